@@ -1,0 +1,61 @@
+Partial Class ValroRio
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents FlowLayoutPanel1 As System.Windows.Forms.FlowLayoutPanel
+    Friend WithEvents FinishBtn As System.Windows.Forms.Button
+    Friend WithEvents NextBtn As System.Windows.Forms.Button
+    Friend WithEvents PreviousBtn As System.Windows.Forms.Button
+    Friend WithEvents MainSetupTabCtl As Infragistics.Win.UltraWinTabControl.UltraTabControl
+    Friend WithEvents UltraTabSharedControlsPage2 As Infragistics.Win.UltraWinTabControl.UltraTabSharedControlsPage
+    Friend WithEvents WelcomeTab As Infragistics.Win.UltraWinTabControl.UltraTabPageControl
+    Friend WithEvents ControllerTab As Infragistics.Win.UltraWinTabControl.UltraTabPageControl
+    Friend WithEvents SourcesTab As Infragistics.Win.UltraWinTabControl.UltraTabPageControl
+    Friend WithEvents ZonesTab As Infragistics.Win.UltraWinTabControl.UltraTabPageControl
+    Friend WithEvents ZoneGroupsTab As Infragistics.Win.UltraWinTabControl.UltraTabPageControl
+    Friend WithEvents AdvancedTab As Infragistics.Win.UltraWinTabControl.UltraTabPageControl
+    Friend WithEvents LicenseTab As Infragistics.Win.UltraWinTabControl.UltraTabPageControl
+    Friend WithEvents SummaryTab As Infragistics.Win.UltraWinTabControl.UltraTabPageControl
+    Friend WithEvents TableLayoutPanel1 As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents ControllerTypePnl As System.Windows.Forms.Panel
+    Friend WithEvents ControllerTypeCB As System.Windows.Forms.ComboBox
+    Friend WithEvents ControllerTypeLbl As System.Windows.Forms.Label
+    Friend WithEvents ControllerUnitsUDC As System.Windows.Forms.NumericUpDown
+    Friend WithEvents ControllerUnitsLbl As System.Windows.Forms.Label
+    Friend WithEvents ControllerSerialPortPnl As System.Windows.Forms.Panel
+    Friend WithEvents ControllerBarixPortTB As System.Windows.Forms.MaskedTextBox
+    Friend WithEvents ControllerCOMPortUDC As System.Windows.Forms.NumericUpDown
+    Friend WithEvents ControllerBarixPortRB As System.Windows.Forms.RadioButton
+    Friend WithEvents ControllerCOMPortRB As System.Windows.Forms.RadioButton
+    Friend WithEvents ControllerSerialPortTypeLbl As System.Windows.Forms.Label
+    Friend WithEvents ControllerNuvoNetAdapterPnl As System.Windows.Forms.Panel
+    Friend WithEvents ControllerNuvoNetAdapterCB As System.Windows.Forms.CheckBox
+    Friend WithEvents ControllerKeypadPnl As System.Windows.Forms.Panel
+    Friend WithEvents ControllerUNOS1andS2RB As System.Windows.Forms.RadioButton
+    Friend WithEvents ControllerUNOS2RB As System.Windows.Forms.RadioButton
+    Friend WithEvents ControllerUNOS1RB As System.Windows.Forms.RadioButton
+    Friend WithEvents Label2 As System.Windows.Forms.Label
+    Friend WithEvents TableLayoutPanel3 As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents SourcesBarixAudioPnl As System.Windows.Forms.Panel
+    Friend WithEvents Label7 As System.Windows.Forms.Label
+    Friend WithEvents SourcesBarixTB As System.Windows.Forms.MaskedTextBox
+    Friend WithEvents SourcesNuvoTunerIDPnl As System.Windows.Forms.Panel
+    Friend WithEvents Label8 As System.Windows.Forms.Label
+    Friend WithEvents SourcesNuvoTunerBRB As System.Windows.Forms.RadioButton
+    Friend WithEvents SourcesNuvoTunerARB As System.Windows.Forms.RadioButton
+    Friend WithEvents SourcesSerialPnl As System.Windows.Forms.Panel
+    Friend WithEvents SourcesBarixPortTB As System.Windows.Forms.MaskedTextBox
+    Friend WithEvents SourcesCOMPortUDC As System.Windows.Forms.NumericUpDown
+    Friend WithEvents SourcesBarixPortRB As System.Windows.Forms.RadioButton
+    Friend WithEvents SourcesCOMPortRB As System.Windows.Forms.RadioButton
+    Friend WithEvents Label9 As System.Windows.Forms.Label
+    Friend WithEvents Label10 As System.Windows.Forms.Label
+    Friend WithEvents TableLayoutPanel6 As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents Label1 As System.Windows.Forms.Label
+    Friend WithEvents TableLayoutPanel7 As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents ZonesLB As System.Windows.Forms.ListBox
+    Friend WithEvents TableLayoutPanel9 As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents Label11 As System.Windows.Forms.Label
+    Friend WithEvents TableLayoutPanel10 As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents TableLayoutPanel11 As System.Windows.Forms.TableLayoutPanel
+
+End Class

@@ -1,0 +1,57 @@
+Partial Class ValroRio
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents EnableSiriusPnl As System.Windows.Forms.Panel
+    Friend WithEvents EnableDABPnl As System.Windows.Forms.Panel
+    Friend WithEvents EnableDABCB As System.Windows.Forms.CheckBox
+    Friend WithEvents ToolTip1 As System.Windows.Forms.ToolTip
+    Friend WithEvents ZonePageVolumeUDC As System.Windows.Forms.NumericUpDown
+    Friend WithEvents Label37 As System.Windows.Forms.Label
+    Friend WithEvents GroupBox8 As System.Windows.Forms.GroupBox
+    Friend WithEvents PageVolumeUseSettingRB As System.Windows.Forms.RadioButton
+    Friend WithEvents PageVolumeUseCurrentRB As System.Windows.Forms.RadioButton
+    Friend WithEvents DemoExplainPnl As System.Windows.Forms.Panel
+    Friend WithEvents OnkyoPnl As System.Windows.Forms.Panel
+    Friend WithEvents Label38 As System.Windows.Forms.Label
+    Friend WithEvents OnkyoTunerRB As System.Windows.Forms.RadioButton
+    Friend WithEvents OnkyoReceiverRB As System.Windows.Forms.RadioButton
+    Friend WithEvents EqSettingsPnl As System.Windows.Forms.Panel
+    Friend WithEvents LoudnessCompensationPnl As System.Windows.Forms.Panel
+    Friend WithEvents UltraTabPageControl1 As Infragistics.Win.UltraWinTabControl.UltraTabPageControl
+    Friend WithEvents MusicServicesTabCtrl As System.Windows.Forms.TabControl
+    Friend WithEvents WMtab As System.Windows.Forms.TabPage
+    Friend WithEvents iTunestab As System.Windows.Forms.TabPage
+    Friend WithEvents iPodtab As System.Windows.Forms.TabPage
+    Friend WithEvents SHOUTcastTab As System.Windows.Forms.TabPage
+    Friend WithEvents RadioTimeTab As System.Windows.Forms.TabPage
+    Friend WithEvents LastFMTab As System.Windows.Forms.TabPage
+    Friend WithEvents MP3tunesTab As System.Windows.Forms.TabPage
+    Friend WithEvents EnableScrobbleIPodCB As System.Windows.Forms.CheckBox
+    Friend WithEvents EnableIPodCB As System.Windows.Forms.CheckBox
+    Friend WithEvents EnableScrobbleITunesCB As System.Windows.Forms.CheckBox
+    Friend WithEvents EnableITunesCB As System.Windows.Forms.CheckBox
+    Friend WithEvents EnableLastFMScrobblingServiceCB As System.Windows.Forms.CheckBox
+    Friend WithEvents EnableLastFMCB As System.Windows.Forms.CheckBox
+    Friend WithEvents EnableScrobbleMP3tunesCB As System.Windows.Forms.CheckBox
+    Friend WithEvents EnableMP3tunesCB As System.Windows.Forms.CheckBox
+    Friend WithEvents EnableScrobbleRadioTimeCB As System.Windows.Forms.CheckBox
+    Friend WithEvents EnableRadioTimeCB As System.Windows.Forms.CheckBox
+    Friend WithEvents EnableScrobbleSHOUTcastCB As System.Windows.Forms.CheckBox
+    Friend WithEvents EnableSHOUTcastCB As System.Windows.Forms.CheckBox
+    Friend WithEvents EnableScrobbleWindowsCB As System.Windows.Forms.CheckBox
+    Friend WithEvents EnableWindowsCB As System.Windows.Forms.CheckBox
+    Friend WithEvents GroupBox10 As System.Windows.Forms.GroupBox
+    Friend WithEvents ITunesMultiLibRB As System.Windows.Forms.RadioButton
+    Friend WithEvents ITunesSingleLibRB As System.Windows.Forms.RadioButton
+    Friend WithEvents ITunesSyncFolderBrowseCMD As System.Windows.Forms.Button
+    Friend WithEvents ITunesSyncFolderTB As System.Windows.Forms.TextBox
+    Friend WithEvents Label62 As System.Windows.Forms.Label
+    Friend WithEvents CustomInternetTab As System.Windows.Forms.TabPage
+    Friend WithEvents EnableScrobbleCustomINetCB As System.Windows.Forms.CheckBox
+    Friend WithEvents EnableCustomINetCB As System.Windows.Forms.CheckBox
+    Friend WithEvents GroupBox12 As System.Windows.Forms.GroupBox
+    Friend WithEvents RadioTimeLatTB As System.Windows.Forms.TextBox
+    Friend WithEvents RadioTimeLongTB As System.Windows.Forms.TextBox
+    Friend WithEvents Label66 As System.Windows.Forms.Label
+    Friend WithEvents Label67 As System.Windows.Forms.Label
+End Class

@@ -1,0 +1,22 @@
+Imports Devices.BaseObjects
+
+Namespace AVMatrixSwitch
+Public Class AVSource_NUVO_SiriusTuner_T2SR
+	Inherits AVSource_NUVO_Tuner
+
+	Public Sub New(ByVal Parent As BaseObject)
+		MyBase.New(Parent, "NUVO Sirius T2SR", "Nuvo Sirius Tuner" & AVSource.InstanceCount)
+		TunerTypesConfigured = Remote.MediaItemTypeEnum.SiriusXMRadio Or Remote.MediaItemTypeEnum.AudioPlayerTuner
+		TunerControls = Remote.TunerCapabilitiesEnum.CanTune Or Remote.TunerCapabilitiesEnum.CanStep Or _
+			Remote.TunerCapabilitiesEnum.CanListPresets Or _
+			 Remote.TunerCapabilitiesEnum.CanGetStationName Or Remote.TunerCapabilitiesEnum.CanGetDescription Or _
+			Remote.TunerCapabilitiesEnum.CanGetModeInfo
+		' Same setup as the DAB model, with the T2SR flag and 57600 baud, but Sirius is enabled
+		' and band selection is left out.
+		EnableSirius(ChangedByEnum.Device) = True
+		isT2SR = True
+		BaudRate.Value = 57600
+	End Sub
+
+End Class
+End Namespace

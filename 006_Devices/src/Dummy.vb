@@ -1,0 +1,6 @@
+''' <summary>
+''' The Form base and designer setup live in Dummy.Designer.vb.
+''' </summary>
+Public Class Dummy
+
+End Class

@@ -1,0 +1,3 @@
+Imports System
+
+<Assembly: CLSCompliant(False)> 

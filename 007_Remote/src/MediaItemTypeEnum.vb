@@ -1,0 +1,19 @@
+Public Enum MediaItemTypeEnum
+    Unknown = 0
+    AM = 1
+    FM = 2
+    WX = 4
+    XM = 8
+    Sirius = 16
+    DAB = 32
+    iNetRadio = 256
+    WM = 4096
+    iPod = 8192
+    iTunes = 16384
+    Other = 32768
+
+    ''' <summary>
+    ''' AllRadio leaves out WX (4); its value works out to 315.
+    ''' </summary>
+    AllRadio = AM Or FM Or XM Or Sirius Or iNetRadio Or DAB
+End Enum

@@ -1,0 +1,82 @@
+Imports System.Drawing
+Imports Remote
+
+Namespace Radio
+    Public Class DefaultRadioImages
+        Private Shared AM_GUID As New Guid
+        Private Shared FM_GUID As New Guid
+        Private Shared DAB_GUID As New Guid
+        Private Shared iNET_GUID As New Guid
+        Private Shared SIRIUS_GUID As New Guid
+        Private Shared XM_GUID As New Guid
+        Private Shared WX_GUID As New Guid
+
+        Private Shared ImagesPath As String
+        ''' <summary>
+        ''' Shared by all callers and used as a folder. "C:\img" gives "C:\img\AM.png". If never
+        ''' set, the name becomes "\AM.png".
+        ''' </summary>
+        Public Shared Property Path() As String
+            Get
+                Return ImagesPath
+            End Get
+            Set(ByVal value As String)
+                ImagesPath = value
+            End Set
+        End Property
+
+        ''' <summary>
+        ''' Each call reads the file again and returns a new Image the caller must dispose. GDI+
+        ''' keeps the file locked until then.
+        ''' </summary>
+        Public Shared Function GetImageByRadioType(ByVal ByRadioType As MediaItemTypeEnum) As Image
+            Dim oTmp As Exception
+            ' Any load failure, such as a missing or unreadable file, is caught here, so the
+            ' caller gets Nothing instead of an exception.
+            Try
+                Select Case ByRadioType
+                    Case MediaItemTypeEnum.AMRadio
+                        Return Image.FromFile(ImagesPath & "\AM.png")
+                    Case MediaItemTypeEnum.FMRadio
+                        Return Image.FromFile(ImagesPath & "\FM.png")
+                    Case MediaItemTypeEnum.FMRadio
+                        Return Image.FromFile(ImagesPath & "\DAB.png")
+                    Case MediaItemTypeEnum.online
+                        Return Image.FromFile(ImagesPath & "\iNET.png")
+                    Case MediaItemTypeEnum.Sirius
+                        Return Image.FromFile(ImagesPath & "\Sirius.png")
+                    Case MediaItemTypeEnum.WX
+                        Return Image.FromFile(ImagesPath & "\WX.png")
+                    Case MediaItemTypeEnum.XM
+                        Return Image.FromFile(ImagesPath & "\XM.png")
+                End Select
+            Catch ex As Exception
+                oTmp = ex
+            End Try
+            Return Nothing
+        End Function
+
+        ''' <summary>
+        ''' Types with no case here return the default Guid.
+        ''' </summary>
+        Public Shared Function GetImageIDByRadioType(ByVal ByRadioType As MediaItemTypeEnum) As System.Guid
+            Select Case ByRadioType
+                Case MediaItemTypeEnum.AMRadio
+                    Return AM_GUID
+                Case MediaItemTypeEnum.FMRadio
+                    Return FM_GUID
+                Case MediaItemTypeEnum.online
+                    Return iNET_GUID
+                Case MediaItemTypeEnum.Sirius
+                    Return SIRIUS_GUID
+                Case MediaItemTypeEnum.WX
+                    Return WX_GUID
+                Case MediaItemTypeEnum.XM
+                    Return XM_GUID
+                Case Else
+                    Return Nothing
+            End Select
+        End Function
+
+    End Class
+End Namespace
