@@ -164,6 +164,8 @@ Public Enum ActivationErrorEnum
     SerialNumberNotActivated
     SerialNumberCannotBeActivated
     Unknown
+    AnySerialNumberNotRequired
+    GeneralServerError
 End Enum
 
 
@@ -179,3 +181,16 @@ Public Enum MediaItemFeaturesEnum
     HiddenSelectable = 4
 End Enum
 #End Region
+
+''' <summary>
+''' One bit per day, from Sunday = 1 to Saturday = 64, the same bits as the matrix's Today().
+''' </summary>
+<Flags()> Public Enum DaysOfWeekEnum
+    Sun = 1
+    Mon = 2
+    Tues = 4
+    Wed = 8
+    Thu = 16
+    Fri = 32
+    Sat = 64
+End Enum

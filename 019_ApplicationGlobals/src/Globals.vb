@@ -92,6 +92,15 @@ Public Module Globals
         AE_Warning = 400
 
         AE_Information = 500
+
+        ' Events named by the part of the program they come from.
+        SoftwareApp = 1000
+        Remote = 1001
+        WCFRemote = 1002
+        MusicService = 1003
+        RadioTimeError = 1004
+        WMLibrary = 1005
+        LanraLorHardwareInfo = 1006
     End Enum
 
     ' App Trace Log ' 

@@ -5,6 +5,8 @@ Public Enum PlayerSettingsEnum
     SupportsGetNextMediaItem = 4
     SupportsGetExtendedMetaData = 8
     ImplementsNativeScrobbling = 16
+    DisplayTitle = 32
+    DisplayArtist = 64
 
     SupportsDisplayProgressInfo = 256    ' If false, system will hide Progress Bar and Track Length NowPlayingInfoEnums
     SupportsPositioningWithinTrack = 512 ' If true, supports ability to seek within current track
@@ -33,6 +35,11 @@ Public Enum PlayerSettingsEnum
     SupportsRepeatMode + _
     SupportsDisplayQueue + _
     SupportsSaveAsPlaylist
+
+    ''' <summary>
+    ''' Stations tuned from presets: one continuous stream with no track moves.
+    ''' </summary>
+    PresetBasedSettings = IsContinuousStream
 End Enum
 
 Public Enum SHOUTcastSortByEnum

@@ -221,14 +221,13 @@ Namespace MusicServices
             ' The flags are combined with +, which gives the same result as Or only while each
             ' listed flag is a distinct bit and none is listed twice.
             PlayerSettings = PlayerSettingsEnum.PresetBasedSettings + _
-                             PlayerSettingsEnum.DisplaySongOrTitle + _
+                             PlayerSettingsEnum.DisplayTitle + _
                              PlayerSettingsEnum.DisplayArtist + _
-                             PlayerSettingsEnum.DisplayProgress + _
-                             PlayerSettingsEnum.DisplayRepeatMode + _
-                             PlayerSettingsEnum.DisplayShuffleMode + _
-                             PlayerSettingsEnum.DisplayFavorite + _
-                             PlayerSettingsEnum.ThumbsUp + _
-                             PlayerSettingsEnum.ThumbsDown
+                             PlayerSettingsEnum.SupportsDisplayProgressInfo + _
+                             PlayerSettingsEnum.SupportsRepeatMode + _
+                             PlayerSettingsEnum.SupportsShuffleMode + _
+                             PlayerSettingsEnum.SupportsFavorites + _
+                             PlayerSettingsEnum.SupportsThumbsUpDown
         End Sub
     End Class
 
@@ -255,11 +254,9 @@ Namespace MusicServices
             PlayerSettings = PlayerSettingsEnum.PresetBasedSettings + _
                              PlayerSettingsEnum.DisplayTitle + _
                              PlayerSettingsEnum.DisplayArtist + _
-                             PlayerSettingsEnum.DisplayProgress + _
-                             PlayerSettingsEnum.Rewind + _
-                             PlayerSettingsEnum.FastForward + _
-                             PlayerSettingsEnum.ThumbsUp + _
-                             PlayerSettingsEnum.ThumbsDown
+                             PlayerSettingsEnum.SupportsDisplayProgressInfo + _
+                             PlayerSettingsEnum.SupportsPositioningWithinTrack + _
+                             PlayerSettingsEnum.SupportsThumbsUpDown
         End Sub
     End Class
 #End Region
