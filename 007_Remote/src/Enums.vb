@@ -113,6 +113,12 @@ Public Enum ControllerTypeEnum
     Russound_ACA_C5
     LanraLorDemo
     ChannelVision_ARIA
+    DeviceProxySourceSetup
+    LanraLorOEM
+    NuvoOEM
+    DigitalMediaPlayer
+    LanraLor_HD
+    LanraLor_STB
 End Enum
 
 ''' <summary>

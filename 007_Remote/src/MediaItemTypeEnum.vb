@@ -11,6 +11,10 @@ Public Enum MediaItemTypeEnum
     iPod = 8192
     iTunes = 16384
     Other = 32768
+    ''' <summary>
+    ''' An item of a music service (Last.fm, SHOUTcast, RadioTime and the like).
+    ''' </summary>
+    MusicService = 131072
 
     ''' <summary>
     ''' AllRadio leaves out WX (4); its value works out to 315.

@@ -26,4 +26,23 @@ Public Enum SourceTypeEnum
 
     BrowserSource = 17
 
+    Analog = 18
+    SPDIF = 19
+    OpticalDrive = 20
+    iPod = 21
+    UPnPMSInputFeed = 22
+
+    ' Tuner model kinds (capability and band tables of AVSource_Tuner); no source is created with them.
+    Tuner_AMFM = 30
+    Tuner_AMFM_RDS = 31
+    Tuner_AMFM_DAB = 32
+    Tuner_AMFM_Sirius = 33
+    Tuner_AMFM_Sirius_2 = 34
+    Tuner_AMFM_Sirius_DAB = 35
+    Tuner_AMFM_Sirius_DAB_2 = 36
+    Tuner_AMFM_XM_Sirius_DAB = 37
+    Tuner_XM = 38
+    Tuner_XM_2 = 39
+    Tuner_Sirius = 40
+
 End Enum

@@ -19,4 +19,12 @@ Public Enum TunerCapabilitiesEnum
     XMOptional = 4096
     SiriusOptional = 8192
     DABOptional = 16384
+    PowerOnOff = 32768
+    TunerStatus = 65536
+    SignalStrengthAvailable = 131072
+    AlwaysLockInStereo = 262144
+    CanGetStationName = 524288
+    CanGetDescription = 1048576
+    CanGetModeInfo = 2097152
+    LookBack = 4194304
 End Enum

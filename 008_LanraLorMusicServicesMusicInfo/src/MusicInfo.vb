@@ -1,5 +1,4 @@
 Imports LanraLor.MusicServices.MusicInfo.MusicPict
-Imports lastfm = Lastfm
 Imports LastFMServices = Lastfm.Services
 Imports System.Xml.Linq
 Imports System.Xml
@@ -43,7 +42,7 @@ Public Class MusicInfo
                             If MusicPict.Height >= MusicPict.Width Then OKFormat = True
                         Case Remote.PictureFormatEnum.Landscape
                             If MusicPict.Width >= MusicPict.Height Then OKFormat = True
-                        Case Remote.PictureFormatEnum.Any
+                        Case Remote.PictureFormatEnum.All
                             OKFormat = True
                     End Select
                     If OKFormat Then

@@ -21,8 +21,8 @@ End Structure
 
 Public Class ShoutCastCacheFile
     Public Header As ShoutCastCFHeader
-    Public Genres() As ShoutCastGenreOnDisk
-    Public Stations() As ShoutCastStationOnDisk
+    Public Genres() As ShoutCastCFGenre
+    Public Stations() As ShoutCastCFStation
 End Class
 
 ''' <summary>

@@ -30,15 +30,20 @@ Public Class AlbumArtworkCache
 
 #Region "Constructor"
     Public Sub New()
-        ' Only the first construction in a process opens the files. FileShare.None means a second
-        ' process trying to open them in the meantime gets an IOException.
-        If AlbumCacheHeader Is Nothing Then
+        ' Only the first construction in a process, or the first after Close, opens the files.
+        ' FileShare.None means a second process trying to open them in the meantime gets an
+        ' IOException.
+        If IndexFile Is Nothing Then
             ' new view
             IndexFile = New FileStream(My.Computer.FileSystem.SpecialDirectories.AllUsersApplicationData + "\AlbumCacheIndex.bin", FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.None)
             ImageFile = New FileStream(My.Computer.FileSystem.SpecialDirectories.AllUsersApplicationData + "\AlbumCacheImages.bin", FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.None)
-            AlbumCacheHeader = New CacheFileHeader
-            AlbumCache = New SortedList
-            ImageFile.SetLength(0)
+            ' The cache saved by the last Close is read back; one that does not match its image
+            ' file is started afresh.
+            If Not LoadCache() Then
+                AlbumCacheHeader = New CacheFileHeader
+                AlbumCache = New SortedList
+                ImageFile.SetLength(0)
+            End If
         End If
     End Sub
 #End Region

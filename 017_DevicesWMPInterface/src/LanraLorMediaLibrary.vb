@@ -2,6 +2,7 @@ Imports System.Xml
 Imports System.Xml.XPath
 Imports System.IO
 Imports ApplicationGlobals
+Imports Devices.WMPInterface.MediaLibrary
 
 ''' <summary>
 ''' Read media library information from lanralor xml files
@@ -47,7 +48,7 @@ Public Class LanraLorMediaLibrary
         End Get
     End Property
 
-    Public ReadOnly Property AlbumID(ByVal MediaObj As Object) As String
+    Public Overrides ReadOnly Property AlbumID(ByVal MediaObj As Object) As String
         Get
             Return CType(MediaObj, LanraLorTrack).AlbumID
         End Get
@@ -165,7 +166,7 @@ Public Class LanraLorMediaLibrary
         ' does not depend on the tracks and is read from the shared Artwork folder.
         processXmlLibraryFile(XmlFilePath, XmlLibType)
         ProcessXmlArtworkFile()
-        CreateMediaLibrary(Remote.MediaItemTypeEnum.LanraLor)
+        CreateMediaLibrary(Remote.MediaItemTypeEnum.iTunes)
     End Sub
 
     ''' <summary>
@@ -224,7 +225,7 @@ Public Class LanraLorMediaLibrary
         End If
         ' This runs even when there is no sync folder, so the result is an empty library
         ' rather than a failure.
-        CreateMediaLibrary(Remote.MediaItemTypeEnum.LanraLor)
+        CreateMediaLibrary(Remote.MediaItemTypeEnum.iTunes)
     End Sub
 
     Public Sub ProcessXmlArtworkFile()
@@ -559,7 +560,7 @@ Public Class LanraLorMediaLibrary
 
     Public Overrides ReadOnly Property Type() As Remote.MediaItemTypeEnum
         Get
-            Return Remote.MediaItemTypeEnum.LanraLor
+            Return Remote.MediaItemTypeEnum.iTunes
         End Get
     End Property
 

@@ -1,8 +1,8 @@
-Imports Devices.MediaLibrary
+Imports Devices.WMPInterface.MediaLibrary
 Imports Remote
 Imports SharePodLib
-Imports Interop.iTunesLib
-Imports Interop.WMPLib
+Imports iTunesLib
+Imports WMPLib
 
 ''' <summary>
 ''' In-memory playlist. It stores the LanraLorTrack unwrapped from each LanraLorMediaItem, not the
@@ -10,9 +10,14 @@ Imports Interop.WMPLib
 ''' </summary>
 Public Class LanraLorPlaylist
     Inherits PlaylistBase
-    Private Tracks As New ArrayList
+    Friend Tracks As New ArrayList
     Private PlaylistName As String
     Private _IsSynchronized As Boolean = False
+
+    ''' <summary>
+    ''' Name of the library file the playlist was read from.
+    ''' </summary>
+    Public Property LibraryName As String
 
     Public Sub New(ByVal Name As String)
         MyBase.New()
@@ -135,7 +140,7 @@ Public Class LanraLorPlaylist
     End Property
     Public Overrides ReadOnly Property Type() As MediaItemTypeEnum
         Get
-            Return MediaItemTypeEnum.LanraLorPlaylist
+            Return MediaItemTypeEnum.iTunes
         End Get
     End Property
 

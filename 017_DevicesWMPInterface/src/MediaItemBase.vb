@@ -656,7 +656,7 @@ Public Class MusicServiceStreamItem2 : Inherits MediaItemTrack
     Overrides Property Type() As Remote.MediaItemTypeEnum
         Get
             ' The type is fixed and assignments are discarded.
-            Return Remote.MediaItemTypeEnum.MusicServiceTrack
+            Return Remote.MediaItemTypeEnum.MusicService
         End Get
         Set(ByVal value As Remote.MediaItemTypeEnum)
 
@@ -702,6 +702,12 @@ Public Class ITMediaItem : Inherits MediaItemTrack
 
 
     Private _Item As iTunesLib.IITTrack, _ID As iTunesMediaID
+
+    Public Sub New(ByVal LibID As String, ByVal MediaObj As iTunesLib.IITTrack)
+        MyBase.New(LibID)
+        _Item = MediaObj
+        _ID = New iTunesMediaID(MediaObj)
+    End Sub
 
     Overrides Property Album() As String
         Get
@@ -907,7 +913,7 @@ Public Class ITMediaItem : Inherits MediaItemTrack
 
     Overrides Property Type() As Remote.MediaItemTypeEnum
         Get
-            Return Remote.MediaItemTypeEnum.ITunesAudioFile
+            Return Remote.MediaItemTypeEnum.iTunes
         End Get
         Set(ByVal value As Remote.MediaItemTypeEnum)
 
@@ -1102,7 +1108,7 @@ Public Class iPodMediaItem : Inherits MediaItemTrack
 
     Overrides Property Type() As Remote.MediaItemTypeEnum
         Get
-            Return Remote.MediaItemTypeEnum.IPodFile
+            Return Remote.MediaItemTypeEnum.iPod
         End Get
         Set(ByVal value As Remote.MediaItemTypeEnum)
 

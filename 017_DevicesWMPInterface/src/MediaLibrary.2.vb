@@ -343,12 +343,12 @@ Public Class MediaLibrary
 
     Public Shared Sub RefreshMediaLibrary(ByVal Type As Remote.MediaItemTypeEnum, ByVal LibID As String, ByVal LibEnabled As Boolean)
         Select Case Type
-            Case Remote.MediaItemTypeEnum.iTunesType
+            Case Remote.MediaItemTypeEnum.iTunes
                 ' iTunes is rebuilt rather than refreshed in place, and LibID is ignored, so every
                 ' iTunes entry is removed and recreated with LibEnabled.
-                RemoveMediaLibrary(Remote.MediaItemTypeEnum.iTunesType)
-                CreateMediaLibraryByType(Remote.MediaItemTypeEnum.iTunesType, LibEnabled)
-            Case Remote.MediaItemTypeEnum.iPodType
+                RemoveMediaLibrary(Remote.MediaItemTypeEnum.iTunes)
+                CreateMediaLibraryByType(Remote.MediaItemTypeEnum.iTunes, LibEnabled)
+            Case Remote.MediaItemTypeEnum.iPod
                 CreateMediaLibraryByType(Type, LibID, LibEnabled)
             Case Else
                 ' For other types only the first matching entry is refreshed, and its definition
@@ -369,10 +369,10 @@ Public Class MediaLibrary
     ''' </summary>
     Public Shared Sub Close(ByVal type As Remote.MediaItemTypeEnum)
         Select Case type
-            Case Remote.MediaItemTypeEnum.iPodType
-                RemoveMediaLibrary(Remote.MediaItemTypeEnum.iPodType)
-            Case Remote.MediaItemTypeEnum.iTunesType
-            Case Remote.MediaItemTypeEnum.WindowsMediaType
+            Case Remote.MediaItemTypeEnum.iPod
+                RemoveMediaLibrary(Remote.MediaItemTypeEnum.iPod)
+            Case Remote.MediaItemTypeEnum.iTunes
+            Case Remote.MediaItemTypeEnum.WM
 
             End Select
 
@@ -454,7 +454,7 @@ Public Class MediaLibrary
 
     Private Shared Sub CreateMediaLibraryByType(ByVal Type As Remote.MediaItemTypeEnum, ByVal LibID As String, ByVal LibEnabled As Boolean)
         Select Case Type
-            Case Remote.MediaItemTypeEnum.iTunesType
+            Case Remote.MediaItemTypeEnum.iTunes
                 LanraLor.AppStatusNotification.NotifyAppStatus.Update("Building iTunes Media Library", 0)
                 Dim L As MediaLibraryDefinition = Nothing
                 Dim libCollection As ArrayList = LanraLorMediaLibrary.GetLibraryCollection("iTunes")
@@ -465,11 +465,11 @@ Public Class MediaLibrary
                     ' iTunes libraries; otherwise each library gets its own entry under its own
                     ' ID.
                     If _LanraLorSyncAggregate Then
-                        L = New MediaLibraryDefinition(iTunesLibraryID, Remote.MusicServices.PlayerSettingsEnum.DefaultSettings)
+                        L = New MediaLibraryDefinition(iTunesLibraryID, Remote.MusicServices.PlayerSettingsEnum.DiscBasedSettings)
                         With L
                             .Library = New LanraLorMediaLibrary
                             .LibraryName = "iTunes Music"
-                            .LibraryType = Remote.MediaItemTypeEnum.iTunesType
+                            .LibraryType = Remote.MediaItemTypeEnum.iTunes
                             .Enabled = LibEnabled
                             .GroupName = "Disc Music"
                         End With
@@ -482,12 +482,12 @@ Public Class MediaLibrary
                         RaiseEvent NotifyMediaLibraryChanged(L, MediaLibraryChangeReasonEnum.LibraryAdded)
                     Else
                         For Each libInfo As LanraLorMediaLibraryInfo In libCollection
-                            L = New MediaLibraryDefinition(libInfo.ID, Remote.MusicServices.PlayerSettingsEnum.DefaultSettings)
+                            L = New MediaLibraryDefinition(libInfo.ID, Remote.MusicServices.PlayerSettingsEnum.DiscBasedSettings)
                             With L
                                 .Library = New LanraLorMediaLibrary
                                 .LibraryID = libInfo.ID
                                 .LibraryName = libInfo.Name
-                                .LibraryType = Remote.MediaItemTypeEnum.iTunesType
+                                .LibraryType = Remote.MediaItemTypeEnum.iTunes
                                 .Enabled = LibEnabled
                                 .GroupName = "Disc Music"
                             End With
@@ -499,13 +499,13 @@ Public Class MediaLibrary
                     End If
                 End If
                 LanraLor.AppStatusNotification.NotifyAppStatus.Update("Completed Building iTunes Media Library", 100)
-            Case Remote.MediaItemTypeEnum.WindowsMediaType
+            Case Remote.MediaItemTypeEnum.WM
                 LanraLor.AppStatusNotification.NotifyAppStatus.Update("Building Windows Media Library", 0)
-                Dim L As MediaLibraryDefinition = New MediaLibraryDefinition(WindowsLibraryID, Remote.MusicServices.PlayerSettingsEnum.DefaultSettings)
+                Dim L As MediaLibraryDefinition = New MediaLibraryDefinition(WindowsLibraryID, Remote.MusicServices.PlayerSettingsEnum.DiscBasedSettings)
                 With L
                     .Library = New WMMediaLibrary
                     .LibraryName = "Windows Music"
-                    .LibraryType = Remote.MediaItemTypeEnum.WindowsMediaType
+                    .LibraryType = Remote.MediaItemTypeEnum.WM
                     .Enabled = LibEnabled
                     .GroupName = "Disc Music"
                 End With
@@ -513,16 +513,16 @@ Public Class MediaLibrary
                 L.Library.BuildMediaLibrary(Nothing)
                 RaiseEvent NotifyMediaLibraryChanged(L, MediaLibraryChangeReasonEnum.LibraryAdded)
                 LanraLor.AppStatusNotification.NotifyAppStatus.Update("Completed Building Windows Media Library", 100)
-            Case Remote.MediaItemTypeEnum.iPodType
+            Case Remote.MediaItemTypeEnum.iPod
                 ' An iPod entry needs the device ID, so a Nothing LibID builds nothing and reports
                 ' no status.
                 If Not LibID Is Nothing Then
                     LanraLor.AppStatusNotification.NotifyAppStatus.Update("Building iPod Media Library", 0)
-                    Dim L As MediaLibraryDefinition = New MediaLibraryDefinition(LibID, Remote.MusicServices.PlayerSettingsEnum.DefaultSettings)
+                    Dim L As MediaLibraryDefinition = New MediaLibraryDefinition(LibID, Remote.MusicServices.PlayerSettingsEnum.DiscBasedSettings)
                     With L
                         .Library = New iPodMediaLibrary(LibID)
                         .LibraryName = "iPod Music"
-                        .LibraryType = Remote.MediaItemTypeEnum.iPodType
+                        .LibraryType = Remote.MediaItemTypeEnum.iPod
                         .Enabled = LibEnabled
                         .GroupName = "iPod Music"
                     End With

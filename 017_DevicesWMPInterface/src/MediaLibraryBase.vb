@@ -80,7 +80,11 @@ Public MustInherit Class MediaLibraryBase
         Dim Drive As String = Left(path, 2)
 
         ' The status code is not read; the constructor treats an empty buffer as no mapping.
-        WNetGetConnection(Drive, UNCNameBuff, buff)
+        ' Where Windows' mpr.dll is absent no drive is mapped.
+        Try
+            WNetGetConnection(Drive, UNCNameBuff, buff)
+        Catch ex As DllNotFoundException
+        End Try
         Return UNCNameBuff.ToString
     End Function
 
@@ -574,7 +578,7 @@ Public MustInherit Class MediaLibraryBase
             ' we reach the start of our page
 
             Select Case view
-                Case MediaViews.Albums, _
+                Case MediaViews.ByAlbum, _
                 MediaViews.VideoAlbums, _
                 MediaViews.VideoMovies
                     ' An unrecognised view leaves EndIndex at 0 and reaches the Case Else
@@ -582,9 +586,9 @@ Public MustInherit Class MediaLibraryBase
                     EndIndex = AlbumList.Count - 1
                 Case MediaViews.All
                     EndIndex = Me.MediaItemCount - 1
-                Case MediaViews.Artists
+                Case MediaViews.ByArtist
                     EndIndex = ArtistList.Count - 1
-                Case MediaViews.Genres
+                Case MediaViews.ByGenre
                     EndIndex = GenreList.Count - 1
             End Select
 
@@ -611,7 +615,7 @@ Public MustInherit Class MediaLibraryBase
 
                     Return GetMediaLibraryObjects2
 
-                Case MediaViews.Albums, _
+                Case MediaViews.ByAlbum, _
                      MediaViews.VideoAlbums, _
                      MediaViews.VideoMovies
                     If Not StartWithChar Is Nothing Then
@@ -704,7 +708,7 @@ Public MustInherit Class MediaLibraryBase
 
                     Return GetMediaLibraryObjects2
 
-                Case MediaViews.Artists
+                Case MediaViews.ByArtist
                     If Not StartWithChar Is Nothing Then
                         ' Skip over any leading non-ascii characters
                         ' All of the non-ascii chars have values that are less than "A"
@@ -757,7 +761,7 @@ Public MustInherit Class MediaLibraryBase
 
                     Return GetMediaLibraryObjects2
 
-                Case MediaViews.Genres
+                Case MediaViews.ByGenre
                     If Not StartWithChar Is Nothing Then
                         ' Skip over any leading non-ascii characters
                         ' All of the non-ascii chars have values that are less than "A"
@@ -864,7 +868,7 @@ Public MustInherit Class MediaLibraryBase
                                 ' Compared case-sensitively against the raw Artists value. The
                                 ' filter must therefore read "The Beatles", not the "Beatles,
                                 ' The" form used as ArtistList keys.
-                                If ArtistFilter.CompareTo(Artists(GetMediaLibraryObjects(i))) <> 0 Then
+                                If ArtistFilter.CompareTo(Artists(GetMediaLibraryObjects.Item(i))) <> 0 Then
                                     ' Remove items not from this artist
                                     GetMediaLibraryObjects.RemoveAt(i)
                                 Else
@@ -877,7 +881,7 @@ Public MustInherit Class MediaLibraryBase
                         If Not GenreFilter Is Nothing Then
                             i = 0
                             While i < GetMediaLibraryObjects.Count
-                                If GenreFilter.CompareTo(Genre(GetMediaLibraryObjects(i))) <> 0 Then
+                                If GenreFilter.CompareTo(Genre(GetMediaLibraryObjects.Item(i))) <> 0 Then
                                     ' Remove items not from this genre
                                     GetMediaLibraryObjects.RemoveAt(i)
                                 Else
@@ -910,7 +914,7 @@ Public MustInherit Class MediaLibraryBase
                             End If
                         Next
                     End If
-                Case MediaViews.Albums, MediaViews.VideoAlbums, MediaViews.VideoMovies
+                Case MediaViews.ByAlbum, MediaViews.VideoAlbums, MediaViews.VideoMovies
                     If (SearchFilter Is Nothing) And (ArtistFilter Is Nothing) And (GenreFilter Is Nothing) Then
                         If AlbumFilter Is Nothing Then
                             For Each album In AlbumList.GetValueList()
@@ -957,7 +961,7 @@ Public MustInherit Class MediaLibraryBase
                         Next
                     End If
 
-                Case MediaViews.Artists
+                Case MediaViews.ByArtist
 
                     If ArtistFilter Is Nothing Then
                         For i = 0 To Me.ArtistList.Count - 1
@@ -974,7 +978,7 @@ Public MustInherit Class MediaLibraryBase
                         Next
                     End If
 
-                Case MediaViews.Genres
+                Case MediaViews.ByGenre
 
                     If GenreFilter Is Nothing Then
                         For i = 0 To Me.GenreList.Count - 1
@@ -1024,15 +1028,15 @@ Public MustInherit Class MediaLibraryBase
             ' Only the names for the searched attributes are set. The others stay Nothing for
             ' the whole scan, which turns their checks below off.
             Select Case SearchIn
-                Case SearchByAttributeEnum.All
+                Case SearchByAttributeEnum.SearchAll
                     SongName = SearchInfo.TitleNames(i)
                     AlbumName = SearchInfo.AlbumNames(i)
                     ArtistName = SearchInfo.ArtistNames(i)
-                Case SearchByAttributeEnum.Album
+                Case SearchByAttributeEnum.SearchAlbums
                     AlbumName = SearchInfo.AlbumNames(i)
-                Case SearchByAttributeEnum.Artist
+                Case SearchByAttributeEnum.SearchArtists
                     ArtistName = SearchInfo.ArtistNames(i)
-                Case SearchByAttributeEnum.Song
+                Case SearchByAttributeEnum.SearchTitles
                     SongName = SearchInfo.TitleNames(i)
             End Select
 

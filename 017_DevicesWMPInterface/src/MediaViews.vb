@@ -46,4 +46,8 @@ Public Enum MediaViews
     Tuner_ByFavorites = &H8000000       '  0x08000000 - Applies to iTunes AND VMR
     Tuner_Station = &H10000000          '  0x10000000 - Applies to iTunes AND VMR
 
+    'Video libraries, listed like albums
+    VideoAlbums = &H20000000
+    VideoMovies = &H40000000
+
 End Enum

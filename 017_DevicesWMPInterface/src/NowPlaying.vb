@@ -1,6 +1,6 @@
 Imports System.Collections.Generic
 Imports Devices.WMPInterface.WMMediaItem
-Imports CybevioWrapper
+Imports Devices.WMPInterface
 Imports Remote
 
 ''' <summary>
@@ -62,7 +62,7 @@ Public Class NowPlaying
     Public Function GetMetaDataFromStream() As Boolean
         If _PlayingList.Count > 0 Then
             Dim pi As NowPlayingItem = DirectCast(_PlayingList(0), NowPlayingItem)
-            Dim mlDef As MediaLibrary.MediaLibraryModuleInfo = MediaLibrary.GetMediaLibraryDefinitionByID(pi.LibID)
+            Dim mlDef As MediaLibraryDefinition = MediaLibrary.GetMediaLibraryDefinitionByID(pi.LibID)
             Return mlDef.GetMetaDataFromStream
         End If
         Return True
@@ -86,20 +86,21 @@ Public Class NowPlaying
     End Function
 
     ''' <summary>
-    ''' Builds a new wrapper on every call. MediaObj must match Type: IWMPMedia3 for mtComputer,
-    ''' an iTunesDB Track for mtPhone, and a String key for mtDevice. Any other Type throws.
+    ''' Builds a new wrapper on every call. MediaObj must match Type: IWMPMedia3 for WM, a
+    ''' LanraLorTrack for iTunes, an iTunesDB Track for iPod, and a String key for MusicService.
+    ''' Any other Type throws.
     ''' </summary>
     Public Function GetNowPlayingItem(ByVal index As Integer, ByVal ForceRefresh As Boolean) As MediaItemTrackOrStream
         If index >= 0 And index < _PlayingList.Count Then
             Dim pi As NowPlayingItem = DirectCast(_PlayingList(index), NowPlayingItem)
             Select Case pi.Type
-                Case MediaItemTypeEnum.mtStream
-                    Return New Devices.LanraLorMediaItem(pi.LibID, DirectCast(_PlayingList(index), NowPlayingItem).MediaObj)
-                Case MediaItemTypeEnum.mtComputer
+                Case MediaItemTypeEnum.iTunes
+                    Return New LanraLorMediaItem(pi.LibID, DirectCast(_PlayingList(index), NowPlayingItem).MediaObj)
+                Case MediaItemTypeEnum.WM
                     Return New WMMediaItem(pi.LibID, DirectCast(DirectCast(_PlayingList(index), NowPlayingItem).MediaObj, WMPLib.IWMPMedia3))
-                Case MediaItemTypeEnum.mtPhone
+                Case MediaItemTypeEnum.iPod
                     Return New iPodMediaItem(pi.LibID, DirectCast(DirectCast(_PlayingList(index), NowPlayingItem).MediaObj, SharePodLib.Parsers.iTunesDB.Track))
-                Case MediaItemTypeEnum.mtDevice
+                Case MediaItemTypeEnum.MusicService
                     Return MediaLibrary.GetMediaItem(pi.LibID, CStr(DirectCast(_PlayingList(index), NowPlayingItem).MediaObj), ForceRefresh)
                 Case Else
                     Throw New System.Exception(" Invlaid Type in GetNowPlayingItem(index as Integer)")

@@ -55,7 +55,7 @@ Public Class WMPlaylistCollection
             myPlaylists.Clear()
 
             If _Player IsNot Nothing Then
-                Dim playlists As WMPLib.IWMPPlaylistArray
+                Dim playlists As WMPLib.IWMPPlaylist
                 _UnfilteredPlaylists = New ArrayList
                 playlists = _Player.mediaCollection.getByAttribute("MediaType", "Playlist")
 
@@ -189,7 +189,7 @@ Module WMPHelper
 
     Public Sub DisplayMediaPlayerError(ByVal player As WMPLib.WindowsMediaPlayer)
         ApplicationGlobals.Globals.glbAppTracer.TraceEvent(TraceEventType.Error, 200, "Error Count: " & player.Error.errorCount)
-        For i As Integer = 0 To player.errorCount - 1
+        For i As Integer = 0 To player.Error.errorCount - 1
             ApplicationGlobals.Globals.glbAppTracer.TraceEvent(TraceEventType.Error, 200, CType(player.Error(i), String))
         Next
         ApplicationGlobals.Globals.glbAppTracer.TraceEvent(TraceEventType.Error, 200, "WMP Error Reporting Completed")

@@ -293,9 +293,9 @@ Public Class WMMediaItem
 
     Public Overrides Property Type() As MediaItemTypeEnum
         Get
-            ' Always mtComputer, which matches the branch in NowPlaying.GetNowPlayingItem that
+            ' Always WM, which matches the branch in NowPlaying.GetNowPlayingItem that
             ' builds this class.
-            Return MediaItemTypeEnum.mtComputer
+            Return MediaItemTypeEnum.WM
         End Get
         Set(ByVal Value As MediaItemTypeEnum)
             'this will never be used

@@ -1,6 +1,5 @@
 Imports System.IO
 Imports Remote
-Imports Remote.MediaLibrary
 Imports System.Drawing
 Imports System.Xml
 
@@ -96,7 +95,7 @@ Partial Public Class WMMediaLibrary
                 _PlayList = _Player.mediaCollection.getByAttribute("MediaType", "Audio")
 
                 ' This fills AlbumList, so the cover caching below must come after it.
-                CreateMediaLibrary(Remote.MediaItemTypeEnum.Music)
+                CreateMediaLibrary(Remote.MediaItemTypeEnum.WM)
                 ' Now Make sure that all the current album covers are cached
                 For Each ai As AlbumInfo In AlbumList.GetValueList()
                     AddAlbumToCache(ai)
@@ -119,7 +118,7 @@ Partial Public Class WMMediaLibrary
             If Not _Library Is Nothing Then
                 _PlayList = _Player.mediaCollection.getByAttribute("MediaType", "Audio")
 
-                CreateMediaLibrary(Remote.MediaItemTypeEnum.Music)
+                CreateMediaLibrary(Remote.MediaItemTypeEnum.WM)
                 ' Now Make sure that all the current album covers are cached
                 For Each ai As AlbumInfo In AlbumList.GetValueList()
                     AddAlbumToCache(ai)
@@ -322,7 +321,7 @@ Partial Public Class WMMediaLibrary
     End Function
 
     Protected Friend _PlaylistCollection As WMPlaylistCollection
-    Public Overrides ReadOnly Property PlaylistCollection() As Remote.PlaylistCollectionBase
+    Public Overrides ReadOnly Property PlaylistCollection() As PlaylistCollectionBase
         Get
             Return _PlaylistCollection
         End Get
@@ -503,7 +502,7 @@ Partial Public Class WMMediaLibrary
 
     Public Overrides ReadOnly Property Type() As Remote.MediaItemTypeEnum
         Get
-            Return MediaItemTypeEnum.Music
+            Return MediaItemTypeEnum.WM
         End Get
     End Property
 

@@ -15,7 +15,7 @@ Public Class WMPlaylist
 
     'Constructor:Begin------------------------------------------------------------------------------------------------------------------------
     Private Shared WithEvents _Player As WMPLib.WindowsMediaPlayer = New WMPLib.WindowsMediaPlayerClass()
-    Private _PlayList As WMPLib.IWMPPlaylist
+    Friend _PlayList As WMPLib.IWMPPlaylist
     Public Sub New(ByVal playlist As WMPLib.IWMPPlaylist)
         _PlayList = playlist
     End Sub
@@ -23,7 +23,7 @@ Public Class WMPlaylist
 
     Public Overrides ReadOnly Property Type() As Remote.MediaItemTypeEnum
         Get
-            Return Remote.MediaItemTypeEnum.WMPPlaylistObjType
+            Return Remote.MediaItemTypeEnum.WM
         End Get
     End Property
 

@@ -2,9 +2,9 @@ Imports Devices.iPod
 Imports SharePodLib
 Imports Remote
 Imports System.Xml
-Imports Interop.WMPLib
-Imports Interop.iTunesLib
-Imports Devices.MediaLibrary.Artwork
+Imports WMPLib
+Imports iTunesLib
+Imports Devices.WMPInterface.MediaLibrary
 Imports System.IO
 Imports System.Drawing
 Imports ApplicationGlobals.Globals
@@ -14,7 +14,7 @@ Imports ApplicationGlobals.Globals
 ''' </summary>
 Public Class iPodMediaLibrary
     Inherits MediaLibraryBase
-    Private iPod As iPodDevice
+    Friend iPod As SharePodLib.IPod
     Private iPodLibraryID As String
     Private plc As iPodPlaylistCollection
     Private iPodName As String
@@ -47,9 +47,9 @@ Public Class iPodMediaLibrary
             If iPod IsNot Nothing Then
                 ' Only these three families count; for them Location returns the stored file path
                 ' without a drive letter.
-                If iPod.DeviceInfo.Family = iPodConnector.iPodFamily.iPhone Or _
-                    iPod.DeviceInfo.Family = iPodConnector.iPodFamily.iTouch_1G Or _
-                    iPod.DeviceInfo.Family = iPodConnector.iPodFamily.iTouch_2G Then
+                If iPod.DeviceInfo.Family = SharePodLib.FamilyEnum.iPhone3G Or _
+                    iPod.DeviceInfo.Family = SharePodLib.FamilyEnum.iPhoneiPodTouch Or _
+                    iPod.DeviceInfo.Family = SharePodLib.FamilyEnum.iPhoneiPodTouch3G Then
                     Return True
                 End If
             End If
@@ -153,7 +153,7 @@ Public Class iPodMediaLibrary
                 ' afterwards because it walks the AlbumList filled by CreateMediaLibrary.
                 plc = New iPodPlaylistCollection(Me)
                 iPodName = plc.iPodName
-                CreateMediaLibrary(MediaItemTypeEnum.Track)
+                CreateMediaLibrary(MediaItemTypeEnum.iPod)
                 For Each ai As AlbumInfo In AlbumList.GetValueList()
                     AddAlbumToCache(ai)
                 Next
@@ -170,7 +170,7 @@ Public Class iPodMediaLibrary
     ''' </summary>
     Private Sub AddAlbumToCache(ByVal ai As AlbumInfo)
         If ai.ArtworkID.Length > 0 Then
-            If Cache.isArtworkInCache(ai.ArtworkID) = ArtworkCacheStatus.NotAvailable Then
+            If Artwork.Cache.isArtworkInCache(ai.ArtworkID) = ArtworkCacheStatus.NotAvailable Then
                 'Try to load the image from the iPod Cache
                 Dim MaxSize As Integer
                 Dim MaxIndex As Integer
@@ -194,7 +194,7 @@ Public Class iPodMediaLibrary
                             Dim imageContent(m.Length - 1) As Byte
                             m.Position = 0
                             m.Read(imageContent, 0, m.Length)
-                            Cache.AddArtworkToCache(ai.ArtworkID, imageContent, ArtworkSourceEnum.FromiPod, ArtworkTypeEnum.JPEG, img.Height, img.Width, False)
+                            Artwork.Cache.AddArtworkToCache(ai.ArtworkID, imageContent, ArtworkSourceEnum.FromiPod, ArtworkTypeEnum.JPEG, img.Height, img.Width, False)
                             img.Dispose()
                             ' The loop stops after the first song with artwork, so MaxSize and
                             ' MaxIndex are only ever set from one track.
@@ -318,7 +318,7 @@ Public Class iPodMediaLibrary
 
     Public Overrides ReadOnly Property Type() As MediaItemTypeEnum
         Get
-            Return MediaItemTypeEnum.Track
+            Return MediaItemTypeEnum.iPod
         End Get
     End Property
 

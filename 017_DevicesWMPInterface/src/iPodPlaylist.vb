@@ -192,7 +192,7 @@ Public Class iPodPlaylist
 
     Public Overrides ReadOnly Property Type() As Remote.MediaItemTypeEnum
         Get
-            Return Remote.MediaItemTypeEnum.iPodPlaylist
+            Return Remote.MediaItemTypeEnum.iPod
         End Get
     End Property
 

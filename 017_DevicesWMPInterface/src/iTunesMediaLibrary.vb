@@ -60,7 +60,7 @@ Public Class iTunesMediaLibrary
         _PlaylistCollection = New iTunesPlaylistCollection
         ' Without a library playlist the base library is not populated.
         If Not _iTunesMediaLibrary Is Nothing Then
-            CreateMediaLibrary(Remote.MediaItemTypeEnum.iTunesMediaItem)
+            CreateMediaLibrary(Remote.MediaItemTypeEnum.iTunes)
         End If
     End Sub
 
@@ -75,7 +75,7 @@ Public Class iTunesMediaLibrary
             Dim i As Integer
             Dim sl As New SortedList
             Select Case view
-                Case MediaViews.Tracks
+                Case MediaViews.All
                     ' An album filter takes precedence. Artist and genre filters then narrow
                     ' its results. Without an album filter, only one of artist or genre is
                     ' applied.
@@ -150,7 +150,7 @@ Public Class iTunesMediaLibrary
 
                     End If
                     Return sl
-                Case MediaViews.Albums
+                Case MediaViews.ByAlbum
                     If SearchFilter Is Nothing And ArtistFilter Is Nothing And GenreFilter Is Nothing Then Return Me.AlbumList
                     Dim ae As IDictionaryEnumerator = Me.AlbumList.GetEnumerator
                     While ae.MoveNext
@@ -187,7 +187,7 @@ Public Class iTunesMediaLibrary
                     End While
 
                     Return sl
-                Case MediaViews.Artists
+                Case MediaViews.ByArtist
                     If SearchFilter Is Nothing Then
                         Return Me.ArtistList
                     Else
@@ -199,8 +199,8 @@ Public Class iTunesMediaLibrary
                     End If
                 ' Playlists and other have no branch of their own, so they reach the final
                 ' Return Nothing.
-                Case MediaViews.Playlists
-                Case MediaViews.Genres
+                Case MediaViews.MyPlaylists
+                Case MediaViews.ByGenre
                     If SearchFilter Is Nothing Then
                         Return Me.GenreList
                     Else
@@ -210,7 +210,7 @@ Public Class iTunesMediaLibrary
                         Next
                         Return sl
                     End If
-                Case MediaViews.other
+                Case MediaViews.Unknown
                 Case Else
                     ' This is caught below, so the caller sees Nothing rather than the
                     ' exception.
@@ -349,7 +349,7 @@ Public Class iTunesMediaLibrary
     End Property
     Public Overrides ReadOnly Property Type() As Remote.MediaItemTypeEnum
         Get
-            Return Remote.MediaItemTypeEnum.iTunesMediaItem
+            Return Remote.MediaItemTypeEnum.iTunes
         End Get
     End Property
     ''' <summary>

@@ -20,7 +20,7 @@ Public Class iTunesPlaylist
         _iPlayList = pl
     End Sub
 
-    Public ReadOnly Property GetIITPlaylist() As iTunesLib.IITPlaylistCollection
+    Public ReadOnly Property GetIITPlaylist() As iTunesLib.IITUserPlaylist
         Get
             Return _iPlayList
         End Get
@@ -28,7 +28,7 @@ Public Class iTunesPlaylist
 
     Public Overrides ReadOnly Property Type() As Remote.MediaItemTypeEnum
         Get
-            Return Remote.MediaItemTypeEnum.UserplaylistObjType
+            Return Remote.MediaItemTypeEnum.iTunes
         End Get
     End Property
 
@@ -152,10 +152,10 @@ Public Class iTunesPlaylist
     Public Overrides Property Item(ByVal index As Integer) As Object
         Get
             'ID list is 0 based, playlist is 1 based
-            If (index < 1) Or (index > _iPlayList.count) Then
+            If (index < 1) Or (index > _iPlayList.Tracks.Count) Then
                 Throw New ArgumentOutOfRangeException(CStr(index))
             End If
-            Return _iPlayList.Item(index)
+            Return _iPlayList.Tracks.Item(index)
         End Get
         Set(ByVal Value As Object)
             Throw New NotSupportedException("Cannot set a Media Item using this function.  Call insert or add instead")
@@ -180,7 +180,7 @@ Public Class iTunesPlaylist
 
     Public Overrides Sub RemoveAt(ByVal index As Integer)
         'ID list is 0 based, playlist is 1 based
-        If (index < 1) Or (index > _iPlayList.count) Then
+        If (index < 1) Or (index > _iPlayList.Tracks.Count) Then
             Throw New ArgumentOutOfRangeException(CStr(index))
         End If
         _iPlayList.Tracks.Item(index).Delete()

@@ -86,6 +86,15 @@ Namespace Bitwise
 #Region "BCX List"
 
     ''' <summary>
+    ''' One macro of a BCX program: its index in the program and its name.
+    ''' </summary>
+    <Serializable()> _
+    Public Class BCXMacro
+        Public Index As Integer
+        Public Name As String
+    End Class
+
+    ''' <summary>
     ''' Name and MACAddress are plain pass-through properties. XML serialization writes them like
     ''' the public fields. Binary serialization stores the private fields _Name and _MACAddress
     ''' instead, so renaming those breaks data saved earlier.

@@ -77,7 +77,7 @@ Namespace MusicServices
                         Where ts.<band>.Value.StartsWith("AM", StringComparison.CurrentCultureIgnoreCase) Or ts.<band>.Value.StartsWith("FM", StringComparison.CurrentCultureIgnoreCase)
                         Select New RadioStation With {
                             .Description = String.Format("{1} {0} ({2}) {3}", ts.<band>.Value, ts.<frequency>.Value, ts.<call_sign>.Value, ts.<slogan>.Value).Trim(" "c),
-                            .RadioType = IIf(ts.<band>.Value.StartsWith("AM", StringComparison.CurrentCultureIgnoreCase), Remote.MediaItemTypeEnum.RadioAM, Remote.MediaItemTypeEnum.RadioFM),
+                            .RadioType = IIf(ts.<band>.Value.StartsWith("AM", StringComparison.CurrentCultureIgnoreCase), Remote.MediaItemTypeEnum.AM, Remote.MediaItemTypeEnum.FM),
                             .Local = True,
                             .Setting = ts.<frequency>.Value,
                             .Category = LookupGenre(genres, ts.<genre_id>.Value),

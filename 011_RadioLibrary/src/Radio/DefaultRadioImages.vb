@@ -35,13 +35,13 @@ Namespace Radio
             ' caller gets Nothing instead of an exception.
             Try
                 Select Case ByRadioType
-                    Case MediaItemTypeEnum.AMRadio
+                    Case MediaItemTypeEnum.AM
                         Return Image.FromFile(ImagesPath & "\AM.png")
-                    Case MediaItemTypeEnum.FMRadio
+                    Case MediaItemTypeEnum.FM
                         Return Image.FromFile(ImagesPath & "\FM.png")
-                    Case MediaItemTypeEnum.FMRadio
+                    Case MediaItemTypeEnum.FM
                         Return Image.FromFile(ImagesPath & "\DAB.png")
-                    Case MediaItemTypeEnum.online
+                    Case MediaItemTypeEnum.iNetRadio
                         Return Image.FromFile(ImagesPath & "\iNET.png")
                     Case MediaItemTypeEnum.Sirius
                         Return Image.FromFile(ImagesPath & "\Sirius.png")
@@ -61,11 +61,11 @@ Namespace Radio
         ''' </summary>
         Public Shared Function GetImageIDByRadioType(ByVal ByRadioType As MediaItemTypeEnum) As System.Guid
             Select Case ByRadioType
-                Case MediaItemTypeEnum.AMRadio
+                Case MediaItemTypeEnum.AM
                     Return AM_GUID
-                Case MediaItemTypeEnum.FMRadio
+                Case MediaItemTypeEnum.FM
                     Return FM_GUID
-                Case MediaItemTypeEnum.online
+                Case MediaItemTypeEnum.iNetRadio
                     Return iNET_GUID
                 Case MediaItemTypeEnum.Sirius
                     Return SIRIUS_GUID

@@ -580,7 +580,7 @@ Public Class RadioDataBase
 
             If IsNullOrEmptyOrZeroLength(Station.Description) Then
                 ' The default description is the Setting plus the enum name, for example "101.1
-                ' Radio_OTA".
+                ' FM".
                 Station.Description = Station.Setting & " " & [Enum].GetName(Station.RadioType.GetType, Station.RadioType)
             End If
             If IsNullOrEmptyOrZeroLength(Station.Category) Then
@@ -835,14 +835,14 @@ Public Class RadioDataBase
         Dim line As String
         Dim values As String()
         Dim Stn As RadioStation
-        Dim StationType As Remote.MediaItemTypeEnum = Remote.MediaItemTypeEnum.Radio_iCast
+        Dim StationType As Remote.MediaItemTypeEnum = Remote.MediaItemTypeEnum.iNetRadio
 
-        ' The suffix checks run in this order, so "siriusxm.csv" is read as Radio_SiriusXM because
+        ' The suffix checks run in this order, so "siriusxm.csv" is read as XM because
         ' it also ends with "xm.csv".
         If path.ToLower.EndsWith("xm.csv") Then
-            StationType = Remote.MediaItemTypeEnum.Radio_SiriusXM
+            StationType = Remote.MediaItemTypeEnum.XM
         ElseIf path.ToLower.EndsWith("sirius.csv") Then
-            StationType = Remote.MediaItemTypeEnum.Radio_Sirius
+            StationType = Remote.MediaItemTypeEnum.Sirius
         End If
 
         Try
@@ -857,10 +857,10 @@ Public Class RadioDataBase
                     If values.Length = 4 Then
                         Stn = New RadioStation
                         With Stn
-                            ' A Setting containing a dot is always treated as Radio_iCast,
+                            ' A Setting containing a dot is always treated as iNetRadio,
                             ' whatever the file name says.
                             If values(0).Contains(".") Then
-                                .RadioType = Remote.MediaItemTypeEnum.Radio_iCast
+                                .RadioType = Remote.MediaItemTypeEnum.iNetRadio
                             Else
                                 .RadioType = StationType
                             End If
@@ -931,8 +931,8 @@ Public Class RadioDataBase
         Dim dec As New XDeclaration("1.0", "UTF-8", "yes")
         Dim SystemConfig As New XDocument(dec, New XElement(XName.Get("RadioStations")))
 
-        Dim CategoryList = {Remote.MediaItemTypeEnum.Radio_OTA, Remote.MediaItemTypeEnum.Radio_InternetTuner, Remote.MediaItemTypeEnum.Radio_iCast, _
-                            Remote.MediaItemTypeEnum.Unknown, Remote.MediaItemTypeEnum.Radio_Sirius, Remote.MediaItemTypeEnum.Radio_SiriusXM}
+        Dim CategoryList = {Remote.MediaItemTypeEnum.AM, Remote.MediaItemTypeEnum.FM, Remote.MediaItemTypeEnum.WX, Remote.MediaItemTypeEnum.DAB, Remote.MediaItemTypeEnum.iNetRadio, _
+                            Remote.MediaItemTypeEnum.Unknown, Remote.MediaItemTypeEnum.Sirius, Remote.MediaItemTypeEnum.XM}
 
         Try
 

@@ -201,15 +201,15 @@ Public Class RadioStation
             ' A value that fails the check for this type is dropped silently. Types not listed
             ' here never store a value.
             Select Case _RadioType
-                Case Remote.MediaItemTypeEnum.InternetRadio, Remote.MediaItemTypeEnum.DigitalRadio, Remote.MediaItemTypeEnum.FMTuner, Remote.MediaItemTypeEnum.AMTuner
+                Case Remote.MediaItemTypeEnum.iNetRadio, Remote.MediaItemTypeEnum.DAB, Remote.MediaItemTypeEnum.AM
                     If isFrequency(Value, False) Then
                         _Setting = Value
                     End If
-                Case Remote.MediaItemTypeEnum.FMRadio
+                Case Remote.MediaItemTypeEnum.FM
                     If isFrequency(Value, True) Then
                         _Setting = Value
                     End If
-                Case Remote.MediaItemTypeEnum.SatelliteRadio
+                Case Remote.MediaItemTypeEnum.Sirius, Remote.MediaItemTypeEnum.XM
                     _Setting = Value
             End Select
             ' Raised even when the value was rejected above.

@@ -1,0 +1,3 @@
+Partial Public Class iPodPlaylistCollection
+    Private _iPodML As iPodMediaLibrary
+End Class
