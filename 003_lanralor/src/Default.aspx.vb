@@ -156,10 +156,10 @@ Partial Public Class _Default
                     Dim s As Remote.SourceInfo = CType(Sources(i), Remote.SourceInfo)
                     ' This check runs before the Source_Off filter, so any media player source
                     ' sets the flag even if it is not listed.
-                    If s.SourceType = Remote.SourceTypeEnum.MPLAYER Then
+                    If s.SourceType = Remote.SourceTypeEnum.WindowsMediaPlayer Then
                         MediaPlayerSourceFound = True
                     End If
-                    If s.SourceType <> Remote.SourceTypeEnum.Source_Off Then
+                    If s.SourceType <> Remote.SourceTypeEnum.None Then
                         miSource.AddSpinnerItem(Truncated(CType(Sources(i), Remote.SourceInfo).Name), s.ID)
                     End If
                 Next
@@ -256,25 +256,25 @@ Partial Public Class _Default
                 Dim sc As Remote.SystemCapabilitiesEnum = sysInfo.SystemCapabilities
                 Dim bShowAnyButtons As Boolean = False
                 'DND
-                If (sc And Remote.SystemCapabilitiesEnum.supportsDND) = Remote.SystemCapabilitiesEnum.supportsDND Then
+                If (sc And Remote.SystemCapabilitiesEnum.SupportHardwareDND) = Remote.SystemCapabilitiesEnum.SupportHardwareDND Then
                     bShowAnyButtons = True
                 Else
                     CType(Me.theDNDButton, System.Web.UI.Control).Visible = False
                 End If
                 'Lock
-                If (sc And Remote.SystemCapabilitiesEnum.supportsLock) = Remote.SystemCapabilitiesEnum.supportsLock Then
+                If (sc And Remote.SystemCapabilitiesEnum.SupportHardwareKeypadLock) = Remote.SystemCapabilitiesEnum.SupportHardwareKeypadLock Then
                     bShowAnyButtons = True
                 Else
                     CType(Me.theLockButton, System.Web.UI.Control).Visible = False
                 End If
                 'Master volume
-                If (sc And Remote.SystemCapabilitiesEnum.supportsMasterVolume) = Remote.SystemCapabilitiesEnum.supportsMasterVolume Then
+                If (sc And Remote.SystemCapabilitiesEnum.SupportHardwareMasterMode) = Remote.SystemCapabilitiesEnum.SupportHardwareMasterMode Then
                     bShowAnyButtons = True
                 Else
                     CType(Me.theMasterButton, System.Web.UI.Control).Visible = False
                 End If
                 'Party
-                If (sc And Remote.SystemCapabilitiesEnum.supportsParty) = Remote.SystemCapabilitiesEnum.supportsParty Then
+                If (sc And Remote.SystemCapabilitiesEnum.SupportHardwarePartyMode) = Remote.SystemCapabilitiesEnum.SupportHardwarePartyMode Then
                     bShowAnyButtons = True
                 Else
                     CType(Me.thePartyButton, System.Web.UI.Control).Visible = False
@@ -330,7 +330,7 @@ Partial Public Class _Default
                 End If
 
                 'If zone only system, then disable some parts of this UI
-                If sysInfo.SystemType = Remote.ControllerTypeEnum.ZoneOnly Then
+                If sysInfo.SystemType = Remote.ControllerTypeEnum.MultiSource_MediaPlayer Then
                     Me.FocusElementID = "miSource"
                     HFshowZones.Value = CStr(0)
                     HFshowPower.Value = CStr(0)
@@ -353,23 +353,27 @@ Partial Public Class _Default
     Private Sub EnablePanelBySourceType(ByVal SourceType As Remote.SourceTypeEnum)
         Select Case SourceType
             ' Only one panel group is shown. The tuner types get TunerContent and tunerRemote,
-            ' iPod and media_center get the media player panel, and MPLAYER and every other
-            ' unlisted type take the keypad branch. virtualRemote is shown in both non-tuner
+            ' the two media players get the media player panel, and every other unlisted type
+            ' takes the keypad branch. virtualRemote is shown in both non-tuner
             ' branches.
-            Case Remote.SourceTypeEnum.digital_audio_server, _
-                Remote.SourceTypeEnum.satelite_radio, _
-                Remote.SourceTypeEnum.traditional_radio, _
-                Remote.SourceTypeEnum.studio_audio_controller, _
-                Remote.SourceTypeEnum.audio_out, _
-                Remote.SourceTypeEnum.network_device, _
-                Remote.SourceTypeEnum.LDNet
+            Case Remote.SourceTypeEnum.RussoundAMFMTuner, _
+                Remote.SourceTypeEnum.RussoundXMTuner, _
+                Remote.SourceTypeEnum.NuvoAMFMTuner, _
+                Remote.SourceTypeEnum.NuvoXMTuner, _
+                Remote.SourceTypeEnum.RussoundSiriusTuner, _
+                Remote.SourceTypeEnum.NuvoAMFM_T2SR, _
+                Remote.SourceTypeEnum.NuvoSirius_T2SR, _
+                Remote.SourceTypeEnum.Onkyo_T4555_Tuner, _
+                Remote.SourceTypeEnum.NuvoT2DAB, _
+                Remote.SourceTypeEnum.ArcamT32, _
+                Remote.SourceTypeEnum.Cambridge650T
                 Me.virtualRemote.Style("display") = "none"
                 Me.MediaPlayerContent.Style("display") = "none"
                 Me.KeypadContent.Style("display") = "none"
                 Me.TunerContent.Style("display") = ""
                 Me.tunerRemote.Style("display") = ""
-            Case Remote.SourceTypeEnum.iPod, _
-                Remote.SourceTypeEnum.media_center
+            Case Remote.SourceTypeEnum.WindowsMediaPlayer, _
+                Remote.SourceTypeEnum.BarixEstreamerPlayer
                 Me.virtualRemote.Style("display") = ""
                 Me.MediaPlayerContent.Style("display") = ""
                 Me.KeypadContent.Style("display") = "none"

@@ -25,7 +25,7 @@ Partial Public Class GetAlbumCoverArt
         Dim bytes() As Byte = Nothing
 
         'see if the call is targeting a playlist
-        Dim mediaType As Remote.MediaItemTypeEnum = Remote.MediaItemTypeEnum.ImageItem
+        Dim mediaType As Remote.MediaItemTypeEnum = Remote.MediaItemTypeEnum.Unknown
         Dim Height As Integer = 0
         Dim Width As Integer = 0
 
@@ -64,6 +64,14 @@ Partial Public Class GetAlbumCoverArt
                             ' ------------------------------------------------------------------------
                             bytes = GetMediaPlayerCoverArt(CType(sourceID, Integer), Height, Width)
                         End If
+                    Case "musiclibrary"
+                        ' ------------------------------------------------------------------------
+                        'get the cover art image of a library album (AlbumImage = its cover art ID)
+                        ' ------------------------------------------------------------------------
+                        Dim albumImage As String = Request.QueryString("AlbumImage")
+                        If Not albumImage Is Nothing Then
+                            bytes = GetMediaLibraryCoverArt(albumImage)
+                        End If
                 End Select
 
             End If
@@ -71,7 +79,7 @@ Partial Public Class GetAlbumCoverArt
             Dim image As System.Drawing.Image
 
             If bytes Is Nothing OrElse bytes.Length = 0 Then
-                If mediaType = Remote.MediaItemTypeEnum.TunerItem Then
+                If mediaType = Remote.MediaItemTypeEnum.iNetRadio Then
                     image = System.Drawing.Image.FromFile(Page.MapPath("Images\iNetRadio.jpg"))
                 Else
                     '======================================
@@ -129,6 +137,19 @@ Partial Public Class GetAlbumCoverArt
             Else
                 Return iMp.MPGetCurrentSongCoverArt(sourceID)
             End If
+
+        Catch ex As Exception
+
+        End Try
+        Return Nothing
+    End Function
+
+
+    Public Function GetMediaLibraryCoverArt(ByVal AlbumCoverArtID As String) As Byte()
+
+        Try
+            Dim iMl As Remote.iMediaLibrary = CType(Activator.GetObject(GetType(Remote.iMediaLibrary), "http://" & machineName & ":" + CType(httpChannel, String) & "/RemoteMediaLibraryObject.soap"), Remote.iMediaLibrary)
+            Return iMl.GetAlbumCoverArt(AlbumCoverArtID)
 
         Catch ex As Exception
 

@@ -153,7 +153,7 @@ Public Class LanraLorPage
     Private _ZoneGroups As ArrayList
     Private _Sources As ArrayList
     Private _sys As New LanraLorSvc1
-    Private _status As AppStatus = Nothing
+    Private _status As Remote.AppStatus = Nothing
     Private _config As Specialized.NameValueCollection = Nothing
 
     ''' <summary>
@@ -368,7 +368,7 @@ Public Class LanraLorPage
             Return _sys
         End Get
     End Property
-    Public ReadOnly Property Status() As AppStatus
+    Public ReadOnly Property Status() As Remote.AppStatus
         Get
             ' Cached per request; Nothing if the service returns no status.
             If _status Is Nothing AndAlso Not Sys Is Nothing Then _status = Sys.ApplicationStatus

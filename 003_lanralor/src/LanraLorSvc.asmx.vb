@@ -24,8 +24,8 @@ Public Class LanraLorSvc1
             ' No listening channel is required:
             If System.Runtime.Remoting.Channels.ChannelServices.GetChannel("http") Is Nothing Then System.Runtime.Remoting.Channels.ChannelServices.RegisterChannel(objHttpChannel, False)
 
-            If Configuration.ConfigurationManager.AppSettings("httpChannel") IsNot Nothing Then httpChannel = Configuration.ConfigurationManager.AppSettings("httpChannel")
-            If Configuration.ConfigurationManager.AppSettings("machineName") IsNot Nothing Then machineName = Configuration.ConfigurationManager.AppSettings("machineName")
+            If System.Configuration.ConfigurationManager.AppSettings("httpChannel") IsNot Nothing Then httpChannel = System.Configuration.ConfigurationManager.AppSettings("httpChannel")
+            If System.Configuration.ConfigurationManager.AppSettings("machineName") IsNot Nothing Then machineName = System.Configuration.ConfigurationManager.AppSettings("machineName")
 
             machineName = ConvertMachineName(machineName)
 
@@ -59,7 +59,7 @@ Public Class LanraLorSvc1
             ' Get Zone Group Info
             Dim zngrp As ArrayList = remObject.GetZoneGroupInfo()
 
-            If Configuration.ConfigurationManager.AppSettings("AppendZoneGroups") IsNot Nothing Then returnThis = Configuration.ConfigurationManager.AppSettings("AppendZoneGroups")
+            If System.Configuration.ConfigurationManager.AppSettings("AppendZoneGroups") IsNot Nothing Then returnThis = System.Configuration.ConfigurationManager.AppSettings("AppendZoneGroups")
 
             Dim counter As Integer
             For counter = 0 To zngrp.Count - 1
@@ -203,9 +203,9 @@ Public Class LanraLorSvc1
             Dim req As WebRequest
             Dim resp As WebResponse
 
-            If Configuration.ConfigurationManager.AppSettings("MuteURL") IsNot Nothing Then
+            If System.Configuration.ConfigurationManager.AppSettings("MuteURL") IsNot Nothing Then
 
-                uriString = Configuration.ConfigurationManager.AppSettings("MuteURL")
+                uriString = System.Configuration.ConfigurationManager.AppSettings("MuteURL")
 
                 If uriString.Length > 0 Then
 
@@ -436,8 +436,8 @@ Public Class LanraLorSvc1
     Public Sub KeypadPress(ByVal zone As Integer, ByVal key As Remote.AVKeypadButtons)
 
         Try
-            If key >= Remote.AVKeypadButtons.One And key <= Remote.AVKeypadButtons.Delete Then
-                SetZoneSource(zone, key - Remote.AVKeypadButtons.One)
+            If key >= Remote.AVKeypadButtons.KP_Input1 And key <= Remote.AVKeypadButtons.KP_Input8 Then
+                SetZoneSource(zone, key - Remote.AVKeypadButtons.KP_Input1)
             Else
                 ' Configure Server Connection
                 Dim remObject As Remote.iSysInfo
@@ -462,9 +462,9 @@ Public Class LanraLorSvc1
             Dim req As WebRequest
             Dim resp As WebResponse
 
-            If Configuration.ConfigurationManager.AppSettings("PowerURL") IsNot Nothing Then
+            If System.Configuration.ConfigurationManager.AppSettings("PowerURL") IsNot Nothing Then
 
-                uriString = Configuration.ConfigurationManager.AppSettings("PowerURL")
+                uriString = System.Configuration.ConfigurationManager.AppSettings("PowerURL")
 
                 If uriString.Length > 0 Then
 
@@ -632,9 +632,9 @@ Public Class LanraLorSvc1
             Dim req As WebRequest
             Dim resp As WebResponse
 
-            If Configuration.ConfigurationManager.AppSettings("VolumeURL") IsNot Nothing Then
+            If System.Configuration.ConfigurationManager.AppSettings("VolumeURL") IsNot Nothing Then
 
-                uriString = Configuration.ConfigurationManager.AppSettings("VolumeURL")
+                uriString = System.Configuration.ConfigurationManager.AppSettings("VolumeURL")
 
                 If uriString.Length > 0 Then
 
@@ -679,9 +679,9 @@ Public Class LanraLorSvc1
             Dim req As WebRequest
             Dim resp As WebResponse
 
-            If Configuration.ConfigurationManager.AppSettings("ChangeSourceURL") IsNot Nothing Then
+            If System.Configuration.ConfigurationManager.AppSettings("ChangeSourceURL") IsNot Nothing Then
 
-                uriString = Configuration.ConfigurationManager.AppSettings("ChangeSourceURL")
+                uriString = System.Configuration.ConfigurationManager.AppSettings("ChangeSourceURL")
 
                 If uriString.Length > 0 Then
 
@@ -947,8 +947,8 @@ Public Function GetMediaLibraryTypeByIndex(ByVal index As Integer) As Remote.Med
             Dim remObject As Remote.iMediaLibrary
             remObject = Activator.GetObject(GetType(Remote.iMediaLibrary), "http://" & machineName & ":" & httpChannel & "/RemoteMediaLibraryObject.soap")
 
-            mli.SelectionType = Remote.MediaLibrarySelectionEnum.MediaCollection
-            mli.MediaType = Remote.MediaItemTypeEnum.Music
+            mli.SelectionType = Remote.MediaLibrarySelectionEnum.ByItem
+            mli.MediaType = Remote.MediaItemTypeEnum.WM
             remObject.PlaySelections(sourceID, mli, False)
 
         Catch ex As Exception
@@ -993,7 +993,7 @@ Public Function GetMediaLibraryTypeByIndex(ByVal index As Integer) As Remote.Med
                 ret.Source = CType(remObject.GetSourceInfo()(ret.Zone.SourceID), Remote.SourceInfo)
 
                 ' Clear description for music player.
-                ret.MPStatus = Remote.NowPlayingStatusEnum.Unknown
+                ret.MPStatus = Remote.NowPlayingStatusEnum.Stopped
                 ret.MPAllowSetPosition = False
 
                 ret.ApplicationStatus = remObject.GetApplicationStatus()
@@ -1012,17 +1012,17 @@ Public Function GetMediaLibraryTypeByIndex(ByVal index As Integer) As Remote.Med
                     Case 1 To 4, 10 To 16
                         Dim remTunerObject As Remote.iTuner
                         remTunerObject = Activator.GetObject(GetType(Remote.iSysInfo), "http://" & machineName & ":" & httpChannel & "/RemoteTunerObject.soap")
-                        ret.TunerCapabilities = remTunerObject.TunerGetInfo(ret.Zone.SourceID()).Capabilities()
+                        ret.TunerCapabilities = remTunerObject.TunerGetInfo(ret.Zone.SourceID).Capabilities
 
                         Dim remMPObject As Remote.iMusicPlayer
                         remMPObject = Activator.GetObject(GetType(Remote.iMusicPlayer), "http://" & machineName & ":" & httpChannel & "/RemoteMusicPlayerObject.soap")
-                        ret.MPCurrentSong = remMPObject.mpgetcurrentsong(ret.Zone.SourceID())
+                        ret.MPCurrentSong = remMPObject.mpgetcurrentsong(ret.Zone.SourceID)
 
                     Case 6, 7
                         Dim remMPObject As Remote.iMusicPlayer
                         remMPObject = Activator.GetObject(GetType(Remote.iMusicPlayer), "http://" & machineName & ":" & httpChannel & "/RemoteMusicPlayerObject.soap")
-                        ret.MPStatus = remMPObject.MPGetStatus2(ret.Zone.SourceID())
-                        ret.MPCurrentSong = remMPObject.mpgetcurrentsong(ret.Zone.SourceID())
+                        ret.MPStatus = remMPObject.MPGetStatus2(ret.Zone.SourceID)
+                        ret.MPCurrentSong = remMPObject.mpgetcurrentsong(ret.Zone.SourceID)
 
                         Dim remMQObject As Remote.iMusicQueue
                         remMQObject = Activator.GetObject(GetType(Remote.iMusicQueue), "http://" & machineName & ":" & httpChannel & "/RemoteMusicQueueObject.soap")
@@ -1033,7 +1033,7 @@ Public Function GetMediaLibraryTypeByIndex(ByVal index As Integer) As Remote.Med
                         ret.MPTotalDuration = remMQObject.MQTotalDuration(ret.Zone.SourceID)
 
                         ' Set seekable for UPnP audio
-                        If ret.Source.SourceType = Remote.SourceTypeEnum.UpnpAudio Then
+                        If ret.Source.SourceType = Remote.SourceTypeEnum.BarixEstreamerPlayer Then
                             ret.MPAllowSetPosition = True
                         End If
 
@@ -1214,7 +1214,7 @@ Public Function GetMediaLibraryTypeByIndex(ByVal index As Integer) As Remote.Med
         Catch ex As Exception
         End Try
 
-        Return Remote.ActivationErrorEnum.Failed
+        Return Remote.ActivationErrorEnum.Unknown
 
     End Function
 
@@ -1229,7 +1229,7 @@ Public Function GetMediaLibraryTypeByIndex(ByVal index As Integer) As Remote.Med
         Catch ex As Exception
         End Try
 
-        Return Remote.ActivationErrorEnum.Failed
+        Return Remote.ActivationErrorEnum.Unknown
 
     End Function
 

@@ -22,9 +22,9 @@ Public Partial Class License
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         ' If the item is absent, both controls keep their markup visibility. If present, the value
         ' must convert to Boolean or CType throws.
-        If Me.Item("enableVirtualKeyboard") IsNot Nothing Then
-            Me.virtualKeyboardOuterDiv.Visible = CType(Me.Item("enableVirtualKeyboard"), Boolean)
-            Me.serialNumberKeybd.Visible = CType(Me.Item("enableVirtualKeyboard"), Boolean)
+        If Me.BrowserAppSettings("enableVirtualKeyboard") IsNot Nothing Then
+            Me.virtualKeyboardOuterDiv.Visible = CType(Me.BrowserAppSettings("enableVirtualKeyboard"), Boolean)
+            Me.serialNumberKeybd.Visible = CType(Me.BrowserAppSettings("enableVirtualKeyboard"), Boolean)
         End If
 
     End Sub
@@ -49,11 +49,11 @@ Public Partial Class License
                 Select Case .LicenseType
                     Case LicenseTypeEnum.NotForResale
                         Me.LicenseTypeLbl.Text = "Not For Resale (Unlimited Use)<br/>"
-                    Case LicenseTypeEnum.EvaluationByDate
+                    Case LicenseTypeEnum.TimeLimited
                         Me.LicenseTypeLbl.Text = "Evaluation Copy (" & CStr(.LicenseRemaining) & " day(s) remaining)<br/>"
-                    Case LicenseTypeEnum.RetailUnlimited
+                    Case LicenseTypeEnum.Unlimited
                         Me.LicenseTypeLbl.Text = "Unlimited Use<br/>"
-                    Case LicenseTypeEnum.EvaluationByUsage
+                    Case LicenseTypeEnum.UseLimited
                         Me.LicenseTypeLbl.Text = "Evaluation Copy (" & CStr(.LicenseRemaining) & " uses remaining)<br/>"
                 End Select
 
@@ -62,7 +62,7 @@ Public Partial Class License
                     Me.ActivateCMD.Enabled = False
                     Me.DeactivateCMD.Enabled = True
                 Else
-                    If .LicenseType = LicenseTypeEnum.NotForResale Or .LicenseType = LicenseTypeEnum.RetailUnlimited Then
+                    If .LicenseType = LicenseTypeEnum.NotForResale Or .LicenseType = LicenseTypeEnum.Unlimited Then
                         Me.ActivationStatusLbl.Text = "Your LanraLor license has not been activated"
                         Me.ActivateCMD.Enabled = True
                         Me.DeactivateCMD.Enabled = False

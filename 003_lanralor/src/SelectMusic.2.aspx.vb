@@ -29,8 +29,8 @@ Partial Class SelectMusicPage
                 'Setting default images' sizes
                 SelectMusicCtl.AlbumImageSize = DordaLix.SelectMusicControl.imageSizeEnum.medium
                 ' An unrecognised albumImageSize value keeps the medium default set above.
-                If Me.Item("albumImageSize") IsNot Nothing Then
-                    Select Case CType(Me.Item("albumImageSize"), String).ToLower
+                If Me.BrowserAppSettings("albumImageSize") IsNot Nothing Then
+                    Select Case CType(Me.BrowserAppSettings("albumImageSize"), String).ToLower
                         Case "xsmall"
                             SelectMusicCtl.AlbumImageSize = DordaLix.SelectMusicControl.imageSizeEnum.xsmall
                         Case "small"
@@ -44,8 +44,8 @@ Partial Class SelectMusicPage
                 ' This is the default header size. Unknown or missing albumHeaderSize values keep
                 ' it: xsmall gives 100, small 150, large 300.
                 SelectMusicCtl.AlbumHeaderImageSize = 200
-                If Me.Item("albumHeaderSize") IsNot Nothing Then
-                    Select Case CType(Me.Item("albumHeaderSize"), String).ToLower
+                If Me.BrowserAppSettings("albumHeaderSize") IsNot Nothing Then
+                    Select Case CType(Me.BrowserAppSettings("albumHeaderSize"), String).ToLower
                         Case "xsmall"
                             SelectMusicCtl.AlbumHeaderImageSize = 100
                         Case "small"
@@ -59,7 +59,7 @@ Partial Class SelectMusicPage
                 Dim strMusicGenre As String = Nothing
 
                 Select Case srcInfo.SourceType
-                    Case SourceTypeEnum.SourceMusic, SourceTypeEnum.ExternalUPNP
+                    Case SourceTypeEnum.WindowsMediaPlayer, SourceTypeEnum.BarixEstreamerPlayer
 
                         For Each mediaLibrary As MediaLibraryType In svc1.GetMediaLibraryTypes
                             Me.miMediaTypeBy.AddSpinnerItem(mediaLibrary.Name, mediaLibrary.Type)
@@ -69,14 +69,14 @@ Partial Class SelectMusicPage
                         If currentSong IsNot Nothing Then
                             currentMT = currentSong.Type
                         ElseIf srcInfo.isInternetRadioMode Then
-                            currentMT = MediaItemTypeEnum.InternetRadioChannel
+                            currentMT = MediaItemTypeEnum.iNetRadio
                         Else
                             ' This needs at least one library type from the service. An empty list
                             ' fails here, and the error is handled by the Catch below.
                             currentMT = CType(Me.miMediaTypeBy.SpinnerItems(0), SpinnerItem).Value
                         End If
-                    Case SourceTypeEnum.SourceBroadcastRadio, SourceTypeEnum.SourceLine1, SourceTypeEnum.SourceLine2, SourceTypeEnum.SourceLine3, SourceTypeEnum.ScreenSaver, SourceTypeEnum.SourceCam1, SourceTypeEnum.SourceCam2, SourceTypeEnum.SourceCam3, SourceTypeEnum.SourceCam4, SourceTypeEnum.ExternalDTV, SourceTypeEnum.SourceRecorder
-                        ' For tuner and other non-library sources, the starting type is the
+                    Case SourceTypeEnum.RussoundAMFMTuner, SourceTypeEnum.RussoundXMTuner, SourceTypeEnum.NuvoAMFMTuner, SourceTypeEnum.NuvoXMTuner, SourceTypeEnum.RussoundSiriusTuner, SourceTypeEnum.NuvoAMFM_T2SR, SourceTypeEnum.NuvoSirius_T2SR, SourceTypeEnum.Onkyo_T4555_Tuner, SourceTypeEnum.NuvoT2DAB, SourceTypeEnum.ArcamT32, SourceTypeEnum.Cambridge650T
+                        ' For tuner sources, the starting type is the
                         ' source's selected tuner type. The spinner lookup below then selects it.
                         currentMT = srcInfo.TunerTypeSelected
 
@@ -84,24 +84,24 @@ Partial Class SelectMusicPage
                         ' MediaItemTypeEnum value, and any non-zero result counts as True. The
                         ' spinner order is fixed as AM, DAB, FM, Sirius, XM, whatever bits are
                         ' set.
-                        If srcInfo.TunerTypesConfigured And CInt(MediaItemTypeEnum.AmRadioStation) Then
-                            Me.miMediaTypeBy.AddSpinnerItem("AM Radio", CType(MediaItemTypeEnum.AmRadioStation, Integer))
+                        If srcInfo.TunerTypesConfigured And CInt(MediaItemTypeEnum.AM) Then
+                            Me.miMediaTypeBy.AddSpinnerItem("AM Radio", CType(MediaItemTypeEnum.AM, Integer))
                         End If
 
-                        If srcInfo.TunerTypesConfigured And CInt(MediaItemTypeEnum.DabRadioStation) Then
-                            Me.miMediaTypeBy.AddSpinnerItem("DAB Radio", CType(MediaItemTypeEnum.DabRadioStation, Integer))
+                        If srcInfo.TunerTypesConfigured And CInt(MediaItemTypeEnum.DAB) Then
+                            Me.miMediaTypeBy.AddSpinnerItem("DAB Radio", CType(MediaItemTypeEnum.DAB, Integer))
                         End If
 
-                        If srcInfo.TunerTypesConfigured And CInt(MediaItemTypeEnum.FmRadioStation) Then
-                            Me.miMediaTypeBy.AddSpinnerItem("FM Radio", CType(MediaItemTypeEnum.FmRadioStation, Integer))
+                        If srcInfo.TunerTypesConfigured And CInt(MediaItemTypeEnum.FM) Then
+                            Me.miMediaTypeBy.AddSpinnerItem("FM Radio", CType(MediaItemTypeEnum.FM, Integer))
                         End If
 
-                        If srcInfo.TunerTypesConfigured And CInt(MediaItemTypeEnum.SiriusRadioStation) Then
-                            Me.miMediaTypeBy.AddSpinnerItem("Sirius Radio", CType(MediaItemTypeEnum.SiriusRadioStation, Integer))
+                        If srcInfo.TunerTypesConfigured And CInt(MediaItemTypeEnum.Sirius) Then
+                            Me.miMediaTypeBy.AddSpinnerItem("Sirius Radio", CType(MediaItemTypeEnum.Sirius, Integer))
                         End If
 
-                        If srcInfo.TunerTypesConfigured And CInt(MediaItemTypeEnum.XmRadioStation) Then
-                            Me.miMediaTypeBy.AddSpinnerItem("XM Radio", CType(MediaItemTypeEnum.XmRadioStation, Integer))
+                        If srcInfo.TunerTypesConfigured And CInt(MediaItemTypeEnum.XM) Then
+                            Me.miMediaTypeBy.AddSpinnerItem("XM Radio", CType(MediaItemTypeEnum.XM, Integer))
                         End If
 
 
@@ -118,7 +118,7 @@ Partial Class SelectMusicPage
                     If sli.Value = currentMT Then
                         Me.miMediaTypeBy.SelectedIndex = index
                         Select Case srcInfo.SourceType
-                            Case SourceTypeEnum.ExternalUPNP, SourceTypeEnum.SourceMusic
+                            Case SourceTypeEnum.BarixEstreamerPlayer, SourceTypeEnum.WindowsMediaPlayer
                                 SelectMusicCtl.MediaLibraryID = svc1.GetMediaLibraryTypeByIndex(index).ID
 
                         End Select
@@ -151,8 +151,8 @@ Partial Class SelectMusicPage
                     Dim currSong As MediaItem = svc1.GetCurrentSong(srcInfo.ID)
                     If Not currSong Is Nothing Then
                         Select Case currSong.Type
-                            Case MediaItemTypeEnum.InternetRadioChannel
-                            Case MediaItemTypeEnum.VideoFolder, MediaItemTypeEnum.Video, MediaItemTypeEnum.Song
+                            Case MediaItemTypeEnum.iNetRadio
+                            Case MediaItemTypeEnum.Video, MediaItemTypeEnum.WM, MediaItemTypeEnum.iTunes, MediaItemTypeEnum.iPod
                                 ' Index 1 is the Album entry that SetupSelectMusicControl adds for
                                 ' these media types.
                                 Me.miSelectMusicBy.SelectedIndex = 1
@@ -161,7 +161,7 @@ Partial Class SelectMusicPage
                                     ' changed.
                                     .SaveState()
                                     .Album = currSong.Album
-                                    .SelectionType = MediaLibrarySelectionEnum.songs
+                                    .SelectionType = MediaLibrarySelectionEnum.ByItem
                                 End With
                         End Select
 
@@ -178,9 +178,9 @@ Partial Class SelectMusicPage
 
                 Me.cursorFocusHF.Value = "miMainPage"
                 SetSelectViewDetails()
-                If (Item("enableVirtualKeyboard")) IsNot Nothing Then
+                If (BrowserAppSettings("enableVirtualKeyboard")) IsNot Nothing Then
                     ' The item value is converted late-bound to Boolean.
-                    Me.virtualKeyboardOuterDiv.Visible = Item("enableVirtualKeyboard")
+                    Me.virtualKeyboardOuterDiv.Visible = BrowserAppSettings("enableVirtualKeyboard")
                 End If
 
             End If
@@ -202,9 +202,9 @@ Partial Class SelectMusicPage
         Select Case Me.SelectMusicCtl.MediaType
             ' Radio types have no Play Now button, so focus returns to the main menu. In the songs
             ' view a station was chosen, so a tuning notice pops up.
-            Case MediaItemTypeEnum.SiriusRadioStation, MediaItemTypeEnum.XmRadioStation, MediaItemTypeEnum.HdRadioStation, MediaItemTypeEnum.AmRadioStation, MediaItemTypeEnum.FmRadioStation, MediaItemTypeEnum.InternetRadioChannel
+            Case MediaItemTypeEnum.Sirius, MediaItemTypeEnum.XM, MediaItemTypeEnum.FM, MediaItemTypeEnum.AM, MediaItemTypeEnum.FM, MediaItemTypeEnum.iNetRadio
                 Me.cursorFocusHF.Value = "miMainPage"
-                If Me.SelectMusicCtl.View = MediaLibrarySelectionEnum.songs Then
+                If Me.SelectMusicCtl.View = MediaLibrarySelectionEnum.ByItem Then
                     Me.HFPopupAlert.Value = "Tuning to radio station..."
                 End If
             Case Else
@@ -228,7 +228,7 @@ Partial Class SelectMusicPage
     Protected Sub SelectMusicCtl_PageBack(ByVal sender As Object, ByVal e As DordaLix.SelectMusicEventArgs) Handles SelectMusicCtl.PageBack
         ' Response.Redirect ends the request, so the lines below run only when the home page is
         ' not requested.
-        If e.ReturnToHomePage Then Response.Redirect("default.aspx")
+        If e.ReturnToHomePage Then Response.Redirect("Default.aspx")
 
         Me.cursorFocusHF.Value = "ITEM0"
         SetSelectViewDetails()
@@ -242,23 +242,23 @@ Partial Class SelectMusicPage
 
         'Load dropdown list based on the current source's media type.
         Select Case srcInfo.SourceType
-            Case SourceTypeEnum.SourceMusic, SourceTypeEnum.ExternalUPNP
+            Case SourceTypeEnum.WindowsMediaPlayer, SourceTypeEnum.BarixEstreamerPlayer
                 Select Case SelectMusicCtl.MediaType
-                    Case MediaItemTypeEnum.InternetRadioChannel
-                        miSelectMusicBy.AddSpinnerItem("All Genres", MediaLibrarySelectionEnum.genres)
-                        Me.miSelectMusicBy.AddSpinnerItem("Select Genres", MediaLibrarySelectionEnum.selectgenres)
-                        Me.miSelectMusicBy.AddSpinnerItem("Favorites", MediaLibrarySelectionEnum.favorites)
+                    Case MediaItemTypeEnum.iNetRadio
+                        miSelectMusicBy.AddSpinnerItem("All Genres", MediaLibrarySelectionEnum.ByAllGenres)
+                        Me.miSelectMusicBy.AddSpinnerItem("Select Genres", MediaLibrarySelectionEnum.ByGenre)
+                        Me.miSelectMusicBy.AddSpinnerItem("Favorites", MediaLibrarySelectionEnum.ByFavorites)
                         ' For internet radio this selects Select Genres, and for the library it
                         ' selects Album. The control's View always follows the selected item's
                         ' value.
                         miSelectMusicBy.SelectedIndex = 1
                         SelectMusicCtl.View = CInt(Me.miSelectMusicBy.SelectedValue)
                     Case Else
-                        Me.miSelectMusicBy.AddSpinnerItem("Song Title", MediaLibrarySelectionEnum.songs)
-                        Me.miSelectMusicBy.AddSpinnerItem("Album", MediaLibrarySelectionEnum.albums)
-                        Me.miSelectMusicBy.AddSpinnerItem("Artist", MediaLibrarySelectionEnum.artists)
-                        Me.miSelectMusicBy.AddSpinnerItem("Genre", MediaLibrarySelectionEnum.selectgenres)
-                        Me.miSelectMusicBy.AddSpinnerItem("Playlist", MediaLibrarySelectionEnum.playlists)
+                        Me.miSelectMusicBy.AddSpinnerItem("Song Title", MediaLibrarySelectionEnum.ByItem)
+                        Me.miSelectMusicBy.AddSpinnerItem("Album", MediaLibrarySelectionEnum.ByAlbum)
+                        Me.miSelectMusicBy.AddSpinnerItem("Artist", MediaLibrarySelectionEnum.ByArtist)
+                        Me.miSelectMusicBy.AddSpinnerItem("Genre", MediaLibrarySelectionEnum.ByGenre)
+                        Me.miSelectMusicBy.AddSpinnerItem("Playlist", MediaLibrarySelectionEnum.ByPlaylist)
                         miSelectMusicBy.SelectedIndex = 1
                         SelectMusicCtl.View = CInt(Me.miSelectMusicBy.SelectedValue)
                 End Select
@@ -266,9 +266,9 @@ Partial Class SelectMusicPage
                 Exit Select
 
             Case Else
-                Me.miSelectMusicBy.AddSpinnerItem("Category", MediaLibrarySelectionEnum.selectgenres)
-                Me.miSelectMusicBy.AddSpinnerItem("All Stations", MediaLibrarySelectionEnum.songs)
-                Me.miSelectMusicBy.AddSpinnerItem("Favorites", MediaLibrarySelectionEnum.favorites)
+                Me.miSelectMusicBy.AddSpinnerItem("Category", MediaLibrarySelectionEnum.ByGenre)
+                Me.miSelectMusicBy.AddSpinnerItem("All Stations", MediaLibrarySelectionEnum.ByItem)
+                Me.miSelectMusicBy.AddSpinnerItem("Favorites", MediaLibrarySelectionEnum.ByFavorites)
                 ' For tuner sources the first entry, Category, is the default view.
                 miSelectMusicBy.SelectedIndex = 0
                 SelectMusicCtl.View = CInt(Me.miSelectMusicBy.SelectedValue)
@@ -293,7 +293,7 @@ Partial Class SelectMusicPage
         Dim viewing As MediaLibrarySelectionEnum = SelectMusicCtl.View
         Dim currType As MediaItemTypeEnum = SelectMusicCtl.MediaType
         Select Case currType
-            Case MediaItemTypeEnum.AmRadioStation, MediaItemTypeEnum.FmRadioStation
+            Case MediaItemTypeEnum.AM, MediaItemTypeEnum.FM
                 Me.miMediaTypeBy.Show = True
                 Me.miSelectMusicBy.Show = True
                 Me.DisplayControl(Me.miViewQueue_Container, False)
@@ -301,7 +301,7 @@ Partial Class SelectMusicPage
                 Me.DisplayControl(Me.miPlayNow_Container, False)
                 Me.DisplayControl(Me.miRebuildLibrary_Container, True)
 
-            Case MediaItemTypeEnum.InternetRadioChannel
+            Case MediaItemTypeEnum.iNetRadio
                 Me.miMediaTypeBy.Show = True
                 Me.miSelectMusicBy.Show = True
                 Me.DisplayControl(Me.miViewQueue_Container, False)
@@ -309,7 +309,7 @@ Partial Class SelectMusicPage
                 Me.DisplayControl(Me.miPlayNow_Container, False)
                 Me.DisplayControl(Me.miRebuildLibrary_Container, True)
 
-            Case MediaItemTypeEnum.XmRadioStation, MediaItemTypeEnum.SiriusRadioStation
+            Case MediaItemTypeEnum.XM, MediaItemTypeEnum.Sirius
 
                 ' XM and Sirius hide the media type spinner. The view spinner stays visible.
                 Me.miMediaTypeBy.Show = False
@@ -318,7 +318,7 @@ Partial Class SelectMusicPage
                 Me.DisplayControl(Me.miAddToQueue_Container, False)
                 Me.DisplayControl(Me.miPlayNow_Container, False)
                 Me.DisplayControl(Me.miRebuildLibrary_Container, True)
-            Case MediaItemTypeEnum.VideoFolder, MediaItemTypeEnum.Video, MediaItemTypeEnum.Song
+            Case MediaItemTypeEnum.Video, MediaItemTypeEnum.WM, MediaItemTypeEnum.iTunes, MediaItemTypeEnum.iPod
                 Me.miMediaTypeBy.Show = True
                 Me.miSelectMusicBy.Show = True
                 Me.DisplayControl(Me.miViewQueue_Container, True)
@@ -327,14 +327,14 @@ Partial Class SelectMusicPage
                 Me.DisplayControl(Me.miRebuildLibrary_Container, True)
 
                 Select Case viewing
-                    Case MediaLibrarySelectionEnum.songs
+                    Case MediaLibrarySelectionEnum.ByItem
                         Me.pageTitle.InnerText = "View Songs"
                         ' A set Album, Artist, Genre or Playlist means the song list is filtered.
                         If (Me.SelectMusicCtl.Album IsNot Nothing) Or (Me.SelectMusicCtl.Artist IsNot Nothing) Or (Me.SelectMusicCtl.Genre IsNot Nothing) Or (Me.SelectMusicCtl.Playlist IsNot Nothing) Then
                             'We are viewing songs in an album, artist, genre or playlist, so don't show the media library selection spinner
                             Me.miSelectMusicBy.Show = False
                         End If
-                    Case MediaLibrarySelectionEnum.view
+                    Case MediaLibrarySelectionEnum.ByItemDetail
                         'viewing a specific song.
                         Me.miSelectMusicBy.Show = False
                         Me.pageTitle.InnerText = "View Song Details"
@@ -345,12 +345,12 @@ Partial Class SelectMusicPage
 
         ' The configuration overrides are applied last, so they hide these rows for every media
         ' type. The item is compared late-bound with False.
-        If (Me.Item("showViewQueue")) IsNot Nothing Then
-            If (Me.Item("showViewQueue") = False) Then Me.DisplayControl(Me.miViewQueue_Container, False)
+        If (Me.BrowserAppSettings("showViewQueue")) IsNot Nothing Then
+            If (Me.BrowserAppSettings("showViewQueue") = False) Then Me.DisplayControl(Me.miViewQueue_Container, False)
         End If
 
-        If (Me.Item("showRefreshLibrary")) IsNot Nothing Then
-            If (Me.Item("showRefreshLibrary") = False) Then Me.DisplayControl(Me.miRebuildLibrary_Container, False)
+        If (Me.BrowserAppSettings("showRefreshLibrary")) IsNot Nothing Then
+            If (Me.BrowserAppSettings("showRefreshLibrary") = False) Then Me.DisplayControl(Me.miRebuildLibrary_Container, False)
         End If
 
     End Sub
@@ -417,10 +417,10 @@ Partial Class SelectMusicPage
         If srcInfo IsNot Nothing Then
             Select Case srcInfo.SourceType
 
-                Case SourceTypeEnum.ExternalUPNP, SourceTypeEnum.SourceMusic
+                Case SourceTypeEnum.BarixEstreamerPlayer, SourceTypeEnum.WindowsMediaPlayer
                     'Make sure the media library ID is set whenever we switch to another media type within the music source.
                     Select Case SelectMusicCtl.MediaType
-                        Case CType(MediaItemTypeEnum.VideoFolder, MediaItemTypeEnum), CType(MediaItemTypeEnum.Video, MediaItemTypeEnum), CType(MediaItemTypeEnum.Song, MediaItemTypeEnum)
+                        Case CType(MediaItemTypeEnum.Video, MediaItemTypeEnum), CType(MediaItemTypeEnum.WM, MediaItemTypeEnum), CType(MediaItemTypeEnum.iTunes, MediaItemTypeEnum), CType(MediaItemTypeEnum.iPod, MediaItemTypeEnum)
                             Dim mlt As MediaLibraryType
                             ' The spinner index maps to the library type because the spinner was
                             ' built from GetMediaLibraryTypes in the same order. If the lookup

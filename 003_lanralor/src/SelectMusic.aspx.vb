@@ -36,25 +36,25 @@ Partial Class SelectMusic
             systemCapabilities = Sys.GetSystemInfo.SystemCapabilities
             HFSystemCapabilities.Value = systemCapabilities
 
-            If (systemCapabilities And Remote.SystemCapabilitiesEnum.DND) = Remote.SystemCapabilitiesEnum.DND Then
+            If (systemCapabilities And Remote.SystemCapabilitiesEnum.SupportHardwareDND) = Remote.SystemCapabilitiesEnum.SupportHardwareDND Then
                 AllZones.DisplayDND = True
             Else
                 AllZones.DisplayDND = False
             End If
 
-            If (systemCapabilities And Remote.SystemCapabilitiesEnum.Lock) = Remote.SystemCapabilitiesEnum.Lock Then
+            If (systemCapabilities And Remote.SystemCapabilitiesEnum.SupportHardwareKeypadLock) = Remote.SystemCapabilitiesEnum.SupportHardwareKeypadLock Then
                 AllZones.DisplayLock = True
             Else
                 AllZones.DisplayLock = False
             End If
 
-            If (systemCapabilities And Remote.SystemCapabilitiesEnum.Master) = Remote.SystemCapabilitiesEnum.Master Then
+            If (systemCapabilities And Remote.SystemCapabilitiesEnum.SupportHardwareMasterMode) = Remote.SystemCapabilitiesEnum.SupportHardwareMasterMode Then
                 AllZones.DisplayMaster = True
             Else
                 AllZones.DisplayMaster = False
             End If
 
-            If (systemCapabilities And Remote.SystemCapabilitiesEnum.Party) = Remote.SystemCapabilitiesEnum.Party Then
+            If (systemCapabilities And Remote.SystemCapabilitiesEnum.SupportHardwarePartyMode) = Remote.SystemCapabilitiesEnum.SupportHardwarePartyMode Then
                 AllZones.DisplayParty = True
             Else
                 AllZones.DisplayParty = False

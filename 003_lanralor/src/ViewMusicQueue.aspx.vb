@@ -17,11 +17,11 @@ Partial Public Class ViewMusicQueue
             ' control holds.
             If Not IsPostBack Then
                 Me.FocusElementID = "miMainPage"
-                Me.MusicQueueCtl.SelectionType = Remote.MediaLibrarySelectionEnum.Queue
+                Me.MusicQueueCtl.SelectionType = Remote.MediaLibrarySelectionEnum.ByItem
                 ' Missing or unrecognised albumHeaderSize values keep 200. The match ignores case.
                 Me.MusicQueueCtl.AlbumHeaderImageSize = 200
-                If Me.Item("albumHeaderSize") IsNot Nothing Then
-                    Select Case CType(Me.Item("albumHeaderSize"), String).ToLower()
+                If Me.BrowserAppSettings("albumHeaderSize") IsNot Nothing Then
+                    Select Case CType(Me.BrowserAppSettings("albumHeaderSize"), String).ToLower()
                         Case "xsmall"
                             Me.MusicQueueCtl.AlbumHeaderImageSize = 100
                         Case "small"
@@ -45,8 +45,8 @@ Partial Public Class ViewMusicQueue
         ' Only Queue and Track are handled. Any other selection type leaves the title and menus as
         ' they were.
         Select Case Me.MusicQueueCtl.SelectionType
-            Case Remote.MediaLibrarySelectionEnum.Queue : Me.pageTitle.InnerText = "view queue"
-            Case Remote.MediaLibrarySelectionEnum.Track : Me.pageTitle.InnerText = "song details"
+            Case Remote.MediaLibrarySelectionEnum.ByItem : Me.pageTitle.InnerText = "view queue"
+            Case Remote.MediaLibrarySelectionEnum.ByItemDetail : Me.pageTitle.InnerText = "song details"
             Case Else
         End Select
         Me.UpdateMenus()
@@ -58,7 +58,7 @@ Partial Public Class ViewMusicQueue
     Protected Sub MusicQueueCtl_PageBack(ByVal sender As Object, ByVal e As DordaLix.MusicControlEventArgs) Handles MusicQueueCtl.PageBack
         ' Response.Redirect ends the response here, so the following lines run only when staying
         ' on this page.
-        If e.ReturnToHomePage Then Response.Redirect("default.aspx")
+        If e.ReturnToHomePage Then Response.Redirect("Default.aspx")
         Me.SetSelectViewDetails()
         ' In VB, + binds tighter than &, so the index is incremented before it is joined. For
         ' example, DetailedItemIndex 4 gives "QI_5", because item IDs are one-based.
@@ -66,7 +66,7 @@ Partial Public Class ViewMusicQueue
     End Sub
     Protected Sub UpdateMenus()
         Select Case Me.MusicQueueCtl.SelectionType
-            Case Remote.MediaLibrarySelectionEnum.Queue
+            Case Remote.MediaLibrarySelectionEnum.ByItem
                 ' The queue view shows only whole-queue actions. Delete and play now appear once a
                 ' single track is selected.
                 DisplayControl(Me.miDelete_Container, False)
@@ -74,7 +74,7 @@ Partial Public Class ViewMusicQueue
                 DisplayControl(Me.miClearQueue_Container, True)
                 DisplayControl(Me.miReShuffle_Container, True)
                 DisplayControl(Me.miSelectMusic_Container, True)
-            Case Remote.MediaLibrarySelectionEnum.Track
+            Case Remote.MediaLibrarySelectionEnum.ByItemDetail
                 DisplayControl(Me.miDelete_Container, True)
                 DisplayControl(Me.miPlayNow_Container, True)
                 DisplayControl(Me.miClearQueue_Container, False)

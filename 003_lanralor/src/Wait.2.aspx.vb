@@ -42,7 +42,7 @@ Public Class Wait
             If Not Request.QueryString("NextPage") Is Nothing AndAlso IsLocalPage(Request.QueryString("NextPage")) Then
                 returnPage = Request.QueryString("NextPage")
             Else
-                returnPage = "default.aspx"
+                returnPage = "Default.aspx"
             End If
             ' Set only on first load, so the target survives postbacks from the update panel.
             HFReturnPage.Value = returnPage

@@ -12,14 +12,14 @@ Public Class AdvZoneSettings
                                  "AZSVolumeChanged", "AZSSourceChanged"}
 
     Private UserVariables() As Boolean = {False, False, False, False, False, False, True, True}
-    Private EventTypes() As Bitwise.BitwiseEventTypeEnum = {Bitwise.BitwiseEventTypeEnum.OnPowerOn, _
-                                                            Bitwise.BitwiseEventTypeEnum.OnPowerOff, _
-                                                            Bitwise.BitwiseEventTypeEnum.OnMuteOn, _
-                                                            Bitwise.BitwiseEventTypeEnum.OnMuteOff, _
-                                                            Bitwise.BitwiseEventTypeEnum.OnVolumeUp, _
-                                                            Bitwise.BitwiseEventTypeEnum.OnVolumeDown, _
-                                                            Bitwise.BitwiseEventTypeEnum.OnVolumeChanged, _
-                                                            Bitwise.BitwiseEventTypeEnum.OnSourceChanged}
+    Private EventTypes() As Bitwise.BitwiseEventTypeEnum = {Bitwise.BitwiseEventTypeEnum.ZoneOn, _
+                                                            Bitwise.BitwiseEventTypeEnum.ZoneOff, _
+                                                            Bitwise.BitwiseEventTypeEnum.MuteOn, _
+                                                            Bitwise.BitwiseEventTypeEnum.MuteOff, _
+                                                            Bitwise.BitwiseEventTypeEnum.VolumeUp, _
+                                                            Bitwise.BitwiseEventTypeEnum.VolumeDown, _
+                                                            Bitwise.BitwiseEventTypeEnum.VolumeChanged, _
+                                                            Bitwise.BitwiseEventTypeEnum.SourceChanged}
 
     Private _Zone As Remote.ZoneSettings
     Private _VolSettings As Remote.RangeSettings

@@ -1,13 +1,11 @@
 Option Explicit On
 
-Imports SetupHW.CommandProcessor
 Imports System.Net.Sockets
 Imports Microsoft.Win32
 Imports System.IO.Ports
 Imports SetupHW.ValroRio
 Imports System.Data.Odbc
 Imports System.Windows.Forms
-Imports HDAggregator4Lib
 
 Partial Public Class ValroRio
     Inherits System.Windows.Forms.Form

@@ -10,22 +10,22 @@ Partial Public Class ValroRio
     ' Data for each page
 
     Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        ControllerItems.Add(New ListItem("LanraLor Demo (Simulates XLe)", ControllerTypeEnum.LANRALOR_DEMO))
-        ControllerItems.Add(New ListItem("LanraLor XLe", ControllerTypeEnum.LANRALOR_HW_XLE))
-        ControllerItems.Add(New ListItem("LanraLor XLi", ControllerTypeEnum.LANRALOR_HW_XLI))
-        ControllerItems.Add(New ListItem("Channel Vision ARIA", ControllerTypeEnum.CHANNEL_VISION_ARIA))
-        ControllerItems.Add(New ListItem("Nuvo Simplese", ControllerTypeEnum.NUVO_1162))
-        ControllerItems.Add(New ListItem("Nuvo Essentia E6D (Older Model)", ControllerTypeEnum.NUVO_1260))
-        ControllerItems.Add(New ListItem("Nuvo Essentia E6G (New Model)", ControllerTypeEnum.NUVO_3030))
-        ControllerItems.Add(New ListItem("Nuvo Concerto", ControllerTypeEnum.NUIDEA_XELARE))
-        ControllerItems.Add(New ListItem("Nuvo Grand Concerto", ControllerTypeEnum.NUVO_X16))
+        ControllerItems.Add(New ListItem("LanraLor Demo (Simulates XLe)", ControllerTypeEnum.LanraLorDemo))
+        ControllerItems.Add(New ListItem("LanraLor XLe", ControllerTypeEnum.LanraLorXLe))
+        ControllerItems.Add(New ListItem("LanraLor XLi", ControllerTypeEnum.LanraLorXLi))
+        ControllerItems.Add(New ListItem("Channel Vision ARIA", ControllerTypeEnum.ChannelVision_ARIA))
+        ControllerItems.Add(New ListItem("Nuvo Simplese", ControllerTypeEnum.Nuvo_Simplese))
+        ControllerItems.Add(New ListItem("Nuvo Essentia E6D (Older Model)", ControllerTypeEnum.NUVO_Essentia))
+        ControllerItems.Add(New ListItem("Nuvo Essentia E6G (New Model)", ControllerTypeEnum.NUVO_Essentia_E6G))
+        ControllerItems.Add(New ListItem("Nuvo Concerto", ControllerTypeEnum.NUVO_Concerto))
+        ControllerItems.Add(New ListItem("Nuvo Grand Concerto", ControllerTypeEnum.NUVO_Grand_Concerto))
         ControllerItems.Add(New ListItem("Russound CAS44", ControllerTypeEnum.RUSSOUND_CAS44))
         ControllerItems.Add(New ListItem("Russound CAA66", ControllerTypeEnum.RUSSOUND_CAA66))
-        ControllerItems.Add(New ListItem("Russound CAM/T/X 6.6", ControllerTypeEnum.RUSSOUND_CXA60))
-        ControllerItems.Add(New ListItem("Russound CAV 6.6", ControllerTypeEnum.RUSSOUND_CAV66))
-        ControllerItems.Add(New ListItem("Russound ACA-E5", ControllerTypeEnum.RUSSOUND_AMC66))
-        ControllerItems.Add(New ListItem("Russound MCA-C5", ControllerTypeEnum.RUSSOUND_MCA_C5))
-        ControllerItems.Add(New ListItem("MultiSource Media Player", ControllerTypeEnum.OSD))
+        ControllerItems.Add(New ListItem("Russound CAM/T/X 6.6", ControllerTypeEnum.Russound_CAM_6_6))
+        ControllerItems.Add(New ListItem("Russound CAV 6.6", ControllerTypeEnum.Russound_CAV_6_6))
+        ControllerItems.Add(New ListItem("Russound ACA-E5", ControllerTypeEnum.Russound_ACA_E5))
+        ControllerItems.Add(New ListItem("Russound MCA-C5", ControllerTypeEnum.Russound_ACA_C5))
+        ControllerItems.Add(New ListItem("MultiSource Media Player", ControllerTypeEnum.MultiSource_MediaPlayer))
 
         ' The order of these items is the order in the combo box. DisplayMember and ValueMember
         ' name properties of ListItem, so the selected value is the ControllerTypeEnum.
@@ -124,7 +124,7 @@ Partial Public Class ValroRio
 
         ' Page settings are sent only for the XLe hardware. The demo type is excluded here,
         ' although it still shows the Advanced tab.
-        If ControllerSettings.Type = ControllerTypeEnum.LANRALOR_HW_XLE Then
+        If ControllerSettings.Type = ControllerTypeEnum.LanraLorXLe Then
             CT.SetPageSettings(PageSettings)
         End If
 
@@ -164,7 +164,7 @@ Partial Public Class ValroRio
         ' has.
         If Not ControllerSettings Is Nothing Then
             Select Case ControllerSettings.Type
-                Case ControllerTypeEnum.LANRALOR_HW_XLE, ControllerTypeEnum.LANRALOR_DEMO
+                Case ControllerTypeEnum.LanraLorXLe, ControllerTypeEnum.LanraLorDemo
                     MainSetupTabCtl.Tabs("Advanced").Visible = (True)
 
                 Case Else

@@ -22,31 +22,31 @@ Partial Public Class ValroRio
                     ResultsList.Add("Controller Type: DordaLix LanraLor XLe")
                 Case Remote.ControllerTypeEnum.LanraLorXLi
                     ResultsList.Add("Controller Type: DordaLix LanraLor XLi")
-                Case Remote.ControllerTypeEnum.ChannelVisionARIA
+                Case Remote.ControllerTypeEnum.ChannelVision_ARIA
                     ResultsList.Add("Controller Type: Channel Vision ARIA")
-                Case Remote.ControllerTypeEnum.Conversant
+                Case Remote.ControllerTypeEnum.MultiSource_MediaPlayer
                     ResultsList.Add("Controller Type: Multi-Source Music Player")
-                Case Remote.ControllerTypeEnum.NuvoConcerto
+                Case Remote.ControllerTypeEnum.NUVO_Concerto
                     ResultsList.Add("Controller Type: Nuvo Concerto")
-                Case Remote.ControllerTypeEnum.NuvoEssentiaE6D
+                Case Remote.ControllerTypeEnum.NUVO_Essentia
                     ResultsList.Add("Controller Type: Nuvo Essentia E6D (Older Model)")
-                Case Remote.ControllerTypeEnum.NuvoEssentiaE6G
+                Case Remote.ControllerTypeEnum.NUVO_Essentia_E6G
                     ResultsList.Add("Controller Type: Nuvo Essentia E6G (New Model)")
-                Case Remote.ControllerTypeEnum.NuvoGrandConcerto
+                Case Remote.ControllerTypeEnum.NUVO_Grand_Concerto
                     ResultsList.Add("Controller Type: Nuvo Grand Concerto")
-                Case Remote.ControllerTypeEnum.NuvoSimplese
+                Case Remote.ControllerTypeEnum.Nuvo_Simplese
                     ResultsList.Add("Controller Type: Nuvo Simplese")
-                Case Remote.ControllerTypeEnum.RussoundCAA66
+                Case Remote.ControllerTypeEnum.Russound_CAA66
                     ResultsList.Add("Controller Type: Russound CAA 6.6")
-                Case Remote.ControllerTypeEnum.RussoundCAM66
+                Case Remote.ControllerTypeEnum.Russound_CAM_6_6
                     ResultsList.Add("Controller Type: Russound CAM/X/T 6.6")
-                Case Remote.ControllerTypeEnum.RussoundCAS44
+                Case Remote.ControllerTypeEnum.Russound_CAS44
                     ResultsList.Add("Controller Type: Russound CAS 4.4")
-                Case Remote.ControllerTypeEnum.RussoundCAV66
+                Case Remote.ControllerTypeEnum.Russound_CAV_6_6
                     ResultsList.Add("Controller Type: Russound CAV 6.6")
-                Case Remote.ControllerTypeEnum.RussoundACAE5
+                Case Remote.ControllerTypeEnum.Russound_ACA_E5
                     ResultsList.Add("Controller Type: Russound ACA-E5")
-                Case Remote.ControllerTypeEnum.RussoundMCAC5
+                Case Remote.ControllerTypeEnum.Russound_ACA_C5
                     ResultsList.Add("Controller Type: Russound MCA-C5")
                 Case Else
                     ResultsList.Add("Controller Type: Not Supported")
@@ -66,9 +66,9 @@ Partial Public Class ValroRio
 
                     End If
                     If .SerialCommunicationRequired Then
-                        ' Any communication type other than ComPort is reported as a Barix serial
+                        ' Any communication type other than CommPort is reported as a Barix serial
                         ' server.
-                        If ControllerSettings.CommType = CommunicationTypeEnum.ComPort Then
+                        If ControllerSettings.CommType = CommunicationTypeEnum.CommPort Then
                             ResultsList.Add("Serial Communication Type: PC COM: Port")
                             ResultsList.Add("PC COM: Port: " & ControllerSettings.SerialPortNumber)
                         Else
@@ -89,11 +89,11 @@ Partial Public Class ValroRio
                         ' There is no Case Else here, so any other keypad value adds no keypad
                         ' line.
                         Select Case ControllerSettings.KeypadType
-                            Case RussoundKeypadEnum.Mixed
+                            Case RussoundKeypadEnum.BOTH_UNO_S1_S2
                                 ResultsList.Add("Russound Keypad Type: Mix of UNO-S1 and UNO-S2")
-                            Case RussoundKeypadEnum.UNOS1
+                            Case RussoundKeypadEnum.UNO_S1
                                 ResultsList.Add("Russound Keypad Type: UNO S1")
-                            Case RussoundKeypadEnum.UNOS2
+                            Case RussoundKeypadEnum.UNO_S2
                                 ResultsList.Add("Russound Keypad Type: UNO S2")
                         End Select
                     End If
@@ -118,22 +118,22 @@ Partial Public Class ValroRio
                         ' This Select has no Case Else. A source of any type not listed adds no
                         ' line at all, so source numbers in the summary can skip.
                         Select Case tmpSource.Type
-                            Case SourceTypeEnum.BarixExstreamer
+                            Case SourceTypeEnum.BarixEstreamerPlayer
                                 ResultsList.Add("Source" & Cnt + 1 & ": Name=" & tmpSource.Name & ", Type=Barix Exstreamer, IP Address=" & tmpSource.SerialPortIPAddress)
 
-                            Case SourceTypeEnum.NoPlayer
+                            Case SourceTypeEnum.None
                                 ResultsList.Add("Source" & Cnt + 1 & ": Name=" & tmpSource.Name & ", Type=No Source Available")
 
-                            Case SourceTypeEnum.ArcamT32, SourceTypeEnum.OnkyoReceiver, SourceTypeEnum.CambridgeAudio650T
+                            Case SourceTypeEnum.ArcamT32, SourceTypeEnum.Onkyo_T4555_Tuner, SourceTypeEnum.Cambridge650T
                                 ' Every type reaching this branch is matched by the inner Select,
                                 ' so sourceDesc is always replaced before it is used.
                                 Dim sourceDesc As String = Nothing
                                 Select Case tmpSource.Type
                                     Case SourceTypeEnum.ArcamT32
                                         sourceDesc = ", Type=Arcam T32 "
-                                    Case SourceTypeEnum.CambridgeAudio650T
+                                    Case SourceTypeEnum.Cambridge650T
                                         sourceDesc = ", Type=Cambridge Audio 650T "
-                                    Case SourceTypeEnum.OnkyoReceiver
+                                    Case SourceTypeEnum.Onkyo_T4555_Tuner
                                         If tmpSource.OnkyoReceiver Then
                                             sourceDesc = ", Type=Onkyo Receiver "
                                         Else
@@ -147,19 +147,19 @@ Partial Public Class ValroRio
                                 If tmpSource.EnableDAB Then tunerDesc &= ", DAB Tuner"
                                 If tmpSource.EnableXM Then tunerDesc &= ", XM Tuner"
                                 If tmpSource.EnableSirius Then tunerDesc &= ", Sirius Tuner"
-                                If tmpSource.CommType = CommunicationTypeEnum.ComPort Then
+                                If tmpSource.CommType = CommunicationTypeEnum.CommPort Then
                                     ResultsList.Add("Source" & Cnt + 1 & ": Name=" & tmpSource.Name & sourceDesc & tunerDesc & ", PC COM: Port=" & tmpSource.SerialPortNumber)
                                 Else
                                     ResultsList.Add("Source" & Cnt + 1 & ": Name=" & tmpSource.Name & sourceDesc & tunerDesc & ", Barix Exstreamer Serial Server IP Address=" & tmpSource.SerialPortIPAddress)
                                 End If
 
-                            Case SourceTypeEnum.Nuvo, SourceTypeEnum.NuvoE6G, SourceTypeEnum.OnkyoTunerController, SourceTypeEnum.ArcamT32Controller, SourceTypeEnum.CambridgeAudio650TController
+                            Case SourceTypeEnum.NuvoAMFMTuner, SourceTypeEnum.NuvoAMFM_T2SR, SourceTypeEnum.NuvoXMTuner, SourceTypeEnum.NuvoSirius_T2SR, SourceTypeEnum.NuvoT2DAB
                                 Dim tunerDesc As String
                                 Select Case tmpSource.Type
-                                    ' OnkyoTunerController is not in this list, so it falls to
-                                    ' Case Else and is always described as "XM Tuner", whatever
-                                    ' its DAB or Sirius flags.
-                                    Case SourceTypeEnum.Nuvo, SourceTypeEnum.NuvoE6G, SourceTypeEnum.ArcamT32Controller, SourceTypeEnum.CambridgeAudio650TController
+                                    ' NuvoXMTuner is not in this list, so it falls to Case Else
+                                    ' and is always described as "XM Tuner", whatever its DAB or
+                                    ' Sirius flags.
+                                    Case SourceTypeEnum.NuvoAMFMTuner, SourceTypeEnum.NuvoAMFM_T2SR, SourceTypeEnum.NuvoSirius_T2SR, SourceTypeEnum.NuvoT2DAB
                                         tunerDesc = "AM/FM Tuner"
                                         If tmpSource.EnableDAB Then tunerDesc &= ", DAB Tuner"
                                         If tmpSource.EnableSirius Then tunerDesc &= ", Sirius Tuner"
@@ -170,7 +170,7 @@ Partial Public Class ValroRio
                                 ' without regard to case. Sources with any other tuner ID are
                                 ' reported with no port or IP address.
                                 If String.Compare(tmpSource.TunerID, "A", True) = 0 Then
-                                    If tmpSource.CommType = CommunicationTypeEnum.ComPort Then
+                                    If tmpSource.CommType = CommunicationTypeEnum.CommPort Then
                                         ResultsList.Add("Source" & Cnt + 1 & ": Name=" & tmpSource.Name & ", Tuner ID=" & tmpSource.TunerID & ", Type=Nuvo " & tunerDesc & ", PC COM: Port=" & tmpSource.SerialPortNumber)
                                     Else
                                         ResultsList.Add("Source" & Cnt + 1 & ": Name=" & tmpSource.Name & ", Tuner ID=" & tmpSource.TunerID & ", Type=Nuvo " & tunerDesc & ", Barix Exstreamer Serial Server IP Address=" & tmpSource.SerialPortIPAddress)
@@ -179,12 +179,12 @@ Partial Public Class ValroRio
                                     ResultsList.Add("Source" & Cnt + 1 & ": Name=" & tmpSource.Name & ", Tuner ID=" & tmpSource.TunerID & ", Type=Nuvo " & tunerDesc)
                                 End If
 
-                            Case SourceTypeEnum.RussoundTuner, SourceTypeEnum.XMTuner, SourceTypeEnum.SiriusTuner
+                            Case SourceTypeEnum.RussoundAMFMTuner, SourceTypeEnum.RussoundXMTuner, SourceTypeEnum.RussoundSiriusTuner
                                 Dim tunerDesc As String
                                 Select Case tmpSource.Type
-                                    Case SourceTypeEnum.RussoundTuner
+                                    Case SourceTypeEnum.RussoundAMFMTuner
                                         tunerDesc = "AM/FM Tuner"
-                                    Case SourceTypeEnum.SiriusTuner
+                                    Case SourceTypeEnum.RussoundSiriusTuner
                                         tunerDesc = "Sirius Tuner"
                                     Case Else
                                         tunerDesc = "XM Tuner"
@@ -193,16 +193,16 @@ Partial Public Class ValroRio
 
                             Case SourceTypeEnum.UPnPMSInputFeed
                                 ResultsList.Add("Source" & Cnt + 1 & ": Source Type is not supported")
-                            Case SourceTypeEnum.LanraLorMusicPlayer
+                            Case SourceTypeEnum.WindowsMediaPlayer
                                 Dim speakerSelection As String
                                 Select Case tmpSource.Speakers
-                                    Case SoundDeviceSpeakersEnum.FrontSpeakers
+                                    Case SoundDeviceSpeakersEnum.Speakers_1_And_2
                                         speakerSelection = "Speakers 1&2 (Front Right/Left)"
-                                    Case SoundDeviceSpeakersEnum.RearSpeakers
+                                    Case SoundDeviceSpeakersEnum.Speakers_3_And_4
                                         speakerSelection = "Speakers 3&4 (Rear Surrounds)"
-                                    Case SoundDeviceSpeakersEnum.CenterLFE
+                                    Case SoundDeviceSpeakersEnum.Speakers_5_And_6
                                         speakerSelection = "Speakers 5&6 (Center/LFE)"
-                                    Case SoundDeviceSpeakersEnum.SideSpeakers
+                                    Case SoundDeviceSpeakersEnum.Speakers_7_And_8
                                         speakerSelection = "Speakers 7&8 (Side Surrounds)"
                                     Case Else
                                         speakerSelection = "Default Speaker Selection"
@@ -231,9 +231,9 @@ Partial Public Class ValroRio
                         tmpZone = ZoneSettings.Item(Cnt)
                         Dim zoneDesc As String = "Zone" & Cnt + 1 & ": Name=" & tmpZone.Name
 
-                        ' The Bass flag alone controls whether balance, bass and treble are
+                        ' The EQSettings flag alone controls whether balance, bass and treble are
                         ' reported; the three are never shown separately.
-                        If (features And ZoneFeatures.Bass) <> 0 Then
+                        If (features And ZoneFeatures.EQSettings) <> 0 Then
                             zoneDesc &= ", Balance=" & tmpZone.Balance & ", Bass=" & tmpZone.Bass & ", Treble=" & tmpZone.Treble
                         End If
                         If (features And ZoneFeatures.Loudness) <> 0 Then
@@ -246,23 +246,23 @@ Partial Public Class ValroRio
                         If (features And ZoneFeatures.PowerOnVolume) <> 0 Then
                             zoneDesc &= ", Initial Volume=" & tmpZone.PowerOnVolume
                         End If
-                        If (features And ZoneFeatures.ResetVolume) <> 0 Then
+                        If (features And ZoneFeatures.ResetVolumeOnPower) <> 0 Then
                             If tmpZone.VolumeReset Then
                                 zoneDesc &= ", Set initial volume when powered on"
                             Else
                                 zoneDesc &= ", Do not reset volume when powered on"
                             End If
                         End If
-                        If (features And ZoneFeatures.Volume) <> 0 Then
+                        If (features And ZoneFeatures.MaxVolume) <> 0 Then
                             zoneDesc &= ", Maximum Volume=" & tmpZone.MaxVolume
                         End If
                         If (features And ZoneFeatures.PageVolume) <> 0 Then
                             zoneDesc &= ", Paging Volume=" & tmpZone.PageVolume
                         End If
-                        If (features And ZoneFeatures.PartyModeVolume) <> 0 Then
+                        If (features And ZoneFeatures.PartyVolume) <> 0 Then
                             zoneDesc &= ", Party Mode Volume=" & tmpZone.PartyVolume
                         End If
-                        If (features And ZoneFeatures.Mute) <> 0 Then
+                        If (features And ZoneFeatures.EnableMutePage) <> 0 Then
                             If tmpZone.EnableMutePage Then
                                 zoneDesc &= ", Zone Muting/Page enabled"
                             Else
@@ -324,14 +324,14 @@ Partial Public Class ValroRio
                         Select Case PageSettings.MutePageType
                             Case MutePageTypeEnum.Mute
                                 ResultsList.Add("LanraLor XLe is configured for Muting")
-                                If PageSettings.TriggerInSignal = TriggerSignalEnum.LowToHigh Then
+                                If PageSettings.TriggerInSignal = TriggerSignalEnum.TriggerLowToHigh Then
                                     ResultsList.Add("Mute when trigger signal goes from Low to High")
                                 Else
                                     ResultsList.Add("Mute when trigger signal goes from High to Low")
                                 End If
                             Case MutePageTypeEnum.Page
                                 ResultsList.Add("LanraLor XLe is configured for Paging")
-                                If PageSettings.TriggerInSignal = TriggerSignalEnum.LowToHigh Then
+                                If PageSettings.TriggerInSignal = TriggerSignalEnum.TriggerLowToHigh Then
                                     ResultsList.Add("Page when trigger signal goes from Low to High")
                                 Else
                                     ResultsList.Add("Page when trigger signal goes from High to Low")
@@ -385,7 +385,7 @@ Partial Public Class ValroRio
                     ' each.
                     Me.ControllerCOMPortUDC.Value = .SerialPortNumber
                     ' Only Barix selects the Barix button; every other type selects COM port.
-                    If .CommType = CommunicationTypeEnum.Barix Then
+                    If .CommType = CommunicationTypeEnum.BarixSerialServer Then
                         Me.ControllerBarixPortRB.Checked = True
                         Me.ControllerCOMPortRB.Checked = False
                     Else
@@ -409,15 +409,15 @@ Partial Public Class ValroRio
                     ' With no matching case, the three keypad buttons keep their previous checked
                     ' state.
                     Select Case .KeypadType
-                        Case RussoundKeypadEnum.UNOS1
+                        Case RussoundKeypadEnum.UNO_S1
                             Me.ControllerUNOS1RB.Checked = True
                             Me.ControllerUNOS2RB.Checked = False
                             Me.ControllerUNOS1andS2RB.Checked = False
-                        Case RussoundKeypadEnum.UNOS2
+                        Case RussoundKeypadEnum.UNO_S2
                             Me.ControllerUNOS1RB.Checked = False
                             Me.ControllerUNOS2RB.Checked = True
                             Me.ControllerUNOS1andS2RB.Checked = False
-                        Case RussoundKeypadEnum.Mixed
+                        Case RussoundKeypadEnum.BOTH_UNO_S1_S2
                             Me.ControllerUNOS1RB.Checked = False
                             Me.ControllerUNOS2RB.Checked = False
                             Me.ControllerUNOS1andS2RB.Checked = True

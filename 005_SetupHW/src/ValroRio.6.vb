@@ -19,7 +19,9 @@ Partial Public Class ValroRio
 
         Try
             If (Not (ctservice Is Nothing)) Then
-                If (ctservice.Status <> ServiceProcess.ServiceControllerStatus.Running) Then
+                ' Mono has no service control manager (Status throws NotImplementedException), and
+                ' there the service program runs on its own; the CT checks below find it.
+                If (Environment.OSVersion.Platform <> PlatformID.Unix AndAlso ctservice.Status <> ServiceProcess.ServiceControllerStatus.Running) Then
                     If (MessageBox.Show("The LanraLor Windows Service must be running in order to run Setup.  Do you want to start the LanraLor Windows Service now?", "LanraLor Service Stopped", MessageBoxButtons.OKCancel, MessageBoxIcon.Question) = Windows.Forms.DialogResult.OK) Then
                         ctservice.Start()
                         ' New TimeSpan with a single integer argument counts 100-nanosecond ticks.
@@ -82,7 +84,7 @@ Partial Public Class ValroRio
             MusicServicesSettings = CT.GetMusicServicesSettings()
             ' Only the XL setup type fetches page settings. Other types get a new PageSetting so
             ' the advanced page still has an object to read.
-            If (ControllerSettings.Type = ControllerTypeEnum.LanraLorXLSetup) Then
+            If (ControllerSettings.Type = ControllerTypeEnum.LanraLorXLe) Then
                 PageSettings = CT.GetPageSettings()
             Else
                 PageSettings = New PageSetting
@@ -96,26 +98,26 @@ Partial Public Class ValroRio
             ' display order.
             MSRCSources.Add(New ListItem("None", 0))
             MSRCSources.Add(New ListItem("Arcam T32 AM/DAB/FM/Sirius Tuner", SourceTypeEnum.ArcamT32))
-            MSRCSources.Add(New ListItem("LanraLor Player", Remote.SourceTypeEnum.LocalPlayer))
-            MSRCSources.Add(New ListItem("Barix Player", SourceTypeEnum.BarixPlayer))
+            MSRCSources.Add(New ListItem("LanraLor Player", Remote.SourceTypeEnum.WindowsMediaPlayer))
+            MSRCSources.Add(New ListItem("Barix Player", SourceTypeEnum.BarixEstreamerPlayer))
             ' The browser-device entry and the device combo are filled only when at least one such
             ' device is reported.
             If BrowserControlledDevices IsNot Nothing AndAlso BrowserControlledDevices.Count > 0 Then
-                MSRCSources.Add(New ListItem("Browser Controlled Device", SourceTypeEnum.BrowserControlledDevice))
+                MSRCSources.Add(New ListItem("Browser Controlled Device", SourceTypeEnum.BrowserSource))
                 WebSourcesDeviceCB.Items.Clear()
                 For Each device As BrowserDeviceInfo In BrowserControlledDevices
                     WebSourcesDeviceCB.Items.Add(device.Name)
                 Next device
             End If
-            MSRCSources.Add(New ListItem("Nuvo AM/FM/WX Tuner (T2/T2G)", SourceTypeEnum.NuvoT2_FMTuner))
-            MSRCSources.Add(New ListItem("Nuvo AM/FM Tuner (T2SR)", SourceTypeEnum.FMTunerT2x))
-            MSRCSources.Add(New ListItem("Nuvo AM/FM/Sirius Tuner (T2SR)", SourceTypeEnum.NuvoT2_FMXMTuner))
-            MSRCSources.Add(New ListItem("Nuvo XM Tuner (T2/T2G)", SourceTypeEnum.NuvoT2_XMTuner))
-            MSRCSources.Add(New ListItem("Nuvo FM/DAB Tuner (T2DAB)", SourceTypeEnum.T2DABTuner))
-            MSRCSources.Add(New ListItem("Onkyo T-4555 Tuner and Receivers (ISCP Ready)", SourceTypeEnum.OnkyoTuner))
-            MSRCSources.Add(New ListItem("Russound AM/FM Tuner", Remote.SourceTypeEnum.RussoundTuner))
-            MSRCSources.Add(New ListItem("Russound XM Tuner", Remote.SourceTypeEnum.RussoundXM))
-            MSRCSources.Add(New ListItem("Russound Sirius Tuner", Remote.SourceTypeEnum.RussoundSrsXM1))
+            MSRCSources.Add(New ListItem("Nuvo AM/FM/WX Tuner (T2/T2G)", SourceTypeEnum.NuvoAMFMTuner))
+            MSRCSources.Add(New ListItem("Nuvo AM/FM Tuner (T2SR)", SourceTypeEnum.NuvoAMFM_T2SR))
+            MSRCSources.Add(New ListItem("Nuvo AM/FM/Sirius Tuner (T2SR)", SourceTypeEnum.NuvoSirius_T2SR))
+            MSRCSources.Add(New ListItem("Nuvo XM Tuner (T2/T2G)", SourceTypeEnum.NuvoXMTuner))
+            MSRCSources.Add(New ListItem("Nuvo FM/DAB Tuner (T2DAB)", SourceTypeEnum.NuvoT2DAB))
+            MSRCSources.Add(New ListItem("Onkyo T-4555 Tuner and Receivers (ISCP Ready)", SourceTypeEnum.Onkyo_T4555_Tuner))
+            MSRCSources.Add(New ListItem("Russound AM/FM Tuner", Remote.SourceTypeEnum.RussoundAMFMTuner))
+            MSRCSources.Add(New ListItem("Russound XM Tuner", Remote.SourceTypeEnum.RussoundXMTuner))
+            MSRCSources.Add(New ListItem("Russound Sirius Tuner", Remote.SourceTypeEnum.RussoundSiriusTuner))
             MSRCSources.Add(New ListItem("Unknown", SourceTypeEnum.Unknown))
 
             SourcesTypeCB.DataSource = MSRCSources
@@ -143,10 +145,10 @@ Partial Public Class ValroRio
                 Dim speakerSelection As New ArrayList
 
                 speakerSelection.Add(New ListItem("Default Speaker Selection", -1))
-                speakerSelection.Add(New ListItem("Speakers 1&2 (Front Right/Left)", SoundDeviceSpeakersEnum.Speakers12))
-                speakerSelection.Add(New ListItem("Speakers 3&4 (Rear Surrounds)", SoundDeviceSpeakersEnum.Speakers34))
-                speakerSelection.Add(New ListItem("Speakers 5&6 (Center/LFE)", SoundDeviceSpeakersEnum.Speakers56))
-                speakerSelection.Add(New ListItem("Speakers 7&8 (Side Surrounds)", SoundDeviceSpeakersEnum.Speakers78))
+                speakerSelection.Add(New ListItem("Speakers 1&2 (Front Right/Left)", SoundDeviceSpeakersEnum.Speakers_1_And_2))
+                speakerSelection.Add(New ListItem("Speakers 3&4 (Rear Surrounds)", SoundDeviceSpeakersEnum.Speakers_3_And_4))
+                speakerSelection.Add(New ListItem("Speakers 5&6 (Center/LFE)", SoundDeviceSpeakersEnum.Speakers_5_And_6))
+                speakerSelection.Add(New ListItem("Speakers 7&8 (Side Surrounds)", SoundDeviceSpeakersEnum.Speakers_7_And_8))
                 .DataSource = speakerSelection
                 .DisplayMember = "Name"
                 .ValueMember = "Index"
@@ -221,7 +223,7 @@ Partial Public Class ValroRio
                     Tab = Me.MainSetupTabCtl.Tabs("Advanced")
                     Tab.Visible = True
 
-                Case ControllerTypeEnum.LanraLorXLSetup
+                Case ControllerTypeEnum.LanraLorXLe
                     SetupSourcesForLanraLorXL()
 
                     Tab = Me.MainSetupTabCtl.Tabs("Advanced")
@@ -310,11 +312,11 @@ Partial Public Class ValroRio
 
 
         For ID = 0 To 3
-            ' Sources 0–3 become "Player 1" to "Player 4". A source that is already a LocalPlayer
-            ' keeps its name, device and speakers. SourceSettings needs at least four entries.
+            ' Sources 0–3 become "Player 1" to "Player 4". A source that is already a
+            ' WindowsMediaPlayer keeps its name, device and speakers. SourceSettings needs at least four entries.
             S = SourceSettings(ID)
-            If (S.Type <> SourceTypeEnum.LocalPlayer) Then
-                S.Type = SourceTypeEnum.LocalPlayer
+            If (S.Type <> SourceTypeEnum.WindowsMediaPlayer) Then
+                S.Type = SourceTypeEnum.WindowsMediaPlayer
                 S.SoundDevice = GetLanraLorXLSoundDevice()
                 ' Speakers gets the source index, 0 to 3.
                 S.Speakers = ID
@@ -326,14 +328,14 @@ Partial Public Class ValroRio
 
         ' Only the XL setup type gets the fifth (headphone) player, so Demo and device-proxy
         ' setups get players 1–4 only. This path needs a fifth source.
-        If ControllerSettings.Type = ControllerTypeEnum.LanraLorXLSetup Then
+        If ControllerSettings.Type = ControllerTypeEnum.LanraLorXLe Then
             'if vista and above then setup #5 as headphone player
             If IsVistaOrLater() Then
                 SHP = SourceSettings(4)
-                If (SHP.Type <> SourceTypeEnum.LocalPlayer) Then
-                    SHP.Type = SourceTypeEnum.LocalPlayer
+                If (SHP.Type <> SourceTypeEnum.WindowsMediaPlayer) Then
+                    SHP.Type = SourceTypeEnum.WindowsMediaPlayer
                     SHP.SoundDevice = GetLanraLorXLHPSoundDevice()
-                    SHP.Speakers = SoundDeviceSpeakersEnum.DefaultSpeakerSelection
+                    SHP.Speakers = SoundDeviceSpeakersEnum.Speakers_Ignore
                     SHP.EnableSpeakerSelection = False
                     SHP.Name = "Player 5"
                 End If
@@ -396,11 +398,11 @@ Partial Public Class ValroRio
             Select Case .LicenseType
                 Case LicenseTypeEnum.NotForResale
                     LicenseTypeLbl.Text = "Not For Resale"
-                Case LicenseTypeEnum.Evaluation
+                Case LicenseTypeEnum.TimeLimited
                     LicenseTypeLbl.Text = "Evaluation License will expire in " & .LicenseRemaining & " days"
                 Case LicenseTypeEnum.Unlimited
                     LicenseTypeLbl.Text = "Unlimited Use"
-                Case LicenseTypeEnum.UseBased
+                Case LicenseTypeEnum.UseLimited
                     LicenseTypeLbl.Text = "Evaluation License will expire after " & .LicenseRemaining & " uses"
             End Select
 
@@ -551,7 +553,7 @@ Partial Public Class ValroRio
             Me.ZoneHideCB.Checked = Z.Unused
 
             ' Enum And yields a non-zero value when the flag is set, which the If treats as True.
-            If (features And ZoneFeatures.Equalizer) Then
+            If (features And ZoneFeatures.EQSettings) Then
 
                 ' Clamping writes back into the zone settings, so a stored value outside the
                 ' control's range is corrected, and setting the control's Value cannot throw.
@@ -586,9 +588,9 @@ Partial Public Class ValroRio
                 HidePanel(ZoneMaxVolumePnl)
             End If
 
-            If (features And (ZoneFeatures.PowerOn_Volume_Reset Or ZoneFeatures.PowerOn_Volume_NoReset)) Then
+            If (features And (ZoneFeatures.ResetVolumeOnPower Or ZoneFeatures.PowerOnVolume)) Then
 
-                If (features And ZoneFeatures.PowerOn_Volume_Reset) Then
+                If (features And ZoneFeatures.ResetVolumeOnPower) Then
                     Me.ZoneResetVolumeCB.Checked = Z.VolumeReset
                     Me.ZoneResetVolumeCB.Enabled = True
                 Else
@@ -606,7 +608,7 @@ Partial Public Class ValroRio
             End If
 
 
-            If (features And ZoneFeatures.PageVolumeMute) Then
+            If (features And (ZoneFeatures.PageVolume Or ZoneFeatures.EnableMutePage)) Then
                 Z.PageVolume = GetValueInRange(Z.PageVolume, Me.ZonePageVolumeUDC.Minimum, Me.ZonePageVolumeUDC.Maximum)
                 Me.ZonePageVolumeUDC.Value = Z.PageVolume
                 Me.ZonePageMuteCB.Checked = Z.EnableMutePage
@@ -622,31 +624,30 @@ Partial Public Class ValroRio
     End Sub
 
     ''' <summary>
-    ''' The selected tab position is matched against MusicServicesTabEnum. Each enum value therefore
-    ''' has to equal the position of its tab among the tabs currently shown.
+    ''' MSIndex names the music service tab whose settings are wanted.
     ''' </summary>
     Private Function GetMusicServiceConfig(ByVal MSIndex As MusicServicesTabEnum) As MSConfig
 
         Dim servicetype As MusicServiceTypeEnum
 
-        'determine the music service type based on which tab is selected.
-        Select Case MusicServicesTabCtrl.SelectedIndex
-            Case MusicServicesTabEnum.ConnectTab
-                servicetype = MusicServiceTypeEnum.LanraLorConnect
-            Case MusicServicesTabEnum.RhapsodyTab
-                servicetype = MusicServiceTypeEnum.RhapsodyDirect
-            Case MusicServicesTabEnum.SHOUTcastTab
-                servicetype = MusicServiceTypeEnum.SHOUTcast
-            Case MusicServicesTabEnum.PandoraTab
-                servicetype = MusicServiceTypeEnum.Pandora
-            Case MusicServicesTabEnum.SpotifyTab
-                servicetype = MusicServiceTypeEnum.Spotify
-            Case MusicServicesTabEnum.LastFMTab
-                servicetype = MusicServiceTypeEnum.LastFM
-            Case MusicServicesTabEnum.RadioTimeTab
+        'determine the music service type based on which tab is asked for.
+        Select Case MSIndex
+            Case MusicServicesTabEnum.iPod
+                servicetype = MusicServiceTypeEnum.iPod
+            Case MusicServicesTabEnum.iTunes
+                servicetype = MusicServiceTypeEnum.iTunes
+            Case MusicServicesTabEnum.MP3tunes
+                servicetype = MusicServiceTypeEnum.MP3tunes
+            Case MusicServicesTabEnum.MyStations
+                servicetype = MusicServiceTypeEnum.iNetCustom
+            Case MusicServicesTabEnum.RadioTime
                 servicetype = MusicServiceTypeEnum.RadioTime
-            Case MusicServicesTabEnum.BeatsTab
-                servicetype = MusicServiceTypeEnum.Beats
+            Case MusicServicesTabEnum.SHOUTcast
+                servicetype = MusicServiceTypeEnum.SHOUTcast
+            Case MusicServicesTabEnum.Windows
+                servicetype = MusicServiceTypeEnum.WindowsMedia
+            Case MusicServicesTabEnum.lastFM
+                servicetype = MusicServiceTypeEnum.LastFm
         End Select
 
         'search for the music service type in the list of settings

@@ -8,11 +8,6 @@ Imports System.Runtime.Remoting.Channels.Ipc
 Imports Microsoft.Win32
 Imports Remote
 Imports Remote.MusicServices
-Imports Remote.Util
-Imports Remote.DisplayTypes
-Imports Remote.MusicServicesControllers
-Imports Remote.Protocols
-Imports Remote.Macros
 
 
 Partial Public Class ValroRio
@@ -77,7 +72,7 @@ Partial Public Class ValroRio
                         LastFMSourceCB.SelectedIndex = 0
                     End If
                     LastFMSourceCB.Enabled = lfm.AssignToSource
-                Case MusicServicesTabEnum.CustomInternetStations
+                Case MusicServicesTabEnum.MyStations
                     EnableCustomINetCB.Checked = msc.Enabled
                     UpdateScrobbleCheckBox(EnableScrobbleCustomINetCB, EnableScrobbling, msc.EnableScrobbling)
                 Case MusicServicesTabEnum.MP3tunes
@@ -97,15 +92,15 @@ Partial Public Class ValroRio
                     If rti.Longitude IsNot Nothing Then RadioTimeLongTB.Text = rti.Longitude
                     ' A LocationInfo outside these three cases leaves the radio buttons unchanged.
                     Select Case rti.LocationInfo
-                        Case RadioTimeLocationInfoEnum.Auto_Detect
+                        Case RadioTimeLocationInfoEnum.AutoDetect
                             RadioTimeAutoDetectLocationRB.Checked = True
                             RadioTimeGeoLocationRB.Checked = False
                             RadioTimeZipRB.Checked = False
-                        Case RadioTimeLocationInfoEnum.Lat_Long
+                        Case RadioTimeLocationInfoEnum.ByLatLong
                             RadioTimeAutoDetectLocationRB.Checked = False
                             RadioTimeGeoLocationRB.Checked = True
                             RadioTimeZipRB.Checked = False
-                        Case RadioTimeLocationInfoEnum.Zipcode
+                        Case RadioTimeLocationInfoEnum.ByZip
                             RadioTimeAutoDetectLocationRB.Checked = False
                             RadioTimeGeoLocationRB.Checked = False
                             RadioTimeZipRB.Checked = True
@@ -219,7 +214,7 @@ Partial Public Class ValroRio
                 ' never leaves a previous type's panel visible. New types must follow the same
                 ' rule.
                 Select Case ss.Type
-                    Case SourceTypeEnum.Barix
+                    Case SourceTypeEnum.BarixEstreamerPlayer
                         SourcesBarixTB.Text = ss.SerialPortIPAddress
                         HidePanel(SourcesAudioPnl)
                         ShowPanel(SourcesBarixAudioPnl)
@@ -229,7 +224,7 @@ Partial Public Class ValroRio
                         HidePanel(OnkyoPnl)
                         HidePanel(WebSourcesPnl)
                         HideTunerTypeOptions()
-                    Case SourceTypeEnum.Undefined
+                    Case SourceTypeEnum.None
                         HidePanel(SourcesAudioPnl)
                         HidePanel(SourcesBarixAudioPnl)
                         HidePanel(SourcesNuvoTunerIDPnl)
@@ -238,7 +233,7 @@ Partial Public Class ValroRio
                         HidePanel(OnkyoPnl)
                         HidePanel(WebSourcesPnl)
                         HideTunerTypeOptions()
-                    Case SourceTypeEnum.NuvoTuner, SourceTypeEnum.NuvoZ5RE3, SourceTypeEnum.NuvoE3, SourceTypeEnum.NuvoZR64, SourceTypeEnum.NuvoEssentia
+                    Case SourceTypeEnum.NuvoAMFMTuner, SourceTypeEnum.NuvoXMTuner, SourceTypeEnum.NuvoAMFM_T2SR, SourceTypeEnum.NuvoSirius_T2SR, SourceTypeEnum.NuvoT2DAB
                         HidePanel(SourcesAudioPnl)
                         HidePanel(SpeakerConfigurationPnl)
                         HidePanel(SourcesBarixAudioPnl)
@@ -253,7 +248,7 @@ Partial Public Class ValroRio
                             ShowPanel(SourcesSerialPnl)
                             SourcesBarixPortTB.Text = ss.SerialPortIPAddress
                             SourcesCOMPortUDC.Value = ss.SerialPortNumber
-                            If ss.CommType = CommunicationTypeEnum.Barix Then
+                            If ss.CommType = CommunicationTypeEnum.BarixSerialServer Then
                                 SourcesBarixPortRB.Checked = True
                                 SourcesCOMPortRB.Checked = False
                             Else
@@ -266,19 +261,19 @@ Partial Public Class ValroRio
                             HidePanel(SourcesSerialPnl)
                         End If
                         ShowTunerTypeOptions(ss.Type, ss.EnableDAB, ss.EnableSirius, ss.EnableXM)
-                    Case SourceTypeEnum.TivoDVR, SourceTypeEnum.Xantech, SourceTypeEnum.OnkyoTuner
+                    Case SourceTypeEnum.ArcamT32, SourceTypeEnum.Cambridge650T, SourceTypeEnum.Onkyo_T4555_Tuner
                         SourcesBarixPortTB.Text = ss.SerialPortIPAddress
                         SourcesCOMPortUDC.Value = ss.SerialPortNumber
-                        If ss.CommType = CommunicationTypeEnum.Barix Then
+                        If ss.CommType = CommunicationTypeEnum.BarixSerialServer Then
                             SourcesBarixPortRB.Checked = True
                             SourcesCOMPortRB.Checked = False
                         Else
                             SourcesBarixPortRB.Checked = False
                             SourcesCOMPortRB.Checked = True
                         End If
-                        ' OnkyoPnl applies only to the Onkyo tuner within this shared TiVo,
-                        ' Xantech and Onkyo branch.
-                        If ss.Type = SourceTypeEnum.OnkyoTuner Then
+                        ' OnkyoPnl applies only to the Onkyo tuner within this shared Arcam,
+                        ' Cambridge and Onkyo branch.
+                        If ss.Type = SourceTypeEnum.Onkyo_T4555_Tuner Then
                             ShowPanel(OnkyoPnl)
                             If ss.OnkyoReceiver Then
                                 OnkyoReceiverRB.Checked = True
@@ -313,7 +308,7 @@ Partial Public Class ValroRio
                         HidePanel(OnkyoPnl)
                         HidePanel(WebSourcesPnl)
                         HideTunerTypeOptions()
-                    Case SourceTypeEnum.MediaCenterPC
+                    Case SourceTypeEnum.WindowsMediaPlayer
                         ' An empty device name is replaced by the first listed device and written
                         ' back, so just viewing this source changes its settings. SourcesAudioCB
                         ' needs at least one item for index 0.
@@ -327,9 +322,9 @@ Partial Public Class ValroRio
                         End If
                         SourcesAudioSpeakersCB.SelectedValue = CInt(ss.Speakers)
                         ' Speaker configuration is hidden on LanraLor controllers and for speaker
-                        ' values below Stereo. SourcesAudioSpeakersCB_SelectedIndexChanged repeats
-                        ' this rule, and the two must agree.
-                        If IsLanraLorHardware() Or CType(ss.Speakers, Integer) < SoundDeviceSpeakersEnum.Stereo Then
+                        ' values below Speakers_1_And_2. SourcesAudioSpeakersCB_SelectedIndexChanged
+                        ' repeats this rule, and the two must agree.
+                        If IsLanraLorHardware() Or CType(ss.Speakers, Integer) < SoundDeviceSpeakersEnum.Speakers_1_And_2 Then
                             HidePanel(SpeakerConfigurationPnl)
                         Else
                             ShowPanel(SpeakerConfigurationPnl)
@@ -342,7 +337,7 @@ Partial Public Class ValroRio
                         HidePanel(OnkyoPnl)
                         HidePanel(WebSourcesPnl)
                         HideTunerTypeOptions()
-                    Case SourceTypeEnum.WebBrowserControlledDevice
+                    Case SourceTypeEnum.BrowserSource
                         ShowPanel(WebSourcesPnl)
                         ' Same default-and-write-back rule as the sound device. WebSourcesDeviceCB
                         ' needs at least one item.
@@ -406,8 +401,8 @@ Partial Public Class ValroRio
     Private Sub ShowTunerTypeOptions(ByVal TunerSourceType As SourceTypeEnum, ByVal EnableDAB As Boolean, ByVal EnableSirius As Boolean, ByVal EnableXM As Boolean)
         Dim tcs As TunerCapabilitiesEnum = CT.GetTunerCapabilities(TunerSourceType)
         Dim mtst As MediaItemTypeEnum = CT.GetTunersSupported(TunerSourceType)
-        If (mtst And MediaItemTypeEnum.DAB) <> MediaItemTypeEnum.Undefined Then
-            If (tcs And TunerCapabilitiesEnum.DAB) <> 0 Then
+        If (mtst And MediaItemTypeEnum.DAB) <> MediaItemTypeEnum.Unknown Then
+            If (tcs And TunerCapabilitiesEnum.DABOptional) <> 0 Then
                 EnableDABCB.Checked = EnableDAB
                 EnableDABPnl.Visible = True
             Else
@@ -416,8 +411,8 @@ Partial Public Class ValroRio
         Else
             EnableDABPnl.Visible = False
         End If
-        If (mtst And MediaItemTypeEnum.Satellite) <> MediaItemTypeEnum.Undefined Then
-            If (tcs And TunerCapabilitiesEnum.Sirius) <> 0 Then
+        If (mtst And (MediaItemTypeEnum.XM Or MediaItemTypeEnum.Sirius)) <> MediaItemTypeEnum.Unknown Then
+            If (tcs And TunerCapabilitiesEnum.SiriusOptional) <> 0 Then
                 EnableSiriusCB.Checked = EnableSirius
                 EnableSiriusPnl.Visible = True
             Else
@@ -426,10 +421,10 @@ Partial Public Class ValroRio
         Else
             EnableSiriusPnl.Visible = False
         End If
-        ' Sirius and XM are both gated on Satellite support and then told apart by their
-        ' capability flags.
-        If (mtst And MediaItemTypeEnum.Satellite) <> MediaItemTypeEnum.Undefined Then
-            If (tcs And TunerCapabilitiesEnum.XM) <> 0 Then
+        ' Sirius and XM are both gated on satellite (XM or Sirius) support and then told apart by
+        ' their capability flags.
+        If (mtst And (MediaItemTypeEnum.XM Or MediaItemTypeEnum.Sirius)) <> MediaItemTypeEnum.Unknown Then
+            If (tcs And TunerCapabilitiesEnum.XMOptional) <> 0 Then
                 EnableXMCB.Checked = EnableXM
                 EnableXMPnl.Visible = True
             Else
@@ -484,7 +479,7 @@ Partial Public Class ValroRio
             ss.Speakers = CType(SourcesAudioSpeakersCB.SelectedValue, SoundDeviceSpeakersEnum)
             ' Same visibility rule as in UpdateSourcePage. The speaker value is stored before the
             ' panel is toggled.
-            If IsLanraLorHardware() Or SourcesAudioSpeakersCB.SelectedValue < SoundDeviceSpeakersEnum.Stereo Then
+            If IsLanraLorHardware() Or SourcesAudioSpeakersCB.SelectedValue < SoundDeviceSpeakersEnum.Speakers_1_And_2 Then
                 HidePanel(SpeakerConfigurationPnl)
             Else
                 ShowPanel(SpeakerConfigurationPnl)
@@ -521,7 +516,7 @@ Partial Public Class ValroRio
         If SourcesLB.SelectedIndex >= 0 And SourcesLB.SelectedIndex < SourceSettings.Count Then
             If SourcesCOMPortRB.Checked Then
                 Dim ss As SourceSettings = CType(SourceSettings(SourcesLB.SelectedIndex), SourceSettings)
-                ss.CommType = CommunicationTypeEnum.COM
+                ss.CommType = CommunicationTypeEnum.CommPort
                 ' The partner is cleared explicitly so only one connection type stays checked. The
                 ' partner's handler ignores the uncheck.
                 SourcesBarixPortRB.Checked = False
@@ -533,7 +528,7 @@ Partial Public Class ValroRio
         If SourcesLB.SelectedIndex >= 0 And SourcesLB.SelectedIndex < SourceSettings.Count Then
             If SourcesBarixPortRB.Checked Then
                 Dim ss As SourceSettings = CType(SourceSettings(SourcesLB.SelectedIndex), SourceSettings)
-                ss.CommType = CommunicationTypeEnum.Barix
+                ss.CommType = CommunicationTypeEnum.BarixSerialServer
                 ' Mirror of the COM handler: only one connection type stays checked.
                 SourcesCOMPortRB.Checked = False
             End If
@@ -627,17 +622,17 @@ Partial Public Class ValroRio
         Dim err As ActivationErrorEnum = CT.ActivateLicense(LicenseSerialNumberTB.Text)
         LicenseSettings = CT.GetLicenseSettings()
         UpdateLicensePage()
-        If err <> ActivationErrorEnum.None Then
+        If err <> ActivationErrorEnum.ActivationOK Then
             DisplayActivationError(err)
         End If
     End Sub
     Public Sub DisplayActivationError(ByVal err As ActivationErrorEnum)
         Select Case err
-            Case ActivationErrorEnum.SerialNumberUnknown
+            Case ActivationErrorEnum.InvalidSerialNumber
                 LicenseStatusLbl.Text = "The serial number is not valid"
-            Case ActivationErrorEnum.ServerUnavailable
+            Case ActivationErrorEnum.ActivationServerUnavailable
                 LicenseStatusLbl.Text = "The activation server is currently not available.  Try again later."
-            Case ActivationErrorEnum.AlreadyActivated
+            Case ActivationErrorEnum.ActivationCountExceeded
                 LicenseStatusLbl.Text = "This serial number has already been activated"
             Case Else
                 ' Codes without their own message show the code's number in parentheses.
@@ -651,7 +646,7 @@ Partial Public Class ValroRio
         Dim err As ActivationErrorEnum = CT.DeActivateLicense(LicenseSerialNumberTB.Text)
         LicenseSettings = CT.GetLicenseSettings()
         UpdateLicensePage()
-        If err <> ActivationErrorEnum.None Then
+        If err <> ActivationErrorEnum.ActivationOK Then
             DisplayActivationError(err)
         End If
     End Sub

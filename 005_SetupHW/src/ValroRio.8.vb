@@ -77,11 +77,11 @@ Partial Public Class ValroRio
     End Sub
 
     Private Sub ControllerBarixPortRB_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ControllerBarixPortRB.Click
-        ControllerSettings.CommType = CommunicationTypeEnum.Barix
+        ControllerSettings.CommType = CommunicationTypeEnum.BarixSerialServer
     End Sub
 
     Private Sub ControllerCOMPortRB_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ControllerCOMPortRB.Click
-        ControllerSettings.CommType = CommunicationTypeEnum.SerialPort
+        ControllerSettings.CommType = CommunicationTypeEnum.CommPort
     End Sub
 
     Private Sub ControllerCOMPortUDC_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ControllerCOMPortUDC.ValueChanged
@@ -93,15 +93,15 @@ Partial Public Class ValroRio
     End Sub
 
     Private Sub ControllerUNOS1andS2RB_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ControllerUNOS1andS2RB.Click
-        ControllerSettings.KeypadType = RussoundKeypadEnum.UnosAndS2
+        ControllerSettings.KeypadType = RussoundKeypadEnum.BOTH_UNO_S1_S2
     End Sub
 
     Private Sub ControllerUNOS1RB_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ControllerUNOS1RB.Click
-        ControllerSettings.KeypadType = RussoundKeypadEnum.Unos
+        ControllerSettings.KeypadType = RussoundKeypadEnum.UNO_S1
     End Sub
 
     Private Sub ControllerUNOS2RB_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ControllerUNOS2RB.Click
-        ControllerSettings.KeypadType = RussoundKeypadEnum.UnosII
+        ControllerSettings.KeypadType = RussoundKeypadEnum.UNO_S2
     End Sub
 
     Private Sub SourceGainTB_Scroll(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SourceGainTB.Scroll

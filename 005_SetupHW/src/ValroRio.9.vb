@@ -1,8 +1,6 @@
 Option Explicit On
 Imports System.Runtime.Remoting.Channels
 Imports System.Runtime.Remoting.Channels.Tcp
-Imports Remote.ProductConfig
-Imports Remote.LogicalDeviceSource
 Imports Remote
 
 Partial Public Class ValroRio
@@ -136,7 +134,7 @@ Partial Public Class ValroRio
             If Not MSconfigBase Is Nothing Then
                 With CType(MSconfigBase, Remote.MusicServices.RadioTimeConfig)
                     If RadioTimeZipRB.Checked = True Then
-                        .LocationInfo = MusicServices.RadioTimeLocationInfoEnum.ZipCode
+                        .LocationInfo = MusicServices.RadioTimeLocationInfoEnum.ByZip
                     End If
                 End With
             End If
@@ -150,7 +148,7 @@ Partial Public Class ValroRio
             If Not MSconfigBase Is Nothing Then
                 With CType(MSconfigBase, Remote.MusicServices.RadioTimeConfig)
                     If RadioTimeAutoDetectLocationRB.Checked = True Then
-                        .LocationInfo = MusicServices.RadioTimeLocationInfoEnum.AutodetectIP
+                        .LocationInfo = MusicServices.RadioTimeLocationInfoEnum.AutoDetect
                     End If
                 End With
             End If
@@ -163,7 +161,7 @@ Partial Public Class ValroRio
             If Not MSconfigBase Is Nothing Then
                 With CType(MSconfigBase, Remote.MusicServices.RadioTimeConfig)
                     If RadioTimeGeoLocationRB.Checked = True Then
-                        .LocationInfo = MusicServices.RadioTimeLocationInfoEnum.GeoLocation
+                        .LocationInfo = MusicServices.RadioTimeLocationInfoEnum.ByLatLong
                     End If
                 End With
             End If
@@ -206,7 +204,7 @@ Partial Public Class ValroRio
     End Sub
 
     ''' <summary>
-    ''' One handler covers both choices: unchecked means Bitrate. Because of this, the other radio
+    ''' One handler covers both choices: unchecked means Name. Because of this, the other radio
     ''' button needs no handler of its own.
     ''' </summary>
     Private Sub SHOUTcastSortyByListenerCountRB_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SHOUTcastSortyByListenerCountRB.CheckedChanged
@@ -217,7 +215,7 @@ Partial Public Class ValroRio
                     If SHOUTcastSortyByListenerCountRB.Checked = True Then
                         .SortBy = MusicServices.SHOUTcastSortByEnum.ListenerCount
                     Else
-                        .SortBy = MusicServices.SHOUTcastSortByEnum.Bitrate
+                        .SortBy = MusicServices.SHOUTcastSortByEnum.Name
                     End If
                 End With
             End If

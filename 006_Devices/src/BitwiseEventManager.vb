@@ -70,26 +70,26 @@ Public Class BitwiseEventManager
         Dim VolumeLevel As Integer = -1
 
         'Map an AVZone property change to a BWeventType
-        Dim bwEventType As Bitwise.BitwiseEventTypeEnum = Bitwise.BitwiseEventTypeEnum.NotSet
+        Dim bwEventType As Bitwise.BitwiseEventTypeEnum = Bitwise.BitwiseEventTypeEnum.None
 
         'Map an AVZone property to a Bitwise Event Type
         Select Case (e.PropertyName)
 
             Case "Power"
                 If CBool(e.NewValue) = True Then
-                    bwEventType = Bitwise.BitwiseEventTypeEnum.On
+                    bwEventType = Bitwise.BitwiseEventTypeEnum.ZoneOn
                 Else
-                    bwEventType = Bitwise.BitwiseEventTypeEnum.On
+                    bwEventType = Bitwise.BitwiseEventTypeEnum.ZoneOff
                 End If
             Case "Volume"
-                bwEventType = Bitwise.BitwiseEventTypeEnum.ZoneVolumeChanged
+                bwEventType = Bitwise.BitwiseEventTypeEnum.VolumeChanged
                 VolumeLevel = CInt(e.NewValue)
 
             Case "VolumeAdjusted"
                 If CDbl(e.NewValue) > 0 Then
-                    bwEventType = Bitwise.BitwiseEventTypeEnum.ZoneVolumeUp
+                    bwEventType = Bitwise.BitwiseEventTypeEnum.VolumeUp
                 Else
-                    bwEventType = Bitwise.BitwiseEventTypeEnum.ZoneVolumeDown
+                    bwEventType = Bitwise.BitwiseEventTypeEnum.VolumeDown
                 End If
 
             Case "Input Source"
@@ -100,9 +100,9 @@ Public Class BitwiseEventManager
 
             Case "Muted"
                 If CBool(e.NewValue) Then
-                    bwEventType = Bitwise.BitwiseEventTypeEnum.Muted
+                    bwEventType = Bitwise.BitwiseEventTypeEnum.MuteOn
                 Else
-                    bwEventType = Bitwise.BitwiseEventTypeEnum.UnMuted
+                    bwEventType = Bitwise.BitwiseEventTypeEnum.MuteOff
                 End If
 
             Case Else
@@ -111,7 +111,7 @@ Public Class BitwiseEventManager
 
 
         'If we've successfully mapped...
-        If Not bwEventType = Bitwise.BitwiseEventTypeEnum.NotSet Then
+        If Not bwEventType = Bitwise.BitwiseEventTypeEnum.None Then
 
             'Compose list of Bitwise Events that are defined for incoming EventType indicated by the property change
             Dim bwelist As ArrayList = GetBitwiseEventsByTypeAndZoneID(bwEventType, z.ZoneID.Value)
@@ -227,13 +227,13 @@ Public Class BitwiseEventManager
 
     Private Sub UpdateZoneVolumeType(ByVal be As Bitwise.BitwiseEvent)
         'If this is a ZoneVolumeUp/Down event, set the zone's VolumeControlType to FixedPress
-        If be.ZoneEventType = Bitwise.BitwiseEventTypeEnum.ZoneVolumeDown Or be.ZoneEventType = Bitwise.BitwiseEventTypeEnum.ZoneVolumeUp Then
+        If be.ZoneEventType = Bitwise.BitwiseEventTypeEnum.VolumeDown Or be.ZoneEventType = Bitwise.BitwiseEventTypeEnum.VolumeUp Then
 
             ' ZoneOrSourceID is used as a zone ID here because volume up/down entries are keyed by
             ' zone.
             Dim _zone As AVMatrixSwitch.AVZone = FindZoneByID(be.ZoneOrSourceID)
             If Not _zone Is Nothing Then
-                _zone.VolumeControlType(BaseObjects.ChangedByEnum.Ignore) = BaseObjects.VolumeControlTypeEnum.FixedPress
+                _zone.VolumeControlType(BaseObjects.ChangedByEnum.Ignore) = VolumeControlTypeEnum.Relative
             End If
         End If
     End Sub
@@ -291,7 +291,7 @@ Public Class BitwiseEventManager
         For Each be As Bitwise.BitwiseEvent In _bwList
             If be.ZoneOrSourceID = ZoneID Then
                 'EventType can be AllEventsForZone
-                If EventType = Bitwise.BitwiseEventTypeEnum.AllEventsForZoneOrSource Or be.ZoneEventType = EventType Then
+                If EventType = Bitwise.BitwiseEventTypeEnum.All Or be.ZoneEventType = EventType Then
                     tempBWList.Add(be)
                 End If
             End If
@@ -307,7 +307,7 @@ Public Class BitwiseEventManager
         For Each be As Bitwise.BitwiseEvent In _bwList
             If be.ZoneOrSourceID = SourceID Then
                 'EventType can be AllEventsForSource
-                If EventType = Bitwise.BitwiseEventTypeEnum.AllEventsForZoneOrSource And EventType = Bitwise.BitwiseEventTypeEnum.SourceChanged Or EventType = Bitwise.BitwiseEventTypeEnum.SourceIsPlaying Or be.ZoneEventType = EventType Then
+                If EventType = Bitwise.BitwiseEventTypeEnum.All And EventType = Bitwise.BitwiseEventTypeEnum.SourceChanged Or EventType = Bitwise.BitwiseEventTypeEnum.SourceActive Or be.ZoneEventType = EventType Then
                     tempBWList.Add(be)
                 End If
             End If

@@ -220,7 +220,7 @@ Public Class LanraLorKeypadHub
                     If keypad.ZoneID.Value <> value Then
                         keypad.ZoneID.Value = value
                         If Not CurrentMatrix.Matrix Is Nothing Then
-                            CurrentMatrix.Matrix.NotifyConfigChanged(ConfigurationChangeEnum.Zone)
+                            CurrentMatrix.Matrix.NotifyConfigChanged(ConfigurationChangeEnum.KeypadSettings)
                         End If
                     End If
                 End If
@@ -270,7 +270,7 @@ Public Class LanraLorKeypadHub
             ' changed while it is being enumerated.
             mtrx.KeypadHubs.Remove(keypadhub)
 
-            mtrx.NotifyConfigChanged(ConfigurationChangeEnum.Zone)
+            mtrx.NotifyConfigChanged(ConfigurationChangeEnum.KeypadSettings)
 
         End If
 

@@ -11,4 +11,5 @@ End Enum
 Public Enum VolumeControlTypeEnum
     Absolute = 1 ' 0-100 in 1 unit steps
     Relative = 2 ' 0-100 in 5 unit steps
+    NonAdjustable = 3 ' fixed volume
 End Enum

@@ -119,6 +119,13 @@ Public Enum ControllerTypeEnum
     DigitalMediaPlayer
     LanraLor_HD
     LanraLor_STB
+    ' named by 023's Remoting objects; no matrix driver reports them
+    LanraLor
+    Rio
+    NUVONE
+    rkNET
+    rkNETe
+    ChannelVision_dS
 End Enum
 
 ''' <summary>
@@ -185,6 +192,7 @@ Public Enum MediaItemFeaturesEnum
     FavoriteSelectable = 1 ' True if favorite is selectable
     RecordSelectable = 2   ' True if record is selectable
     HiddenSelectable = 4
+    Streamed = 8           ' the item is a stream (023 RemoteMusicPlayer/RemoteMusicQueue)
 End Enum
 #End Region
 

@@ -15,6 +15,11 @@ Public Enum MediaItemTypeEnum
     ''' An item of a music service (Last.fm, SHOUTcast, RadioTime and the like).
     ''' </summary>
     MusicService = 131072
+    ''' <summary>
+    ''' Local video and picture libraries (022 MSManager).
+    ''' </summary>
+    Video = 262144
+    Picture = 524288
 
     ''' <summary>
     ''' AllRadio leaves out WX (4); its value works out to 315.

@@ -17,4 +17,8 @@ Public Enum MediaLibrarySelectionEnum
 
     ByAllGenres = 512     ' special
 
+    ' Every track of the artists or genres the filter selects.
+    ArtistTracks = 1024
+    GenreTracks = 2048
+
 End Enum

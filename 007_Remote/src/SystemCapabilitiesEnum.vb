@@ -19,4 +19,10 @@ Public Enum SystemCapabilitiesEnum
 
     SupportRelativeVolumeControlOnly = 8192
     SupportEQSettings = 16384
+
+    ' controller features reported by 023 RemoteServer
+    Remote = 32768
+    Thermostat = 65536
+    RFIR = 131072
+    Connectors = 262144
 End Enum

@@ -19,6 +19,7 @@ Public Enum ConfigurationChangeEnum
     ''' Handlers should treat this as a change to every other member of the list.
     ''' </summary>
     ConfigurationSettings         ' Everything is different
+    RepeatStatus                  ' a source's repeat or shuffle mode changed
 End Enum
 
 ''' <summary>

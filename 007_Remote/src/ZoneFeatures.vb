@@ -13,4 +13,5 @@ Public Enum ZoneFeatures
     PartyVolume = 64
 
     EnableMutePage = 128
+    FixedVolume = 256
 End Enum

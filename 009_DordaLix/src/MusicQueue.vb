@@ -55,7 +55,7 @@ Public Class MusicQueue
 			' it survives moving between pages.
 			Dim x As Object = Page.Session("SelectionType")
 			If x Is Nothing Then
-				Return Remote.MediaLibrarySelectionEnum.Genre
+				Return Remote.MediaLibrarySelectionEnum.ByItem
 			Else
 				Return CType(x, Remote.MediaLibrarySelectionEnum)
 			End If
@@ -363,7 +363,7 @@ Public Class MusicQueue
 
 		Select Case SelectionType
 
-			Case Remote.MediaLibrarySelectionEnum.DetailedItem
+			Case Remote.MediaLibrarySelectionEnum.ByItemDetail
 				qItems = iMQ.MQGetItems(SourceID, DetailedItemIndex, 1)
 
 			Case Else
@@ -400,11 +400,11 @@ Public Class MusicQueue
 
 
 		Select Case SelectionType
-			Case Remote.MediaLibrarySelectionEnum.Genre
+			Case Remote.MediaLibrarySelectionEnum.ByItem
 				'
 				'	Get art for album and display
 				'
-				Dim ImageTemplate As String = String.Format("{0}/GetImage.ashx?Height={1}&Width={2}", Page.TemplateSourceDirectory, AlbumHeaderImageSize, AlbumHeaderImageSize)
+				Dim ImageTemplate As String = String.Format("{0}/GetImage2.aspx?Height={1}&Width={2}", Page.TemplateSourceDirectory, AlbumHeaderImageSize, AlbumHeaderImageSize)
 
 				' The summary header is drawn only when the queue returned at least one item.
 				If Not qItem Is Nothing Then
@@ -461,13 +461,13 @@ Public Class MusicQueue
 				End If
 
 
-			Case Remote.MediaLibrarySelectionEnum.DetailedItem
+			Case Remote.MediaLibrarySelectionEnum.ByItemDetail
 				'
 				'	Get art for album and display
 				'
 				Dim ReleaseDate As String
 				Dim Track As String
-				Dim ImageTemplate As String = String.Format("{0}/GetImage.ashx?Height={1}&Width={2}", Page.TemplateSourceDirectory, AlbumHeaderImageSize, AlbumHeaderImageSize)
+				Dim ImageTemplate As String = String.Format("{0}/GetImage2.aspx?Height={1}&Width={2}", Page.TemplateSourceDirectory, AlbumHeaderImageSize, AlbumHeaderImageSize)
 
 				Track = qItem.Track
 				If Track.Length = 0 Then
@@ -570,8 +570,8 @@ Public Class MusicQueue
 			'	Build the Music Library List
 			'
 			Select Case SelectionType
-				Case Remote.MediaLibrarySelectionEnum.Genre
-					Dim ImageTemplate As String = String.Format("{0}/GetImage.ashx?Height={1}&Width={2}", Page.TemplateSourceDirectory, AlbumHeaderImageSize, AlbumHeaderImageSize)
+				Case Remote.MediaLibrarySelectionEnum.ByItem
+					Dim ImageTemplate As String = String.Format("{0}/GetImage2.aspx?Height={1}&Width={2}", Page.TemplateSourceDirectory, AlbumHeaderImageSize, AlbumHeaderImageSize)
 
 					Dim QIImage As String
 					output.AddAttribute("cellpadding", "2")
@@ -608,7 +608,7 @@ Public Class MusicQueue
 								output.AddAttribute("onmouseover", "this.className='queueViewTD_Hover';this.focus();")
 								output.AddAttribute("onmouseout", "this.className='queueViewTD';this.blur()")
 								output.AddAttribute("onblur", "this.className='queueViewTD'")
-								If qItem.Type = Remote.MediaType.Radio Then
+								If (qItem.Type And Remote.MediaItemTypeEnum.AllRadio) Then
 									output.AddAttribute("onfocus", "this.className='queueViewTD_Hover';UpdateFieldOnFocus('qItemDescription','" & MakeJavaScriptString(qItem.StationDescription) & "');UpdateFieldOnFocus('qItemCategory','" & MakeJavaScriptString(qItem.GenreOrCategory & " [" & qItem.ServiceType & "]") & "');UpdateImageOnFocus('qItemAlbumImage','" & MakeJavaScriptString(QIImage) & "')")
 								Else
 									output.AddAttribute("onfocus", "this.className='queueViewTD_Hover';UpdateFieldOnFocus('qItemAlbum','" & MakeJavaScriptString(qItem.Album) & "');" & "UpdateFieldOnFocus('qItemArtist','" & MakeJavaScriptString(qItem.Artist) & "');" & "UpdateFieldOnFocus('qItemInfo','" & MakeJavaScriptString(GetQItemInfoAsString(qItem)) & "');" & "UpdateImageOnFocus('qItemAlbumImage','" & MakeJavaScriptString(QIImage) & "')")
@@ -616,7 +616,7 @@ Public Class MusicQueue
 
 							Else
 								output.AddAttribute("onmouseout", "this.className='queueViewTD'")
-								If qItem.Type = Remote.MediaType.Radio Then
+								If (qItem.Type And Remote.MediaItemTypeEnum.AllRadio) Then
 									output.AddAttribute("onmouseover", "this.className='queueViewTD_Hover';UpdateFieldOnFocus('qItemDescription','" & MakeJavaScriptString(qItem.StationSetting) & "');UpdateFieldOnFocus('qItemCategory','" & MakeJavaScriptString(qItem.GenreOrCategory & " [" & qItem.ServiceType & "]") & "');UpdateImageOnFocus('qItemAlbumImage','" & MakeJavaScriptString(QIImage) & "')")
 								Else
 									output.AddAttribute("onmouseover", "this.className='queueViewTD_Hover';UpdateFieldOnFocus('qItemAlbum','" & MakeJavaScriptString(qItem.Album) & "');" & "UpdateFieldOnFocus('qItemArtist','" & MakeJavaScriptString(qItem.Artist) & "');" & "UpdateFieldOnFocus('qItemInfo','" & MakeJavaScriptString(GetQItemInfoAsString(qItem)) & "');" & "UpdateImageOnFocus('qItemAlbumImage','" & MakeJavaScriptString(QIImage) & "')")
@@ -649,7 +649,7 @@ Public Class MusicQueue
 							output.AddStyleAttribute("height", "26px")
 							output.AddStyleAttribute("overflow", "hidden")
 							output.RenderBeginTag("div")
-							If qItem.Type = Remote.MediaType.Radio Then
+							If (qItem.Type And Remote.MediaItemTypeEnum.AllRadio) Then
 								' Radio rows show the service type in brackets before the station
 								' text. Other rows show the title.
 								output.Write(System.Web.HttpUtility.HtmlEncode("[" & qItem.ServiceType & "] " & qItem.StationSetting))
@@ -807,7 +807,7 @@ Public Class MusicQueue
 				' Back from the list view tells handlers to go to the home page. Back from an item
 				' returns to the list. MoveToPreviousPage runs before the event, so handlers
 				' already see the list state.
-				If SelectionType = Remote.MediaLibrarySelectionEnum.Genre Then
+				If SelectionType = Remote.MediaLibrarySelectionEnum.ByItem Then
 					e.ReturnToHomePage = True
 				End If
 				PageBackVisible = False
@@ -895,7 +895,7 @@ Public Class MusicQueue
 	End Sub
 
 	Public Sub MoveToPreviousPage()
-		SelectionType = Remote.MediaLibrarySelectionEnum.Genre
+		SelectionType = Remote.MediaLibrarySelectionEnum.ByItem
 		FirstRowIndex = RowIndexLevel1
 	End Sub
 
@@ -922,7 +922,7 @@ Public Class MusicQueue
 	''' </summary>
 	Public Sub UpdateSelection(ByVal eventArgument As String)
 
-		SelectionType = Remote.MediaLibrarySelectionEnum.DetailedItem
+		SelectionType = Remote.MediaLibrarySelectionEnum.ByItemDetail
 		DetailedItemIndex = CInt(eventArgument) + FirstRowIndex
 		RowIndexLevel1 = FirstRowIndex
 		FirstRowIndex = 0
@@ -984,7 +984,7 @@ Public Class MusicQueue
 		Dim nowPlayingItemID As Integer
 
 		'	Determine MaxRows based on page size
-		If SelectionType = Remote.MediaLibrarySelectionEnum.Genre Then
+		If SelectionType = Remote.MediaLibrarySelectionEnum.ByItem Then
 
 			'Set iMQ to service selected by user and get number of items in Queue
 			iMQ = Activator.GetObject(GetType(Remote.iMusicQueue), "http://" & machineName & ":" & httpChannel & "/RemoteMusicQueueObject.soap")

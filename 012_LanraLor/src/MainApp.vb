@@ -221,12 +221,12 @@ Partial Public Class MainApp
         Dim ul As New License.License
 
         Select Case ul.LicenseType
-        Case Remote.LicenseTypeEnum.Evaluation, Remote.LicenseTypeEnum.DemoEvaluation
+        Case Remote.LicenseTypeEnum.TimeLimited, Remote.LicenseTypeEnum.UseLimited
             If ul.LicenseLeft = 0 Then
                 ApplicationGlobals.Globals.Log(TraceEventType.Error, AppEventEnum.SoftwareApp, "The evaluation period has expired.  Please contact www.vendor.example to purchase the software.")
                 Return False
             End If
-        Case Remote.LicenseTypeEnum.Pilot, Remote.LicenseTypeEnum.Standard
+        Case Remote.LicenseTypeEnum.NotForResale, Remote.LicenseTypeEnum.Unlimited
             If Not ul.IsActivated Then
                 If ul.LicenseLeft = 0 Then
                     ApplicationGlobals.Globals.Log(TraceEventType.Error, AppEventEnum.SoftwareApp, "To continue using LanraLor you must Activate your Software.")

@@ -22,6 +22,16 @@ Public Class SelectMusicControl
     End Enum
 
     ''' <summary>
+    ''' The size codes AlbumImageSize takes: 0 to 3 draw covers of 62, 102, 127 and 152 pixels.
+    ''' </summary>
+    Public Enum imageSizeEnum
+        xsmall
+        small
+        medium
+        large
+    End Enum
+
+    ''' <summary>
     ''' Click carries no data. Handlers read the already-updated properties after UpdateSelection.
     ''' </summary>
     Public Event Click(ByVal sender As Object, ByVal e As SelectMusicEventArgs)
@@ -172,7 +182,7 @@ Public Property SelectionType() As MediaLibrarySelectionEnum
             Dim o As Object = ViewState("SelectionType")
             ' An unset view starts on the album list.
             If o Is Nothing Then
-                Return MediaLibrarySelectionEnum.AlbumTitleSorted
+                Return MediaLibrarySelectionEnum.ByAlbum
             End If
             Return CType(o, MediaLibrarySelectionEnum)
         End Get
@@ -420,12 +430,12 @@ Public Property ControlLeft() As Integer
 
     Public Function HasAlbumInfo() As Boolean
         ' MediaType is tested as bit flags. Any radio bit means there is no album information.
-        If (MediaType And MediaItemTypeEnum.AnyRadio) Then
+        If (MediaType And MediaItemTypeEnum.AllRadio) Then
             Return False
         End If
 
-        ' Only the song list (Unknown) and the single-song view (SongTitleSorted) load AlbumList.
-        If SelectionType = MediaLibrarySelectionEnum.SongTitleSorted Or SelectionType = MediaLibrarySelectionEnum.Unknown Then
+        ' Only the song list (ByItem) and the single-song view (ByItemDetail) load AlbumList.
+        If SelectionType = MediaLibrarySelectionEnum.ByItemDetail Or SelectionType = MediaLibrarySelectionEnum.ByItem Then
             Return True
         End If
 
@@ -507,40 +517,40 @@ Public Property ControlLeft() As Integer
 
     ''' <summary>
     ''' Letter tabs appear only on top-level name lists. Views not listed here, such as
-    ''' AnyRadioStationNames, fall through and return False.
+    ''' ByFavorites, fall through and return False.
     ''' </summary>
     Public Function DisplayStartWithMenu() As Boolean
         Select Case SelectionType
-            Case MediaLibrarySelectionEnum.AlbumTitleSorted
+            Case MediaLibrarySelectionEnum.ByAlbum
                 Return True
-            Case MediaLibrarySelectionEnum.ArtistNameSorted
+            Case MediaLibrarySelectionEnum.ByArtist
                 Return True
-            Case MediaLibrarySelectionEnum.GenreNameSorted
+            Case MediaLibrarySelectionEnum.ByGenre
                 Return True
-            Case MediaLibrarySelectionEnum.AnyRadioStationCategoryNames
+            Case MediaLibrarySelectionEnum.ByGenre
                 Return True
-            Case MediaLibrarySelectionEnum.ArtistMusicSelection
+            Case MediaLibrarySelectionEnum.AlbumsByArtist
                 Return False
-            Case MediaLibrarySelectionEnum.GenreMusicSelection
+            Case MediaLibrarySelectionEnum.AlbumsByGenre
                 Return False
-            Case MediaLibrarySelectionEnum.SongTitleSorted
+            Case MediaLibrarySelectionEnum.ByItemDetail
                 Return False
-            Case MediaLibrarySelectionEnum.PlaylistSongs
+            Case MediaLibrarySelectionEnum.ByItemDetailForPlaylist
                 Return False
-            Case MediaLibrarySelectionEnum.Unknown
-                ' An Unknown view counts as top level only when nothing narrows it.
+            Case MediaLibrarySelectionEnum.ByItem
+                ' A ByItem view counts as top level only when nothing narrows it.
                 If Artist Is Nothing And Album Is Nothing And Genre Is Nothing And Playlist Is Nothing Then
                     Return True
                 End If
                 Return False
-            Case MediaLibrarySelectionEnum.PlaylistNames
+            Case MediaLibrarySelectionEnum.ByPlaylist
                 Return False
         End Select
 
     End Function
 
     Public Function isRadio() As Boolean
-        If (MediaType And MediaItemTypeEnum.AnyRadio) Then
+        If (MediaType And MediaItemTypeEnum.AllRadio) Then
             Return True
         End If
 
@@ -692,7 +702,7 @@ Public Property ControlLeft() As Integer
             output.AddAttribute("border", "0")
 
             ' is this a song or a radio station? if radio, 
-            If (mi.Type = MediaItemTypeEnum.NetRadio) Then
+            If (mi.Type = MediaItemTypeEnum.iNetRadio) Then
 
                 ' a radio station must show the station icon
                 output.AddAttribute("src", RadioStationImage)
@@ -721,7 +731,7 @@ Public Property ControlLeft() As Integer
             output.WriteLine()
 
             ' is this a song or a radio station?
-            If (mi.Type = MediaItemTypeEnum.NetRadio) Then
+            If (mi.Type = MediaItemTypeEnum.iNetRadio) Then
                 RenderDivElement(output, "songDetailsAlbum", mi.StationDescription)
                 RenderDivElement(output, "songDetailsArtist", mi.GenreOrCategory)
             Else
@@ -876,8 +886,8 @@ Public Property ControlLeft() As Integer
                 ' Music radio stations do not currently support coverArt
                 ' So show just a text layout
 
-                If SelectionType <> MediaLibrarySelectionEnum.GenreNameSorted AND _
-                    SelectionType <> MediaLibrarySelectionEnum.AnyRadioStationCategoryNames Then
+                If SelectionType <> MediaLibrarySelectionEnum.ByGenre AND _
+                    SelectionType <> MediaLibrarySelectionEnum.ByGenre Then
                     RenderTitleAndSubTitleHeader(output, " ", " ")
 
                 End If
@@ -885,10 +895,10 @@ Public Property ControlLeft() As Integer
 
                 Select Case SelectionType
                     ' The album grids get a blank text header that hovering over a cover fills in.
-                    Case MediaLibrarySelectionEnum.AlbumTitleSorted, MediaLibrarySelectionEnum.ArtistMusicSelection, MediaLibrarySelectionEnum.GenreMusicSelection
+                    Case MediaLibrarySelectionEnum.ByAlbum, MediaLibrarySelectionEnum.AlbumsByArtist, MediaLibrarySelectionEnum.AlbumsByGenre
                         RenderTitleAndSubTitleHeader(output, " ", " ")
 
-                    Case MediaLibrarySelectionEnum.Unknown
+                    Case MediaLibrarySelectionEnum.ByItem
                         If AlbumList.Count > 0 Then
                             If NoCoverArt Then
                                 RenderTitleAndSubTitleHeader(output, " ", " ")
@@ -898,7 +908,7 @@ Public Property ControlLeft() As Integer
                         End If
                     ' The single-song view shows only this detail block, because its
                     ' SelectionViewEnum stays None below.
-                    Case MediaLibrarySelectionEnum.SongTitleSorted
+                    Case MediaLibrarySelectionEnum.ByItemDetail
                         RenderMediaItemDetail(output)
                 End Select
             End If
@@ -920,18 +930,18 @@ Public Property ControlLeft() As Integer
             Else
 
 
-                ' Views not matched below, such as SongTitleSorted and PlaylistSongs, stay None
+                ' Views not matched below, such as ByItemDetail and ByItemDetailForPlaylist, stay None
                 ' and render no list.
                 Dim sv As SelectionViewEnum = SelectionViewEnum.None
 
                 Select Case SelectionType
-                    Case MediaLibrarySelectionEnum.AlbumTitleSorted, MediaLibrarySelectionEnum.ArtistMusicSelection, MediaLibrarySelectionEnum.GenreMusicSelection
+                    Case MediaLibrarySelectionEnum.ByAlbum, MediaLibrarySelectionEnum.AlbumsByArtist, MediaLibrarySelectionEnum.AlbumsByGenre
                         If NoCoverArt Then
                             sv = SelectionViewEnum.ByRows
                         Else
                             sv = SelectionViewEnum.ByImages
                         End If
-                    Case MediaLibrarySelectionEnum.ArtistNameSorted, MediaLibrarySelectionEnum.GenreNameSorted, MediaLibrarySelectionEnum.AnyRadioStationCategoryNames, MediaLibrarySelectionEnum.Unknown, MediaLibrarySelectionEnum.PlaylistNames, MediaLibrarySelectionEnum.AnyRadioStationNames
+                    Case MediaLibrarySelectionEnum.ByArtist, MediaLibrarySelectionEnum.ByGenre, MediaLibrarySelectionEnum.ByGenre, MediaLibrarySelectionEnum.ByItem, MediaLibrarySelectionEnum.ByPlaylist, MediaLibrarySelectionEnum.ByFavorites
                         sv = SelectionViewEnum.ByRows
                 End Select
 
@@ -1114,7 +1124,7 @@ Public Property ControlLeft() As Integer
                                 ' Music radio item colors are different
                                 If isRadio() Then
                                     Select Case View
-                                        Case MediaLibrarySelectionEnum.GenreNameSorted, MediaLibrarySelectionEnum.AnyRadioStationCategoryNames
+                                        Case MediaLibrarySelectionEnum.ByGenre, MediaLibrarySelectionEnum.ByGenre
                                             output.AddAttribute("onmouseover", "this.className='albumViewTD_Hover';" + sMCERunningjavascript)
                                             If isMCERunning Then
                                                 output.AddAttribute("onfocus", "this.className='albumViewTD_Hover';")
@@ -1147,7 +1157,7 @@ Public Property ControlLeft() As Integer
                                     End Select
                                 Else
                                     Select Case SelectionType
-                                        Case MediaLibrarySelectionEnum.Unknown, MediaLibrarySelectionEnum.SongTitleSorted
+                                        Case MediaLibrarySelectionEnum.ByItem, MediaLibrarySelectionEnum.ByItemDetail
 
                                             ' Song rows post their index on the page, not a name.
                                             output.AddAttribute("onclick", "this.className='albumViewTD_Active';" + cs.GetPostBackEventReference(Me, CStr(rowIndex)))
@@ -1213,7 +1223,7 @@ Public Property ControlLeft() As Integer
                                                 End If
                                             End If
 
-                                        Case MediaLibrarySelectionEnum.AlbumTitleSorted, MediaLibrarySelectionEnum.ArtistMusicSelection, MediaLibrarySelectionEnum.GenreMusicSelection
+                                        Case MediaLibrarySelectionEnum.ByAlbum, MediaLibrarySelectionEnum.AlbumsByArtist, MediaLibrarySelectionEnum.AlbumsByGenre
                                             output.AddAttribute("onclick", "this.className='albumViewTD_Active';" + cs.GetPostBackEventReference(Me, (CType(DisplayList(rowIndex), AlbumItem).Name)))
 
                                             If isMCERunning Then
@@ -1252,9 +1262,9 @@ Public Property ControlLeft() As Integer
 
 
                                 Select Case SelectionType
-                                    Case MediaLibrarySelectionEnum.AlbumTitleSorted, MediaLibrarySelectionEnum.ArtistMusicSelection, MediaLibrarySelectionEnum.GenreMusicSelection
+                                    Case MediaLibrarySelectionEnum.ByAlbum, MediaLibrarySelectionEnum.AlbumsByArtist, MediaLibrarySelectionEnum.AlbumsByGenre
                                         output.Write(HttpUtility.HtmlEncode(DirectCast(DisplayList(rowIndex), AlbumItem).Name))
-                                    Case MediaLibrarySelectionEnum.Unknown, MediaLibrarySelectionEnum.AnyRadioStationNames
+                                    Case MediaLibrarySelectionEnum.ByItem, MediaLibrarySelectionEnum.ByFavorites
                                         output.Write(HttpUtility.HtmlEncode(DirectCast(DisplayList(rowIndex), MediaItem).SongOrTitle))
                                     Case Else
                                         output.Write(HttpUtility.HtmlEncode(DirectCast(DisplayList(rowIndex), MediaLibraryContainer).Name))
@@ -1271,8 +1281,8 @@ Public Property ControlLeft() As Integer
 
             ' The single-song and playlist-song views never page up, and neither does the first
             ' page.
-            If SelectionType = MediaLibrarySelectionEnum.SongTitleSorted Or _
-               SelectionType = MediaLibrarySelectionEnum.PlaylistSongs Or _
+            If SelectionType = MediaLibrarySelectionEnum.ByItemDetail Or _
+               SelectionType = MediaLibrarySelectionEnum.ByItemDetailForPlaylist Or _
                 FirstRowIndex = 0 Then
                 PageUpVisible = False
             Else
@@ -1507,17 +1517,17 @@ Public Property ControlLeft() As Integer
                 Select Case SelectionType
                     ' A song or list inside a playlist is sent to the service as a playlist
                     ' selection.
-                    Case MediaLibrarySelectionEnum.SongTitleSorted
+                    Case MediaLibrarySelectionEnum.ByItemDetail
                         If Playlist IsNot Nothing Then
-                            .SelectionType = MediaLibrarySelectionEnum.PlaylistSongs
+                            .SelectionType = MediaLibrarySelectionEnum.ByItemDetailForPlaylist
                         Else
-                            .SelectionType = MediaLibrarySelectionEnum.SongTitleSorted
+                            .SelectionType = MediaLibrarySelectionEnum.ByItemDetail
                         End If
-                    Case MediaLibrarySelectionEnum.Unknown
+                    Case MediaLibrarySelectionEnum.ByItem
                         If Playlist IsNot Nothing Then
-                            .SelectionType = MediaLibrarySelectionEnum.PlaylistNames
+                            .SelectionType = MediaLibrarySelectionEnum.ByPlaylist
                         Else
-                            .SelectionType = MediaLibrarySelectionEnum.Unknown
+                            .SelectionType = MediaLibrarySelectionEnum.ByItem
                         End If
                     Case Else
                         .SelectionType = SelectionType
@@ -1543,7 +1553,7 @@ Public Property ControlLeft() As Integer
                 ' The event is raised before FirstRowIndex moves, so handlers see the old index.
                 OnPageUp(EventArgs.Empty)
                 Select Case SelectionType
-                    Case MediaLibrarySelectionEnum.AlbumTitleSorted, MediaLibrarySelectionEnum.ArtistMusicSelection, MediaLibrarySelectionEnum.GenreMusicSelection
+                    Case MediaLibrarySelectionEnum.ByAlbum, MediaLibrarySelectionEnum.AlbumsByArtist, MediaLibrarySelectionEnum.AlbumsByGenre
                         If NoCoverArt Then
                             FirstRowIndex = FirstRowIndex - MaxRows
                         Else
@@ -1560,7 +1570,7 @@ Public Property ControlLeft() As Integer
             Case "PageDown"
                 OnPageDown(EventArgs.Empty)
                 Select Case SelectionType
-                    Case MediaLibrarySelectionEnum.AlbumTitleSorted, MediaLibrarySelectionEnum.ArtistMusicSelection, MediaLibrarySelectionEnum.GenreMusicSelection
+                    Case MediaLibrarySelectionEnum.ByAlbum, MediaLibrarySelectionEnum.AlbumsByArtist, MediaLibrarySelectionEnum.AlbumsByGenre
                         If NoCoverArt Then
                             FirstRowIndex = FirstRowIndex + MaxRows
                         Else
@@ -1620,7 +1630,7 @@ Public Property ControlLeft() As Integer
     ''' <summary>
     ''' Turns the screen size kept in ViewState into row and column counts. Example: at 1280x1000,
     ''' the width left is 980 and the height left is CInt(700) = 700, so titleHeight = Max(200, 301)
-    ''' = 301. In AlbumTitleSorted, atHeight is 140, so MaxRows = 560 \ 27 = 20, MaxImageRows = 560
+    ''' = 301. In ByAlbum, atHeight is 140, so MaxRows = 560 \ 27 = 20, MaxImageRows = 560
     ''' \ 152 = 3, and MaxImagesPerRow = 980 \ 152 = 6.
     ''' </summary>
     Public Sub CalculateLayout()
@@ -1646,20 +1656,20 @@ Public Property ControlLeft() As Integer
 
         Dim atHeight As Integer
         Select Case SelectionType
-            Case MediaLibrarySelectionEnum.AlbumTitleSorted, MediaLibrarySelectionEnum.ArtistMusicSelection, MediaLibrarySelectionEnum.GenreMusicSelection
+            Case MediaLibrarySelectionEnum.ByAlbum, MediaLibrarySelectionEnum.AlbumsByArtist, MediaLibrarySelectionEnum.AlbumsByGenre
                 atHeight = 140
-            Case MediaLibrarySelectionEnum.PlaylistNames
+            Case MediaLibrarySelectionEnum.ByPlaylist
                 atHeight = 37
-            Case MediaLibrarySelectionEnum.ArtistNameSorted, MediaLibrarySelectionEnum.GenreNameSorted, MediaLibrarySelectionEnum.AnyRadioStationCategoryNames
+            Case MediaLibrarySelectionEnum.ByArtist, MediaLibrarySelectionEnum.ByGenre, MediaLibrarySelectionEnum.ByGenre
                 If isRadio() Then
                     atHeight = 37
                 Else
                     atHeight = 80
                 End If
 
-            Case MediaLibrarySelectionEnum.AnyRadioStationNames
+            Case MediaLibrarySelectionEnum.ByFavorites
                 atHeight = 97
-            Case MediaLibrarySelectionEnum.Unknown
+            Case MediaLibrarySelectionEnum.ByItem
 
                 If Album Is Nothing And Playlist Is Nothing Then
                     ' different display size for radio stations
@@ -1726,7 +1736,7 @@ Public Property ControlLeft() As Integer
         Dim obj As iMediaLibrary
 
         MediaSel.MediaType = MediaType
-        MediaSel.SelectionType = MediaLibrarySelectionEnum.Unknown 'any value will do when playing stations
+        MediaSel.SelectionType = MediaLibrarySelectionEnum.ByItem 'any value will do when playing stations
         MediaSel.StationID = stationID
         obj = DirectCast(Activator.GetObject(GetType(iMediaLibrary), "http://" + machineName + ":" + httpChannel.ToString + "/RemoteMediaLibraryObject.soap"), iMediaLibrary)
         ' This call has no Try, so remoting errors propagate to the postback handler.
@@ -1738,44 +1748,44 @@ Public Property ControlLeft() As Integer
         ' clicked in.
         SaveState()
         Select Case SelectionType
-            Case MediaLibrarySelectionEnum.ArtistMusicSelection, MediaLibrarySelectionEnum.GenreMusicSelection, MediaLibrarySelectionEnum.AlbumTitleSorted
-                SelectionType = MediaLibrarySelectionEnum.Unknown
+            Case MediaLibrarySelectionEnum.AlbumsByArtist, MediaLibrarySelectionEnum.AlbumsByGenre, MediaLibrarySelectionEnum.ByAlbum
+                SelectionType = MediaLibrarySelectionEnum.ByItem
                 Artist = Nothing
                 Genre = Nothing
                 FirstRowIndex = 0
                 Album = eventArgument.Replace("\", "")
-            Case MediaLibrarySelectionEnum.ArtistNameSorted
+            Case MediaLibrarySelectionEnum.ByArtist
                 FirstRowIndex = 0
-                SelectionType = MediaLibrarySelectionEnum.ArtistMusicSelection
+                SelectionType = MediaLibrarySelectionEnum.AlbumsByArtist
                 Artist = eventArgument.Replace("\", "")
-            Case MediaLibrarySelectionEnum.AnyRadioStationNames
+            Case MediaLibrarySelectionEnum.ByFavorites
                 FirstRowIndex = 0
                 PlayStation(eventArgument)
-            Case MediaLibrarySelectionEnum.GenreNameSorted, MediaLibrarySelectionEnum.AnyRadioStationCategoryNames
+            Case MediaLibrarySelectionEnum.ByGenre, MediaLibrarySelectionEnum.ByGenre
                 FirstRowIndex = 0
                 Genre = eventArgument.Replace("\", "")
                 If isRadio() Then
-                    SelectionType = MediaLibrarySelectionEnum.Unknown
+                    SelectionType = MediaLibrarySelectionEnum.ByItem
                 Else
-                    SelectionType = MediaLibrarySelectionEnum.GenreMusicSelection
+                    SelectionType = MediaLibrarySelectionEnum.AlbumsByGenre
                 End If
 
-            Case MediaLibrarySelectionEnum.Unknown
+            Case MediaLibrarySelectionEnum.ByItem
                 If isRadio() Then
                     ' if doing nextpage then it will have gobbled up the current selection 
                     ' restore it so we select the radio station
                     RestoreState()
                     PlayStation(eventArgument)
                 Else
-                    SelectionType = MediaLibrarySelectionEnum.SongTitleSorted
+                    SelectionType = MediaLibrarySelectionEnum.ByItemDetail
                     ' For a song list, the posted argument is the row's index on the current page
                     ' (CStr(rowIndex)). Adding it gives the absolute index of that song. Example:
                     ' FirstRowIndex 40 and row 3 give 43.
                     FirstRowIndex = FirstRowIndex + CInt(eventArgument)
                 End If
-            Case MediaLibrarySelectionEnum.PlaylistNames
+            Case MediaLibrarySelectionEnum.ByPlaylist
                 FirstRowIndex = 0
-                SelectionType = MediaLibrarySelectionEnum.Unknown
+                SelectionType = MediaLibrarySelectionEnum.ByItem
                 Playlist = eventArgument.Replace("\", "")
         End Select
 
@@ -1783,7 +1793,7 @@ Public Property ControlLeft() As Integer
         StartWithChar = Nothing
         ' Song view keeps Filter because its FirstRowIndex counts positions within the filtered
         ' list. Clearing Filter would point the index at a different song.
-        If SelectionType <> MediaLibrarySelectionEnum.SongTitleSorted Then
+        If SelectionType <> MediaLibrarySelectionEnum.ByItemDetail Then
             Filter = Nothing
         End If
     End Sub
@@ -1863,7 +1873,7 @@ Public Property ControlLeft() As Integer
             NoCoverArt = CType(ConfigurationManager.AppSettings("NoCoverArt"), Boolean)
         Else
             Dim MyMediaType As MediaItemTypeEnum = MediaType
-            If MyMediaType = MediaItemTypeEnum.FlashiPod Then
+            If MyMediaType = MediaItemTypeEnum.iPod Then
                 If ConfigurationManager.AppSettings("iPodNoCoverArt") IsNot Nothing Then
                     If CType(ConfigurationManager.AppSettings("iPodNoCoverArt"), Boolean) Then
                         NoCoverArt = True
@@ -1895,30 +1905,30 @@ Public Property ControlLeft() As Integer
         obj = DirectCast(Activator.GetObject(GetType(iMediaLibrary), "http://" + machineName + ":" + httpChannel.ToString + "/RemoteMediaLibraryObject.soap"), iMediaLibrary)
 
         Select Case SelectionType
-            Case MediaLibrarySelectionEnum.AlbumTitleSorted, MediaLibrarySelectionEnum.ArtistMusicSelection, MediaLibrarySelectionEnum.GenreMusicSelection
+            Case MediaLibrarySelectionEnum.ByAlbum, MediaLibrarySelectionEnum.AlbumsByArtist, MediaLibrarySelectionEnum.AlbumsByGenre
                 If NoCoverArt Then
                     MaxItems = MaxRows
                 Else
                     MaxItems = MaxImagesPerRow * MaxImageRows
                 End If
-                ms.SelectionType = MediaLibrarySelectionEnum.AlbumTitleSorted
+                ms.SelectionType = MediaLibrarySelectionEnum.ByAlbum
                 ' One item more than a page is requested. Render only draws MaxItems slots, and
                 ' the surplus item is what makes DisplayList.Count > MaxItems true, which turns on
                 ' PageDown.
                 DisplayList = obj.GetMediaLibraryItems(ms, FirstRowIndex, MaxItems + 1, StartWithChar)
-            Case MediaLibrarySelectionEnum.SongTitleSorted
+            Case MediaLibrarySelectionEnum.ByItemDetail
                 EnableSearch = False
                 MaxItems = 1
-                ms.SelectionType = MediaLibrarySelectionEnum.Unknown
+                ms.SelectionType = MediaLibrarySelectionEnum.ByItem
                 ' In song view, FirstRowIndex is the absolute index of one song. It is fetched
-                ' from the same list with the Unknown selection and the kept Filter, so exactly
+                ' from the same list with the ByItem selection and the kept Filter, so exactly
                 ' one item is requested.
                 DisplayList = obj.GetMediaLibraryItems(ms, FirstRowIndex, 1, Nothing)
             Case Else
                 Dim MyMediaType As MediaItemTypeEnum = MediaType
                 ' Search stays on only for non-radio top-level lists. Any narrowing selection or
                 ' radio media turns it off.
-                If (MyMediaType And MediaItemTypeEnum.AnyRadio) = 0 AndAlso _
+                If (MyMediaType And MediaItemTypeEnum.AllRadio) = 0 AndAlso _
                      Genre Is Nothing AndAlso Artist Is Nothing AndAlso Album Is Nothing AndAlso Playlist Is Nothing Then
                     ' dont disable search if browsing music/album whatever by genre...
                 Else

@@ -49,7 +49,7 @@ Namespace AVMatrixSwitch
             MyBase.New(Parent, "ZoneGroup", "ZoneGroup" & CStr(InstanceCount))
             prvMatrix = CType(Parent.Parent, AVMatrixSwitch.AVMatrixSwitchBase)
             prvMatrix.MultiZoneGroups.Add(Me)
-            Me.DisplayName.Value(ChangedByEnum.Device) = Me.Name
+            Me.DisplayName.SetValue(ChangedByEnum.Device) = Me.Name
             InstanceCount += 1
             TypeFamily = "ZoneGroup"
             Volume.Value = prvMatrix.ZoneGroupTurnOnVolume.Value
@@ -175,7 +175,7 @@ Namespace AVMatrixSwitch
                     End If
                 Next
                 If prvTurnZoneGroupOff Then
-                    Power.Value(ChangedByEnum.Device) = False
+                    Power.SetValue(ChangedByEnum.Device) = False
                 End If
             End If
         End Sub
@@ -224,7 +224,7 @@ Namespace AVMatrixSwitch
                         Else
                             Me.SetZGSource(CInt(e.NewValue))
                         End If
-                        prvMatrix.NotifyConfigChanged(Remote.ConfigurationChangeEnum.ZoneGroupPropertiesChanged)
+                        prvMatrix.NotifyConfigChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
                     Case "Muted"
                         If Not Me.Power.Value Then
                             Me.Power.Value = True
@@ -242,7 +242,7 @@ Namespace AVMatrixSwitch
                             System.Threading.Thread.Sleep(1000) ' Wait a bit, then resend volume to amp
                             Me.Volume.Value = OldVolume
                         End If
-                        prvMatrix.NotifyConfigChanged(Remote.ConfigurationChangeEnum.ZoneGroupPropertiesChanged)
+                        prvMatrix.NotifyConfigChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
                     Case "Sleep Delay"
                         If Me.Power.Value Then Me.SetZGSleepDelay(CInt(e.NewValue))
                     Case "Volume"
@@ -251,7 +251,7 @@ Namespace AVMatrixSwitch
                         Else
                             Me.SetZGVolume(CInt(e.NewValue))
                         End If
-                        prvMatrix.NotifyConfigChanged(Remote.ConfigurationChangeEnum.ZoneGroupPropertiesChanged)
+                        prvMatrix.NotifyConfigChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
                     Case "Muted Volume"
                         Me.SetZGMuteVolume()
                 End Select
@@ -302,7 +302,7 @@ Namespace AVMatrixSwitch
         Private Sub SetZGMute(ByVal muteOn As Boolean)
             For Each prvMultiZoneGroupItem As MultiZoneGroupItem In Zones
                 Dim prvZone As AVZone = prvMatrix.Zones(prvMultiZoneGroupItem.ZoneID.Value)
-                If Not prvZone.DND.Value Then prvZone.Mute.Value(ChangedByEnum.Device) = muteOn
+                If Not prvZone.DND.Value Then prvZone.Mute.SetValue(ChangedByEnum.Device) = muteOn
             Next
 
             If muteOn Then 'Apply Volume to ZoneGroupites
@@ -317,7 +317,7 @@ Namespace AVMatrixSwitch
             For Each prvMultiZoneGroupItem As MultiZoneGroupItem In Zones
                 Dim prvZone As AVZone = prvMatrix.Zones(prvMultiZoneGroupItem.ZoneID.Value)
                 If Not prvZone.DND.Value Then
-                    If prvZone.Volume.Value <> 0 Then prvZone.MutedVolumeLevel.Value(ChangedByEnum.Device) = prvZone.Volume.Value
+                    If prvZone.Volume.Value <> 0 Then prvZone.MutedVolumeLevel.SetValue(ChangedByEnum.Device) = prvZone.Volume.Value
                 End If
             Next
         End Sub
@@ -379,7 +379,7 @@ Namespace AVMatrixSwitch
             End If
             ' The delay works as a command, so it is reset to 0. ChangedBy Device keeps the
             ' handler from acting on the reset.
-            SleepDelay.Value(ChangedByEnum.Device) = 0
+            SleepDelay.SetValue(ChangedByEnum.Device) = 0
         End Sub
 
         Private Sub SleepDelayTimerElapsedHandler(sender As Object, e As ElapsedEventArgs)
@@ -433,13 +433,13 @@ Namespace AVMatrixSwitch
             If Not prvFound Then
                 prvMultiZoneGroupItem = New MultiZoneGroupItem(Me)
                 prvMultiZoneGroupItem.ZoneID.Value = zoneID
-                prvMultiZoneGroupItem.Master.Value(ChangedByEnum.Device) = Master
-                prvMultiZoneGroupItem.Lock.Value(ChangedByEnum.Device) = KeypadLock
+                prvMultiZoneGroupItem.Master.SetValue(ChangedByEnum.Device) = Master
+                prvMultiZoneGroupItem.Lock.SetValue(ChangedByEnum.Device) = KeypadLock
             End If
             ' The offset is updated for existing zones too. Master and Lock are set only when the
             ' item is created.
             prvMultiZoneGroupItem.VolumeAdjustment.Value = VolumeOffset
-            prvMatrix.NotifyConfigChanged(Remote.ConfigurationChangeEnum.ZoneGroupZoneAdded)
+            prvMatrix.NotifyConfigChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
         End Sub
 
         Public Sub RemoveZoneFromZoneGroup(ByVal zoneID As Integer)
@@ -449,7 +449,7 @@ Namespace AVMatrixSwitch
                     ' enumeration would throw.
                     Zones.Remove(prvMultiZoneGroupItem)
                     RemoveChild(prvMultiZoneGroupItem)
-                    prvMatrix.NotifyConfigChanged(Remote.ConfigurationChangeEnum.ZoneGroupZoneAdded)
+                    prvMatrix.NotifyConfigChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
                     Exit For
                 End If
             Next

@@ -150,7 +150,7 @@ Namespace AVMatrixSwitch
             Lock = New BaseObjects.PropertyBoolean(Me, "Lock", False, ReadWritePropertyEnum.ReadWriteProperty)
             Master = New BaseObjects.PropertyBoolean(Me, "Master", False, ReadWritePropertyEnum.ReadWriteProperty)
             MaxVolume = New BaseObjects.PropertyInteger(Me, "Max Volume", 100, ReadWritePropertyEnum.ReadWriteProperty)
-            VolumeControlType = New BaseObjects.PropertyInteger(Me, "Volume Type", VolumeControlTypeEnum.Stepping, ReadWritePropertyEnum.ReadWriteProperty)
+            VolumeControlType = New BaseObjects.PropertyInteger(Me, "Volume Type", VolumeControlTypeEnum.Relative, ReadWritePropertyEnum.ReadWriteProperty)
             VolumeUp = New BaseObjects.PropertyCommand(Me, "Volume Up", ReadWritePropertyEnum.ReadWriteProperty)
             VolumeDown = New BaseObjects.PropertyCommand(Me, "Volume Down", ReadWritePropertyEnum.ReadWriteProperty)
             EnableFixedVolume = New BaseObjects.PropertyBoolean(Me, "Enable Fixed Volume", False, ReadWritePropertyEnum.ReadWriteProperty)
@@ -304,7 +304,7 @@ Namespace AVMatrixSwitch
                                 SleepDelay.Value = 0
                             End If
                         Case "Max Volume"
-                            prvMatrix.NotifyConfigChanged(ConfigurationChangeEnum.VolumeSetup)
+                            prvMatrix.NotifyConfigChanged(ConfigurationChangeEnum.ZoneSettings)
                         Case "Enable Fixed Volume"
                             If CBool(e.NewValue) Then
                                 ' Enabling fixed volume applies the stored level at once. Later

@@ -105,7 +105,7 @@ Public MustInherit Class AVMatrixSwitchBase
             glbDefaultPostCommandDelay = CInt(System.Configuration.ConfigurationManager.AppSettings("DefaultPostCommandDelayInMS"))
         End If
 
-        ManufacturerModel(BaseObjects.ChangedByEnum.Device) = CInt(MatrixTypes.Generic)
+        ManufacturerModel(BaseObjects.ChangedByEnum.Device) = CInt(MatrixTypes.UnknownModel)
 
         NumberOfControllers.UILabel = "Number of Units"
         NumberOfSources.UILabel = "Sources"
@@ -146,7 +146,7 @@ Public MustInherit Class AVMatrixSwitchBase
             ' Media_Too models never get automatic player pause and resume. For the others, a
             ' missing AutoPausePlaylist setting means on. A present value must convert to Boolean
             ' or Init throws.
-            If ManufacturerModel.Value <> MatrixTypes.Media_Too Then
+            If ManufacturerModel.Value <> MatrixTypes.MultiSource_MediaPlayer Then
                 Dim AutoPause As Boolean = True
                 If System.Configuration.ConfigurationManager.AppSettings("AutoPausePlaylist") IsNot Nothing Then AutoPause = CType(System.Configuration.ConfigurationManager.AppSettings("AutoPausePlaylist"), Boolean)
                 If AutoPause = True Then
@@ -179,7 +179,7 @@ Public MustInherit Class AVMatrixSwitchBase
 #End Region
 
 #Region " Notification methods "
-    Public Sub NotifyConfigChanged(Optional ByVal Change As Remote.ConfigurationChangeEnum = Remote.ConfigurationChangeEnum.SourceChange)
+    Public Sub NotifyConfigChanged(Optional ByVal Change As Remote.ConfigurationChangeEnum = Remote.ConfigurationChangeEnum.SourceSettings)
         RaiseEvent DeviceSettingsChanged(Me, New Remote.ConfigurationEventArgs(Change))
     End Sub
 #End Region
@@ -842,7 +842,7 @@ Public MustInherit Class AVMatrixSwitchBase
         For i As Integer = 0 To ConvertIndexToBit.Length - 1
             If (ConvertIndexToBit(i) And EnabledSources) <> 0 Then
                 If i < NumberOfSources.Value Then
-                    If Sources(i).SourceType.Value <> SourceTypeEnum.Disabled Then
+                    If Sources(i).SourceType.Value <> Remote.SourceTypeEnum.None Then
                         Return i
                     End If
                     ' Else - we have a source enabled that is off the end of the number of sources
@@ -998,7 +998,7 @@ Public MustInherit Class AVMatrixSwitchBase
         newZonesGroup.LocationSortIndex.Value = InstanceCounter
         newZonesGroup.DisplayName.Value = zoneGroupName
         newZonesGroup.Init()
-        NotifyConfigChanged(Remote.ConfigurationChangeEnum.PlaylistChange)
+        NotifyConfigChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
 
         Return newZonesGroup
     End Function
@@ -1020,7 +1020,7 @@ Public MustInherit Class AVMatrixSwitchBase
                 removeZonesGroup.Close()
                 Me.MultiZoneGroups.Remove(removeZonesGroup)
                 Me.MultiZoneGroupContainer.RemoveChild(removeZonesGroup)
-                NotifyConfigChanged(Remote.ConfigurationChangeEnum.PlaylistChange)
+                NotifyConfigChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
                 Exit For
             End If
         Next

@@ -21,6 +21,11 @@ Namespace AVMatrixSwitch
         ChannelNumber = 6
         ChannelName = 7
         AlbumDate_RDS_Data = 8
+        ''' <summary>
+        ''' The high nibble: a type holding all of it is &amp;HF0 or more, which RNET reserves for
+        ''' framing, so it goes out escaped.
+        ''' </summary>
+        MultiFieldMask = &HF0
     End Enum
 
     ''' <summary>

@@ -43,7 +43,7 @@ Public Class AVSource_Arcam_T32
 	Public Sub New(ByVal Parent As BaseObject)
 		MyBase.New(Parent, "Arcam T32", "Arcam T32" & AVSource.InstanceCount)
 
-		TunerTypesConfigured = MediaItemTypeEnum.AMRadio Or MediaItemTypeEnum.FMRadio
+		TunerTypesConfigured = MediaItemTypeEnum.AM Or MediaItemTypeEnum.FM
 		TunerControls = CType(25007, TunerCapabilitiesEnum)
 		BaudRate.Value = 38400
 
@@ -60,7 +60,7 @@ Public Class AVSource_Arcam_T32
 			TuningTimeoutTimer.AutoReset = False
 			AddHandler TuningTimeoutTimer.Elapsed, AddressOf TuningTimeoutHandler
 
-			TunerTypesConfigured = MediaItemTypeEnum.AMRadio Or MediaItemTypeEnum.FMRadio
+			TunerTypesConfigured = MediaItemTypeEnum.AM Or MediaItemTypeEnum.FM
 
 			'Set the current state of the tuner
 			Me.Power.Value = True
@@ -145,16 +145,16 @@ Public Class AVSource_Arcam_T32
 						Else
 							Me.Power(ChangedByEnum.Device) = True
 						End If
-					Case ArcamT32CommandsEnum.RDSEnable
+					Case ArcamT32CommandsEnum.EnableRDS
 					Case ArcamT32CommandsEnum.MonoStereo
 					Case ArcamT32CommandsEnum.RDSPresent
-					Case ArcamT32CommandsEnum.Stereo
+					Case ArcamT32CommandsEnum.EnableStereoOrMono
 						If Message(5) = 0 Then
 							Me.MonoOrStereo(ChangedByEnum.Device) = 1
 						Else
 							Me.MonoOrStereo(ChangedByEnum.Device) = 0
 						End If
-					Case ArcamT32CommandsEnum.PresetInfo
+					Case ArcamT32CommandsEnum.GetPresetInfo
 						If Not ApplicationGlobals.Globals.glbRadioDB Is Nothing Then
 							Dim Station As RadioStation = New RadioStation
 							' Byte 5 is the preset number and byte 6 its type. AM/FM types carry
@@ -162,21 +162,21 @@ Public Class AVSource_Arcam_T32
 							' type bytes, hence the length minus 2.
 							Select Case Message(6)
 								Case 0
-									Station.RadioType = MediaItemTypeEnum.AMRadio
-									Station.Setting = GetStationFrequency(MediaItemTypeEnum.AMRadio, Message(7), Message(8))
+									Station.RadioType = MediaItemTypeEnum.AM
+									Station.Setting = GetStationFrequency(MediaItemTypeEnum.AM, Message(7), Message(8))
 									Station.Description = Station.Setting & "AM"
 								Case 1
-									Station.RadioType = MediaItemTypeEnum.FMRadio
-									Station.Setting = GetStationFrequency(MediaItemTypeEnum.AMRadio, Message(7), Message(8))
+									Station.RadioType = MediaItemTypeEnum.FM
+									Station.Setting = GetStationFrequency(MediaItemTypeEnum.AM, Message(7), Message(8))
 									Station.Description = Station.Setting & "FM"
 								Case 2
-									Station.RadioType = MediaItemTypeEnum.FMRadio
+									Station.RadioType = MediaItemTypeEnum.FM
 									Station.Description = System.Text.Encoding.ASCII.GetString(Message, 7, Message(4) - 2)
 								Case 3
-									Station.RadioType = MediaItemTypeEnum.DABRadio
+									Station.RadioType = MediaItemTypeEnum.DAB
 									Station.Description = System.Text.Encoding.ASCII.GetString(Message, 7, Message(4) - 2)
 								Case 4
-									Station.RadioType = MediaItemTypeEnum.SiriusXMRadio
+									Station.RadioType = MediaItemTypeEnum.Sirius
 									Station.Description = System.Text.Encoding.ASCII.GetString(Message, 7, Message(4) - 2)
 							End Select
 							Station.PresetBankID = 1
@@ -187,18 +187,18 @@ Public Class AVSource_Arcam_T32
 						End If
 					Case ArcamT32CommandsEnum.StationAutostore
 						'Message(5) = Preset (Hex)
-					Case ArcamT32CommandsEnum.RDSGenre, ArcamT32CommandsEnum.RDSProgramType
+					Case ArcamT32CommandsEnum.RequestFMGenre, ArcamT32CommandsEnum.RequestCategoryInfo
 						' REQ_PACKET_DATA_OFFSET + 1 is 5, the response data offset, so the whole
 						' data field becomes the text.
 						StationCategory.Value = Encoding.ASCII.GetString(Message, REQ_PACKET_DATA_OFFSET + 1, Message(RSP_PACKET_DATA_LENGTH_OFFSET))
 					Case ArcamT32CommandsEnum.RDSText
 						'Text message 
-					Case ArcamT32CommandsEnum.RDSTextA
+					Case ArcamT32CommandsEnum.RequestRDSInfo
 						StationTitle.Value = Encoding.ASCII.GetString(Message, REQ_PACKET_DATA_OFFSET + 1, Message(RSP_PACKET_DATA_LENGTH_OFFSET))
 					Case ArcamT32CommandsEnum.RDSTime
-					Case ArcamT32CommandsEnum.StationInfo
+					Case ArcamT32CommandsEnum.RequestStationInfo
 						StationChannelInfo.Value = Encoding.ASCII.GetString(Message, REQ_PACKET_DATA_OFFSET + 1, Message(RSP_PACKET_DATA_LENGTH_OFFSET))
-					Case ArcamT32CommandsEnum.SoftwareVersion
+					Case ArcamT32CommandsEnum.RequestSoftwareVersion
 						Select Case Message(5)
 							Case &HF0
 								TunerRS232Version.Value = String.Format("{0}.{1}", Message(6), Message(6))
@@ -207,10 +207,10 @@ Public Class AVSource_Arcam_T32
 							Case &HF3
 								TunerDABVersion.Value = String.Format("{0}.{1}", Message(6), Message(6))
 						End Select
-					Case ArcamT32CommandsEnum.StationDescription
+					Case ArcamT32CommandsEnum.RequestMusicInfo
 						StationDescription.Value = System.Text.Encoding.ASCII.GetString(Message, REQ_PACKET_DATA_OFFSET + 1, Message(RSP_PACKET_DATA_LENGTH_OFFSET))
 					Case ArcamT32CommandsEnum.TestMode
-					Case ArcamT32CommandsEnum.RadioInfo 'FE 03 24 01 F3 - 01 = byte containing status.  
+					Case ArcamT32CommandsEnum.RequestTunerPreset 'FE 03 24 01 F3 - 01 = byte containing status.  
 
 
 
@@ -226,10 +226,10 @@ Public Class AVSource_Arcam_T32
 						' Codes match SetTunerBand: 0 FM, 1 AM, 2 DAB, 3 Sirius. An unknown code
 						' leaves the band unchanged.
 						Select Case (Message(REQ_PACKET_DATA_OFFSET + 1))
-							Case 0 : NewBand = MediaItemTypeEnum.FMRadio
-							Case 1 : NewBand = MediaItemTypeEnum.AMRadio
-							Case 2 : NewBand = MediaItemTypeEnum.DABRadio
-							Case 3 : NewBand = MediaItemTypeEnum.SiriusXMRadio
+							Case 0 : NewBand = MediaItemTypeEnum.FM
+							Case 1 : NewBand = MediaItemTypeEnum.AM
+							Case 2 : NewBand = MediaItemTypeEnum.DAB
+							Case 3 : NewBand = MediaItemTypeEnum.Sirius
 						End Select
 						If NewBand <> 0 Then
 							StationPresetBankID.Value = 0
@@ -244,7 +244,7 @@ Public Class AVSource_Arcam_T32
 						StationPresetBankID.Value = 0
 						StationPresetID.Value = 0
 
-						If StationBand.Value = MediaItemTypeEnum.AMRadio Or StationBand.Value = MediaItemTypeEnum.FMRadio Then
+						If StationBand.Value = MediaItemTypeEnum.AM Or StationBand.Value = MediaItemTypeEnum.FM Then
 							StationSetting(ChangedByEnum.Device) = GetStationFrequency(StationBand.Value, Message(REQ_PACKET_DATA_OFFSET + 1), Message(REQ_PACKET_DATA_OFFSET + 2))
 							Dim CurrentStation As RadioStation = LookupStationInfo(StationBand.Value, StationSetting.Value)
 							If Not CurrentStation Is Nothing Then
@@ -281,7 +281,7 @@ Public Class AVSource_Arcam_T32
 	''' byte in decimal with the second padded to two digits: 98, 5 gives "98.05".
 	''' </summary>
 	Private Function GetStationFrequency(ByVal Band As MediaItemTypeEnum, ByVal p1 As Byte, ByVal p2 As Byte) As String
-		If Band = MediaItemTypeEnum.AMRadio Then
+		If Band = MediaItemTypeEnum.AM Then
 			Return String.Format("{0:d}{1:d}.{2:d}{3:d}", (p1 >> 4) And &HF, p1 And &HF, (p2 >> 4) And &HF, p2 And &HF)
 		Else
 			Return String.Format("{0:d}.{1:d2}", p1, p2)
@@ -293,9 +293,9 @@ Public Class AVSource_Arcam_T32
 	''' </summary>
 	Public Overrides Sub GetTunerStatus()
 		Select Case StationBand.Value
-			Case MediaItemTypeEnum.AMRadio
+			Case MediaItemTypeEnum.AM
 				SendCommand(ArcamT32CommandsEnum.Tune, 1, REQ_STATE)
-			Case MediaItemTypeEnum.FMRadio
+			Case MediaItemTypeEnum.FM
 				SendCommand(ArcamT32CommandsEnum.EnableRDS, 1, &H0)
 				SendCommand(ArcamT32CommandsEnum.Tune, 1, REQ_STATE)
 
@@ -303,7 +303,7 @@ Public Class AVSource_Arcam_T32
 				SendCommand(ArcamT32CommandsEnum.RequestRDSInfo, 1, REQ_STATE)
 
 				SendCommand(ArcamT32CommandsEnum.RequestStationInfo, 1, REQ_STATE)
-			Case MediaItemTypeEnum.DABRadio, MediaItemTypeEnum.SiriusXMRadio
+			Case MediaItemTypeEnum.DAB, MediaItemTypeEnum.Sirius
 				SendCommand(ArcamT32CommandsEnum.RequestStationInfo, 1, REQ_STATE)
 				SendCommand(ArcamT32CommandsEnum.RequestCategoryInfo, 1, REQ_STATE)
 				SendCommand(ArcamT32CommandsEnum.RequestMusicInfo, 1, REQ_STATE)
@@ -320,7 +320,7 @@ Public Class AVSource_Arcam_T32
 	Public Overrides Sub TunerStep(ByVal up As Boolean)
 		' AM and FM step with Tune, direction 1 up and 0 down. Other bands send remote-control key
 		' codes instead.
-		If StationBand.Value = MediaItemTypeEnum.AMRadio Or StationBand.Value = MediaItemTypeEnum.FMRadio Then
+		If StationBand.Value = MediaItemTypeEnum.AM Or StationBand.Value = MediaItemTypeEnum.FM Then
 			If up Then
 				SendCommand(ArcamT32CommandsEnum.Tune, 1, &H1, 0)
 			Else
@@ -372,20 +372,20 @@ Public Class AVSource_Arcam_T32
 	Public Overrides Sub SetTunerBand(ByVal band As MediaItemTypeEnum)
 
 		Select Case band
-			Case MediaItemTypeEnum.FMRadio
+			Case MediaItemTypeEnum.FM
 				SendCommand(ArcamT32CommandsEnum.SelectBand, 1, 0)
-			Case MediaItemTypeEnum.AMRadio
+			Case MediaItemTypeEnum.AM
 				SendCommand(ArcamT32CommandsEnum.SelectBand, 1, 1)
-			Case MediaItemTypeEnum.DABRadio
+			Case MediaItemTypeEnum.DAB
 				SendCommand(ArcamT32CommandsEnum.SelectBand, 1, 2)
-			Case MediaItemTypeEnum.SiriusXMRadio
+			Case MediaItemTypeEnum.Sirius
 				SendCommand(ArcamT32CommandsEnum.SelectBand, 1, 3)
 		End Select
 	End Sub
 
 	Public Overrides Sub SetTunerMode(ByVal mode As TunerModeTypes)
 		' Mono or stereo is only sent while on FM; on other bands the call does nothing.
-		If StationBand.Value = MediaItemTypeEnum.FMRadio Then
+		If StationBand.Value = MediaItemTypeEnum.FM Then
 			If mode = TunerModeTypes.Mono Then
 				SendCommand(ArcamT32CommandsEnum.EnableStereoOrMono, 1, 1, 0)
 			Else

@@ -110,11 +110,11 @@ Public Class AVSource_CAMBRIDGE_AUDIO_650T
                             ' matching the values SetTunerBand sends.
                             Select Case CByte(Message(6) - AsciiZero)
                                 Case 0
-                                    StationBand.Value = MediaItemTypeEnum.FMTuner
+                                    StationBand.Value = MediaItemTypeEnum.FM
                                 Case 1
-                                    StationBand.Value = MediaItemTypeEnum.AMTuner
+                                    StationBand.Value = MediaItemTypeEnum.AM
                                 Case 2
-                                    StationBand.Value = MediaItemTypeEnum.SiriusTuner
+                                    StationBand.Value = MediaItemTypeEnum.Sirius
                             End Select
                         Case 9
                             ' Takes the data from position 6 and drops the final byte, i.e. all
@@ -173,8 +173,8 @@ Public Class AVSource_CAMBRIDGE_AUDIO_650T
     Public Sub New(ByVal Parent As BaseObject)
         MyBase.New(Parent, "Cambridge Audio 650T", "Cambridge Audio 650T" & AVSource.InstanceCount)
         ''' Put any constructor specific logic here for this module.
-        TunerTypesConfigured = MediaItemTypeEnum.AMFMTuner
-        TunerControls = TunerCapabilitiesEnum.PowerOnOff Or TunerCapabilitiesEnum.DirectEntry Or TunerCapabilitiesEnum.LookBackNext Or TunerCapabilitiesEnum.LookBackPrevious Or TunerCapabilitiesEnum.PresetUpDown Or TunerCapabilitiesEnum.StepUp Or TunerCapabilitiesEnum.StepDown Or TunerCapabilitiesEnum.TunerBand Or TunerCapabilitiesEnum.TunerStatus
+        TunerTypesConfigured = MediaItemTypeEnum.AM Or MediaItemTypeEnum.FM
+        TunerControls = TunerCapabilitiesEnum.PowerOnOff Or TunerCapabilitiesEnum.DirectTuneAMFM Or TunerCapabilitiesEnum.LookBack Or TunerCapabilitiesEnum.LookBack Or TunerCapabilitiesEnum.SelectPresets Or TunerCapabilitiesEnum.[Step] Or TunerCapabilitiesEnum.[Step] Or TunerCapabilitiesEnum.Bands Or TunerCapabilitiesEnum.TunerStatus
         BaudRate.Value = 9600
     End Sub
     Public Overrides Sub Init()
@@ -250,11 +250,11 @@ Public Class AVSource_CAMBRIDGE_AUDIO_650T
     End Sub
     Public Overrides Sub SetTunerBand(ByVal band As Remote.MediaItemTypeEnum)
         Select Case band
-            Case MediaItemTypeEnum.AMTuner
+            Case MediaItemTypeEnum.AM
                 SendCommand(CA650TCommandEnum.GeneralCommand, 4, "1")
-            Case MediaItemTypeEnum.FMTuner
+            Case MediaItemTypeEnum.FM
                 SendCommand(CA650TCommandEnum.GeneralCommand, 4, "0")
-            Case MediaItemTypeEnum.SiriusTuner
+            Case MediaItemTypeEnum.Sirius
                 SendCommand(CA650TCommandEnum.GeneralCommand, 4, "2")
         End Select
     End Sub

@@ -6,9 +6,9 @@ Public Class AVSource_NUVO_T2DAB
 
 	Public Sub New(ByVal Parent As BaseObject)
 		MyBase.New(Parent, "NUVO DAB T2DAB", "Nuvo DAB Tuner" & AVSource.InstanceCount)
-		TunerTypesConfigured = Remote.MediaItemTypeEnum.DABRadio Or Remote.MediaItemTypeEnum.AudioPlayerTuner
-		TunerControls = Remote.TunerCapabilitiesEnum.CanTune Or Remote.TunerCapabilitiesEnum.CanStep Or _
-			Remote.TunerCapabilitiesEnum.CanSelectBand Or Remote.TunerCapabilitiesEnum.CanListPresets Or _
+		TunerTypesConfigured = Remote.MediaItemTypeEnum.DAB Or Remote.MediaItemTypeEnum.Other
+		TunerControls = Remote.TunerCapabilitiesEnum.DirectTuneAMFM Or Remote.TunerCapabilitiesEnum.[Step] Or _
+			Remote.TunerCapabilitiesEnum.Bands Or Remote.TunerCapabilitiesEnum.QueryPresets Or _
 			Remote.TunerCapabilitiesEnum.CanGetStationName Or Remote.TunerCapabilitiesEnum.CanGetDescription Or _
 			Remote.TunerCapabilitiesEnum.CanGetModeInfo
 

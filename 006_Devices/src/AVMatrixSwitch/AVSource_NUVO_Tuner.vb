@@ -123,8 +123,8 @@ Namespace AVMatrixSwitch
                     Select Case item.SourceType.Value
                         ' DirectCast assumes every source of these types is an
                         ' AVSource_NUVO_Tuner.
-                        Case SourceTypeEnum.Tuner_NV_T6, SourceTypeEnum.Tuner_NV_T4, _
-                            SourceTypeEnum.Tuner_NV_TS, SourceTypeEnum.Tuner_NV_T8, SourceTypeEnum.Tuner_NV_T8P
+                        Case SourceTypeEnum.NuvoAMFMTuner, SourceTypeEnum.NuvoXMTuner, _
+                            SourceTypeEnum.NuvoAMFM_T2SR, SourceTypeEnum.NuvoSirius_T2SR, SourceTypeEnum.NuvoT2DAB
                             ' The first matching source with Tuner ID 0 is taken as the master.
                             ' The link is set both ways, so the master's MasterRef points at this
                             ' slave. Only one slave stays linked, whichever ran last.
@@ -475,7 +475,7 @@ Namespace AVMatrixSwitch
                                     ' InitTunerSettings zeroes the preset IDs, so
                                     ' DelayedPresetNotification must run after it or the saved
                                     ' preset would be wiped again.
-                                    InitTunerSettings(rxTuner, ParseFrequency(temp.Substring(2), band), MediaItemTypeEnum.Radio_AM)
+                                    InitTunerSettings(rxTuner, ParseFrequency(temp.Substring(2), band), MediaItemTypeEnum.AM)
 
                                     If rxTuner.PresetFound Then DelayedPresetNotification(rxTuner)
                                 Case "AR"   ' Station Artist
@@ -483,34 +483,34 @@ Namespace AVMatrixSwitch
                                 Case "CA"   ' Station Category
                                     rxTuner.StationCategory.Value = temp.Substring("CATEGORY".Length).Trim(""""c)
                                 Case "CH" 'Station Channel Number, String, & Category
-                                    rxTuner.StationChannelInfo.Value(ChangedByEnum.Device) = temp.Substring("CHANNEL".Length).Trim(""""c)
+                                    rxTuner.StationChannelInfo.SetValue(ChangedByEnum.Device) = temp.Substring("CHANNEL".Length).Trim(""""c)
                                 Case "CO"   ' Station Component
                                     rxTuner.StationArtist.Value = temp.Substring("COMPONENT".Length).Trim(""""c)
                                 Case "DA"
-                                    InitTunerSettings(rxTuner, "", MediaItemTypeEnum.Radio_DAB)
+                                    InitTunerSettings(rxTuner, "", MediaItemTypeEnum.DAB)
 
                                 Case "DI"
                                     If rxTuner.XM Then
-                                        rxTuner.StationChannelInfo.Value(ChangedByEnum.Device) = temp.Substring("CHANNEL".Length).Trim(""""c)
+                                        rxTuner.StationChannelInfo.SetValue(ChangedByEnum.Device) = temp.Substring("CHANNEL".Length).Trim(""""c)
                                     End If
                                 Case "EN"   ' Show String
                                     rxTuner.StationAlbum.Value = temp.Substring("SERVICE".Length).Trim(""""c)
                                 Case "FM"   ' Station Freq FM
-                                    InitTunerSettings(rxTuner, ParseFrequency(temp.Substring(2), band), MediaItemTypeEnum.Radio_FM)
+                                    InitTunerSettings(rxTuner, ParseFrequency(temp.Substring(2), band), MediaItemTypeEnum.FM)
                                     If rxTuner.PresetFound Then DelayedPresetNotification(rxTuner)
                                 Case "FR"   ' Station String
-                                    rxTuner.StationDescription.Value(ChangedByEnum.Device) = temp.Substring("FREQUENCY".Length).Trim(""""c)
+                                    rxTuner.StationDescription.SetValue(ChangedByEnum.Device) = temp.Substring("FREQUENCY".Length).Trim(""""c)
                                 Case "OF"   ' Tuner Power Off
-                                    rxTuner.Power.Value(ChangedByEnum.Device) = False
+                                    rxTuner.Power.SetValue(ChangedByEnum.Device) = False
                                 Case "ON"   ' Tuner Power On 
-                                    rxTuner.Power.Value(ChangedByEnum.Device) = True
+                                    rxTuner.Power.SetValue(ChangedByEnum.Device) = True
                                 ' A preset reply only records the preset and sets PresetFound. The
                                 ' status request below makes the tuner send its frequency, and
                                 ' that later AM/FM/XM/SR element turns the saved preset into a
                                 ' notification.
                                 Case "PR"   ' Preset response
                                     If isT2SR Then
-                                        rxTuner.StationDescription.Value(ChangedByEnum.Device) = CStr(elements(1)).Trim(""""c)
+                                        rxTuner.StationDescription.SetValue(ChangedByEnum.Device) = CStr(elements(1)).Trim(""""c)
                                         rxTuner.SavedPresetDescription = CStr(elements(1)).Trim(""""c)
                                         ' On this model the bank is the single digit at index 6
                                         ' and the preset is the two digits at 7-8. The description
@@ -518,7 +518,7 @@ Namespace AVMatrixSwitch
                                         rxTuner.SavedPresetBankID = CInt(temp.Substring(6, 1))
                                         rxTuner.SavedPresetID = CInt(temp.Substring(7, 2))
                                     Else
-                                        rxTuner.StationDescription.Value(ChangedByEnum.Device) = temp.Substring("PREsets".Length).Trim(""""c)
+                                        rxTuner.StationDescription.SetValue(ChangedByEnum.Device) = temp.Substring("PREsets".Length).Trim(""""c)
                                         ' Without isT2SR there is one bank, and the preset number
                                         ' is the two characters at index 6-7.
                                         rxTuner.SavedPresetBankID = 1
@@ -527,13 +527,13 @@ Namespace AVMatrixSwitch
                                     ' band is local to this call and is set only by a frequency
                                     ' element parsed earlier in the same message. It is not
                                     ' carried over from previous messages.
-                                    If band = MediaItemTypeEnum.Radio_DAB Then
+                                    If band = MediaItemTypeEnum.DAB Then
                                         DelayedPresetNotification(rxTuner)
                                     Else
                                         rxTuner.PresetFound = True
                                     End If
 
-                                    rxTuner.StationChannelInfo.Value(ChangedByEnum.Device) = ""
+                                    rxTuner.StationChannelInfo.SetValue(ChangedByEnum.Device) = ""
                                     GetTunerStatus()
                                 Case "RD" ' Station RadioText (RT) or Program Service (PS)
 
@@ -543,7 +543,7 @@ Namespace AVMatrixSwitch
                                     Select Case temp.Substring(0, 5)
 
                                         Case "RDSRT"
-                                            rxTuner.StationTitle.Value(ChangedByEnum.Device) = temp.Substring(5).Trim(""""c)
+                                            rxTuner.StationTitle.SetValue(ChangedByEnum.Device) = temp.Substring(5).Trim(""""c)
 
                                         Case "RDSPS"
                                             rxTuner.StationChannelInfo.Value = temp.Substring(6).Trim(""""c)
@@ -554,16 +554,16 @@ Namespace AVMatrixSwitch
                                     rxTuner.StationTitle.Value = temp.Substring("TITLE".Length).Trim(""""c)
 
                                 Case "WX" ' Station Freq WX
-                                    InitTunerSettings(rxTuner, ParseFrequency(temp.Substring(2), band), MediaItemTypeEnum.Radio_WX)
+                                    InitTunerSettings(rxTuner, ParseFrequency(temp.Substring(2), band), MediaItemTypeEnum.WX)
                                 Case "XM" ' Station Freq XM
-                                    InitTunerSettings(rxTuner, ParseFrequency(temp.Substring(2), band), MediaItemTypeEnum.Radio_XM)
+                                    InitTunerSettings(rxTuner, ParseFrequency(temp.Substring(2), band), MediaItemTypeEnum.XM)
                                     If rxTuner.PresetFound Then DelayedPresetNotification(rxTuner)
                                 Case "SR" ' Station Freq Sirius
-                                    InitTunerSettings(rxTuner, ParseFrequency(temp.Substring(2), band), MediaItemTypeEnum.Radio_Sirius)
+                                    InitTunerSettings(rxTuner, ParseFrequency(temp.Substring(2), band), MediaItemTypeEnum.Sirius)
                                     If rxTuner.PresetFound Then DelayedPresetNotification(rxTuner)
                                 Case Else
                                     If rxTuner.XM And temp.StartsWith("""") Then
-                                        rxTuner.StationDescription.Value(ChangedByEnum.Device) = temp.Trim(""""c)
+                                        rxTuner.StationDescription.SetValue(ChangedByEnum.Device) = temp.Trim(""""c)
                                     Else
                                         Globals.Log("Unhandled Message in ProcessRxMessage: " & ASCIIEncoding.ASCII.GetString(Message, 0, size))
                                     End If
@@ -588,25 +588,25 @@ Namespace AVMatrixSwitch
         ''' </summary>
         Public Sub InitTunerSettings(ByVal tuner As AVSource_NUVO_Tuner, ByVal station As String, ByVal radioType As MediaItemTypeEnum)
             With tuner
-                .StationBand.Value(ChangedByEnum.Device) = radioType
-                .StationAlbum.Value(ChangedByEnum.Device) = ""
-                .StationArtist.Value(ChangedByEnum.Device) = ""
-                .StationChannelInfo.Value(ChangedByEnum.Device) = ""
-                .StationTitle.Value(ChangedByEnum.Device) = ""
+                .StationBand.SetValue(ChangedByEnum.Device) = radioType
+                .StationAlbum.SetValue(ChangedByEnum.Device) = ""
+                .StationArtist.SetValue(ChangedByEnum.Device) = ""
+                .StationChannelInfo.SetValue(ChangedByEnum.Device) = ""
+                .StationTitle.SetValue(ChangedByEnum.Device) = ""
                 .StationPresetBankID.Value = 0
                 .StationPresetID.Value = 0
-                .StationSetting.Value(ChangedByEnum.Device) = station
+                .StationSetting.SetValue(ChangedByEnum.Device) = station
 
                 If Not Globals.glbRadioDB Is Nothing Then
                     Dim stat = Globals.glbRadioDB.GetStationBySetting(radioType, station)
                     If Not stat Is Nothing Then
-                        .StationDescription.Value(ChangedByEnum.Device) = stat.Description
-                        .StationArtworkID.Value(ChangedByEnum.Device) = stat.LogoURL
-                        .StationCategory.Value(ChangedByEnum.Device) = stat.Category
+                        .StationDescription.SetValue(ChangedByEnum.Device) = stat.Description
+                        .StationArtworkID.SetValue(ChangedByEnum.Device) = stat.LogoURL
+                        .StationCategory.SetValue(ChangedByEnum.Device) = stat.Category
                     Else
-                        .StationDescription.Value(ChangedByEnum.Device) = ""
-                        .StationArtworkID.Value(ChangedByEnum.Device) = ""
-                        .StationCategory.Value(ChangedByEnum.Device) = "Other"
+                        .StationDescription.SetValue(ChangedByEnum.Device) = ""
+                        .StationArtworkID.SetValue(ChangedByEnum.Device) = ""
+                        .StationCategory.SetValue(ChangedByEnum.Device) = "Other"
                     End If
                 End If
             End With
@@ -687,15 +687,15 @@ Namespace AVMatrixSwitch
 
                 ' Set the Radio Band Info
                 If XM And Not IsDecimal AndAlso (CInt(freq) < 300) Then
-                    band = MediaItemTypeEnum.Radio_XM
+                    band = MediaItemTypeEnum.XM
                 ElseIf Sirius And Not IsDecimal AndAlso (CInt(freq) < 300) Then
-                    band = MediaItemTypeEnum.Radio_Sirius
+                    band = MediaItemTypeEnum.Sirius
                 ElseIf DigitCount = 1 Then
-                    band = MediaItemTypeEnum.Radio_WX
+                    band = MediaItemTypeEnum.WX
                 ElseIf IsDecimal Then
-                    band = MediaItemTypeEnum.Radio_FM
+                    band = MediaItemTypeEnum.FM
                 Else
-                    band = MediaItemTypeEnum.Radio_AM
+                    band = MediaItemTypeEnum.AM
                 End If
 
                 Return freq
@@ -776,15 +776,15 @@ Namespace AVMatrixSwitch
             SetTunerBand(band)
             Select Case StationBand.Value
 
-                Case MediaItemTypeEnum.Radio_AM
+                Case MediaItemTypeEnum.AM
                     SendCommand(NuvoCommandTypes.TunerAMFreq, tunerid, StationFreq)
-                Case MediaItemTypeEnum.Radio_FM
+                Case MediaItemTypeEnum.FM
                     SendCommand(NuvoCommandTypes.TunerFMFreq, tunerid, StationFreq)
-                Case MediaItemTypeEnum.Radio_WX
+                Case MediaItemTypeEnum.WX
                     SendCommand(NuvoCommandTypes.TunerWXBand, tunerid, StationFreq)
-                Case MediaItemTypeEnum.Radio_XM
+                Case MediaItemTypeEnum.XM
                     SendCommand(NuvoCommandTypes.TunerXMFreq, tunerid, StationFreq)
-                Case MediaItemTypeEnum.Radio_Sirius
+                Case MediaItemTypeEnum.Sirius
                     SendCommand(NuvoCommandTypes.TunerSiriusFreq, tunerid, StationFreq)
             End Select
         End Sub
@@ -808,17 +808,17 @@ Namespace AVMatrixSwitch
             'Only change bands if we have to
             If tuner.StationBand.Value <> band Then
                 Select Case band
-                    Case MediaItemTypeEnum.Radio_AM
+                    Case MediaItemTypeEnum.AM
                         SendCommand(NuvoCommandTypes.TunerChangeToAM, tunerid, Nothing)
-                    Case MediaItemTypeEnum.Radio_Sirius
+                    Case MediaItemTypeEnum.Sirius
                         SendCommand(NuvoCommandTypes.TunerChangeToSirius, tunerid, Nothing)
-                    Case MediaItemTypeEnum.Radio_FM
+                    Case MediaItemTypeEnum.FM
                         SendCommand(NuvoCommandTypes.TunerChangeToFM, tunerid, Nothing)
-                    Case MediaItemTypeEnum.Radio_WX
+                    Case MediaItemTypeEnum.WX
                         SendCommand(NuvoCommandTypes.TunerChangeToWX, tunerid, Nothing)
-                    Case MediaItemTypeEnum.Radio_XM
+                    Case MediaItemTypeEnum.XM
                         SendCommand(NuvoCommandTypes.TunerChangeToXM, tunerid, Nothing)
-                    Case MediaItemTypeEnum.Radio_DAB
+                    Case MediaItemTypeEnum.DAB
                         SendCommand(NuvoCommandTypes.TunerChangeToDAB, tunerid, Nothing)
                 End Select
             End If

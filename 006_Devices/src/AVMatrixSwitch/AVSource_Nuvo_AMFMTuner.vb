@@ -8,7 +8,7 @@ Public Class AVSource_NUVO_AMFMTuner
 	Public Sub New(ByVal Parent As BaseObject)
 		MyBase.New(Parent, "NUVO AMFMTuner", "Nuvo AM/FM Tuner" & AVSource.InstanceCount)
 		' Both AM and FM bits are set, so either band can be selected.
-		TunerTypesConfigured = MediaItemTypeEnum.AMRadio Or MediaItemTypeEnum.FMRadio
+		TunerTypesConfigured = MediaItemTypeEnum.AM Or MediaItemTypeEnum.FM
 		TunerControls = CType(943, TunerCapabilitiesEnum)
 	End Sub
 

@@ -38,8 +38,8 @@ Public Class AVSource_ONKYO_T4555
         DelayedGetTunerStatus = New System.Timers.Timer(10000)
 
         BaudRate.Value = 9600
-        TunerTypesConfigured = MediaItemTypeEnum.AMFMTuner
-        TunerControls = TunerCapabilitiesEnum.PowerOnOff Or TunerCapabilitiesEnum.DirectEntry Or TunerCapabilitiesEnum.PresetUpDown Or TunerCapabilitiesEnum.StepDown Or TunerCapabilitiesEnum.StepUp Or TunerCapabilitiesEnum.TunerBand Or TunerCapabilitiesEnum.TunerStatus Or TunerCapabilitiesEnum.TunerPresetSet Or TunerCapabilitiesEnum.TunerPresetUp Or TunerCapabilitiesEnum.TunerPresetDown
+        TunerTypesConfigured = MediaItemTypeEnum.AM Or MediaItemTypeEnum.FM
+        TunerControls = TunerCapabilitiesEnum.PowerOnOff Or TunerCapabilitiesEnum.DirectTuneAMFM Or TunerCapabilitiesEnum.SelectPresets Or TunerCapabilitiesEnum.[Step] Or TunerCapabilitiesEnum.[Step] Or TunerCapabilitiesEnum.Bands Or TunerCapabilitiesEnum.TunerStatus Or TunerCapabilitiesEnum.SavePresets Or TunerCapabilitiesEnum.SelectPresets Or TunerCapabilitiesEnum.SelectPresets
     End Sub
     Public Overrides Sub Init()
         If Not Me.Initialized Then
@@ -108,15 +108,15 @@ Public Class AVSource_ONKYO_T4555
                             ' 31, &H20 is 32 and &H21 is 33, matching SetTunerBand. Codes not
                             ' listed leave the band unchanged.
                             Case &H18
-                                StationBand(ChangedByEnum.Device) = MediaItemTypeEnum.FMTuner
+                                StationBand(ChangedByEnum.Device) = MediaItemTypeEnum.FM
                             Case &H19
-                                StationBand(ChangedByEnum.Device) = MediaItemTypeEnum.AMTuner
+                                StationBand(ChangedByEnum.Device) = MediaItemTypeEnum.AM
                             Case &H1F
-                                StationBand(ChangedByEnum.Device) = MediaItemTypeEnum.CDTuner
+                                StationBand(ChangedByEnum.Device) = MediaItemTypeEnum.Other
                             Case &H20
-                                StationBand(ChangedByEnum.Device) = MediaItemTypeEnum.DABTuner
+                                StationBand(ChangedByEnum.Device) = MediaItemTypeEnum.DAB
                             Case &H21
-                                StationBand(ChangedByEnum.Device) = MediaItemTypeEnum.SiriusTuner
+                                StationBand(ChangedByEnum.Device) = MediaItemTypeEnum.Sirius
                         End Select
                     Case "PRS" 'preset station
                         If Not glbRadioDB Is Nothing Then
@@ -139,12 +139,12 @@ Public Class AVSource_ONKYO_T4555
                             glbRadioDB.NotifyTunerPreset(Station)
                         End If
                     Case "TUN"
-                        If StationBand.Value = MediaItemTypeEnum.FMTuner Then
+                        If StationBand.Value = MediaItemTypeEnum.FM Then
                             ' FM frequencies come as five digits with two implied decimals, e.g.
                             ' "08790" becomes "087.90" and then "87.90" after TrimStart. This
                             ' relies on StationBand already holding FM, so the SLI reply must be
                             ' processed before the TUN reply.
-                            InitTunerSettings((Data.Substring(0, 3) + "." + Data.Substring(3, 2)).TrimStart("0"), MediaItemTypeEnum.FMTuner)
+                            InitTunerSettings((Data.Substring(0, 3) + "." + Data.Substring(3, 2)).TrimStart("0"), MediaItemTypeEnum.FM)
                         Else
                             ' Other bands use the digits as they are, minus leading zeros, e.g. AM
                             ' "00810" becomes "810".
@@ -530,15 +530,15 @@ Public Class AVSource_ONKYO_T4555
     ''' </summary>
     Public Overrides Sub SetTunerBand(ByVal band As Remote.MediaItemTypeEnum)
         Select Case band
-            Case MediaItemTypeEnum.AMTuner
+            Case MediaItemTypeEnum.AM
                 SendCommand("SLI25")
-            Case MediaItemTypeEnum.FMTuner
+            Case MediaItemTypeEnum.FM
                 SendCommand("SLI24")
-            Case MediaItemTypeEnum.CDTuner
+            Case MediaItemTypeEnum.Other
                 SendCommand("SLI31")
-            Case MediaItemTypeEnum.DABTuner
+            Case MediaItemTypeEnum.DAB
                 SendCommand("SLI32")
-            Case MediaItemTypeEnum.SiriusTuner
+            Case MediaItemTypeEnum.Sirius
                 SendCommand("SLI33")
         End Select
     End Sub

@@ -8,11 +8,11 @@ Public Class AVSource_Russound_AMFMTuner
 
     Public Sub New(ByVal Parent As BaseObject)
         MyBase.New(parent, "Russound AMFMTuner", "Russound AM/FM Tuner" & Instancecount)
-        TunerTypesConfigured = Remote.MediaItemTypeEnum.AMRadioStationBit Or Remote.MediaItemTypeEnum.FMRadioStationBit
-        TunerControls = Remote.TunerCapabilitiesEnum.AMRadioCanStore Or Remote.TunerCapabilitiesEnum.AlwaysLockInStereo _
-                       Or Remote.TunerCapabilitiesEnum.FMRadioCanStore Or Remote.TunerCapabilitiesEnum.SignalStrengthAvailable
+        TunerTypesConfigured = Remote.MediaItemTypeEnum.AM Or Remote.MediaItemTypeEnum.FM
+        TunerControls = Remote.TunerCapabilitiesEnum.SavePresets Or Remote.TunerCapabilitiesEnum.AlwaysLockInStereo _
+                       Or Remote.TunerCapabilitiesEnum.SavePresets Or Remote.TunerCapabilitiesEnum.SignalStrengthAvailable
         ' Starts on FM so a band is reported before the first display message arrives.
-        StationBand.Value = MediaItemTypeEnum.FMRadioStationBit
+        StationBand.Value = MediaItemTypeEnum.FM
         ' The event is raised for every tuner source on the switch, so the handler filters by
         ' SourceID below.
         AddHandler Russound_CAV_6_6.TunerDisplayEvent, AddressOf TunerDisplayEventHandler
@@ -22,7 +22,7 @@ Public Class AVSource_Russound_AMFMTuner
         MyBase.Init()
     End Sub
 
-    Public Sub TunerDisplayEventHandler(sender As Devices.AVMatrixSwitch.AVSource_Tuner, e As Devices.TunerNotificationEvent)
+    Public Sub TunerDisplayEventHandler(sender As Devices.AVMatrixSwitch.AVSource_Tuner, e As Devices.AVMatrixSwitch.TunerNotificationEvent)
         ' Messages for other sources also reach this handler; only this tuner's SourceID is
         ' processed.
         If e.Source <> SourceID.Value Then
@@ -33,16 +33,16 @@ Public Class AVSource_Russound_AMFMTuner
         'This is most likely the band and frequency plus a bit of crap.
         If e.MessageType = &H10 Then
             Dim sb As New System.Text.StringBuilder
-            Dim band As MediaItemTypeEnum = MediaItemTypeEnum.Undefined
+            Dim band As MediaItemTypeEnum = MediaItemTypeEnum.Unknown
             ' A message ending in neither "FM" nor "AM" leaves band Undefined and is ignored.
             If e.DisplayMessage.EndsWith("FM") Then
-                band = MediaItemTypeEnum.FMRadioStationBit
+                band = MediaItemTypeEnum.FM
             Else
                 If e.DisplayMessage.EndsWith("AM") Then
-                    band = MediaItemTypeEnum.AMRadioStationBit
+                    band = MediaItemTypeEnum.AM
                 End If
             End If
-            If band = MediaItemTypeEnum.AMRadioStationBit Or band = MediaItemTypeEnum.FMRadioStationBit Then
+            If band = MediaItemTypeEnum.AM Or band = MediaItemTypeEnum.FM Then
                 StationBand.Value = band
                 StationSetting.Value = ParseFrequency(e.DisplayMessage)
                 'Do a query if the radio DB is installed and active.

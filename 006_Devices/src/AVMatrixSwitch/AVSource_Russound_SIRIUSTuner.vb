@@ -6,10 +6,10 @@ Public Class AVSource_Russound_SIRIUSTuner
 
     Public Sub New(Parent As BaseObject)
         MyBase.New(Parent, "Russound SIRIUSTuner", "Russound SIRIUSTuner" & Instancecount)
-        TunerTypesConfigured = Remote.MediaItemTypeEnum.SatelliteRadioStationBit
-        TunerControls = Remote.TunerCapabilitiesEnum.XMSatelliteRadio
+        TunerTypesConfigured = Remote.MediaItemTypeEnum.Sirius
+        TunerControls = Remote.TunerCapabilitiesEnum.XMOptional
         ' Sirius uses the generic satellite band but shares the XM capability flag.
-        StationBand.Value = Remote.MediaItemTypeEnum.SatelliteRadioStationBit
+        StationBand.Value = Remote.MediaItemTypeEnum.Sirius
     End Sub
 
 

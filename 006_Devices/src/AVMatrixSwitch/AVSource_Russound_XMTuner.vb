@@ -6,10 +6,10 @@ Public Class AVSource_Russound_XMTuner
 
     Public Sub New(Parent As BaseObject)
         MyBase.New(Parent, "Russound XMTuner", "Russound XMTuner" & Instancecount)
-        TunerTypesConfigured = Remote.MediaItemTypeEnum.XMRadioStationBit
-        TunerControls = Remote.TunerCapabilitiesEnum.XMSatelliteRadio
+        TunerTypesConfigured = Remote.MediaItemTypeEnum.XM
+        TunerControls = Remote.TunerCapabilitiesEnum.XMOptional
         ' Default band so the tuner reports XM before any display message arrives.
-        StationBand.Value = Remote.MediaItemTypeEnum.XMRadioStationBit
+        StationBand.Value = Remote.MediaItemTypeEnum.XM
     End Sub
 
 End Class

@@ -11,7 +11,7 @@ Public MustInherit Class AVSource_Russound_XMorSIRIUSTuner
         MyBase.new(Parent, Type, Name)
         AddHandler Russound_CAV_6_6.TunerDisplayEvent, AddressOf TunerDisplayEventHandler
     End Sub
-    Public Sub TunerDisplayEventHandler(sender As Devices.AVMatrixSwitch.AVSource_Tuner, e As Devices.TunerNotificationEvent)
+    Public Sub TunerDisplayEventHandler(sender As Devices.AVMatrixSwitch.AVSource_Tuner, e As Devices.AVMatrixSwitch.TunerNotificationEvent)
 
         ' The display event is raised for every source; other sources are skipped.
         If e.Source <> SourceID.Value Then

@@ -98,15 +98,15 @@ Namespace AVMatrixSwitch
                 ' by the tuner module.
                 Dim TempVal As MediaItemTypeEnum = CType(_TunerTypesConfigured, MediaItemTypeEnum)
 
-                If EnableDAB.Value And CBool(_TunerControls And TunerCapabilitiesEnum.DAB) Then
+                If EnableDAB.Value And CBool(_TunerControls And TunerCapabilitiesEnum.DABOptional) Then
                     TempVal = TempVal Or MediaItemTypeEnum.DAB
                 End If
 
-                If EnableXM.Value And CBool(_TunerControls And TunerCapabilitiesEnum.XM) Then
+                If EnableXM.Value And CBool(_TunerControls And TunerCapabilitiesEnum.XMOptional) Then
                     TempVal = TempVal Or MediaItemTypeEnum.XM
                 End If
 
-                If EnableSirius.Value And CBool(_TunerControls And TunerCapabilitiesEnum.Sirius) Then
+                If EnableSirius.Value And CBool(_TunerControls And TunerCapabilitiesEnum.SiriusOptional) Then
                     TempVal = TempVal Or MediaItemTypeEnum.Sirius
                 End If
 

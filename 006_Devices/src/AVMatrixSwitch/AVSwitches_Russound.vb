@@ -34,7 +34,7 @@ Namespace AVMatrixSwitch
 
         Public Sub New(ByVal parent As BaseObject)
             MyBase.New(parent, "CAM66 Matrix", "CAM66")
-            Me.ManufacturerModel(ChangedByEnum.Device) = Manufacturer.Russound
+            Me.ManufacturerModel(ChangedByEnum.Device) = MatrixTypes.Russound_CAM_6_6
 
             Me.NumberOfSources(ChangedByEnum.Device) = DefaultNumberOfSources
             Me.ZonesPerController = DefaultNumberOfZonesPerController
@@ -77,7 +77,7 @@ Namespace AVMatrixSwitch
 
         Public Sub New(ByVal parent As BaseObject)
             MyBase.New(parent, "CAA66 Matrix", "CAA66")
-            Me.ManufacturerModel(ChangedByEnum.Device) = Manufacturer.Russound
+            Me.ManufacturerModel(ChangedByEnum.Device) = MatrixTypes.Russound_CAA66
 
             Me.NumberOfSources(ChangedByEnum.Device) = DefaultNumberOfSources
             Me.ZonesPerController = DefaultNumberOfZonesPerController
@@ -148,7 +148,7 @@ Namespace AVMatrixSwitch
 
         Public Sub New(ByVal parent As BaseObject)
             MyBase.New(parent, "CAS44 Matrix", "CAS44")
-            Me.ManufacturerModel(ChangedByEnum.Device) = Manufacturer.Russound
+            Me.ManufacturerModel(ChangedByEnum.Device) = MatrixTypes.Russound_CAS44
 
             Me.NumberOfSources(ChangedByEnum.Device) = DefaultNumberOfSources
             Me.ZonesPerController = DefaultNumberOfZonesPerController

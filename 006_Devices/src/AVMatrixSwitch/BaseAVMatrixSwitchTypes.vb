@@ -44,5 +44,26 @@ Namespace AVMatrixSwitch
         EQ_Settings_Enabled                 = &H800
         Loudness_Enabled                    = &H1000
         Multi_Line_Display                  = &H2000
+        ' Feature bits named by the matrix drivers.
+        MasterMute                          = &H4000
+        Power                               = &H8000
+        Volume                              = &H10000
+        Toggle_Mute                         = &H20000
+        SourceVolume                        = &H40000
+        RNET_MATRIX_SWITCH                  = &H80000
+        RS_232                              = &H100000
+        PARTYMODE_SUPPORTED                 = &H200000
+        KEYPAD_SUPPORT                      = &H400000
+        HIGHEND_MODEL                       = &H800000
+        NUVO_GC                             = &H1000000
+        IndependentSources                  = &H2000000
+        IndependentZones                    = &H4000000
+        FixedNumberOfSources                = &H8000000
+        SingleOrSplitController             = &H10000000
+        ''' <summary>
+        ''' Every feature bit; the No_*, Do_Not_* and SupportRelativeVolumeControlOnly limits are
+        ''' not part of it.
+        ''' </summary>
+        All = Display_Keypad_Message Or Display_Auto_Scroll Or Keypad_Echos_KeypadEvent Or Keypad_DisplayTrackStatus Or ConfigurableSourceInputGain Or Balance_Settings_Enabled Or EQ_Settings_Enabled Or Loudness_Enabled Or Multi_Line_Display Or MasterMute Or Power Or Volume Or Toggle_Mute Or SourceVolume Or RNET_MATRIX_SWITCH Or RS_232 Or PARTYMODE_SUPPORTED Or KEYPAD_SUPPORT Or HIGHEND_MODEL Or NUVO_GC Or IndependentSources Or IndependentZones Or FixedNumberOfSources Or SingleOrSplitController
     End Enum
 End Namespace

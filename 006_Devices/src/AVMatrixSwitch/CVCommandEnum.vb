@@ -21,6 +21,10 @@ Namespace AVMatrixSwitch
         GlobalVolumeReset
         GlobalMute
         GlobalStatus
+
+        ' The fixed-source toggle ("SF"); nothing queues it yet.
+        SourceToggleFixed
+        ZoneSourceToggleFixed
     End Enum
 
 End Namespace

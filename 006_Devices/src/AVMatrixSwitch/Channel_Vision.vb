@@ -91,7 +91,7 @@ Namespace AVMatrixSwitch
                 For index As Integer = 0 To NumberOfZones.Value - 1
                     ' Set with ChangedByEnum.Ignore; BaseObject.Notify raises no event for that
                     ' source.
-                    Zones(index).VolumeControlType(ChangedByEnum.Ignore) = DeviceSupportsVolumeControl.Relative
+                    Zones(index).VolumeControlType(ChangedByEnum.Ignore) = Remote.VolumeControlTypeEnum.Relative
                 Next
 
             End If
@@ -214,22 +214,22 @@ Namespace AVMatrixSwitch
                 TempString &= "A"
             End If
             Select Case Command
-                Case CVCommandEnum.ControllerPowerToggle
+                Case CVCommandEnum.GlobalZonePowerToggle
                     TempString &= "PA"
-                Case CVCommandEnum.SetMute, CVCommandEnum.ZoneMute
+                Case CVCommandEnum.GlobalMute, CVCommandEnum.ZoneMute
                     TempString &= "MT"
-                Case CVCommandEnum.SetSelectSource, CVCommandEnum.ZoneSelectSource
+                Case CVCommandEnum.GlobalSelectSource, CVCommandEnum.ZoneSelectSource
                     ' SourceID is zero based, so source 0 is sent as "S1".
                     TempString &= "S" & CStr(SourceID + 1)
                 Case CVCommandEnum.SourceToggleFixed, CVCommandEnum.ZoneSourceToggleFixed
                     TempString &= "SF"
-                Case CVCommandEnum.VolumeDown, CVCommandEnum.ZoneVolumeDown
+                Case CVCommandEnum.GlobalVolumeDown, CVCommandEnum.ZoneVolumeDown
                     TempString &= "V-"
-                Case CVCommandEnum.VolumeSet, CVCommandEnum.ZoneVolumeSet
+                Case CVCommandEnum.GlobalVolumeReset, CVCommandEnum.ZoneVolumeReset
                     TempString &= "VC"
-                Case CVCommandEnum.VolumeUp, CVCommandEnum.ZoneVolumeUp
+                Case CVCommandEnum.GlobalVolumeUp, CVCommandEnum.ZoneVolumeUp
                     TempString &= "V+"
-                Case CVCommandEnum.ZonePowerToggle, CVCommandEnum.SetPower
+                Case CVCommandEnum.ZonePowerToggle, CVCommandEnum.ZoneAllPowerToggle
                     TempString &= "PL"
             End Select
 
@@ -292,7 +292,7 @@ Namespace AVMatrixSwitch
 
                 ' Raised for every program change once initialized, including unmatched property
                 ' names.
-                NotifyConfigChanged(Remote.ConfigurationChangeEnum.AVZone)
+                NotifyConfigChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
             End If
         End Sub
 

@@ -15,6 +15,7 @@ Namespace AVMatrixSwitch
         TwoDigit
         FourDigit
         Tuner
+        PlusMinus           '.One placeholder character replaced by the value's text.
     End Enum
 #End Region
 

@@ -9,6 +9,9 @@ Namespace AVMatrixSwitch
         Paused
         FastForward
         Rewind
+        PlayingAll
+        PlayingShuffle
+        PlayingAllShuffle
     End Enum
 
     Public Enum RepeatModeEnum

@@ -28,6 +28,18 @@ Namespace AVMatrixSwitch
         SelectBand = 36
         ProgramPreset = 37
         Seek = 38
+        ' Reply names the receive code lists with no command code known; numbered past a byte,
+        ' so no reply matches them.
+        RadioData = 256
+        MonoStereo = 257
+        RDSPresent = 258
+        StationAutostore = 259
+        RDSText = 260
+        RDSTime = 261
+        TestMode = 262
+        PresetDefined = 263
+        NoSpanBand = 264
+        CurrentStationInfo = 265
     End Enum
 
     Friend Enum ArcamT32RCCommandsEnum

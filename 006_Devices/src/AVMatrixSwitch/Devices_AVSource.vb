@@ -41,7 +41,7 @@ Namespace AVMatrixSwitch
         Public Sub New(ByVal Parent As BaseObjects.BaseObject, ByVal Type As String, ByVal Name As String) ' Creates a new object that is not partially created
             MyBase.new(Parent, Type, Name)
             SourceID = New BaseObjects.PropertyInteger(Me, "Source ID", -1, BaseObjects.ReadWritePropertyEnum.ReadOnlyProperty)
-            SourceType = New BaseObjects.PropertyInteger(Me, "Source Type", SourceTypeDef.SrcNONE, BaseObjects.ReadWritePropertyEnum.ReadWriteProperty)
+            SourceType = New BaseObjects.PropertyInteger(Me, "Source Type", SourceTypeDef.None, BaseObjects.ReadWritePropertyEnum.ReadWriteProperty)
             InputGain = New BaseObjects.PropertyInteger(Me, "Input Gain", 0, BaseObjects.ReadWritePropertyEnum.ReadWriteProperty)
             SrcVolumeEnable = New BaseObjects.PropertyBoolean(Me, "Source Volume Enable", False, BaseObjects.ReadWritePropertyEnum.ReadWriteProperty)
             SrcMute = New BaseObjects.PropertyBoolean(Me, "Source Mute", False, BaseObjects.ReadWritePropertyEnum.ReadWriteProperty)
@@ -54,7 +54,7 @@ Namespace AVMatrixSwitch
         Public Sub New(ByVal Parent As BaseObjects.BaseObject) ' Creates a new object that is not partially created
             MyBase.new(Parent, "Source", "Source" & InstanceCount)
             SourceID = New BaseObjects.PropertyInteger(Me, "Source ID", -1, BaseObjects.ReadWritePropertyEnum.ReadOnlyProperty)
-            SourceType = New BaseObjects.PropertyInteger(Me, "Source Type", SourceTypeDef.SrcNONE, BaseObjects.ReadWritePropertyEnum.ReadWriteProperty)
+            SourceType = New BaseObjects.PropertyInteger(Me, "Source Type", SourceTypeDef.None, BaseObjects.ReadWritePropertyEnum.ReadWriteProperty)
             InputGain = New BaseObjects.PropertyInteger(Me, "Input Gain", 0, BaseObjects.ReadWritePropertyEnum.ReadWriteProperty)
             SrcVolumeEnable = New BaseObjects.PropertyBoolean(Me, "Source Volume Enable", False, BaseObjects.ReadWritePropertyEnum.ReadWriteProperty)
             SrcMute = New BaseObjects.PropertyBoolean(Me, "Source Mute", False, BaseObjects.ReadWritePropertyEnum.ReadWriteProperty)
@@ -202,33 +202,33 @@ Namespace AVMatrixSwitch
         ''' current SourceType.
         ''' </summary>
         Public Shared Function IsTunerDevice(ByVal SourceType As Integer) As Boolean
-            Return (SourceType = SourceTypeDef.SrcAMFMTuner) Or (SourceType = SourceTypeDef.SrcXMTuner) Or (SourceType = SourceTypeDef.SrcOnkyoXM) _
-            Or (SourceType = SourceTypeDef.SrcT2SR) Or (SourceType = SourceTypeDef.SrcT65SR) Or (SourceType = SourceTypeDef.SrcT2DAB) Or (SourceType = SourceTypeDef.SrcS1Player) _
-            Or (SourceType = SourceTypeDef.SrcSIRIUS_T2SR) Or (SourceType = SourceTypeDef.SrcT32DAB) Or (SourceType = SourceTypeDef.SrcT65DAB) Or (SourceType = SourceTypeDef.SrcSiriusT2SR) Or (SourceType = SourceTypeDef.SrcONKYO_T4555)
+            Return (SourceType = SourceTypeDef.RussoundAMFMTuner) Or (SourceType = SourceTypeDef.RussoundXMTuner) Or (SourceType = SourceTypeDef.RussoundSIRIUSTuner) _
+            Or (SourceType = SourceTypeDef.NuvoAMFMTuner) Or (SourceType = SourceTypeDef.NuvoXMTuner) Or (SourceType = SourceTypeDef.NuvoDABTuner) Or (SourceType = SourceTypeDef.XantechAMFMTuner) _
+            Or (SourceType = SourceTypeDef.NuvoAMFM_T2SR) Or (SourceType = SourceTypeDef.ArcamT32) Or (SourceType = SourceTypeDef.Cambridge650T) Or (SourceType = SourceTypeDef.NuvoSirius_T2SR) Or (SourceType = SourceTypeDef.Onkyo_T4555)
         End Function
 
         Public Shared Function IsMediaPlayerDevice(ByVal SourceType As Integer) As Boolean
-            Return (SourceType = SourceTypeDef.SrcExstreamer) Or (SourceType = SourceTypeDef.SrcWMP)
+            Return (SourceType = SourceTypeDef.BarixExstreamer) Or (SourceType = SourceTypeDef.WMPDevice)
         End Function
 
         Public Function IsXMTunerDevice() As Boolean
-            Return (SourceType.Value = SourceTypeDef.SrcT65SR) Or (SourceType.Value = SourceTypeDef.SrcXMTuner) Or (SourceType.Value = SourceTypeDef.SrcONKYO_T4555)
+            Return (SourceType.Value = SourceTypeDef.NuvoXMTuner) Or (SourceType.Value = SourceTypeDef.RussoundXMTuner) Or (SourceType.Value = SourceTypeDef.Onkyo_T4555)
         End Function
 
         Public Function IsDABTunerDevice() As Boolean
-            Return (SourceType.Value = SourceTypeDef.SrcT2DAB)
+            Return (SourceType.Value = SourceTypeDef.NuvoDABTuner)
         End Function
 
         Public Function IsWMPDevice() As Boolean
-            Return SourceType.Value = SourceTypeDef.SrcWMP
+            Return SourceType.Value = SourceTypeDef.WMPDevice
         End Function
 
         Public Function IsExstreamerDevice() As Boolean
-            Return SourceType.Value = SourceTypeDef.SrcExstreamer
+            Return SourceType.Value = SourceTypeDef.BarixExstreamer
         End Function
 
         Public Function IsCatalogedSource() As Boolean
-            Return (SourceType.Value = SourceTypeDef.SrcCatalogedSource)
+            Return (SourceType.Value = SourceTypeDef.CatalogedSource)
         End Function
 
         Public Function IsMediaPlayerDevice() As Boolean
@@ -239,7 +239,7 @@ Namespace AVMatrixSwitch
         ''' The new ID is used as the index, so that Sources slot now refers to this object.
         ''' </summary>
         Public Sub SourceIDChanged(ByVal sender As BaseObjects.BaseObject, ByVal e As BaseObjects.PropertyChangedEvent)
-            prvMatrix.Sources.Item(CInt(e.NewValue)) = Me
+            prvMatrix.Sources(CInt(e.NewValue)) = Me
         End Sub
 
         ''' <summary>
@@ -253,9 +253,8 @@ Namespace AVMatrixSwitch
                     Case "Input Gain"
                         If (prvMatrix.Capabilities And MatrixCapabilityFlags.ConfigurableSourceInputGain) <> 0 Then prvMatrix.SetSourceInputGain(SourceID.Value, CInt(e.NewValue))
                     Case "Name"
-                        ' The DirectCast needs prvMatrix to really be NUVO_Grand_Concerto for both
-                        ' of these models.
-                        If prvMatrix.ManufacturerModel.Value = AVManufacturerModels.NUVOGrandConcerto Or prvMatrix.ManufacturerModel.Value = AVManufacturerModels.NUVOGrandConcerto_HDIP2 Then
+                        ' The DirectCast needs prvMatrix to really be NUVO_Grand_Concerto.
+                        If prvMatrix.ManufacturerModel.Value = MatrixTypes.NUVO_Grand_Concerto Then
                             DirectCast(prvMatrix, NUVO_Grand_Concerto).SourceSetName(SourceID.Value, e.NewValue)
                         End If
                 End Select
@@ -273,43 +272,43 @@ Namespace AVMatrixSwitch
         Public Sub SourceTypeChanged(ByVal sender As BaseObjects.BaseObject, ByVal e As BaseObjects.PropertyChangedEvent)
             Dim ReplacementSource As AVSource = Nothing
             If Not e.ChangeBy = BaseObjects.ChangedByEnum.Ignore And Not e.ChangeBy = BaseObjects.ChangedByEnum.XML Then
-                ' Each case compares against the enum's numeric value as text. SrcNONE,
-                ' SrcS1Player and SrcPreamp all become a plain AVSource, and any value not listed
+                ' Each case compares against the enum's numeric value as text. None,
+                ' XantechAMFMTuner and Other all become a plain AVSource, and any value not listed
                 ' throws.
                 Select Case e.NewValue
-                    Case CStr(SourceTypeDef.SrcNONE)
+                    Case CStr(SourceTypeDef.None)
                         ReplacementSource = New AVSource(Parent)
-                    Case CStr(SourceTypeDef.SrcAMFMTuner)
+                    Case CStr(SourceTypeDef.RussoundAMFMTuner)
                         ReplacementSource = New AVSource_Russound_AMFMTuner(Parent)
-                    Case CStr(SourceTypeDef.SrcXMTuner)
+                    Case CStr(SourceTypeDef.RussoundXMTuner)
                         ReplacementSource = New AVSource_Russound_XMTuner(Parent)
-                    Case CStr(SourceTypeDef.SrcOnkyoXM)
+                    Case CStr(SourceTypeDef.RussoundSIRIUSTuner)
                         ReplacementSource = New AVSource_Russound_SIRIUSTuner(Parent)
-                    Case CStr(SourceTypeDef.SrcT2SR)
+                    Case CStr(SourceTypeDef.NuvoAMFMTuner)
                         ReplacementSource = New AVSource_NUVO_AMFMTuner(Parent)
-                    Case CStr(SourceTypeDef.SrcT65SR)
+                    Case CStr(SourceTypeDef.NuvoXMTuner)
                         ReplacementSource = New AVSource_NUVO_XMTuner(Parent)
-                    Case CStr(SourceTypeDef.SrcS1Player)
+                    Case CStr(SourceTypeDef.XantechAMFMTuner)
                         ReplacementSource = New AVSource(Parent)
-                    Case CStr(SourceTypeDef.SrcWMP)
+                    Case CStr(SourceTypeDef.WMPDevice)
                         ReplacementSource = New AVSource_WMP(Parent)
-                    Case CStr(SourceTypeDef.SrcExstreamer)
+                    Case CStr(SourceTypeDef.BarixExstreamer)
                         ReplacementSource = New AVSource_Exstreamer(Parent)
-                    Case CStr(SourceTypeDef.SrcPreamp)
+                    Case CStr(SourceTypeDef.Other)
                         ReplacementSource = New AVSource(Parent)
-                    Case CStr(SourceTypeDef.SrcONKYO_T4555)
+                    Case CStr(SourceTypeDef.Onkyo_T4555)
                         ReplacementSource = New AVSource_ONKYO_T4555(Parent)
-                    Case CStr(SourceTypeDef.SrcSIRIUS_T2SR)
+                    Case CStr(SourceTypeDef.NuvoAMFM_T2SR)
                         ReplacementSource = New AVSource_NUVO_SiriusTuner_T2SR(Parent)
-                    Case CStr(SourceTypeDef.SrcSiriusT2SR)
+                    Case CStr(SourceTypeDef.NuvoSirius_T2SR)
                         ReplacementSource = New AVSource_NUVO_SiriusTuner_T2SR(Parent)
-                    Case CStr(SourceTypeDef.SrcT2DAB)
+                    Case CStr(SourceTypeDef.NuvoDABTuner)
                         ReplacementSource = New AVSource_NUVO_T2DAB(Parent)
-                    Case CStr(SourceTypeDef.SrcT32DAB)
+                    Case CStr(SourceTypeDef.ArcamT32)
                         ReplacementSource = New AVSource_Arcam_T32(Parent)
-                    Case CStr(SourceTypeDef.SrcT65DAB)
+                    Case CStr(SourceTypeDef.Cambridge650T)
                         ReplacementSource = New AVSource_CAMBRIDGE_AUDIO_650T(Parent)
-                    Case CStr(SourceTypeDef.SrcBrowser)
+                    Case CStr(SourceTypeDef.BrowserSource)
                         ReplacementSource = New AVSource_Browser(Parent)
                     Case Else
                         Throw New Exception("Unexpected Source Type in SourceTypeChanged()")
@@ -318,7 +317,7 @@ Namespace AVMatrixSwitch
                 ' matrix's Sources. Init runs after the copy and reads the gain range from the
                 ' replacement's own prvMatrix.
                 ReplacementSource.CopyProperties(Me)
-                ReplacementSource.prvMatrix.Sources.Item(SourceID.Value) = ReplacementSource
+                ReplacementSource.prvMatrix.Sources(SourceID.Value) = ReplacementSource
                 ReplacementSource.Init()
 
                 ' Raised while the old object is still open, so handlers can read both objects and
@@ -338,8 +337,8 @@ Namespace AVMatrixSwitch
         ''' </summary>
         Public Overrides Sub CopyProperties(ByVal CopyFromSource As BaseObjects.BaseObject)
             MyBase.CopyProperties(CopyFromSource)
-            SourceType.SetValue(CType(CopyFromSource, AVSource).SourceType.Value, BaseObjects.ChangedByEnum.Ignore)
-            SourceID.SetValue(CType(CopyFromSource, AVSource).SourceID.Value, BaseObjects.ChangedByEnum.Ignore)
+            SourceType.SetValue(BaseObjects.ChangedByEnum.Ignore) = CType(CopyFromSource, AVSource).SourceType.Value
+            SourceID.SetValue(BaseObjects.ChangedByEnum.Ignore) = CType(CopyFromSource, AVSource).SourceID.Value
         End Sub
     End Class
 
@@ -393,7 +392,7 @@ Namespace AVMatrixSwitch
                 End If
                 ' Resets the value so the property does not keep the delay. It is marked Device,
                 ' which this handler ignores, so the reset does not re-enter.
-                SleepDelay.SetValue(0, BaseObjects.ChangedByEnum.Device)
+                SleepDelay.SetValue(BaseObjects.ChangedByEnum.Device) = 0
             End If
         End Sub
 

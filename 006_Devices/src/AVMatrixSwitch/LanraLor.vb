@@ -21,7 +21,7 @@ Namespace AVMatrixSwitch
 
         Sub New(ByVal Parent As Devices.BaseObjects.BaseObject)
             MyBase.New(Parent, "LanraLorXLi Matrix", "LanraLorXLi")
-            ManufacturerModel(ChangedByEnum.Device) = ManufacturerModelEnum.LanraLorXLi
+            ManufacturerModel(ChangedByEnum.Device) = MatrixTypes.LanraLorXLi_Matrix
             NumberOfSources(ChangedByEnum.Device) = DefaultNumberOfSources
             ZonesPerController = DefaultNumberOfZonesPerController
             ' Total zones are zones per controller times controllers: 6 * 1 = 6.
@@ -54,7 +54,7 @@ Namespace AVMatrixSwitch
 
         Sub New(ByVal Parent As Devices.BaseObjects.BaseObject)
             MyBase.New(Parent, "LanraLorXLe Matrix", "LanraLorXLe")
-            ManufacturerModel(ChangedByEnum.Device) = ManufacturerModelEnum.LanraLorXLe
+            ManufacturerModel(ChangedByEnum.Device) = MatrixTypes.LanraLorXLe_Matrix
             ' The source count depends on the operating system: 9 sources when Globals.IsVista is
             ' true, otherwise MAX_SOURCES - 1 = 8. DefaultNumberOfSources applies the same rule,
             ' so change both together.
@@ -100,7 +100,7 @@ Namespace AVMatrixSwitch
 
         Sub New(ByVal Parent As Devices.BaseObjects.BaseObject)
             MyBase.New(Parent, "LanraLorDemo", "LanraLorDemo")
-            ManufacturerModel(ChangedByEnum.Device) = ManufacturerModelEnum.LanraLorDemo
+            ManufacturerModel(ChangedByEnum.Device) = MatrixTypes.LanraLorDemo_Matrix
             ZonesPerController = MAX_ZONES_PER_CONTROLLER
             NumberOfZones(ChangedByEnum.Device) = MAX_ZONES_PER_CONTROLLER
             NumberOfControllers(ChangedByEnum.Device) = 1

@@ -109,7 +109,7 @@ Public MustInherit Class LanraLorDemoBase : Inherits AVMatrixSwitchBase
 
             'According to product literature, have 4 sources plus 4 'external' players
             For i = 0 To 3
-                Sources(i).SourceType.Value = AVSourceType.MediaDevice
+                Sources(i).SourceType.Value = SourceTypeDef.WMPDevice
                 ' DirectCast throws unless sources 0 to 3 are AVSource_WMP instances.
                 Dim WMP As AVSource_WMP = DirectCast(Sources(i), AVSource_WMP)
                 WMP.AudioDriver.Value = CStr(AudioDevices.GetList(0))
@@ -122,13 +122,13 @@ Public MustInherit Class LanraLorDemoBase : Inherits AVMatrixSwitchBase
             Next
 
             'Set Player 5
-            Sources(4).SourceType.Value = AVSourceType.None
+            Sources(4).SourceType.Value = SourceTypeDef.None
             Sources(4).DisplayName.Value = "Player 5"
 
             'Set external sources
             For i = 1 To 4
                 ' Fills sources 5 to 8, named "Ext Source 1" to "Ext Source 4".
-                Sources(i + 4).SourceType.Value = AVSourceType.None
+                Sources(i + 4).SourceType.Value = SourceTypeDef.None
                 Sources(i + 4).DisplayName.Value = "Ext Source " & i
             Next
 
@@ -173,7 +173,7 @@ Public MustInherit Class LanraLorDemoBase : Inherits AVMatrixSwitchBase
                     ItemUsed = False
             End Select
             ' Any handled request reports a full configuration change, whatever the property.
-            If ItemUsed Then NotifyConfigChanged(ConfigurationChangeEnum.All)
+            If ItemUsed Then NotifyConfigChanged(ConfigurationChangeEnum.ConfigurationSettings)
         End If
     End Sub
 
@@ -200,6 +200,7 @@ Public MustInherit Class LanraLorDemoBase : Inherits AVMatrixSwitchBase
             If ZoneID >= 0 And ZoneID < NumberOfZones.Value Then
                 With Zones(ZoneID)
                     If Volume > .MaxVolume.Value Then Volume = .MaxVolume.Value
+                    .Volume(ChangedByEnum.Device) = Volume
                 End With
             End If
 

@@ -69,6 +69,43 @@ Namespace AVMatrixSwitch
 		Private Const MinuteTimeout = 60 * 3
 		Private DebugTestRunning As Boolean
 		Private VolumeBalanceTable() As Integer
+
+		''' <summary>
+		''' Base class for the LanraLor XL card: the card's settings, its trigger outputs and the
+		''' controller object the driver talks through.
+		''' </summary>
+		Public Sub New(ByVal Parent As BaseObject, ByVal Type As String, ByVal Name As String)
+			MyBase.New(Parent, Type, Name)
+			ControllerID = New PropertyInteger(Me, "Controller ID", DefaultControllerID)
+			ExtPageMuteEnabled = New PropertyInteger(Me, "PageOrMute Enable", 0)
+			ExtPageMuteTrigger = New PropertyInteger(Me, "PageOrMute Trigger Level", 0)
+			ExtPageSourceID = New PropertyInteger(Me, "Change Page Source", -1)
+			ResetVolumeOnPage = New PropertyBoolean(Me, "Page Volume Reset", True)
+			TriggerOutMode1 = New PropertyInteger(Me, "Trigger Out Mode1", 0)
+			TriggerOutMode2 = New PropertyInteger(Me, "Trigger Out Mode2", 0)
+			TriggerOutMode3 = New PropertyInteger(Me, "Trigger Out Mode3", 0)
+			TriggerOutMode4 = New PropertyInteger(Me, "Trigger Out Mode4", 0)
+			TriggerOutMode5 = New PropertyInteger(Me, "Trigger Out Mode5", 0)
+			TriggerOutValue1 = New PropertyInteger(Me, "Trigger Out Values1", 0)
+			TriggerOutValue2 = New PropertyInteger(Me, "Trigger Out Values2", 0)
+			TriggerOutValue3 = New PropertyInteger(Me, "Trigger Out Values3", 0)
+			TriggerOutValue4 = New PropertyInteger(Me, "Trigger Out Values4", 0)
+			TriggerOutValue5 = New PropertyInteger(Me, "Trigger Out Values5", 0)
+			' What the card reports about itself; read again on every start, so not saved.
+			MajorVersion = New PropertyInteger(Me, "Major Version", 0, ReadWritePropertyEnum.ReadOnlyProperty)
+			MinorVersion = New PropertyInteger(Me, "Minor Version", 0, ReadWritePropertyEnum.ReadOnlyProperty)
+			ReportedUnits = New PropertyInteger(Me, "Reported Units", 0, ReadWritePropertyEnum.ReadOnlyProperty)
+			MajorVersion.Persist = False
+			MinorVersion.Persist = False
+			ReportedUnits.Persist = False
+
+			VolumeBalanceTable = New Integer() {0, 2, 5, 10, 20, 30, 50, 80}
+			PerCommandDelay = 20
+
+			CTController = New CControllerClass()
+
+			Capabilities = CType(7488, MatrixCapabilityFlags)
+		End Sub
 		'==========================================================================
 		'     	      	Basic IAVDevice Methods
 		'==========================================================================
@@ -460,7 +497,7 @@ Namespace AVMatrixSwitch
 			' For unknown reason there is a skip in the internal bank index at index 5
 			' Insert a skip here so it works like the RMC-MINI
 			Select Case Me.ManufacturerModel.Value
-				Case ManufacturerEnumeration.LanraLorXL
+				Case MatrixTypes.LanraLorXLe_Matrix
 					'********************************************************************************
 					'********************************************************************************
 					'NOTE. vista fix for error in library driver
@@ -482,8 +519,8 @@ Namespace AVMatrixSwitch
 			For Loop1 = 0 To SystemInfo.numInternalSources - 1
 				' Only sources not already typed LanraLorXL are reset, so user edits to configured
 				' sources are kept. The CType below throws if the source is not an AVSource_WMP.
-				If Not Sources(MapInternalSources(Loop1)).SourceType.Value = AVSourcetype.LanraLorXL Then
-					Sources(MapInternalSources(Loop1)).SourceType.Value = AVSourcetype.LanraLorXL
+				If Not Sources(MapInternalSources(Loop1)).SourceType.Value = SourceTypeDef.WMPDevice Then
+					Sources(MapInternalSources(Loop1)).SourceType.Value = SourceTypeDef.WMPDevice
 					With CType(Sources(MapInternalSources(Loop1)), AVSource_WMP)
 						.DisplayName.Value = "Player " & (Loop1 + 1)
 						.AudioDriver.Value = "Default DirectSound Device"
@@ -492,7 +529,7 @@ Namespace AVMatrixSwitch
 							.EnableSpeakerSelection.Value = True
 						End If
 					End With
-					NotifyConfigChanged(ConfigurationChangeEnum.Builtins)
+					NotifyConfigChanged(ConfigurationChangeEnum.SourceSettings)
 				End If
 			Next
 		End Sub
@@ -639,7 +676,7 @@ Namespace AVMatrixSwitch
 					Case Else
 				End Select
 				' Runs for every program change, including names that matched no Case.
-				NotifyConfigChanged(ConfigurationChangeEnum.Builtins)
+				NotifyConfigChanged(ConfigurationChangeEnum.ControllerSettings)
 			End If
 		End Sub
 
@@ -949,7 +986,7 @@ Namespace AVMatrixSwitch
 		''' <summary>
 		''' SourceID and flags are ignored. The zone is set up from the Source it already holds.
 		''' </summary>
-		Public Overrides Sub MakeConnection(ByVal SourceID As Integer, ByVal ZoneID As Integer, ByVal flags As Remote.AVFlags)
+		Public Overrides Sub MakeConnection(ByVal SourceID As Integer, ByVal ZoneID As Integer, ByVal flags As AVFlags)
 			SetupZone(ZoneID)
 		End Sub
 

@@ -160,44 +160,43 @@ Namespace AVMatrixSwitch
 #End Region
 
     ''' <summary>
-    ''' Visual Basic cases don't fall through, so Xantech, SendIR, None and unlisted types land in
+    ''' Visual Basic cases don't fall through, so Xantech, UnknownModel and unlisted types land in
     ''' empty branches and the function returns 0. The two count functions below behave the same
     ''' way.
     ''' </summary>
     Public Function MaxNumberOfControllers(ByVal type As MatrixTypes) As Integer
       Select Case type
-        Case MatrixTypes.Aria
+        Case MatrixTypes.ChannelVision_ARIA
           Return ChannelVision_Aria.DefaultNumberOfControllers
-        Case MatrixTypes.NUVO, MatrixTypes.SimplESE
+        Case MatrixTypes.NUVO_Concerto, MatrixTypes.NUVO_Simplese
           Return NUVOMatrixSwitch.DefaultNumberOfControllers
-        Case MatrixTypes.NUVOEssentia_E6G, MatrixTypes.Grand
+        Case MatrixTypes.NUVO_Essentia_E6G, MatrixTypes.NUVO_Grand_Concerto
           Return NUVO_Essentia_E6G.DefaultNumberOfControllers
-        Case MatrixTypes.NUVOEssentia
+        Case MatrixTypes.NUVO_Essentia
           Return NUVO_Essentia.DefaultNumberOfControllers
-        Case MatrixTypes.CAA66
+        Case MatrixTypes.Russound_CAA66
           Return Russound_CAA66.DefaultNumberOfControllers
-        Case MatrixTypes.CAS44
+        Case MatrixTypes.Russound_CAS44
           Return Russound_CAS44.DefaultNumberOfControllers
-        Case MatrixTypes.CAM66
+        Case MatrixTypes.Russound_CAM_6_6
           Return Russound_CAM_6_6.DefaultNumberOfControllers
-        Case MatrixTypes.CAV66
+        Case MatrixTypes.Russound_CAV_6_6
           Return Russound_CAV_6_6.DefaultNumberOfControllers
         ' E5 and C5 share the base class counts here and for zones per controller, but their
         ' source counts come from their own classes.
-        Case MatrixTypes.E5Controller
+        Case MatrixTypes.Russound_ACA_E5
           Return Russound_ACA_Base.DefaultNumberOfControllers
-        Case MatrixTypes.C5Controller
+        Case MatrixTypes.Russound_MCA_C5
           Return Russound_ACA_Base.DefaultNumberOfControllers
-        Case MatrixTypes.Xantech
-        Case MatrixTypes.SendIR
-        Case MatrixTypes.None
-        Case MatrixTypes.MSMP
+        Case MatrixTypes.Xantech_ZPR6810, MatrixTypes.Xantech_MC44, MatrixTypes.Xantech_MC88
+        Case MatrixTypes.UnknownModel
+        Case MatrixTypes.MultiSource_MediaPlayer
           Return MultiSourceMediaPlayer.DefaultNumberOfControllers
-        Case MatrixTypes.LanraLorDemo
+        Case MatrixTypes.LanraLorDemo_Matrix
           Return LanraLorDemo.DefaultNumberOfControllers
-        Case MatrixTypes.LanraLorXLe
+        Case MatrixTypes.LanraLorXLe_Matrix
           Return LanraLorXLe.DefaultNumberOfControllers
-        Case MatrixTypes.LanraLorXLi
+        Case MatrixTypes.LanraLorXLi_Matrix
           Return LanraLorXLi.DefaultNumberOfControllers
         Case Else
 
@@ -206,40 +205,39 @@ Namespace AVMatrixSwitch
     End Function
 
     ''' <summary>
-    ''' Returns 0 for Xantech, SendIR, None and unlisted types.
+    ''' Returns 0 for Xantech, UnknownModel and unlisted types.
     ''' </summary>
     Public Function NumberOfSources(ByVal type As MatrixTypes) As Integer
       Select Case type
-        Case MatrixTypes.Aria
+        Case MatrixTypes.ChannelVision_ARIA
           Return ChannelVision_Aria.DefaultNumberOfSources
-        Case MatrixTypes.NUVO, MatrixTypes.SimplESE
+        Case MatrixTypes.NUVO_Concerto, MatrixTypes.NUVO_Simplese
           Return NUVOMatrixSwitch.DefaultNumberOfSources
-        Case MatrixTypes.NUVOEssentia_E6G, MatrixTypes.Grand
+        Case MatrixTypes.NUVO_Essentia_E6G, MatrixTypes.NUVO_Grand_Concerto
           Return NUVO_Essentia_E6G.DefaultNumberOfSources
-        Case MatrixTypes.NUVOEssentia
+        Case MatrixTypes.NUVO_Essentia
           Return NUVO_Essentia.DefaultNumberOfSources
-        Case MatrixTypes.CAA66
+        Case MatrixTypes.Russound_CAA66
           Return Russound_CAA66.DefaultNumberOfSources
-        Case MatrixTypes.CAS44
+        Case MatrixTypes.Russound_CAS44
           Return Russound_CAS44.DefaultNumberOfSources
-        Case MatrixTypes.CAM66
+        Case MatrixTypes.Russound_CAM_6_6
           Return Russound_CAM_6_6.DefaultNumberOfSources
-        Case MatrixTypes.CAV66
+        Case MatrixTypes.Russound_CAV_6_6
           Return Russound_CAV_6_6.DefaultNumberOfSources
-        Case MatrixTypes.E5Controller
+        Case MatrixTypes.Russound_ACA_E5
           Return Russound_ACA_E5.DefaultNumberOfSources
-        Case MatrixTypes.C5Controller
+        Case MatrixTypes.Russound_MCA_C5
           Return Russound_ACA_C5.DefaultNumberOfSources
-        Case MatrixTypes.Xantech
-        Case MatrixTypes.SendIR
-        Case MatrixTypes.None
-        Case MatrixTypes.MSMP
+        Case MatrixTypes.Xantech_ZPR6810, MatrixTypes.Xantech_MC44, MatrixTypes.Xantech_MC88
+        Case MatrixTypes.UnknownModel
+        Case MatrixTypes.MultiSource_MediaPlayer
           Return MultiSourceMediaPlayer.DefaultNumberOfSources
-        Case MatrixTypes.LanraLorDemo
+        Case MatrixTypes.LanraLorDemo_Matrix
           Return LanraLorDemo.DefaultNumberOfSources
-        Case MatrixTypes.LanraLorXLe
+        Case MatrixTypes.LanraLorXLe_Matrix
           Return LanraLorXLe.DefaultNumberOfSources
-        Case MatrixTypes.LanraLorXLi
+        Case MatrixTypes.LanraLorXLi_Matrix
           Return LanraLorXLi.DefaultNumberOfSources
         Case Else
 
@@ -249,36 +247,35 @@ Namespace AVMatrixSwitch
 
     Public Function NumberOfZonesPerController(ByVal type As MatrixTypes) As Integer
       Select Case type
-        Case MatrixTypes.Aria
+        Case MatrixTypes.ChannelVision_ARIA
           Return ChannelVision_Aria.DefaultNumberOfZonesPerController
-        Case MatrixTypes.NUVO, MatrixTypes.SimplESE
+        Case MatrixTypes.NUVO_Concerto, MatrixTypes.NUVO_Simplese
           Return NUVOMatrixSwitch.DefaultNumberOfZonesPerController
-        Case MatrixTypes.NUVOEssentia_E6G, MatrixTypes.Grand
+        Case MatrixTypes.NUVO_Essentia_E6G, MatrixTypes.NUVO_Grand_Concerto
           Return NUVO_Essentia_E6G.DefaultNumberOfZonesPerController
-        Case MatrixTypes.NUVOEssentia
+        Case MatrixTypes.NUVO_Essentia
           Return NUVO_Essentia.DefaultNumberOfZonesPerController
-        Case MatrixTypes.CAA66
+        Case MatrixTypes.Russound_CAA66
           Return Russound_CAA66.DefaultNumberOfZonesPerController
-        Case MatrixTypes.CAS44
+        Case MatrixTypes.Russound_CAS44
           Return Russound_CAS44.DefaultNumberOfZonesPerController
-        Case MatrixTypes.CAM66
+        Case MatrixTypes.Russound_CAM_6_6
           Return Russound_CAM_6_6.DefaultNumberOfZonesPerController
-        Case MatrixTypes.CAV66
+        Case MatrixTypes.Russound_CAV_6_6
           Return Russound_CAV_6_6.DefaultNumberOfZonesPerController
-        Case MatrixTypes.E5Controller
+        Case MatrixTypes.Russound_ACA_E5
           Return Russound_ACA_Base.DefaultNumberOfZonesPerController
-        Case MatrixTypes.C5Controller
+        Case MatrixTypes.Russound_MCA_C5
           Return Russound_ACA_Base.DefaultNumberOfZonesPerController
-        Case MatrixTypes.Xantech
-        Case MatrixTypes.SendIR
-        Case MatrixTypes.None
-        Case MatrixTypes.MSMP
+        Case MatrixTypes.Xantech_ZPR6810, MatrixTypes.Xantech_MC44, MatrixTypes.Xantech_MC88
+        Case MatrixTypes.UnknownModel
+        Case MatrixTypes.MultiSource_MediaPlayer
           Return MultiSourceMediaPlayer.DefaultNumberOfZonesPerController
-        Case MatrixTypes.LanraLorDemo
+        Case MatrixTypes.LanraLorDemo_Matrix
           Return LanraLorDemo.DefaultNumberOfZonesPerController
-        Case MatrixTypes.LanraLorXLe
+        Case MatrixTypes.LanraLorXLe_Matrix
           Return LanraLorXLe.DefaultNumberOfZonesPerController
-        Case MatrixTypes.LanraLorXLi
+        Case MatrixTypes.LanraLorXLi_Matrix
           Return LanraLorXLi.DefaultNumberOfZonesPerController
         Case Else
 
@@ -295,27 +292,27 @@ Namespace AVMatrixSwitch
 
       Dim ret As New RangeSettings
       Select Case type
-        Case MatrixTypes.LanraLorXLe, MatrixTypes.LanraLorXLi, MatrixTypes.LanraLorDemo
+        Case MatrixTypes.LanraLorXLe_Matrix, MatrixTypes.LanraLorXLi_Matrix, MatrixTypes.LanraLorDemo_Matrix
           ret.MinValue = 0
           ret.MaxValue = 80
           ret.StepValue = 1
-        Case MatrixTypes.CAM66, MatrixTypes.CAV66, MatrixTypes.CAA66, MatrixTypes.CAS44, MatrixTypes.E5Controller, MatrixTypes.C5Controller
+        Case MatrixTypes.Russound_CAM_6_6, MatrixTypes.Russound_CAV_6_6, MatrixTypes.Russound_CAA66, MatrixTypes.Russound_CAS44, MatrixTypes.Russound_ACA_E5, MatrixTypes.Russound_MCA_C5
           ret.MinValue = 0
           ret.MaxValue = 100
           ret.StepValue = 2
-        Case MatrixTypes.NUVO, MatrixTypes.NUVOEssentia_E6G, MatrixTypes.SimplESE, MatrixTypes.Grand
+        Case MatrixTypes.NUVO_Concerto, MatrixTypes.NUVO_Essentia_E6G, MatrixTypes.NUVO_Simplese, MatrixTypes.NUVO_Grand_Concerto
           ret.MinValue = 0
           ret.MaxValue = 79
           ret.StepValue = 1
-        Case MatrixTypes.NUVOEssentia
+        Case MatrixTypes.NUVO_Essentia
           ret.MinValue = 0
           ret.MaxValue = 78
           ret.StepValue = 1
-        Case MatrixTypes.MSMP
+        Case MatrixTypes.MultiSource_MediaPlayer
           ret.MinValue = 0
           ret.MaxValue = 100
           ret.StepValue = 1
-        Case MatrixTypes.Aria
+        Case MatrixTypes.ChannelVision_ARIA
           ret.MinValue = 0
           ret.MaxValue = 40
           ret.StepValue = 1
@@ -330,28 +327,28 @@ Namespace AVMatrixSwitch
     Public Function GetEQSettingsRange(ByVal type As MatrixTypes) As RangeSettings
       Dim ret As New RangeSettings
       Select Case type
-        Case MatrixTypes.LanraLorXLe, MatrixTypes.LanraLorXLi, MatrixTypes.LanraLorDemo
+        Case MatrixTypes.LanraLorXLe_Matrix, MatrixTypes.LanraLorXLi_Matrix, MatrixTypes.LanraLorDemo_Matrix
           ret.MinValue = -7
           ret.MaxValue = 7
           ret.StepValue = 1
-        Case MatrixTypes.CAM66, MatrixTypes.CAV66, MatrixTypes.CAA66, MatrixTypes.CAS44, MatrixTypes.E5Controller, MatrixTypes.C5Controller
+        Case MatrixTypes.Russound_CAM_6_6, MatrixTypes.Russound_CAV_6_6, MatrixTypes.Russound_CAA66, MatrixTypes.Russound_CAS44, MatrixTypes.Russound_ACA_E5, MatrixTypes.Russound_MCA_C5
           ret.MinValue = -10
           ret.MaxValue = 10
           ret.StepValue = 1
-        Case MatrixTypes.NUVO, MatrixTypes.NUVOEssentia
+        Case MatrixTypes.NUVO_Concerto, MatrixTypes.NUVO_Essentia
           ret.MinValue = -8
           ret.MaxValue = 8
           ret.StepValue = 1
-        Case MatrixTypes.NUVOEssentia_E6G, MatrixTypes.Grand, MatrixTypes.SimplESE
+        Case MatrixTypes.NUVO_Essentia_E6G, MatrixTypes.NUVO_Grand_Concerto, MatrixTypes.NUVO_Simplese
           ret.MinValue = -18
           ret.MaxValue = 18
           ret.StepValue = 2
-        Case MatrixTypes.MSMP
+        Case MatrixTypes.MultiSource_MediaPlayer
           ' A 0 to 0 range leaves a single value, so this type offers no tone adjustment.
           ret.MinValue = 0
           ret.MaxValue = 0
           ret.StepValue = 1
-        Case MatrixTypes.Aria
+        Case MatrixTypes.ChannelVision_ARIA
           ret.MinValue = -10
           ret.MaxValue = 10
           ret.StepValue = 1
@@ -365,31 +362,31 @@ Namespace AVMatrixSwitch
     Public Function GetSourceGainRange(ByVal type As MatrixTypes) As RangeSettings
       Dim ret As New RangeSettings
       Select Case type
-        Case MatrixTypes.LanraLorXLe, MatrixTypes.LanraLorXLi, MatrixTypes.LanraLorDemo
+        Case MatrixTypes.LanraLorXLe_Matrix, MatrixTypes.LanraLorXLi_Matrix, MatrixTypes.LanraLorDemo_Matrix
           ret.MinValue = -20
           ret.MaxValue = 20
           ret.StepValue = 1
-        Case MatrixTypes.CAM66, MatrixTypes.CAV66, MatrixTypes.CAA66, MatrixTypes.CAS44, MatrixTypes.E5Controller, MatrixTypes.C5Controller
+        Case MatrixTypes.Russound_CAM_6_6, MatrixTypes.Russound_CAV_6_6, MatrixTypes.Russound_CAA66, MatrixTypes.Russound_CAS44, MatrixTypes.Russound_ACA_E5, MatrixTypes.Russound_MCA_C5
           ' Min and max are both 0 here and in the 0 to 0 cases below, so these types have no
           ' adjustable source gain.
           ret.MinValue = 0
           ret.MaxValue = 0
           ret.StepValue = 1
-        Case MatrixTypes.NUVOEssentia_E6G, MatrixTypes.NUVOEssentia
+        Case MatrixTypes.NUVO_Essentia_E6G, MatrixTypes.NUVO_Essentia
           ret.MinValue = 0
           ret.MaxValue = 0
           ret.StepValue = 1
-        Case MatrixTypes.NUVO, MatrixTypes.SimplESE, MatrixTypes.Grand
+        Case MatrixTypes.NUVO_Concerto, MatrixTypes.NUVO_Simplese, MatrixTypes.NUVO_Grand_Concerto
           ' NUVO, SimplESE and Grand are the only types with a positive-only gain range, 0 to 14,
           ' which gives 15 levels.
           ret.MinValue = 0
           ret.MaxValue = 14
           ret.StepValue = 1
-        Case MatrixTypes.MSMP
+        Case MatrixTypes.MultiSource_MediaPlayer
           ret.MinValue = 0
           ret.MaxValue = 0
           ret.StepValue = 1
-        Case MatrixTypes.Aria
+        Case MatrixTypes.ChannelVision_ARIA
           ret.MinValue = 0
           ret.MaxValue = 0
           ret.StepValue = 1

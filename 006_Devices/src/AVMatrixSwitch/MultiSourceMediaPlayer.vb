@@ -9,7 +9,7 @@ Public Class MultiSourceMediaPlayer : Inherits AVMatrixSwitchBase
 
     Public Sub New(ByVal Parent As Devices.BaseObjects.BaseObject)
         MyBase.New(Parent, "MultiSource Media Player", "MSMP")
-        ManufacturerModel(ChangedByEnum.Device) = AVManufacturerModelEnum.Microsoft
+        ManufacturerModel(ChangedByEnum.Device) = MatrixTypes.MultiSource_MediaPlayer
         NumberOfSources(ChangedByEnum.Device) = DefaultNumberOfSources
 
         'Set the zones per controller and then set the device number of zones

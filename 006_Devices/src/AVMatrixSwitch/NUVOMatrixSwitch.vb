@@ -264,7 +264,7 @@ Namespace AVMatrixSwitch
 						End If
 					Case Else
 				End Select
-				NotifyConfigChanged(ConfigurationChangeEnum.DeviceCom)
+				NotifyConfigChanged(ConfigurationChangeEnum.ControllerSettings)
 			End If
 		End Sub
 
@@ -586,81 +586,81 @@ Namespace AVMatrixSwitch
 			' instead of sending directly.
 			Dim src = Zones(zone).Source.Value + 1
 			Select Case key
-				Case AVKeypadButtons.Disc
+				Case AVKeypadButtons.KP_Disc
 					SendCommand(NuvoCommandTypes.KeypadDisc, src, Nothing)
-				Case AVKeypadButtons.Eight
+				Case AVKeypadButtons.KP_Eight
 					SendCommand(NuvoCommandTypes.KeypadEight, src, Nothing)
-				Case AVKeypadButtons.Enter
+				Case AVKeypadButtons.KP_Enter
 					SendCommand(NuvoCommandTypes.KeypadEnter, src, Nothing)
-				Case AVKeypadButtons.Five
+				Case AVKeypadButtons.KP_Five
 					SendCommand(NuvoCommandTypes.KeypadFive, src, Nothing)
-				Case AVKeypadButtons.Forward
+				Case AVKeypadButtons.KP_Forward
 					SendCommand(NuvoCommandTypes.KeypadForward, src, Nothing)
-				Case AVKeypadButtons.Four
+				Case AVKeypadButtons.KP_Four
 					SendCommand(NuvoCommandTypes.KeypadFour, src, Nothing)
-				Case AVKeypadButtons.Group
+				Case AVKeypadButtons.KP_Group
 					SendCommand(NuvoCommandTypes.KeypadGroup, src, Nothing)
-				Case AVKeypadButtons.MuteToggle
+				Case AVKeypadButtons.KP_Mute
 					Zones(zone).MuteToggle.Invoke(ChangedByEnum.Device)
-				Case AVKeypadButtons.Next
+				Case AVKeypadButtons.KP_Next
 					SendCommand(NuvoCommandTypes.KeypadNext, src, Nothing)
-				Case AVKeypadButtons.Nine
+				Case AVKeypadButtons.KP_Nine
 					SendCommand(NuvoCommandTypes.KeypadNine, src, Nothing)
-				Case AVKeypadButtons.One
+				Case AVKeypadButtons.KP_One
 					SendCommand(NuvoCommandTypes.KeypadOne, src, Nothing)
-				Case AVKeypadButtons.Pause
+				Case AVKeypadButtons.KP_Pause
 					SendCommand(NuvoCommandTypes.KeypadPause, src, Nothing)
-				Case AVKeypadButtons.Play
+				Case AVKeypadButtons.KP_Play
 					SendCommand(NuvoCommandTypes.KeypadPlay, src, Nothing)
-				Case AVKeypadButtons.Plus10
+				Case AVKeypadButtons.KP_PlusTen
 					SendCommand(NuvoCommandTypes.KeypadPlus10, src, Nothing)
-				Case AVKeypadButtons.Power
+				Case AVKeypadButtons.KP_PowerOnOff
 					Zones(zone).Power.Value = Not (Zones(zone).Power.Value)
-				Case AVKeypadButtons.Previous
+				Case AVKeypadButtons.KP_Previous
 					SendCommand(NuvoCommandTypes.KeypadPrevious, src, Nothing)
-				Case AVKeypadButtons.Repeat
+				Case AVKeypadButtons.KP_Repeat
 					SendCommand(NuvoCommandTypes.KeypadCont, src, Nothing)
-				Case AVKeypadButtons.Rewind
+				Case AVKeypadButtons.KP_Rewind
 					SendCommand(NuvoCommandTypes.KeypadRewind, src, Nothing)
-				Case AVKeypadButtons.Seven
+				Case AVKeypadButtons.KP_Seven
 					SendCommand(NuvoCommandTypes.KeypadSeven, src, Nothing)
-				Case AVKeypadButtons.Shuffle
+				Case AVKeypadButtons.KP_Shuffle
 					SendCommand(NuvoCommandTypes.KeypadShuffle, src, Nothing)
-				Case AVKeypadButtons.Six
+				Case AVKeypadButtons.KP_Six
 					SendCommand(NuvoCommandTypes.KeypadSix, src, Nothing)
-				Case AVKeypadButtons.Source
+				Case AVKeypadButtons.KP_SourceStep
 					SendCommand(NuvoCommandTypes.ZoneCycleSource, zone + 1, Nothing)
-				Case AVKeypadButtons.Stop
+				Case AVKeypadButtons.KP_Stop
 					SendCommand(NuvoCommandTypes.KeypadStop, src, Nothing)
-				Case AVKeypadButtons.Three
+				Case AVKeypadButtons.KP_Three
 					SendCommand(NuvoCommandTypes.KeypadThree, src, Nothing)
-				Case AVKeypadButtons.Two
+				Case AVKeypadButtons.KP_Two
 					SendCommand(NuvoCommandTypes.KeypadTwo, src, Nothing)
-				Case AVKeypadButtons.VolumeDown
+				Case AVKeypadButtons.KP_VolDown
 					SendCommand(NuvoCommandTypes.ZoneDecrementVolume, zone + 1, Nothing)
-				Case AVKeypadButtons.VolumeUp
+				Case AVKeypadButtons.KP_VolUp
 					SendCommand(NuvoCommandTypes.ZoneIncrementVolume, zone + 1, Nothing)
-				Case AVKeypadButtons.Zero
+				Case AVKeypadButtons.KP_Zero
 					SendCommand(NuvoCommandTypes.KeypadZero, src, Nothing)
-				Case AVKeypadButtons.RadioAMEightHot
+				Case AVKeypadButtons.KP_Shift_Eight
 					SendCommand(NuvoCommandTypes.KeypadHotEight, src, Nothing)
-				Case AVKeypadButtons.RadioAMFiveHot
+				Case AVKeypadButtons.KP_Shift_Five
 					SendCommand(NuvoCommandTypes.KeypadHotFive, src, Nothing)
-				Case AVKeypadButtons.RadioAMFourHot
+				Case AVKeypadButtons.KP_Shift_Four
 					SendCommand(NuvoCommandTypes.KeypadHotFour, src, Nothing)
-				Case AVKeypadButtons.RadioAMNineHot
+				Case AVKeypadButtons.KP_Shift_Nine
 					SendCommand(NuvoCommandTypes.KeypadHotNine, src, Nothing)
-				Case AVKeypadButtons.RadioAMOneHot
+				Case AVKeypadButtons.KP_Shift_One
 					SendCommand(NuvoCommandTypes.KeypadHotOne, src, Nothing)
-				Case AVKeypadButtons.RadioAMSevenHot
+				Case AVKeypadButtons.KP_Shift_Seven
 					SendCommand(NuvoCommandTypes.KeypadHotSeven, src, Nothing)
-				Case AVKeypadButtons.RadioAMSixHot
+				Case AVKeypadButtons.KP_Shift_Six
 					SendCommand(NuvoCommandTypes.KeypadHotSix, src, Nothing)
-				Case AVKeypadButtons.RadioAMThreeHot
+				Case AVKeypadButtons.KP_Shift_Three
 					SendCommand(NuvoCommandTypes.KeypadHotThree, src, Nothing)
-				Case AVKeypadButtons.RadioAMTwoHot
+				Case AVKeypadButtons.KP_Shift_Two
 					SendCommand(NuvoCommandTypes.KeypadHotTwo, src, Nothing)
-				Case AVKeypadButtons.RadioAMZeroHot
+				Case AVKeypadButtons.KP_Shift_Zero
 					SendCommand(NuvoCommandTypes.KeypadHotZero, src, Nothing)
 				Case Else
 			End Select

@@ -42,7 +42,7 @@ Public Class NUVO_Essentia
     ''' Both constructors share these defaults: one controller with six zones and six sources.
     ''' </summary>
     Sub NewCommon()
-        ManufacturerModel.Value = Hardware.Remote.RemoteModels.NUVO_Essentia_6_6_XA
+        ManufacturerModel.Value = MatrixTypes.NUVO_Essentia
         NumberOfSources.Value = 6
         ZonesPerController = 6
         NumberOfZones.Value = 6
@@ -397,17 +397,17 @@ Public Class NUVO_Essentia
                     ' Each update is tagged Device so ChangeProperty does not send it back to the
                     ' controller.
                     For i = 0 To NumberOfZones.Value - 1
-                        Zones(i).Mute.SetValue(True, ChangedByEnum.Device)
+                        Zones(i).Mute.SetValue(ChangedByEnum.Device) = True
                     Next
 
                 Case "#ALLMOFF"
                     For j = 0 To NumberOfZones.Value - 1
-                        Zones(j).Mute.SetValue(False, ChangedByEnum.Device)
+                        Zones(j).Mute.SetValue(ChangedByEnum.Device) = False
                     Next
 
                 Case "#ALLOFF"
                     For k = 0 To NumberOfZones.Value - 1
-                        Zones(k).Power.SetValue(False, ChangedByEnum.Device)
+                        Zones(k).Power.SetValue(ChangedByEnum.Device) = False
                     Next
 
                 Case "#ALLV+"
@@ -423,7 +423,7 @@ Public Class NUVO_Essentia
 
                         Case Asc("O")
                             ' *** Version Response
-                            Version.SetValue(messageString.Substring(1, messageString.Length - 2), ChangedByEnum.Device)
+                            Version.SetValue(ChangedByEnum.Device) = messageString.Substring(1, messageString.Length - 2)
                             Globals.Log("Received from Essentia or Simplese: " & messageString)
 
                         Case Asc("Z")
@@ -432,11 +432,11 @@ Public Class NUVO_Essentia
 
                         Case Else
                             ' *** Unexpected message
-                            Globals.Log("Received unhandled message from Essentia or Simplese: " & messageString, System.Diagnostics.TraceEventType.Information)
+                            Globals.Log(System.Diagnostics.TraceEventType.Information, Globals.AppEventEnum.AE_Information, "Received unhandled message from Essentia or Simplese: " & messageString)
                     End Select
             End Select
         Catch
-            Globals.Log("Received unhandled message from Essentia or Simplese: " & messageString, System.Diagnostics.TraceEventType.Information)
+            Globals.Log(System.Diagnostics.TraceEventType.Information, Globals.AppEventEnum.AE_Information, "Received unhandled message from Essentia or Simplese: " & messageString)
         End Try
     End Sub
 
@@ -464,9 +464,9 @@ Public Class NUVO_Essentia
                             ' The sign sits at index 4 and the digits start at index 5, so
                             ' "BASS-03" gives -3.
                             If responses(i).Chars(4) = "-" Then
-                                .Bass.SetValue(-CInt(responses(i).Substring(5)), ChangedByEnum.Device)
+                                .Bass.SetValue(ChangedByEnum.Device) = -CInt(responses(i).Substring(5))
                             Else
-                                .Bass.SetValue(CInt(responses(i).Substring(5)), ChangedByEnum.Device)
+                                .Bass.SetValue(ChangedByEnum.Device) = CInt(responses(i).Substring(5))
                             End If
 
                         Case "GR" ' *** Group Response
@@ -476,9 +476,9 @@ Public Class NUVO_Essentia
 
                         Case "LK" ' *** Lock Response
                             If responses(i).Chars(4) = "N"c Then
-                                .Lock.SetValue(True, ChangedByEnum.Device)
+                                .Lock.SetValue(ChangedByEnum.Device) = True
                             Else
-                                .Lock.SetValue(False, ChangedByEnum.Device)
+                                .Lock.SetValue(ChangedByEnum.Device) = False
                             End If
 
                         Case "OR" ' *** Party Mode Response
@@ -486,21 +486,21 @@ Public Class NUVO_Essentia
 
                         Case "PW" ' *** Power Response 
                             If responses(i).Chars(4) = "N"c Then
-                                .Power.SetValue(True, ChangedByEnum.Device)
+                                .Power.SetValue(ChangedByEnum.Device) = True
                             Else
-                                .Power.SetValue(False, ChangedByEnum.Device)
+                                .Power.SetValue(ChangedByEnum.Device) = False
                             End If
 
                         Case "SR" ' *** Source Response
                             ' Digits start at index 3 and are converted from one-based to
                             ' zero-based.
-                            .Source.SetValue(CInt(responses(i).Substring(3)) - 1, ChangedByEnum.Device)
+                            .Source.SetValue(ChangedByEnum.Device) = CInt(responses(i).Substring(3)) - 1
 
                         Case "TR" ' *** Treble Response
                             If responses(i).Chars(4) = "-" Then
-                                .Treble.SetValue(-CInt(responses(i).Substring(5)), ChangedByEnum.Device)
+                                .Treble.SetValue(ChangedByEnum.Device) = -CInt(responses(i).Substring(5))
                             Else
-                                .Treble.SetValue(CInt(responses(i).Substring(5)), ChangedByEnum.Device)
+                                .Treble.SetValue(ChangedByEnum.Device) = CInt(responses(i).Substring(5))
                             End If
 
                         Case "VH" ' *** Volume Response
@@ -508,13 +508,13 @@ Public Class NUVO_Essentia
                         Case "VO" ' *** Volume Level Response
                             ' This is the inverse of ZoneVolume, so device level 48 reads back as
                             ' volume 30.
-                            .Volume.SetValue(78 - CInt(responses(i).Substring(4)), ChangedByEnum.Device)
+                            .Volume.SetValue(ChangedByEnum.Device) = 78 - CInt(responses(i).Substring(4))
 
                         Case "VR" ' *** Volume Control Response
                             If responses(i).Chars(4) = "1"c Then
-                                .VolumeReset.SetValue(True, ChangedByEnum.Device)
+                                .VolumeReset.SetValue(ChangedByEnum.Device) = True
                             Else
-                                .VolumeReset.SetValue(False, ChangedByEnum.Device)
+                                .VolumeReset.SetValue(ChangedByEnum.Device) = False
                             End If
                     End Select
                 Next

@@ -65,15 +65,15 @@ Namespace AVMatrixSwitch
         ''' </summary>
         Public Sub NewCommon()
             ' Add Settings
-            MyBase.ManufacturerModel.SetValue(BaseObjects.ManufacturerModelEnum.Nuvo_Grand_Concerto_CAA66, BaseObjects.ChangedByEnum.Device)
+            MyBase.ManufacturerModel(BaseObjects.ChangedByEnum.Device) = MatrixTypes.NUVO_Grand_Concerto
 
             ' defaults for the Grand Concerto
-            MyBase.NumberOfSources.SetValue(MAX_NUVO_SOURCES, BaseObjects.ChangedByEnum.Device)
+            MyBase.NumberOfSources.SetValue(BaseObjects.ChangedByEnum.Device) = MAX_NUVO_SOURCES
             ' ZonesPerController is fixed at 8. NumberOfZones starts at 8 for one controller, and
             ' up to two controllers are allowed.
             Me.ZonesPerController = MAX_NUVO_ZONES_PER_CONTROLLER
-            MyBase.NumberOfZones.SetValue(MAX_NUVO_ZONES_PER_CONTROLLER, BaseObjects.ChangedByEnum.Device)
-            MyBase.NumberOfControllers.SetValue(1, BaseObjects.ChangedByEnum.Device)
+            MyBase.NumberOfZones.SetValue(BaseObjects.ChangedByEnum.Device) = MAX_NUVO_ZONES_PER_CONTROLLER
+            MyBase.NumberOfControllers.SetValue(BaseObjects.ChangedByEnum.Device) = 1
             MyBase.NumberOfControllers.MaxRange = MAX_NUVO_CONTROLLERS
             MyBase.NumberOfControllers.MinRange = 1
             MyBase.BaudRate = 57600
@@ -205,7 +205,7 @@ Namespace AVMatrixSwitch
                     Case "Volume Reset" : ZoneResetVolume(Zone, Value)
                 End Select
                 ' This is raised after every Prop, including names that match no case.
-                NotifyConfigChanged(Remote.ConfigurationChangeEnum.AudSourceChanged)
+                NotifyConfigChanged(Remote.ConfigurationChangeEnum.SourceSettings)
             End If
         End Sub
 
@@ -232,13 +232,13 @@ Namespace AVMatrixSwitch
                 If playerState = PlayerStateEnum.Playing Then
                     Dim ap As AVSource_AudioPlayer = Sources(source)
                     If ap.Shuffle.Value Then
-                        If ap.RepeatEx.Value = MusicInfo.RepeatExEnum.One Or ap.RepeatEx.Value = MusicInfo.RepeatExEnum.All Then
+                        If ap.RepeatEx.Value = RepeatModeEnum.RepeatOnceOnly Or ap.RepeatEx.Value = RepeatModeEnum.RepeatOn Then
                             playerState = PlayerStateEnum.PlayingAllShuffle
                         Else
                             playerState = PlayerStateEnum.PlayingShuffle
                         End If
                     Else
-                        If ap.RepeatEx.Value = MusicInfo.RepeatExEnum.One Or ap.RepeatEx.Value = MusicInfo.RepeatExEnum.All Then
+                        If ap.RepeatEx.Value = RepeatModeEnum.RepeatOnceOnly Or ap.RepeatEx.Value = RepeatModeEnum.RepeatOn Then
                             playerState = PlayerStateEnum.PlayingAll
                         End If
                     End If
@@ -325,7 +325,7 @@ Namespace AVMatrixSwitch
         Public Sub QueueNuvoCommand(ByVal command As String, Optional ByVal PostCommandDelay As Integer = 0)
             ' check to see if are in the Standby Mode
             ' if so, send a wakeup command to start things up
-            If MyBase.ManufacturerModel.Value = BaseObjects.ManufacturerModelEnum.Nuvo_Grand_Concerto_CAA66 Then
+            If MyBase.ManufacturerModel.Value = MatrixTypes.NUVO_Grand_Concerto Then
                 ' InStandbyMode starts True, so the first command after construction is also
                 ' preceded by the wake-up CR. The flag is cleared as soon as the CR is queued, not
                 ' when the switch answers.
@@ -349,7 +349,7 @@ Namespace AVMatrixSwitch
 
             ' check to see if we are in the Standy Mode
             ' if so, send a wakeup command to start things up
-            If MyBase.ManufacturerModel.Value = BaseObjects.ManufacturerModelEnum.Nuvo_Grand_Concerto_CAA66 Then
+            If MyBase.ManufacturerModel.Value = MatrixTypes.NUVO_Grand_Concerto Then
                 If InStandbyMode = True Then
                     Dim wakeupCommand() As Byte = {EndOfMessageCR}
 
@@ -985,7 +985,7 @@ Namespace AVMatrixSwitch
                             ' Don't need to do anything with the OK messages
                         Case "#ALLOFF"
                             For i As Integer = 0 To NumberOfZones.Value - 1
-                                Zones(i).Power.SetValue(False, BaseObjects.ChangedByEnum.Device)
+                                Zones(i).Power.SetValue(BaseObjects.ChangedByEnum.Device) = False
                             Next
                             ' Marking standby makes the next command queued on the CAA66 model go
                             ' out after a lone CR.
@@ -1009,7 +1009,7 @@ Namespace AVMatrixSwitch
                                             mute_tmp = True
                                         End If
                                         For i As Integer = 0 To NumberOfZones.Value - 1
-                                            Zones(i).Mute.SetValue(mute_tmp, BaseObjects.ChangedByEnum.Device)
+                                            Zones(i).Mute.SetValue(BaseObjects.ChangedByEnum.Device) = mute_tmp
                                         Next
                                     End If
                                 Case "P"c
@@ -1042,7 +1042,7 @@ Namespace AVMatrixSwitch
                                         ' Drops the first five characters and the last one. A
                                         ' reply shorter than six characters throws, and the Catch
                                         ' logs it.
-                                        Me.Version.SetValue(msg.Substring(5, msg.Length - 6), BaseObjects.ChangedByEnum.Device)
+                                        Me.Version.SetValue(BaseObjects.ChangedByEnum.Device) = msg.Substring(5, msg.Length - 6)
                                     End If
 
                                 Case "Z"c ' Zone Related Commands
@@ -1123,7 +1123,7 @@ Namespace AVMatrixSwitch
             ' does not send a message to tell us which devices has changed
             If groupID > 0 And groupID <= 4 Then
                 For i = 0 To Me.NumberOfZones.Value - 1
-                    If CType(Zones.Item(i), NUVO_Grand_Concerto_Zone).Group.Value = groupID Then
+                    If CType(Zones(i), NUVO_Grand_Concerto_Zone).Group.Value = groupID Then
                         RefreshZoneInformation(i)
                     End If
                 Next
@@ -1456,13 +1456,13 @@ Namespace AVMatrixSwitch
             Dim sourceID As Integer
             sourceID = Zones(zone).Source.Value + 1
 
-            ' Only Next, PlayPause and Prev are forwarded; other keys are ignored.
+            ' Only Next, Play and Previous are forwarded; other keys are ignored.
             Select Case key
-                Case Remote.AVKeypadButtons.[Next]
+                Case Remote.AVKeypadButtons.KP_Next
                     ZoneButtonPressNext(zone)
-                Case Remote.AVKeypadButtons.PlayPause
+                Case Remote.AVKeypadButtons.KP_Play
                     ZoneButtonPressPlayPause(zone)
-                Case Remote.AVKeypadButtons.Prev
+                Case Remote.AVKeypadButtons.KP_Previous
                     ZoneButtonPressPrev(zone)
             End Select
         End Sub
@@ -1523,17 +1523,17 @@ Namespace AVMatrixSwitch
             Dim nvButtonID As Global.Remote.AVKeypadButtons = -1
             Select Case buttonName
                 Case "PREV"
-                    nvButtonID = Remote.AVKeypadButtons.MenuPrev
+                    nvButtonID = Remote.AVKeypadButtons.KP_Previous
                 Case "HPREV"
-                    nvButtonID = Remote.AVKeypadButtons.HoldPrev
+                    nvButtonID = Remote.AVKeypadButtons.KP_Rewind
                 Case "NEXT"
-                    nvButtonID = Remote.AVKeypadButtons.MenuNext
+                    nvButtonID = Remote.AVKeypadButtons.KP_Next
                 Case "HNEXT"
-                    nvButtonID = Remote.AVKeypadButtons.HoldNext
+                    nvButtonID = Remote.AVKeypadButtons.KP_FastForward
                 Case "PLAYPAUSE"
-                    nvButtonID = Remote.AVKeypadButtons.Guide_PlayPause
+                    nvButtonID = Remote.AVKeypadButtons.KP_Play
                 Case "HPLAYPAUSE"
-                    nvButtonID = Remote.AVKeypadButtons.HoldPlayPause
+                    nvButtonID = Remote.AVKeypadButtons.KP_Stop
             End Select
 
             ' Button names not listed stay -1 and are ignored.

@@ -8,7 +8,7 @@ Public Class NUVO_Simplese : Inherits NUVO_Essentia
 
     Public Sub New(ByVal Parent As Devices.BaseObjects.BaseObject)
         MyBase.New(Parent, "NUVO Simplese Matrix", "NUVO")
-        ManufacturerModel(ChangedByEnum.Device) = AVManufacturerModelEnum.NUVO
+        ManufacturerModel(ChangedByEnum.Device) = MatrixTypes.NUVO_Simplese
         NumberOfSources(ChangedByEnum.Device) = MAX_NUVO_SOURCES
 
         'Set the zones per controller for this device

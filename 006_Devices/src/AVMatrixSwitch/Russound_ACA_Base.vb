@@ -12,12 +12,13 @@ Public Class Russound_ACA_Base
     Public Sub New(ByVal Parent As BaseObject, ByVal Type As String, ByVal Name As String)
         MyBase.New(Parent, Type, Name)
         KeypadWidth.Value = 12
-        KeypadType.Value = Remote.KeypadModels.Generic
+        KeypadType.Value = KeypadTypeEnum.Generic
 
         BaudRate = 19200
 
         ExternalSourceKeypadID = &H71
-        Capabilities = MatrixCapabilityFlags.No_Chime_Settings Or MatrixCapabilityFlags.No_Treble_Settings Or MatrixCapabilityFlags.No_Volume_Contour_Settings Or MatrixCapabilityFlags.No_Balance_Settings
+        ' No chime, treble, volume contour or balance settings: none of the setting bits is set.
+        Capabilities = MatrixCapabilityFlags.None
     End Sub
 
     Public Overrides Sub Init()

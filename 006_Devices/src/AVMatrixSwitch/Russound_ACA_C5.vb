@@ -10,7 +10,7 @@ Public Class Russound_ACA_C5
 
     Public Sub New(ByVal parent As BaseObject)
         MyBase.New(parent, "ACA-C5 Matrix", "ACAC5")
-        ManufacturerModel.Value = Remote.RemoteModels.Russound_ACA_C5_XA
+        ManufacturerModel.Value = MatrixTypes.Russound_MCA_C5
         NumberOfSources.Value = DefaultNumberOfSources
         ZonesPerController = DefaultNumberOfSources
         NumberOfZones.Value = DefaultNumberOfSources

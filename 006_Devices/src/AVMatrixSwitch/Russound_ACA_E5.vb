@@ -10,7 +10,7 @@ Public Class Russound_ACA_E5
 
     Public Sub New(ByVal parent As BaseObject)
         MyBase.New(parent, "ACA-E5 Matrix", "ACAE5")
-        ManufacturerModel.Value = Remote.RemoteModels.Russound_ACA_E5_XA
+        ManufacturerModel.Value = MatrixTypes.Russound_ACA_E5
         NumberOfSources.Value = DefaultNumberOfSources
         ZonesPerController = 8
         NumberOfZones.Value = 8

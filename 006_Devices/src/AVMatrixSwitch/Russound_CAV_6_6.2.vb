@@ -24,6 +24,14 @@ Namespace AVMatrixSwitch
 
         Private RNET_KEYPAD_EVENT(,) As Byte
 
+        Private RNET_DEVICE_RESTART_EVENT(,) As Byte
+
+        Private RNET_REMOTECONTROL_MSG(,) As Byte
+
+        Private RNET_ZONEPARAM_MSG(,) As Byte
+
+        Private _RootControllerID As Integer
+
         Private RNET_PERIPHERAL_EVENT(,) As Byte
 
         Private RNET_ZONEINFO_MSG(,) As Byte
@@ -56,6 +64,11 @@ Namespace AVMatrixSwitch
         Private Const RNET_TUNERCMD_SOURCE2_OFF As Integer = &H12
 
         Private Const RNET_TUNERCMD_EVENTID_OFF As Integer = &HE
+
+        ' Frame bytes: start of message, escape (the next byte is inverted) and end of message.
+        Private Const RNETSTART As Byte = &HF0
+        Private Const RNETESCAPE As Byte = &HF1
+        Private Const RNETEND As Byte = &HF7
 
         Friend ExternalSourceKeypadID As Byte
 
@@ -115,7 +128,7 @@ Namespace AVMatrixSwitch
                 MyBase.Init()
                 ' Index 6 is the seventh source. It is renamed only while it still has the default
                 ' name, so a user-chosen name is kept.
-                If ManufacturerModel.Value = RNetMatrixRev.RUSSOUND_CAV_6_6 Then
+                If ManufacturerModel.Value = MatrixTypes.Russound_CAV_6_6 Then
                     If Sources(6).DisplayName.Value.CompareTo("Source7") = 0 Then
                         Sources(6).DisplayName.Value = "Front A/V In"
                     End If
@@ -197,7 +210,7 @@ Namespace AVMatrixSwitch
                         Dim CurrentZone As Russound_CAV_6_6_Zone
                         'If Source is locked for dnd or Party Mode then
                         If Not SourceObj.IsSourceLocked() Then
-                            CurrentZone = CType(Zones.Item(zone), Russound_CAV_6_6_Zone)
+                            CurrentZone = CType(Zones(zone), Russound_CAV_6_6_Zone)
                             'If Partymode is off, then no problem... if it is on then only the master can change the input source
                             'of all other zones.
                             If Not CurrentZone.PartyMode.Value Or CurrentZone.Master.Value Then
@@ -215,7 +228,7 @@ Namespace AVMatrixSwitch
                     Case "Enable Party Mode"
                         'DEVICE IS ALREADY IN PARTY MODE
                         'HOST = Selected FIRST, GUEST = Selected MANUALLY, HOSTLESS = Selected by another GUEST, SELECTED GUEST = SECOND selected GUEST
-                        If Not CType(Zones.Item(zone), Russound_CAV_6_6_Zone).Power.Value And CBool(Value) Then
+                        If Not CType(Zones(zone), Russound_CAV_6_6_Zone).Power.Value And CBool(Value) Then
                             SetZonePowerState(zone, True)
                             Thread.Sleep(300)
                         End If
@@ -228,7 +241,7 @@ Namespace AVMatrixSwitch
 
                         RefreshPartyModeZones()
                     Case "Master"
-                        If Not CType(Zones.Item(zone), Russound_CAV_6_6_Zone).Power.Value And CBool(Value) Then
+                        If Not CType(Zones(zone), Russound_CAV_6_6_Zone).Power.Value And CBool(Value) Then
                             SetZonePowerState(zone, True)
                             Thread.Sleep(300)
                         End If
@@ -238,7 +251,7 @@ Namespace AVMatrixSwitch
                         If CBool(Value) Then
                             Param = 2
                             SetupMasterZone(zone)
-                        ElseIf CType(Zones.Item(zone), Russound_CAV_6_6_Zone).PartyMode.Value Then
+                        ElseIf CType(Zones(zone), Russound_CAV_6_6_Zone).PartyMode.Value Then
                             Param = 1
                         Else
                             Param = 0
@@ -251,7 +264,7 @@ Namespace AVMatrixSwitch
                         ' The DND parameter is sent only when SetSourceDNDLock returns True. The
                         ' refresh afterwards queues a read-back of the zone state.
                         If SetSourceDNDLock(zone, CBool(Value)) Then
-                            If Not CType(Zones.Item(zone), Russound_CAV_6_6_Zone).Power.Value And CBool(Value) Then
+                            If Not CType(Zones(zone), Russound_CAV_6_6_Zone).Power.Value And CBool(Value) Then
                                 SetZonePowerState(zone, True)
                                 Thread.Sleep(300)
                             End If
@@ -268,7 +281,7 @@ Namespace AVMatrixSwitch
                         SetZoneParameter(zone, 5, CInt(Value))
                         ' Only a zone that is already on is cycled off and back on. The calling
                         ' thread blocks for a full second in between.
-                        If Zones.Item(zone).Power.Value Then
+                        If Zones(zone).Power.Value Then
                             SetZonePowerState(zone, False)
                             Thread.Sleep(1000)
                             SetZonePowerState(zone, True)
@@ -296,17 +309,17 @@ Namespace AVMatrixSwitch
                         Debug.Print(Prop)
                 End Select
                 ' This runs for every property, including unrecognised ones that are only printed.
-                Me.NotifyConfigChanged(Remote.ConfigurationChangeEnum.AVMatrixMixModified)
+                Me.NotifyConfigChanged(Remote.ConfigurationChangeEnum.ControllerSettings)
             End If
         End Sub
 
         Public Function IsMasterZone(ByVal zoneID As Integer) As Boolean
-            ' Zones.Item(zoneID) must hold a Russound_CAV_6_6_Zone, or the cast throws
+            ' Zones(zoneID) must hold a Russound_CAV_6_6_Zone, or the cast throws
             ' InvalidCastException.
-            Return CType(Zones.Item(zoneID), Russound_CAV_6_6_Zone).Master.Value
+            Return CType(Zones(zoneID), Russound_CAV_6_6_Zone).Master.Value
         End Function
 
-        Public Overrides Sub MakeConnection(ByVal source As Integer, ByVal zone As Integer, ByVal flags As AVMatrixSwitchBase.AVFlags)
+        Public Overrides Sub MakeConnection(ByVal source As Integer, ByVal zone As Integer, ByVal flags As AVFlags)
             Dim RNET_CONNECT(22) As Byte
 
             RNET_CONNECT(0) = RNETSTART
@@ -727,7 +740,7 @@ Namespace AVMatrixSwitch
             ' The zone info request is queued first. Then, for the CAV 6.6 and DSM models only,
             ' parameters 5 and 8 are read, followed by parameter 4 for every model.
             EnqueueMessage(New QueueElement(RNET_GETZONEINFO, 17, True))
-            If ManufacturerModel.Value = RNetMatrixRev.Russound_CAV_6_6 Or ManufacturerModel.Value = RNetMatrixRev.Russound_DSM_AVrnet_6 Then
+            If ManufacturerModel.Value = MatrixTypes.Russound_CAV_6_6 Or ManufacturerModel.Value = RNetMatrixRev.Russound_DSM_AVrnet_6 Then
                 'Group Assign
                 GetRNETZoneParameter(Zone, 5)
                 'Group status
@@ -807,13 +820,13 @@ Namespace AVMatrixSwitch
         Public Sub RefreshPartyModeZone(ByVal zoneID As Integer)
             Dim i As Integer, MasterZone As Russound_CAV_6_6_Zone = Nothing, MyZone As Russound_CAV_6_6_Zone
             For i = 0 To NumberOfZones.Value - 1
-                If CType(Zones.Item(i), Russound_CAV_6_6_Zone).Master.Value Then
-                    MasterZone = CType(Zones.Item(i), Russound_CAV_6_6_Zone)
+                If CType(Zones(i), Russound_CAV_6_6_Zone).Master.Value Then
+                    MasterZone = CType(Zones(i), Russound_CAV_6_6_Zone)
                     Exit For
                 End If
             Next
             If Not MasterZone Is Nothing Then
-                MyZone = CType(Zones.Item(zoneID), Russound_CAV_6_6_Zone)
+                MyZone = CType(Zones(zoneID), Russound_CAV_6_6_Zone)
                 If Not (MyZone.Master.Value) And MyZone.PartyMode.Value Then
                     MyZone.Volume.Value = MasterZone.Volume.Value
                     MyZone.Source.Value = MasterZone.Source.Value

@@ -7,9 +7,7 @@ Partial Public Class Russound_CAV_6_6
 
 #Region " Private Declarations "
 
-    Private Const RNET_SOURCE_BROADCAST As Integer = 16
     Private Const RNET_MAX_MESSAGE_SIZE As Integer = 256
-    Private Const RNET_TUNERCMD_EVENTID_OFF As Integer = 14
 
     Private SourceNamesTable() As String
     Private MasterStringTable() As String
@@ -188,28 +186,28 @@ Partial Public Class Russound_CAV_6_6
                     End If
 
                     Select Case MessageArray.MessageType
-                        Case MsgType.KeypadMsg
+                        Case MsgType.RNET_KEYPAD_MSG
                             ProcessKeyPadMsg(Message)
-                        Case MsgType.ZoneInfoMsg
+                        Case MsgType.RNET_ZONEINFO_MSG
                             ProcessZoneInfoMsg(Message)
-                        Case MsgType.ZoneOnOffMsg
+                        Case MsgType.RNET_ZONEONOFF_MSG
                             ProcessZoneOnOffMsg(Message)
-                        Case MsgType.AllZonesOnOffMsg
+                        Case MsgType.RNET_ALLZONESONOFF_MSG
                             ProcessAllZonesOnOffMsg(Message)
-                        Case MsgType.ZoneParamMsg
+                        Case MsgType.RNET_ZONEPARAM_MSG
                             ProcessZoneParamMsg(Message)
-                        Case MsgType.LocallyRenderedMsg, MsgType.GloballyRenderedMsg
+                        Case MsgType.RNET_LOCALRENDER_MSG, MsgType.RNET_PROCESS_VIRTUAL_KEYPAD_MSG
                             ProcessLocallyRenderedMsg(Message)
                             ProcessVirtualKeypadEvent(Message)
-                        Case MsgType.TunerDirectMsg
+                        Case MsgType.RNET_TUNER_DIRECT_MSG
                             ProcessTunerDirectMsg(Message)
-                        Case MsgType.TunerBroadcastMsg, MsgType.MediaBroadcastMsg
+                        Case MsgType.RNET_TUNER_BROADCAST_MSG, MsgType.RNET_TUNER_BROADCAST2_MSG
                             ProcessTunerBroadcastMsg(Message)
-                        Case MsgType.SpecialStatusMsg
+                        Case MsgType.RNET_SPECIALSTATUS_MSG
                             ProcessSpecialStatusMsg(Message)
-                        Case MsgType.KeypadEventMsg
+                        Case MsgType.RNET_KEYPAD_EVENT
                             ProcessKeypadEventMsg(Message)
-                        Case MsgType.PeripheralEventMsg
+                        Case MsgType.RNET_PERIPHERAL_EVENT_MSG
                             ProcessPeripheralEventMsg(Message)
                         Case Else
                             ' A message type that matches a template but has no handler throws out

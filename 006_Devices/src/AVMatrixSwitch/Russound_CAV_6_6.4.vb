@@ -14,11 +14,7 @@ Namespace AVMatrixSwitch
 #Region "RNET Protocol"
 
 #Region "RNET Definitions"
-        Private Const RNET_MULTI_FIELD_BROADCAST As Integer = 32
-        Private Const RNET_SOURCE_BROADCAST As Integer = 16
 
-        Private Const RNET_TUNERCMD_SOURCE2_OFF As Integer = 18
-        Private Const RNET_TUNERCMD_EVENTID_OFF As Integer = 14
 
         Private RNET_TunerCMD() As Byte
 
@@ -30,6 +26,26 @@ Namespace AVMatrixSwitch
         Public Shared Event PeripheralNowPlayingState As PeripheralNowPlayingStateEventHandler
         Public Shared Event TunerDisplayEvent As TunerDisplayEventEventHandler
 #End Region
+
+        ''' <summary>
+        ''' RNET models that no MatrixTypes member names; ManufacturerModel holds a MatrixTypes
+        ''' value, so these are numbered past its members.
+        ''' </summary>
+        Enum RNetMatrixRev As Integer
+            RucusRNET1 = 100
+            RNETALLCONTROLLERMODE = 101
+            Russound_DSM_AVrnet_6 = 102
+        End Enum
+
+        ''' <summary>
+        ''' The "Keypad Type" setting: the keypad model on the zones, which sets the keypad text width.
+        ''' </summary>
+        Enum KeypadTypeEnum As Integer
+            kepTypeManual = 0
+            kepTypeKP121 = 1
+            kepTypeKP123 = 2
+            Generic = 3
+        End Enum
 
         Enum MsgType As Integer
             RNET_KEYPAD_MSG             'Used to signal a keypad message has been received
@@ -120,7 +136,7 @@ Namespace AVMatrixSwitch
 
             ' Decode multfied ZoneInfo response message and update 
             ' appropriate zone object to match physical device 
-            If ManufacturerModel.Value = MatrixTypes.Russound_CAA_66 Or ManufacturerModel.Value = MatrixTypes.Russound_CAV_66 Then
+            If ManufacturerModel.Value = MatrixTypes.Russound_CAA66 Or ManufacturerModel.Value = MatrixTypes.Russound_CAV_6_6 Then
                 ' The flat zone index is zones per controller times controller number plus the
                 ' zone within the controller. For example, 6 zones per controller, controller
                 ' 1 and zone 2 give index 8. The two model groups read controller and zone
@@ -133,42 +149,42 @@ Namespace AVMatrixSwitch
             ctrl = DirectCast(Zones(zone), Russound_CAV_6_6_Zone)
 
             If Message(20) = 0 Then
-                ctrl.Power.Value(ChangedByEnum.Device) = False
+                ctrl.Power.SetValue(ChangedByEnum.Device) = False
             Else
-                ctrl.Power.Value(ChangedByEnum.Device) = True
+                ctrl.Power.SetValue(ChangedByEnum.Device) = True
             End If
             Globals.Log("Russound Message: Set power in zone" & zone & " to " & ctrl.Power.Value)
 
-            ctrl.Source.Value(ChangedByEnum.Device) = Message(21)
+            ctrl.Source.SetValue(ChangedByEnum.Device) = Message(21)
             Globals.Log("Russound Message: Set source in zone" & zone & " to " & ctrl.Source.Value)
 
             ' The device reports volume in half steps, so a raw 25 becomes 50.
-            ctrl.Volume.Value(ChangedByEnum.Device) = Message(22) * 2
+            ctrl.Volume.SetValue(ChangedByEnum.Device) = Message(22) * 2
             Globals.Log("Russound Message: Set volume in zone" & zone & " to " & ctrl.Volume.Value)
 
             ' Bass, treble and balance are sent offset by 10, so raw 10 means 0 and raw 0
             ' means -10.
-            ctrl.Bass.Value(ChangedByEnum.Device) = Message(23) - 10
+            ctrl.Bass.SetValue(ChangedByEnum.Device) = Message(23) - 10
             Globals.Log("Russound Message: Set Bass in zone" & zone & " to " & ctrl.Bass.Value)
 
-            ctrl.Treble.Value(ChangedByEnum.Device) = Message(24) - 10
+            ctrl.Treble.SetValue(ChangedByEnum.Device) = Message(24) - 10
             Globals.Log("Russound Message: Set Treble in zone" & zone & " to " & ctrl.Treble.Value)
 
             If Message(25) = 0 Then
-                ctrl.Loudness.Value(ChangedByEnum.Device) = False
+                ctrl.Loudness.SetValue(ChangedByEnum.Device) = False
             Else
-                ctrl.Loudness.Value(ChangedByEnum.Device) = True
+                ctrl.Loudness.SetValue(ChangedByEnum.Device) = True
             End If
             Globals.Log("Russound Message: Set loudness in zone" & zone & " to " & ctrl.Loudness.Value)
 
-            ctrl.Balance.Value(ChangedByEnum.Device) = Message(26) - 10
+            ctrl.Balance.SetValue(ChangedByEnum.Device) = Message(26) - 10
             Globals.Log("Russound Message: Set Balance in zone" & zone & " to " & ctrl.Balance.Value)
 
 
             If Message(28) = 0 Then
-                ctrl.SharedSource.Value(ChangedByEnum.Device) = False
+                ctrl.SharedSource.SetValue(ChangedByEnum.Device) = False
             Else
-                ctrl.SharedSource.Value(ChangedByEnum.Device) = True
+                ctrl.SharedSource.SetValue(ChangedByEnum.Device) = True
             End If
             Globals.Log("Russound Message: Set Shared Source in zone" & zone & " to " & ctrl.SharedSource.Value)
 
@@ -176,23 +192,23 @@ Namespace AVMatrixSwitch
             ' master zone. Any other value leaves both properties unchanged.
             Select Case Message(29)
                 Case 0
-                    ctrl.PartyMode.Value(ChangedByEnum.Device) = False
-                    ctrl.Master.Value(ChangedByEnum.Device) = False
+                    ctrl.PartyMode.SetValue(ChangedByEnum.Device) = False
+                    ctrl.Master.SetValue(ChangedByEnum.Device) = False
                 Case 1
-                    ctrl.PartyMode.Value(ChangedByEnum.Device) = True
-                    ctrl.Master.Value(ChangedByEnum.Device) = False
+                    ctrl.PartyMode.SetValue(ChangedByEnum.Device) = True
+                    ctrl.Master.SetValue(ChangedByEnum.Device) = False
                 Case 2
-                    ctrl.PartyMode.Value(ChangedByEnum.Device) = True
-                    ctrl.Master.Value(ChangedByEnum.Device) = True
+                    ctrl.PartyMode.SetValue(ChangedByEnum.Device) = True
+                    ctrl.Master.SetValue(ChangedByEnum.Device) = True
             End Select
 
 
             Globals.Log("Russound Message: Set Party Mode in zone" & zone & " to " & ctrl.PartyMode.Value)
 
             If Message(30) = 0 Then
-                ctrl.DND.Value(ChangedByEnum.Device) = False
+                ctrl.DND.SetValue(ChangedByEnum.Device) = False
             Else
-                ctrl.DND.Value(ChangedByEnum.Device) = True
+                ctrl.DND.SetValue(ChangedByEnum.Device) = True
             End If
             Globals.Log("Russound Message: Set Do Not Disturb in zone" & zone & " to " & ctrl.DND.Value)
 
@@ -224,10 +240,10 @@ Namespace AVMatrixSwitch
             Next
             Globals.Log(String.Format("Russound Message: Direct Tuner Message from source{0} MessageType:{1} Message:{2}", sourceid, System.Enum.GetName(bMode.GetType(), bMode), msg))
 
-            ' Only radio, IP radio and tuner sources raise TunerDisplayEvent. Messages for
-            ' other source types are only logged.
+            ' Only tuner sources raise TunerDisplayEvent. Messages for other source types are
+            ' only logged.
             If Sources(sourceid) IsNot Nothing Then
-                If Sources(sourceid).SourceType.Value = AVSourceType.Radio Or Sources(sourceid).SourceType.Value = AVSourceType.IpRadio Or Sources(sourceid).SourceType.Value = AVSourceType.Tuner Then
+                If AVSource.IsTunerDevice(Sources(sourceid).SourceType.Value) Then
                     RaiseEvent TunerDisplayEvent(Sources(sourceid), New TunerNotificationEvent(sourceid, RNET_SOURCE_BROADCAST, msg, bMode, flash))
                 End If
             End If
@@ -267,7 +283,7 @@ Namespace AVMatrixSwitch
             Globals.Log(String.Format("Russound Message: Broadcast Tuner Message from source{0} MessageType:{1} Message:{2}", SourceID, System.Enum.GetName(bMode.GetType(), bMode), msg))
 
             If Sources(SourceID) IsNot Nothing Then
-                If Sources(SourceID).SourceType.Value = AVSourceType.Radio Or Sources(SourceID).SourceType.Value = AVSourceType.IpRadio Or Sources(SourceID).SourceType.Value = AVSourceType.Tuner Then
+                If AVSource.IsTunerDevice(Sources(SourceID).SourceType.Value) Then
                     RaiseEvent TunerDisplayEvent(Sources(SourceID), New TunerNotificationEvent(SourceID, Message(20) And &H30, msg, bMode, flash))
                 End If
             End If
@@ -404,7 +420,7 @@ Namespace AVMatrixSwitch
 
 #Region "Overrides"
         Public Sub EnqueueMessage(ByVal elem As QueueElement)
-            If Me.ManufacturerModel.Value = MatrixTypes.Russound_CAV_66 Or Me.ManufacturerModel.Value = MatrixTypes.Russound_CAA_66 Then
+            If Me.ManufacturerModel.Value = MatrixTypes.Russound_CAV_6_6 Or Me.ManufacturerModel.Value = MatrixTypes.Russound_CAA66 Then
                 ' Byte 7 is the message type, and 1 is RNET_RequestData. On these models every
                 ' request is forced to wait up to 2500 ms for an ACK, because the reply itself
                 ' serves as the acknowledgement.

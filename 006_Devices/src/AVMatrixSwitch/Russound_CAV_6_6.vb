@@ -8,6 +8,19 @@ Namespace AVMatrixSwitch
         Inherits AVMatrixSwitchBase
 
         ''' <summary>
+        ''' A CAV 6.6 with its default controller, zone and source counts.
+        ''' </summary>
+        Public Sub New(ByVal parent As BaseObject)
+            Me.New(parent, "CAV66 Matrix", "CAV66")
+            Me.ManufacturerModel(ChangedByEnum.Device) = MatrixTypes.Russound_CAV_6_6
+
+            Me.NumberOfSources(ChangedByEnum.Device) = DefaultNumberOfSources
+            Me.ZonesPerController = DefaultNumberOfZonesPerController
+            Me.NumberOfZones(ChangedByEnum.Device) = DefaultNumberOfControllers * DefaultNumberOfZonesPerController
+            Me.NumberOfControllers(ChangedByEnum.Device) = DefaultNumberOfControllers
+        End Sub
+
+        ''' <summary>
         ''' Builds every message template, the two string tables and the key-code map, then calls
         ''' CommonNew() last. Each template is a two-column Byte array with one row per message
         ''' byte. The first column is a byte value. The second column only ever holds &amp;HFF,

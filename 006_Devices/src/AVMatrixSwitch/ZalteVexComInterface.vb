@@ -22,6 +22,23 @@ Namespace AVMatrixSwitch
         Zones7_12 = 16  'a value of 16 indicates zones 7-12 enabled
     End Enum
 
+    ''' <summary>
+    ''' What the trigger input does: nothing, mute the page/mute zone group, or page it.
+    ''' </summary>
+    Public Enum ExtPageMuteEnableEnum
+        Disable
+        EnableMute
+        EnablePage
+    End Enum
+
+    ''' <summary>
+    ''' Which level of the trigger input turns the page or mute on.
+    ''' </summary>
+    Public Enum ExtPageMuteTriggerEnum
+        WhenTriggerInHighEnable
+        WhenTriggerInLowEnable
+    End Enum
+
     Public Enum LanraLorTriggerEnum
         LowToHigh
         HighToLow

@@ -97,9 +97,9 @@ Namespace BaseObjects
                     Select Case prop.PropertyType
                         ' Only these scalar types and KeyValueList are written, and only when
                         ' Persist is set; other property types are skipped.
-                        Case PropertyTypesEnum.Boolean, PropertyTypesEnum.Date, PropertyTypesEnum.GUID, PropertyTypesEnum.Integer, PropertyTypesEnum.String
+                        Case PropertyTypesEnum.TypeBoolean, PropertyTypesEnum.TypeDate, PropertyTypesEnum.TypeGUID, PropertyTypesEnum.TypeInteger, PropertyTypesEnum.TypeString
                             If prop.Persist Then xmlHelper.AddXmlElement(Doc, ParentNode, prop.Name, prop.ValueAsString)
-                        Case PropertyTypesEnum.KeyValueList ' --> This property outputs the entire Key Value list and shouldn't be a Child of the Property
+                        Case PropertyTypesEnum.TypeKeyValueList ' --> This property outputs the entire Key Value list and shouldn't be a Child of the Property
                             If prop.Persist Then xmlHelper.AddXmlKeyValueList(Doc, ParentNode, prop.Name, CType(prop, PropertyKeyValueList).Value)
                     End Select
                 Next
@@ -123,18 +123,18 @@ Namespace BaseObjects
                     If localName.CompareTo(prop.Name) = 0 Then
                         propfound = True
                         Select Case prop.PropertyType
-                            Case PropertyTypesEnum.Boolean
-                                CType(prop, PropertyBoolean).Value(ChangedByEnum.XML) = CBool(node.InnerText)
-                            Case PropertyTypesEnum.Date
-                                CType(prop, PropertyDate).Value(ChangedByEnum.XML) = CDate(node.InnerText)
-                            Case PropertyTypesEnum.GUID
-                                CType(prop, PropertyGUID).Value(ChangedByEnum.XML) = New Guid(node.InnerText)
-                            Case PropertyTypesEnum.Integer
-                                CType(prop, PropertyInteger).Value(ChangedByEnum.XML) = CInt(node.InnerText)
-                            Case PropertyTypesEnum.String
-                                CType(prop, PropertyString).Value(ChangedByEnum.XML) = node.InnerText
-                            Case PropertyTypesEnum.KeyValueList
-                                CType(prop, PropertyKeyValueList).Value(ChangedByEnum.XML) = xmlHelper.ParseXmlKeyValueList(node)
+                            Case PropertyTypesEnum.TypeBoolean
+                                CType(prop, PropertyBoolean).SetValue(ChangedByEnum.XML) = CBool(node.InnerText)
+                            Case PropertyTypesEnum.TypeDate
+                                CType(prop, PropertyDate).SetValue(ChangedByEnum.XML) = CDate(node.InnerText)
+                            Case PropertyTypesEnum.TypeGUID
+                                CType(prop, PropertyGUID).SetValue(ChangedByEnum.XML) = New Guid(node.InnerText)
+                            Case PropertyTypesEnum.TypeInteger
+                                CType(prop, PropertyInteger).SetValue(ChangedByEnum.XML) = CInt(node.InnerText)
+                            Case PropertyTypesEnum.TypeString
+                                CType(prop, PropertyString).SetValue(ChangedByEnum.XML) = node.InnerText
+                            Case PropertyTypesEnum.TypeKeyValueList
+                                CType(prop, PropertyKeyValueList).SetValue(ChangedByEnum.XML) = xmlHelper.ParseXmlKeyValueList(node)
                         End Select
                         ' The first property with the name wins.
                         Exit For

@@ -259,7 +259,7 @@ Namespace BaseObjects
 
         Private _Date As Date
 
-        Sub New(ByVal Parent As BaseObject, ByVal Name As String, ByVal Value As Date, ByVal ReadWrite As ReadWritePropertyEnum)
+        Sub New(ByVal Parent As BaseObject, ByVal Name As String, ByVal Value As Date, Optional ByVal ReadWrite As ReadWritePropertyEnum = ReadWritePropertyEnum.ReadWriteProperty)
             MyBase.New(Parent, PropertyTypesEnum.TypeDate, "Date", Name, ReadWrite)
             _Date = Value
             UIControlType = ControlTypeEnum.TextBox
@@ -270,7 +270,7 @@ Namespace BaseObjects
         ''' updated and Notify raised only when it differs. Setting the same value keeps the earlier
         ''' changer.
         ''' </summary>
-        WriteOnly Property SetValue(ByVal By As ChangedByEnum) As Date
+        Default WriteOnly Property SetValue(ByVal By As ChangedByEnum) As Date
             Set(ByVal Value As Date)
                 Dim Prev As Date = _Date
                 _Date = Value
@@ -305,7 +305,7 @@ Namespace BaseObjects
 
         Private _Int As Integer
 
-        Sub New(ByVal Parent As BaseObject, ByVal Name As String, ByVal Value As Integer, ByVal ReadWrite As ReadWritePropertyEnum)
+        Sub New(ByVal Parent As BaseObject, ByVal Name As String, ByVal Value As Integer, Optional ByVal ReadWrite As ReadWritePropertyEnum = ReadWritePropertyEnum.ReadWriteProperty)
             MyBase.New(Parent, PropertyTypesEnum.TypeInteger, "Integer", Name, ReadWrite)
             _Int = Value
             UIControlType = ControlTypeEnum.TextBox
@@ -315,7 +315,7 @@ Namespace BaseObjects
         ''' Clamping happens before the change test, so an input that clamps to the current value
         ''' raises nothing. With range 0..10 and current 10, setting 15 stores 10 silently.
         ''' </summary>
-        WriteOnly Property SetValue(ByVal By As ChangedByEnum) As Integer
+        Default WriteOnly Property SetValue(ByVal By As ChangedByEnum) As Integer
             Set(ByVal Value As Integer)
                 Dim Prev As Integer = _Int
                 If HasRange Then
@@ -361,14 +361,14 @@ Namespace BaseObjects
 
         Private _Id As Guid
 
-        Sub New(ByVal Parent As BaseObject, ByVal Name As String, ByVal Value As Guid, ByVal ReadWrite As ReadWritePropertyEnum)
+        Sub New(ByVal Parent As BaseObject, ByVal Name As String, ByVal Value As Guid, Optional ByVal ReadWrite As ReadWritePropertyEnum = ReadWritePropertyEnum.ReadWriteProperty)
             MyBase.New(Parent, PropertyTypesEnum.TypeGUID, "GUID", Name, ReadWrite)
             _Id = Value
             UIControlType = ControlTypeEnum.TextBox
 
         End Sub
 
-        WriteOnly Property SetValue(ByVal By As ChangedByEnum) As Guid
+        Default WriteOnly Property SetValue(ByVal By As ChangedByEnum) As Guid
             Set(ByVal Value As Guid)
                 Dim Prev As Guid = _Id
                 _Id = Value
@@ -403,13 +403,13 @@ Namespace BaseObjects
 
         Private _Bool As Boolean
 
-        Sub New(ByVal Parent As BaseObject, ByVal Name As String, ByVal Value As Boolean, ByVal ReadWrite As ReadWritePropertyEnum)
+        Sub New(ByVal Parent As BaseObject, ByVal Name As String, ByVal Value As Boolean, Optional ByVal ReadWrite As ReadWritePropertyEnum = ReadWritePropertyEnum.ReadWriteProperty)
             MyBase.New(Parent, PropertyTypesEnum.TypeBoolean, "Boolean", Name, ReadWrite)
             _Bool = Value
             UIControlType = ControlTypeEnum.CheckBox
         End Sub
 
-        WriteOnly Property SetValue(ByVal By As ChangedByEnum) As Boolean
+        Default WriteOnly Property SetValue(ByVal By As ChangedByEnum) As Boolean
             Set(ByVal Value As Boolean)
                 Dim Prev As Boolean = _Bool
                 _Bool = Value
@@ -476,13 +476,13 @@ Namespace BaseObjects
 
         Private _Str As String
 
-        Sub New(ByVal Parent As BaseObject, ByVal Name As String, ByVal Value As String, ByVal ReadWrite As ReadWritePropertyEnum)
+        Sub New(ByVal Parent As BaseObject, ByVal Name As String, ByVal Value As String, Optional ByVal ReadWrite As ReadWritePropertyEnum = ReadWritePropertyEnum.ReadWriteProperty)
             MyBase.New(Parent, PropertyTypesEnum.TypeString, "String", Name, ReadWrite)
             _Str = Value
             UIControlType = ControlTypeEnum.TextBox
         End Sub
 
-        WriteOnly Property SetValue(ByVal By As ChangedByEnum) As String
+        Default WriteOnly Property SetValue(ByVal By As ChangedByEnum) As String
             Set(ByVal Value As String)
                 Dim Prev As String
                 Prev = _Str
@@ -523,7 +523,7 @@ Namespace BaseObjects
 
         Private _List As Dictionary(Of String, String)
 
-        Sub New(ByVal Parent As BaseObject, ByVal Name As String, ByVal Value As Dictionary(Of String, String), ByVal ReadWrite As ReadWritePropertyEnum)
+        Sub New(ByVal Parent As BaseObject, ByVal Name As String, ByVal Value As Dictionary(Of String, String), Optional ByVal ReadWrite As ReadWritePropertyEnum = ReadWritePropertyEnum.ReadWriteProperty)
             MyBase.New(Parent, PropertyTypesEnum.TypeKeyValueList, "KeyValueList", Name, ReadWrite)
             _List = Value
         End Sub
@@ -532,7 +532,7 @@ Namespace BaseObjects
         ''' Notify is raised on every set, even with the same dictionary. The reference is stored as
         ''' given, so edits made through it later raise no notification.
         ''' </summary>
-        WriteOnly Property SetValue(ByVal By As ChangedByEnum) As Dictionary(Of String, String)
+        Default WriteOnly Property SetValue(ByVal By As ChangedByEnum) As Dictionary(Of String, String)
             Set(ByVal Value As Dictionary(Of String, String))
                 Dim Prev As Dictionary(Of String, String) = _List
                 _List = Value
@@ -580,7 +580,7 @@ Namespace BaseObjects
         Private _Str As String
         Private _LinkAreas As ArrayList
 
-        Sub New(ByVal Parent As BaseObject, ByVal Name As String, ByVal Value As String, ByVal ReadWrite As ReadWritePropertyEnum)
+        Sub New(ByVal Parent As BaseObject, ByVal Name As String, ByVal Value As String, Optional ByVal ReadWrite As ReadWritePropertyEnum = ReadWritePropertyEnum.ReadWriteProperty)
             ' Reports TypeString but is not a PropertyString, so code that switches on
             ' PropertyType treats it as a string setting.
             MyBase.New(Parent, PropertyTypesEnum.TypeString, "LinkLabel", Name, ReadWrite)
@@ -590,7 +590,7 @@ Namespace BaseObjects
             UIControlType = ControlTypeEnum.LinkLabel
         End Sub
 
-        WriteOnly Property SetValue(ByVal By As ChangedByEnum) As String
+        Default WriteOnly Property SetValue(ByVal By As ChangedByEnum) As String
             Set(ByVal Value As String)
                 Dim Prev As String = _Str
                 _Str = Value

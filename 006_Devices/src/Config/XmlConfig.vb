@@ -114,9 +114,9 @@ Public Module XmlConfig
                         If NodeName = "Settings" Then
                             LoadConfigFromXML(node)
                         Else
-                            ' With no parent object, the ParentID values in the file are used as
-                            ' they stand.
-                            LoadObjectsFromXML(node, Nothing)
+                            ' The root gets a new GUID on every run, so the saved tree is hung
+                            ' under the root whatever root GUID its top ParentID names.
+                            LoadObjectsFromXML(node, RootObj)
 
                             If RootObj.HasChildren = False Then
                                 glbAppSetupRequired = True

@@ -169,7 +169,7 @@ Public Class Player
 
     Sub UpdateStreamMetaData()
 
-        Static av As New MediaItemTrackOrStream(MediaLibrary.WinLibId, MediaItemFlagsEnum.Stream)
+        Static av As New MediaItemTrackOrStream(MediaLibrary.WinLibId, MediaItemFlagsEnum.StreamItem)
 
         currMetaData = CType(BassWMP, BassPlayer).GetMetaDataFromStream
 
@@ -186,13 +186,13 @@ Public Class Player
 
             With currMetaData
                 Select Case .EncodedBy
-                    Case MetaDataEncodedByEnum.SHOUTcast
+                    Case MetaDataEncodedByEnum.icy
                         currMediaItem.Album = .Album
                         currMediaItem.Artists = .Artist
                         currMediaItem.Title = .Title
                         currMediaItem.Genres = .Genre
 
-                    Case MetaDataEncodedByEnum.Unknown
+                    Case MetaDataEncodedByEnum.wma
                         ' PC-MC specific attempt to query what is playing
                         ' at the MusicService (assuming that it is reporting the now
                         ' playing.... (Not luck).  Use the track number (station ID) of
@@ -246,7 +246,7 @@ Public Class Player
     Public Sub SetVolumeAndBalance()
 
         If Not Matrix Is Nothing Then
-            If Matrix.ManufacturerModel.Value = ZalteVex.MatrixManufacturerModelEnum.LanraLorAudioPlayer2 Or Matrix.ManufacturerModel.Value = ZalteVex.MatrixManufacturerModelEnum.LanraLorRadio Then
+            If Matrix.ManufacturerModel.Value = AVMatrixSwitch.MatrixTypes.MultiSource_MediaPlayer Then
                 If Not currWMP Is Nothing Then
                     currWMP.Balance = _Source.SrcBalance.Value
                     currWMP.Volume = _Source.SrcVolume.Value
@@ -388,7 +388,7 @@ Public Class Player
     Public ReadOnly Property Track() As String
         Get
             If Not (currMediaItem Is Nothing) Then
-                If currMediaItem.Type <> Remote.MediaItemTypeEnum.Stream Then
+                If currMediaItem.Type <> Remote.MediaItemTypeEnum.iNetRadio Then
                     Return CType(currMediaItem, WMPInterface.MediaItemTrack).Track
                 End If
             End If
@@ -419,7 +419,7 @@ Public Class Player
     Public ReadOnly Property Released() As String
         Get
             If Not (currMediaItem Is Nothing) Then
-                If currMediaItem.Type <> Remote.MediaItemTypeEnum.Stream Then
+                If currMediaItem.Type <> Remote.MediaItemTypeEnum.iNetRadio Then
                     Return CType(currMediaItem, WMPInterface.MediaItemTrack).Released
                 End If
             End If
@@ -433,7 +433,7 @@ Public Class Player
 
 
             If Not (currMediaItem Is Nothing) Then
-                If (currMediaItem.Type <> Remote.MediaItemTypeEnum.Stream) Then
+                If (currMediaItem.Type <> Remote.MediaItemTypeEnum.iNetRadio) Then
                     Return WMPInterface.MediaLibrary.Artwork.Cache.GetArtworkFromCache(currMediaItem.Artwork)
                 Else
                     If currPict.Count > 0 Then
@@ -476,7 +476,7 @@ Public Class Player
     Public ReadOnly Property StationDescription() As String
         Get
             If Not (currMediaItem Is Nothing) Then
-                If currMediaItem.Type = Remote.MediaItemTypeEnum.Stream Then
+                If currMediaItem.Type = Remote.MediaItemTypeEnum.iNetRadio Then
                     Return CType(currMediaItem, MusicServiceStreamItem).Description
                 End If
             End If
@@ -497,7 +497,7 @@ Public Class Player
     Public ReadOnly Property IsStreamURL() As Boolean
         Get
             If Not (currMediaItem Is Nothing) Then
-                If currMediaItem.Type = Remote.MediaItemTypeEnum.Stream Then
+                If currMediaItem.Type = Remote.MediaItemTypeEnum.iNetRadio Then
                     Return True
                 End If
             End If
@@ -659,7 +659,7 @@ Public Class Player
             Dim MList As List(Of Remote.MediaLibrarySelection)
             MList = LoadMusicSelections()
             If (Not MList Is Nothing) Then
-                AddToNowPlayingList(MList, Remote.AddToQueueEnum.NewQueue, False)
+                AddToNowPlayingList(MList, Remote.AddToQueueEnum.ReplaceAndPlayNow, False)
             End If
             _Matrix.AutoResumeOnStartup(_Source.SourceID.Value)
         Catch ex As Exception
@@ -701,7 +701,7 @@ Public Class Player
     End Sub
 
     Public Sub PauseMusic()
-        If (Me.Type <> Remote.MediaItemTypeEnum.Stream) Then
+        If (Me.Type <> Remote.MediaItemTypeEnum.iNetRadio) Then
             PlayerControl(PlayerActions.PauseMusic)
         End If
     End Sub
@@ -841,7 +841,7 @@ Public Class Player
                             If Not (currMediaItem Is Nothing) Then
                                 CachedLocation = False
                                 tempFileLocation = Nothing
-                                If (currMediaItem.Type = Remote.MediaItemTypeEnum.TrackITunes) Then
+                                If (currMediaItem.Type = Remote.MediaItemTypeEnum.iTunes) Then
                                     Dim aLibrary As Devices.WMPInterface.iPodMediaLibrary
                                     aLibrary = MediaLibrary.GetMediaLibraryByID(currMediaItem.MediaLibraryID)
                                     If aLibrary.IsIPhoneOrITouch Then
@@ -1001,7 +1001,7 @@ Public Class Player
 
             Dim MediaLibraryObj As MediaLibraryDefinition = MediaLibrary.GetMediaLibraryDefinitionByID(NP.GetNowPlayingItemMediaLibraryID(li))
             If Not (MediaLibraryObj Is Nothing) Then
-                If ((MediaLibraryObj.PlayerSettings And Devices.WMPInterface.MediaLibraryDefinition.MediaLibraryPlayerSettingsFlags.RepeatSong) = Devices.WMPInterface.MediaLibraryDefinition.MediaLibraryPlayerSettingsFlags.RepeatSong) Then
+                If ((MediaLibraryObj.PlayerSettings And Remote.MusicServices.PlayerSettingsEnum.IsContinuousStream) = Remote.MusicServices.PlayerSettingsEnum.IsContinuousStream) Then
                     RetVal = LastSongID
                 Else
                     If Forward Then
@@ -1100,7 +1100,7 @@ Public Class Player
                         _LastDisplayTrackInfoState = Devices.AVMatrixSwitch.PlayerStateEnum.Playing
                     Else
                         If Not (currMediaItem Is Nothing) Then
-                            If currMediaItem.Type <> Remote.MediaItemTypeEnum.Stream Then
+                            If currMediaItem.Type <> Remote.MediaItemTypeEnum.iNetRadio Then
                                 currWMP.Pause()
                                 CurrentPlayerMode = PlayerMode.Paused
                                 _LastDisplayTrackInfoState = Devices.AVMatrixSwitch.PlayerStateEnum.Paused
@@ -1153,7 +1153,7 @@ Public Class Player
             Case PlayerMode.Stopped
                 Return Remote.NowPlayingStatusEnum.Stopped
             Case PlayerMode.WaitingToRetry
-                Return Remote.NowPlayingStatusEnum.WaitingToRetry
+                Return Remote.NowPlayingStatusEnum.Retrying
             Case PlayerMode.Buffering
                 Return Remote.NowPlayingStatusEnum.Buffering
             Case Else
@@ -1194,20 +1194,20 @@ Public Class Player
             If Not (SelectionList Is Nothing) AndAlso (SelectionList.Count > 0) Then
 
                 If Not (currMediaItem Is Nothing) Then
-                    If Not ((currMediaItem.Flags And Devices.WMPInterface.MediaItemFlagsEnum.CanAppendToNowPlaying) = Devices.WMPInterface.MediaItemFlagsEnum.CanAppendToNowPlaying) Then
-                        AddToQueue = Remote.AddToQueueEnum.NewQueue
+                    If Not ((currMediaItem.Flags And Devices.WMPInterface.MediaItemFlagsEnum.AllowAddToQueue) = Devices.WMPInterface.MediaItemFlagsEnum.AllowAddToQueue) Then
+                        AddToQueue = Remote.AddToQueueEnum.ReplaceAndPlayNow
                     End If
                 ElseIf (NP.GetNowPlayingListCount = 1) Then
-                    If Not ((NP.GetNowPlayingItem(0, False).Flags And Devices.WMPInterface.MediaItemFlagsEnum.CanAppendToNowPlaying) = Devices.WMPInterface.MediaItemFlagsEnum.CanAppendToNowPlaying) Then
-                        AddToQueue = Remote.AddToQueueEnum.NewQueue
+                    If Not ((NP.GetNowPlayingItem(0, False).Flags And Devices.WMPInterface.MediaItemFlagsEnum.AllowAddToQueue) = Devices.WMPInterface.MediaItemFlagsEnum.AllowAddToQueue) Then
+                        AddToQueue = Remote.AddToQueueEnum.ReplaceAndPlayNow
                     End If
                 End If
 
                 Select Case AddToQueue
-                    Case Remote.AddToQueueEnum.PlayNext
+                    Case Remote.AddToQueueEnum.AddAndPlayNow
                         TotalItems = _TotalItems
-                    Case Remote.AddToQueueEnum.PlayLast
-                    Case Remote.AddToQueueEnum.NewQueue
+                    Case Remote.AddToQueueEnum.AddToQueue
+                    Case Remote.AddToQueueEnum.ReplaceAndPlayNow
                         PlayerControl(PlayerActions.StopMusic)
                         NP.ClearNowPlayingList()
                         _MusicSelections.Clear()
@@ -1241,9 +1241,9 @@ Public Class Player
             SelectionList.Add(Selection)
 
             If (AddToList) Then
-                Return AddToNowPlayingList(SelectionList, Remote.AddToQueueEnum.PlayLast, AutoStart)
+                Return AddToNowPlayingList(SelectionList, Remote.AddToQueueEnum.AddToQueue, AutoStart)
             Else
-                Return AddToNowPlayingList(SelectionList, Remote.AddToQueueEnum.NewQueue, AutoStart)
+                Return AddToNowPlayingList(SelectionList, Remote.AddToQueueEnum.ReplaceAndPlayNow, AutoStart)
             End If
 
 
@@ -1270,11 +1270,11 @@ Public Class Player
 
         Try
             Select Case Selection.MediaType
-                Case Remote.MediaItemTypeEnum.TrackWMP, Remote.MediaItemTypeEnum.TrackITunes, Remote.MediaItemTypeEnum.TrackDVD
+                Case Remote.MediaItemTypeEnum.WM, Remote.MediaItemTypeEnum.iTunes, Remote.MediaItemTypeEnum.Other
                     _Source.iNetRadioMode.Value = False
                     'Music or other media
                     Select Case Selection.SelectionType
-                        Case Remote.MediaLibrarySelectionEnum.Artist, Remote.MediaLibrarySelectionEnum.Genre, Remote.MediaLibrarySelectionEnum.Album
+                        Case Remote.MediaLibrarySelectionEnum.ByArtist, Remote.MediaLibrarySelectionEnum.ByGenre, Remote.MediaLibrarySelectionEnum.ByAlbum
                             MySelection = Selection
                             If Not (MySelection.Album Is Nothing) Then
                                 SL.Add(MySelection.Album)
@@ -1286,7 +1286,7 @@ Public Class Player
                             End If
                             For Each S In SL
 
-                                For Each Item In MediaLibrary.GetMediaLibraryByID(MySelection.MediaLibraryID).GetMediaLibraryObjects2(MediaViews.wmTracks, S, Nothing, Nothing, Nothing, 0, 1000000, Nothing)
+                                For Each Item In MediaLibrary.GetMediaLibraryByID(MySelection.MediaLibraryID).GetMediaLibraryObjects2(MediaViews.All, S, Nothing, Nothing, Nothing, 0, 1000000, Nothing)
                                     RetVal.Add(Item)
                                 Next
 
@@ -1300,16 +1300,16 @@ Public Class Player
                             Next
                             For Each S In SL
                                 If MySelection.SelectionType = Remote.MediaLibrarySelectionEnum.ArtistTracks Then
-                                    MList = MediaLibrary.GetMediaLibraryByID(MySelection.MediaLibraryID).GetMediaLibraryObjects2(MediaViews.wmTracks, Nothing, S, Nothing, Nothing, 0, 1000000, Nothing)
+                                    MList = MediaLibrary.GetMediaLibraryByID(MySelection.MediaLibraryID).GetMediaLibraryObjects2(MediaViews.All, Nothing, S, Nothing, Nothing, 0, 1000000, Nothing)
                                 Else
-                                    MList = MediaLibrary.GetMediaLibraryByID(MySelection.MediaLibraryID).GetMediaLibraryObjects2(MediaViews.wmTracks, Nothing, Nothing, S, Nothing, 0, 1000000, Nothing)
+                                    MList = MediaLibrary.GetMediaLibraryByID(MySelection.MediaLibraryID).GetMediaLibraryObjects2(MediaViews.All, Nothing, Nothing, S, Nothing, 0, 1000000, Nothing)
                                 End If
                                 For Each Item In MList
                                     RetVal.Add(Item)
                                 Next
                             Next
 
-                        Case Remote.MediaLibrarySelectionEnum.Tracks, Remote.MediaLibrarySelectionEnum.TrackITunesByID
+                        Case Remote.MediaLibrarySelectionEnum.ByItem, Remote.MediaLibrarySelectionEnum.ByItemDetail
 
                             If Not (Selection.ItemID Is Nothing) Then
                                 MyTrack2 = MediaLibrary.GetMediaLibraryByID(Selection.MediaLibraryID).GetMediaObject(Selection.ItemID)
@@ -1319,8 +1319,8 @@ Public Class Player
 
                             Else
                                 ms2 = Selection
-                                MyTrack = MediaLibrary.GetMediaLibraryByID(ms2.MediaLibraryID).GetMediaLibraryObjects2(MediaViews.wmTracks, ms2.Album, ms2.Artist, ms2.Genre, ms2.Filter, 0, 1000000, Nothing)
-                                If ms2.SelectionType = Remote.MediaLibrarySelectionEnum.TrackITunesByID Then
+                                MyTrack = MediaLibrary.GetMediaLibraryByID(ms2.MediaLibraryID).GetMediaLibraryObjects2(MediaViews.All, ms2.Album, ms2.Artist, ms2.Genre, ms2.Filter, 0, 1000000, Nothing)
+                                If ms2.SelectionType = Remote.MediaLibrarySelectionEnum.ByItemDetail Then
                                     If (MyTrack.Count >= ms2.ItemIndex) Then
                                         RetVal.Add(MyTrack(ms2.ItemIndex))
                                     End If
@@ -1332,7 +1332,7 @@ Public Class Player
                                 End If
                             End If
 
-                        Case Remote.MediaLibrarySelectionEnum.PlaylistItems, Remote.MediaLibrarySelectionEnum.PlaylistITunesByID
+                        Case Remote.MediaLibrarySelectionEnum.ByPlaylist, Remote.MediaLibrarySelectionEnum.ByItemDetailForPlaylist
 
                             MySelection = Selection
 
@@ -1347,7 +1347,7 @@ Public Class Player
                             For Each PlayList In SL
 
                                 PList = MediaLibrary.GetMediaLibraryByID(MySelection.MediaLibraryID).PlaylistCollection.GetByName(PlayList)
-                                If MySelection.SelectionType = Remote.MediaLibrarySelectionEnum.PlaylistITunesByID Then
+                                If MySelection.SelectionType = Remote.MediaLibrarySelectionEnum.ByItemDetailForPlaylist Then
                                     If (PList.Count >= MySelection.ItemIndex) Then
                                         RetVal.Add(PList(MySelection.ItemIndex))
                                     End If
@@ -1360,7 +1360,7 @@ Public Class Player
                             Next
 
                     End Select
-                Case Remote.MediaItemTypeEnum.Stream
+                Case Remote.MediaItemTypeEnum.iNetRadio
 
                     Dim StreamSelection As Remote.MediaLibrarySelection
                     StreamSelection = Selection

@@ -21,6 +21,7 @@ Public Enum PlayerSettingsEnum
     SupportsThumbsUpDown = 131072
     SupportsStarRating = 262144
     SupportsSaveAsPlaylist = 2097152
+    Enabled = 524288                 ' set by 022 MSiPod when a standard iPod docks
 
     ''' <summary>
     ''' Built with +, which equals Or only while every term is a distinct bit; a repeated term would
@@ -60,6 +61,8 @@ Public Enum MusicServiceTypeEnum
     iNetCustom = 5
     LastFm = 6
     MP3tunes = 7
+    MediaLibraryVideoLocal = 8
+    MediaLibraryPictureLocal = 9
 
     All = 1000
 End Enum

@@ -14,6 +14,7 @@ Namespace MusicServices
         Public Shared Property Country() As String = Nothing
         Public Shared Property UserName() As String = Nothing
         Public Shared Property Password() As String = Nothing
+        Private Shared ReadOnly RTBaseURL As String = If(System.Configuration.ConfigurationManager.AppSettings("RadioTimeBaseURL"), "http://opml.radiotime.com/")
         ''' <summary>
         ''' Zip wins over City, and Country is only sent with City. With neither set, the guide's
         ''' local listing is browsed. Any failure returns Nothing rather than an empty list.
@@ -34,15 +35,15 @@ Namespace MusicServices
 
                 Dim listingsDoc As XElement
                 If queryDetails IsNot Nothing Then
-                    listingsDoc = XElement.Load("http://opml.radiotime.com/search.ashx?" & _
+                    listingsDoc = XElement.Load(RTBaseURL & "search.ashx?" & _
                                                 queryDetails & _
                                                 "&filter=off&types=station&partnerId=YOUR_PARTNER_ID")
                 Else
-                    listingsDoc = XElement.Load("http://opml.radiotime.com/browse.ashx?c=local" & _
+                    listingsDoc = XElement.Load(RTBaseURL & "browse.ashx?c=local" & _
                                                 "&filter=off&types=station&partnerId=YOUR_PARTNER_ID")
                 End If
 
-                Dim genresDoc As XElement = XElement.Load("http://opml.radiotime.com/describe.ashx" & _
+                Dim genresDoc As XElement = XElement.Load(RTBaseURL & "describe.ashx" & _
                                                             "?c=genres&partnerId=YOUR_PARTNER_ID")
 
                 ' Add throws on a repeated or missing guide_id. The outer catch then makes the
@@ -62,7 +63,7 @@ Namespace MusicServices
                 ' single query can filter and map them.
                 Dim bgGenres As New XElement("DetailStations")
                 For Each g In genreList
-                    Dim genre As IEnumerable(Of XElement) = XElement.Load("http://opml.radiotime.com/Describe.ashx" &
+                    Dim genre As IEnumerable(Of XElement) = XElement.Load(RTBaseURL & "Describe.ashx" &
                                                                           "?id=" & g.id &
                                                                           "&detail=genre&partnerId=YOUR_PARTNER_ID") _
                                                                           .Descendants("station")

@@ -72,7 +72,7 @@ Public Class RadioDataBase
 #End Region ' Round 2 Section
 
     Private Const LanraLorS3Site = "http://stations.example"
-    Private Const DefaultRadioDBPath = LanraLorS3Site & "/other/radio/radiostations.xml"
+    Private Shared ReadOnly DefaultRadioDBPath As String = If(System.Configuration.ConfigurationManager.AppSettings("RadioStationsURL"), LanraLorS3Site & "/other/radio/radiostations.xml")
 
     Public Shared ReadOnly Property FavoriteStations() As List(Of String)
         Get

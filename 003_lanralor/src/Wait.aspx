@@ -1,0 +1,33 @@
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="Wait" %>
+<!DOCTYPE html>
+<html>
+<head runat="server">
+    <title>LanraLor</title>
+    <link href="Styles/LanraLor.css" rel="stylesheet" type="text/css" />
+    <script type="text/javascript" src="Scripts/LanraLor.js"></script>
+</head>
+<body>
+    <img id="backgroundIMG" runat="server" src="Images/Background.jpg" alt="" class="backgroundIMG" />
+    <img id="vendorWatermarkNFRStamp" runat="server" src="Images/NFRStamp.png" alt="" class="vendorWatermarkNFRStamp" style="display:none" />
+    <img id="vendorWatermark" runat="server" src="Images/Watermark.png" alt="" class="vendorWatermark" />
+    <div id="pageTitle" runat="server" class="pageTitle"></div>
+    <div id="pageSubTitle" runat="server" class="pageSubTitle"></div>
+    <form id="WaitForm" runat="server">
+        <asp:ScriptManager ID="ScriptManager2" runat="server" />
+        <asp:UpdatePanel ID="pageVars" runat="server">
+            <ContentTemplate>
+                <asp:HiddenField ID="HFReturnPage" runat="server" />
+            </ContentTemplate>
+        </asp:UpdatePanel>
+        <div id="progressLbl" runat="server" class="progressLbl"></div>
+        <table id="progressBarTbl" runat="server" class="progressBar">
+            <tr>
+                <td><img id="progressBarLeftImg" runat="server" src="Images/ProgressLeft.gif" alt="" /></td>
+                <td id="progressTD" runat="server"><img id="progressBarCenterImg" runat="server" src="Images/ProgressCenter.gif" alt="" /></td>
+                <td><img id="progressBarRightImg" runat="server" src="Images/ProgressRight.gif" alt="" /></td>
+            </tr>
+        </table>
+    </form>
+    <script type="text/javascript">returnWhenReady(3000);</script>
+</body>
+</html>
