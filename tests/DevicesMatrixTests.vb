@@ -21,6 +21,7 @@ Public Class DevicesConfigurationTests
 
     <Fact>
     Public Sub ASavedDemoMatrixComesBackAfterARestart()
+        Directory.CreateDirectory(Configuration.ConfigurationManager.AppSettings("ApplicationDataPath"))
         Dim demo As New LanraLorDemo(BaseGlobals.RootObj)
         demo.Init()
         demo.Zones(2).DisplayName.Value = "Library"

@@ -527,3 +527,11 @@ Public Enum WakeupScheduleItemFieldsSpeicifiedEnum
     Playlist = 4
     SourceID = 8
 End Enum
+
+''' <summary>
+''' Source types the device drivers' SourceTypeDef does not list; they take the values after it.
+''' </summary>
+Public Enum AVSourceTypes
+    Tivo = 100
+    AppleTV = 101
+End Enum

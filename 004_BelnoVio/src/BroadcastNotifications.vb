@@ -165,7 +165,7 @@ Public Class NotificationManager
                                 eventSet = New XElement("SourceEvent")
                             Case LanraLorCategoryEnum.MetaData
                                 eventSet = New XElement("MetaDataEvent")
-                            Case LanraLorCategoryEnum.Application
+                            Case LanraLorCategoryEnum.AppStatus
                                 eventSet = New XElement("AppEvent")
                             Case LanraLorCategoryEnum.SystemChanged
                                 eventSet = New XElement("SysChangedEvent")
@@ -355,10 +355,10 @@ Public Class RampVolume
                 rv.mzg.Power.Value = False
                 ' The volume is restored to the pre-fade level after power-off, so the next
                 ' power-on does not start at the faded level.
-                rv.mzg.Volume.SetValue = rv.VolumeAtStart
+                rv.mzg.Volume.Value = rv.VolumeAtStart
             Else
                 rv.z.Power.Value = False
-                rv.z.Volume.SetValue = rv.VolumeAtStart
+                rv.z.Volume.Value = rv.VolumeAtStart
             End If
         End If
     End Sub

@@ -191,7 +191,7 @@ Public Class CTPlaylists
                     Dim audiosrc As AVSource_AudioPlayer = DirectCast(src, AVSource_AudioPlayer)
                     For Each selection As MediaLibrarySelection In audiosrc.Player.GetMusicSelections()
                         ' A radio station selection with no StationID is left out of the file.
-                        If selection.MediaType = MediaItemTypeEnum.RadioStation Then
+                        If selection.MediaType = MediaItemTypeEnum.iNetRadio Then
                             If Not selection.StationID Is Nothing Then
                                 writer.WriteStartElement("Selection")
                                 writer.WriteAttributeString("LibID", selection.MediaLibraryID)
@@ -206,7 +206,7 @@ Public Class CTPlaylists
                             ' Songs and tracks are saved by item ID or index; every other
                             ' selection type is saved by its descriptive fields.
                             Select Case selection.SelectionType
-                                Case MediaLibrarySelectionEnum.Song, MediaLibrarySelectionEnum.Track
+                                Case MediaLibrarySelectionEnum.ByItem, MediaLibrarySelectionEnum.ByItemDetail
                                     ' Save ItemID if it's one of these types
                                     isItemType = 1
                                 Case Else
@@ -452,4 +452,13 @@ Public Class CTPlaylists
         Return elem
     End Function
 
+End Class
+
+Public Class CTPlayListInfoComparer
+    Implements IComparer(Of CTPlaylistInfo)
+
+    ' Playlists are listed by name, ignoring case.
+    Public Function Compare(ByVal x As CTPlaylistInfo, ByVal y As CTPlaylistInfo) As Integer Implements IComparer(Of CTPlaylistInfo).Compare
+        Return String.Compare(x.Name, y.Name, True)
+    End Function
 End Class

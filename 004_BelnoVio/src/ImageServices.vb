@@ -96,7 +96,7 @@ Public Class ImageServices
             g.FillRectangle(Brushes.White, 0, 0, Width, Height)
 
             Select Case TransformMode
-                Case ImageModeEnum.ScaleToFitSmall
+                Case ImageModeEnum.AspectFill
 
                     ' Scales by the smaller ratio, so the image covers the whole canvas and the
                     ' overflow is cut off evenly on both sides. For a 400x200 source into 100x100:
@@ -115,7 +115,7 @@ Public Class ImageServices
                         g.DrawImage(SourceImg, 0, (Height - newH) / 2, Width, newH)
                     End If
 
-                Case ImageModeEnum.ScaleToFillLarge
+                Case ImageModeEnum.AspectFit
 
                     ' Scales by the larger ratio, so the whole image fits and white bands remain.
                     ' For the same 400x200 into 100x100: newH is 50, drawn at y 25, leaving
@@ -133,7 +133,7 @@ Public Class ImageServices
                         g.DrawImage(SourceImg, (Width - newW) / 2, 0, newW, Height)
                     End If
 
-                Case ImageModeEnum.ScaleProportionallyMinimum
+                Case ImageModeEnum.MinAspectFit
 
                     ' The canvas is replaced by one sized to the scaled image, so the result is
                     ' not Width x Height: one side matches and the other is larger. A 400x200
@@ -155,29 +155,29 @@ Public Class ImageServices
                         g = Graphics.FromImage(newImg)
                         g.DrawImage(SourceImg, 0, 0, Width, newH)
                     End If
-                Case ImageModeEnum.ScaleNoProportionallyFit
+                Case ImageModeEnum.ScaleToFit
                     ' Stretches to exactly Width x Height, ignoring the aspect ratio.
                     g.DrawImage(SourceImg, 0, 0, Width, Height)
-                Case ImageModeEnum.AnchorMiddleMiddle
+                Case ImageModeEnum.Center
                     ' Anchor modes draw without scaling. A source larger than the canvas gets
                     ' negative offsets and is clipped. CInt rounds half to even: (100 - 75) / 2 =
                     ' 12.5 gives 12, while (100 - 73) / 2 = 13.5 gives 14.
                     g.DrawImageUnscaled(SourceImg, CInt((Width - SourceImg.Width) / 2), CInt((Height - SourceImg.Height) / 2))
-                Case ImageModeEnum.AnchorMiddleLeft
+                Case ImageModeEnum.CenterLeft
                     g.DrawImageUnscaled(SourceImg, 0, CInt((Height - SourceImg.Height) / 2))
-                Case ImageModeEnum.AnchorMiddleRight
+                Case ImageModeEnum.CenterRight
                     g.DrawImageUnscaled(SourceImg, Width - SourceImg.Width, CInt((Height - SourceImg.Height) / 2))
-                Case ImageModeEnum.AnchorBottomMiddle
+                Case ImageModeEnum.BottomCenter
                     g.DrawImageUnscaled(SourceImg, CInt((Width - SourceImg.Width) / 2), Height - SourceImg.Height)
-                Case ImageModeEnum.AnchorBottomLeft
+                Case ImageModeEnum.BottomLeft
                     g.DrawImageUnscaled(SourceImg, 0, Height - SourceImg.Height)
-                Case ImageModeEnum.AnchorBottomRight
+                Case ImageModeEnum.BottomRight
                     g.DrawImageUnscaled(SourceImg, Width - SourceImg.Width, Height - SourceImg.Height)
-                Case ImageModeEnum.AnchorTopMiddle
+                Case ImageModeEnum.TopCenter
                     g.DrawImageUnscaled(SourceImg, CInt((Width - SourceImg.Width) / 2), 0)
-                Case ImageModeEnum.AnchorTopLeft
+                Case ImageModeEnum.TopLeft
                     g.DrawImageUnscaled(SourceImg, 0, 0)
-                Case ImageModeEnum.AnchorTopRight
+                Case ImageModeEnum.TopRight
                     g.DrawImageUnscaled(SourceImg, Width - SourceImg.Width, 0)
             End Select
 

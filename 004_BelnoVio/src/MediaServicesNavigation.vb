@@ -161,29 +161,29 @@ Public Class MediaServicesNavigation
                 ' MediaItemTypeEnum values are combined as bit flags and tested with And against
                 ' each service root below. A source type not listed leaves the mask at 0, so no
                 ' service roots are added for it.
-                Case AVSourceTypeEnum.AudioPlayer
+                Case SourceTypeDef.BarixExstreamer
                     mType = MediaItemTypeEnum.WindowsMedia Or MediaItemTypeEnum.iTunes Or MediaItemTypeEnum.iPod Or MediaItemTypeEnum.globalPlaylists
-                Case AVSourceTypeEnum.AM, AVSourceTypeEnum.FM, AVSourceTypeEnum.AMFM
+                Case SourceTypeDef.RussoundAMFMTuner, SourceTypeDef.NuvoAMFMTuner, SourceTypeDef.XantechAMFMTuner
                     mType = MediaItemTypeEnum.AM Or MediaItemTypeEnum.FM
-                Case AVSourceTypeEnum.XM, AVSourceTypeEnum.XMDirect
+                Case SourceTypeDef.RussoundXMTuner, SourceTypeDef.NuvoXMTuner
                     mType = MediaItemTypeEnum.XM
                 ' A plain Tuner source checks only EnableSirius, while the WhaBang, HD and Multi
                 ' tuners below check XM, Sirius and DAB.
-                Case AVSourceTypeEnum.Tuner
+                Case SourceTypeDef.NuvoAMFM_T2SR
                     mType = MediaItemTypeEnum.AM Or MediaItemTypeEnum.FM
                     ' The tuner-type source cases cast to AVSource_Tuner, so those sources must be
                     ' AVSource_Tuner instances.
                     If CType(Source, AVSource_Tuner).EnableSirius.Value Then
                         mType = mType Or MediaItemTypeEnum.Sirius
                     End If
-                Case AVSourceTypeEnum.Sirius
+                Case SourceTypeDef.RussoundSIRIUSTuner, SourceTypeDef.NuvoSirius_T2SR
                     mType = MediaItemTypeEnum.Sirius
-                Case AVSourceTypeEnum.DAB
+                Case SourceTypeDef.NuvoDABTuner
                     mType = MediaItemTypeEnum.AM Or MediaItemTypeEnum.FM
                     If CType(Source, AVSource_Tuner).EnableDAB.Value Then
                         mType = mType Or MediaItemTypeEnum.DAB
                     End If
-                Case AVSourceTypeEnum.WhaBang, AVSourceTypeEnum.HDTuner, AVSourceTypeEnum.MultiTuner
+                Case SourceTypeDef.Onkyo_T4555, SourceTypeDef.ArcamT32, SourceTypeDef.Cambridge650T
                     mType = MediaItemTypeEnum.AM Or MediaItemTypeEnum.FM
                     If CType(Source, AVSource_Tuner).EnableXM.Value Then
                         mType = mType Or MediaItemTypeEnum.XM
@@ -194,7 +194,7 @@ Public Class MediaServicesNavigation
                     If CType(Source, AVSource_Tuner).EnableDAB.Value Then
                         mType = mType Or MediaItemTypeEnum.DAB
                     End If
-                Case AVSourceTypeEnum.WMP
+                Case SourceTypeDef.WMPDevice
                     ' Unlike AudioPlayer, a WMP source also offers internet radio.
                     mType = MediaItemTypeEnum.WindowsMedia Or MediaItemTypeEnum.iTunes Or MediaItemTypeEnum.iPod Or MediaItemTypeEnum.globalPlaylists Or MediaItemTypeEnum.iNetRadio
             End Select
@@ -252,9 +252,9 @@ Public Class MediaServicesNavigation
                         ' Copies only the identity and permission fields, so the shared service
                         ' root is not exposed. Attributes, refresh and eject flags are not shown
                         ' at source level.
-                        Dim collectionItem As New Remote.MediaCollection
+                        Dim collectionItem As New MediaCollection
                         With collectionItem
-                            Dim old As Remote.MediaCollection = mediaServiceRoot.CollectionItem
+                            Dim old As MediaCollection = mediaServiceRoot.CollectionItem
                             .AllowAddToQueue = old.AllowAddToQueue
                             .AllowSelect = old.AllowSelect
                             .ID = old.ID
@@ -312,7 +312,7 @@ Public Class MediaServicesNavigation
                     NavigateGlobals.Root.ContainedItems.Add(foundItem)
                     NavigateGlobals.LookupNavigationItem.Add(mlDef.LibraryID, foundItem)
                 End If
-            Case MediaLibraryChangeReasonEnum.LibraryUpdated
+            Case MediaLibraryChangeReasonEnum.LibraryChanged
                 ' an existing music library has been updated
                 foundItem = NavigateGlobals.LookupNavigationItem(mlDef.LibraryID)
                 If foundItem IsNot Nothing Then
@@ -356,7 +356,7 @@ Public Class MediaServicesNavigation
     ''' </summary>
     Public Function CreateMediaServiceRootItem(ByVal LibraryID As String, ByVal Name As String, ByVal TypeAttribute As String, ByVal Type As MediaItemTypeEnum, ByVal GroupName As String) As NavigateListItem
         Dim oMediaServiceRoot As New NavigateListItem
-        Dim collectionItem = New Remote.MediaCollection
+        Dim collectionItem = New MediaCollection
         With collectionItem
             .AllowAddToQueue = False
             .AllowSelect = False
@@ -369,7 +369,7 @@ Public Class MediaServicesNavigation
             .ID = LibraryID
             .Name = Name
             .GroupName = GroupName
-            .Attributes = New List(Of Remote.KeyValueElem)
+            .Attributes = New List(Of KeyValueElem)
             .Attributes.Add(CreateKeyValueElem("Type", TypeAttribute))
             .Attributes.Add(CreateKeyValueElem("GroupName", GroupName))
             ' Registering the library here gives it a fixed prefix for encoded media IDs before
@@ -443,14 +443,14 @@ Public Class MediaServicesNavigation
         For i = 0 To Names.Length - 1
             Dim ID As String = Guid.NewGuid.ToString
             Dim mNavItem As New NavigateListItem
-            mNavItem.CollectionItem = New Remote.MediaCollection
+            mNavItem.CollectionItem = New MediaCollection
             With mNavItem.CollectionItem
                 .AllowAddToQueue = AllowAddToQueue
                 .AllowSelect = CanSelect
                 .AllowSortAndIndex = True
                 .ID = ID
                 .Name = Names(i)
-                .Attributes = New List(Of Remote.KeyValueElem)
+                .Attributes = New List(Of KeyValueElem)
                 .Attributes.Add(CreateKeyValueElem("Type", Attributes(i)))
             End With
             With mNavItem
@@ -569,10 +569,10 @@ Public Class MediaServicesNavigation
                     mi.Flags = mi.Flags Or MediaItem2FlagsEnum.AllowAddToQueue
                 End If
                 If .AllowDeleteItems Then
-                    mi.Flags = mi.Flags Or MediaItem2FlagsEnum.AllowDeleteItems
+                    mi.Flags = mi.Flags Or MediaItem2FlagsEnum.AllowDelete
                 End If
                 If .AllowLibraryRefresh Then
-                    mi.Flags = mi.Flags Or MediaItem2FlagsEnum.AllowLibraryRefresh
+                    mi.Flags = mi.Flags Or MediaItem2FlagsEnum.AllowRefresh
                 End If
                 If .AllowSelect Then
                     mi.Flags = mi.Flags Or MediaItem2FlagsEnum.AllowSelect
@@ -584,13 +584,13 @@ Public Class MediaServicesNavigation
                     mi.Flags = mi.Flags Or MediaItem2FlagsEnum.AllowSortAndIndex
                 End If
                 If .GroupedCollection Then
-                    mi.Flags = mi.Flags Or MediaItem2FlagsEnum.IsGrouping
+                    mi.Flags = mi.Flags Or MediaItem2FlagsEnum.GroupedCollection
                 End If
                 If .SelectByImageRecommended = True Then
-                    mi.Flags = mi.Flags Or MediaItem2FlagsEnum.SelectByImageRecommended
+                    mi.Flags = mi.Flags Or MediaItem2FlagsEnum.SelectItemsByImageRecommended
                 End If
                 ' Every converted collection is flagged as a collection, whatever its permissions.
-                mi.Flags = mi.Flags Or MediaItem2FlagsEnum.IsCollection
+                mi.Flags = mi.Flags Or MediaItem2FlagsEnum.MediaCollection
                 mi.Attributes = New List(Of KeyValueElem)
                 ' Written even when the total is the -1 marker for a full page.
                 mi.Attributes.Add(CreateKeyValueElem("TotalItemsAvailable", CStr(.TotalItemsAvailable)))
@@ -602,7 +602,7 @@ Public Class MediaServicesNavigation
                 If .GroupName IsNot Nothing Then
                     mi.Attributes.Add(CreateKeyValueElem("GroupName", .GroupName))
                 ElseIf GroupName IsNot Nothing Then
-                    mi.Flags = mi.Flags Or MediaItem2FlagsEnum.IsGrouping
+                    mi.Flags = mi.Flags Or MediaItem2FlagsEnum.GroupedCollection
                     mi.Attributes.Add(CreateKeyValueElem("GroupName", GroupName))
                 End If
                 If .MediaCollections IsNot Nothing Or .MediaItems IsNot Nothing Then
@@ -651,7 +651,7 @@ Public Class MediaServicesNavigation
                 mItem.Name = .Name
                 mItem.Flags = mi.Flags
                 mItem.DisplayXML = .DisplayXML
-                mItem.Attributes = New List(Of Remote.KeyValueElem)
+                mItem.Attributes = New List(Of KeyValueElem)
                 If .Attributes IsNot Nothing Then
                     For Each kv As KeyValueElem In .Attributes
                         mItem.Attributes.Add(kv)
@@ -977,7 +977,7 @@ Public Class MediaServicesNavigation
                             Dim MatchedTracks As New List(Of MediaItemBase)
                             ' DiscoverLibraryType only returns these types for an ID that
                             ' GetMediaLibraryByID already found, so the library exists here.
-                            Dim searchResults = MediaLibrary.GetMediaLibraryByID(LibID).Search(SearchByAttributeEnum.All, Keywords)
+                            Dim searchResults = MediaLibrary.GetMediaLibraryByID(LibID).Search(SearchByAttributeEnum.SearchAll, Keywords)
                             If searchResults IsNot Nothing Then
                                 Dim MatchedAlbums As MediaCollection = SearchAlbumAndArtistItems(LibID, MediaViewTypeEnum.ViewByAlbum, searchResults.AlbumList)
                                 If MatchedAlbums IsNot Nothing AndAlso MatchedAlbums.MediaCollections.Count > 0 Then
@@ -1126,7 +1126,7 @@ Public Class MediaServicesNavigation
     Public Function SearchMediaCollectionByAttribute2(ByVal CollectionID As String, ByVal StartIndex As Integer, ByVal MaxItems As Integer, ByVal SearchText As String, ByVal SearchAttribute As Integer) As MediaItem2
         Dim coll As MediaCollection
         ' Playlist searches ignore StartIndex and MaxItems.
-        If SearchAttribute = SearchByAttributeEnum.byPlaylist Then
+        If SearchAttribute = SearchByAttributeEnum.SearchPlaylists Then
             coll = SearchForPlaylistItems(CollectionID, SearchText)
         Else
             coll = SearchForMediaServiceCollections(CollectionID, StartIndex, MaxItems, SearchText, CType(SearchAttribute, Devices.WMPInterface.SearchByAttributeEnum), Nothing)
@@ -1190,15 +1190,15 @@ Public Class MediaServicesNavigation
 
                             'set the AddFlag
                             Select Case SearchBy
-                                Case SearchByAttributeEnum.ByAlbum
+                                Case SearchByAttributeEnum.SearchAlbums
                                     If childNode.MediaViewType = MediaViewTypeEnum.ViewByAlbum Then
                                         addItems = True
                                     End If
-                                Case SearchByAttributeEnum.ByArtist
+                                Case SearchByAttributeEnum.SearchArtists
                                     If childNode.MediaViewType = MediaViewTypeEnum.ViewByArtist Then
                                         addItems = True
                                     End If
-                                Case SearchByAttributeEnum.ByGenre
+                                Case SearchByAttributeEnum.SearchGenres
                                     If childNode.MediaViewType = MediaViewTypeEnum.ViewByGenre Then
                                         addItems = True
                                     End If
@@ -1308,12 +1308,12 @@ Public Class MediaServicesNavigation
                 If AddItem Then
                     ' Collections need a lookup entry to become a selection. Items flagged neither
                     ' as collection nor as track-based media, such as stations, are skipped.
-                    If (l.Flags And MediaItem2FlagsEnum.IsCollection) = MediaItem2FlagsEnum.IsCollection Then
+                    If (l.Flags And MediaItem2FlagsEnum.MediaCollection) = MediaItem2FlagsEnum.MediaCollection Then
                         Dim n As NavigateListItem = CType(NavigateGlobals.LookupNavigationItem(l.ID), NavigateListItem)
                         If n IsNot Nothing Then
                             plist.AddRange(CreateSelectionListFromCollection(l.ID, l.Name, n.LibID, n.MediaItemType, n.MediaViewType, Nothing))
                         End If
-                    ElseIf (l.Flags And MediaItem2FlagsEnum.IsTrackBasedMedia) = MediaItem2FlagsEnum.IsTrackBasedMedia Then
+                    ElseIf (l.Flags And MediaItem2FlagsEnum.MediaItemTrack) = MediaItem2FlagsEnum.MediaItemTrack Then
                         Dim s As MediaLibrarySelection = CreateSelectionFromMediaItem(Source, DecodeMediaItemID(l.ID), DecodeLibraryID(l.ID), Nothing)
                         If s IsNot Nothing Then
                             plist.Add(s)
@@ -1346,12 +1346,12 @@ Public Class MediaServicesNavigation
                     If Source.IsMediaPlayerDevice Then
                         Dim plist As New List(Of MediaLibrarySelection)
                         For Each l As MediaItem2 In m.MediaItems
-                            If (l.Flags And MediaItem2FlagsEnum.IsCollection) = MediaItem2FlagsEnum.IsCollection Then
+                            If (l.Flags And MediaItem2FlagsEnum.MediaCollection) = MediaItem2FlagsEnum.MediaCollection Then
                                 Dim n As NavigateListItem = CType(NavigateGlobals.LookupNavigationItem(l.ID), NavigateListItem)
                                 If n IsNot Nothing Then
                                     plist.AddRange(CreateSelectionListFromCollection(l.ID, l.Name, n.LibID, n.MediaItemType, n.MediaViewType, Nothing))
                                 End If
-                            ElseIf (l.Flags And MediaItem2FlagsEnum.IsTrackBasedMedia) = MediaItem2FlagsEnum.IsTrackBasedMedia Then
+                            ElseIf (l.Flags And MediaItem2FlagsEnum.MediaItemTrack) = MediaItem2FlagsEnum.MediaItemTrack Then
                                 Dim s As MediaLibrarySelection = CreateSelectionFromMediaItem(Source, DecodeMediaItemID(l.ID), DecodeLibraryID(l.ID), Nothing)
                                 If s IsNot Nothing Then
                                     plist.Add(s)
@@ -1498,7 +1498,7 @@ Public Class MediaServicesNavigation
                                 .ItemIndex = -1
                                 .StationID = ItemID
                                 .ItemID = ItemID
-                                .SelectionType = MediaLibrarySelectionEnum.Stream
+                                .SelectionType = MediaLibrarySelectionEnum.ByItem
                             End With
                             mList.Add(ml)
                             NowPlayingInsertPoint = player.Player.AddToNowPlayingList(mList, AddToQueue, True)
@@ -1532,7 +1532,7 @@ Public Class MediaServicesNavigation
                                 .ItemIndex = -1
                                 .StationID = ItemID
                                 .ItemID = ItemID
-                                .SelectionType = MediaLibrarySelectionEnum.Stream
+                                .SelectionType = MediaLibrarySelectionEnum.ByItem
                             End With
                             Return ml
                         End If
@@ -1555,28 +1555,28 @@ Public Class MediaServicesNavigation
             Select Case ViewType
                 Case MediaViewTypeEnum.ViewAlbumsByArtist
                     .Artist = Name
-                    .SelectionType = MediaLibrarySelectionEnum.Artist
+                    .SelectionType = MediaLibrarySelectionEnum.ByArtist
                 Case MediaViewTypeEnum.ViewAlbumsByGenre
                     .Genre = Name
-                    .SelectionType = MediaLibrarySelectionEnum.Genre
+                    .SelectionType = MediaLibrarySelectionEnum.ByGenre
                 Case MediaViewTypeEnum.ViewByAlbum
-                    .SelectionType = MediaLibrarySelectionEnum.AllAlbums
+                    .SelectionType = MediaLibrarySelectionEnum.ByAlbum
                 Case MediaViewTypeEnum.ViewByArtist
-                    .SelectionType = MediaLibrarySelectionEnum.AllArtist
+                    .SelectionType = MediaLibrarySelectionEnum.ArtistTracks
                 Case MediaViewTypeEnum.ViewByGenre
                     .Genre = Name
-                    .SelectionType = MediaLibrarySelectionEnum.AllGenres
+                    .SelectionType = MediaLibrarySelectionEnum.ByAllGenres
                 Case MediaViewTypeEnum.ViewByPlaylist
                     .Playlist = Name
-                    .SelectionType = MediaLibrarySelectionEnum.Playlist
-                Case MediaViewTypeEnum.ViewAllSongs
-                    .SelectionType = MediaLibrarySelectionEnum.AllTracks
+                    .SelectionType = MediaLibrarySelectionEnum.ByPlaylist
+                Case MediaViewTypeEnum.ViewBySong
+                    .SelectionType = MediaLibrarySelectionEnum.ByItem
                 Case MediaViewTypeEnum.ViewMediaItems
                     .Album = Name
-                    .SelectionType = MediaLibrarySelectionEnum.AllTracks
+                    .SelectionType = MediaLibrarySelectionEnum.ByItem
                 Case MediaViewTypeEnum.ViewPlaylistMediaItems
                     .Playlist = Name
-                    .SelectionType = MediaLibrarySelectionEnum.Playlist
+                    .SelectionType = MediaLibrarySelectionEnum.ByPlaylist
                 ' Global playlists expand to their own stored selections; Filter and Name are not
                 ' applied.
                 Case MediaViewTypeEnum.ViewGlobalPlaylistMediaItems
@@ -1594,7 +1594,7 @@ Public Class MediaServicesNavigation
     ''' </summary>
     Private Function FindAudioPlayerSource() As AVSource_AudioPlayer
         For i As Integer = 0 To CurrentMatrix.Matrix.NumberOfSources.Value - 1
-            Dim s As AVSource = CurrentMatrix.Matrix.Sources.Item(i)
+            Dim s As AVSource = CurrentMatrix.Matrix.Sources(i)
             If s.IsMediaPlayerDevice Then
                 Return CType(s, AVSource_AudioPlayer)
             End If
@@ -1711,7 +1711,7 @@ Public Class MediaServicesNavigation
                 ' Only album track lists and playlist contents are built here.
                 Select Case item.MediaViewType
                     Case MediaViewTypeEnum.ViewMediaItems 'album
-                        List = library.GetMediaLibraryObjects(MediaViews.Song, item.CollectionItem.Name, Nothing, Nothing, Nothing)
+                        List = library.GetMediaLibraryObjects(MediaViews.All, item.CollectionItem.Name, Nothing, Nothing, Nothing)
                     Case MediaViewTypeEnum.ViewPlaylistMediaItems
                         List = New ArrayList
                         Dim pl As PlaylistBase = library.PlaylistCollection.GetByName(item.CollectionItem.Name)
@@ -2036,11 +2036,11 @@ Public Class MediaServicesNavigation
             Dim Library As MediaLibraryBase = MediaLibrary.GetMediaLibraryByID(Collection.LibID)
             Select Case Collection.MediaViewType
                 Case MediaViewTypeEnum.ViewAlbumsByGenre
-                    FolderList = Library.GetMediaLibraryObjects(MediaViews.Album, Nothing, Nothing, Collection.CollectionItem.Name, Nothing)
+                    FolderList = Library.GetMediaLibraryObjects(MediaViews.ByAlbum, Nothing, Nothing, Collection.CollectionItem.Name, Nothing)
                 Case MediaViewTypeEnum.ViewAlbumsByArtist
-                    FolderList = Library.GetMediaLibraryObjects(MediaViews.Album, Nothing, Collection.CollectionItem.Name, Nothing, Nothing)
+                    FolderList = Library.GetMediaLibraryObjects(MediaViews.ByAlbum, Nothing, Collection.CollectionItem.Name, Nothing, Nothing)
                 Case MediaViewTypeEnum.ViewByAlbum
-                    FolderList = Library.GetMediaLibraryObjects(MediaViews.Album, Nothing, Nothing, Nothing, Nothing)
+                    FolderList = Library.GetMediaLibraryObjects(MediaViews.ByAlbum, Nothing, Nothing, Nothing, Nothing)
             End Select
 
             ' only add new items, update of exiting folders is taken care of by the event handler
@@ -2106,7 +2106,7 @@ Public Class MediaServicesNavigation
 
             Select Case Collection.MediaViewType
                 Case MediaViewTypeEnum.ViewByArtist
-                    FolderList = Library.GetMediaLibraryObjects(MediaViews.Artist, Nothing, Nothing, Nothing, Nothing)
+                    FolderList = Library.GetMediaLibraryObjects(MediaViews.ByArtist, Nothing, Nothing, Nothing, Nothing)
                     ' iNetMedia is passed as the ContainsFolders argument below, and libItems as
                     ' AllowAddToQueue. Artist and genre children are therefore folders of albums
                     ' that can be queued. Radio category children are station lists that cannot be
@@ -2115,7 +2115,7 @@ Public Class MediaServicesNavigation
                     MediaValue = MediaViewTypeEnum.ViewAlbumsByArtist
                     libItems = True
                 Case MediaViewTypeEnum.ViewByGenre
-                    FolderList = Library.GetMediaLibraryObjects(MediaViews.Genre, Nothing, Nothing, Nothing, Nothing)
+                    FolderList = Library.GetMediaLibraryObjects(MediaViews.ByGenre, Nothing, Nothing, Nothing, Nothing)
                     iNetMedia = True
                     MediaValue = MediaViewTypeEnum.ViewAlbumsByGenre
                     libItems = True
@@ -2390,11 +2390,11 @@ Public Class MediaServicesNavigation
                 End If
                 .CollectionItem.Attributes.Add(CreateKeyValueElem("Type", "LanraLorPlaylist"))
                 Select Case ctp.RepeatMode
-                    Case CTRepeatModeEnum.crmOff
+                    Case RepeatModeEnum.RepeatOff
                         .CollectionItem.Attributes.Add(CreateKeyValueElem("RepeatMode", "Off"))
-                    Case CTRepeatModeEnum.crmOn
+                    Case RepeatModeEnum.RepeatOn
                         .CollectionItem.Attributes.Add(CreateKeyValueElem("RepeatMode", "On"))
-                    Case CTRepeatModeEnum.crmOnceOnly
+                    Case RepeatModeEnum.RepeatOnceOnly
                         .CollectionItem.Attributes.Add(CreateKeyValueElem("RepeateMode", "OnceOnly"))
                 End Select
                 If ctp.ShuffleMode Then
@@ -2555,7 +2555,7 @@ Public Class MediaServicesNavigation
                     ' The item kind sits in the low four bits of Flags; kinds other than these
                     ' three are skipped.
                     Select Case (MSItem.Flags And 15)
-                        Case MediaItem2FlagsEnum.IsCollection
+                        Case MediaItem2FlagsEnum.MediaCollection
                             ' One grouped child collection or stream is enough to mark the whole
                             ' parent as grouping.
                             If Not (CType(MSItem, MusicServiceCollectionItem).GroupName Is Nothing) Then
@@ -2573,7 +2573,7 @@ Public Class MediaServicesNavigation
                 Next
             End If
             If itemIsGroupedCollection Then
-                .Flags = .Flags Or MediaItem2FlagsEnum.IsGrouping
+                .Flags = .Flags Or MediaItem2FlagsEnum.GroupedCollection
             End If
         End With
         Return m
@@ -2880,7 +2880,7 @@ Public Class MediaServicesNavigation
     ''' </summary>
     Public Function AddCollectionItemToNavigationList(ByVal ItemID As String, ByVal LibID As String, ByVal Name As String, ByVal Type As MediaItemTypeEnum, ByVal View As MediaViewTypeEnum, ByVal AllowAddToQueue As Boolean, ByVal CanSelect As Boolean, ByVal CanSortAndIndex As Boolean) As NavigateListItem
         Dim mChild As New NavigateListItem
-        Dim collectionItem = New Remote.MediaCollection
+        Dim collectionItem = New MediaCollection
 
         ' A Nothing ID gets a fresh GUID, so every such call creates a separate entry.
         If ItemID Is Nothing Then
@@ -2890,7 +2890,7 @@ Public Class MediaServicesNavigation
         With mChild
             .ID = ItemID
             .LibID = LibID
-            .CollectionItem = CType(collectionItem, Remote.MediaCollection)
+            .CollectionItem = CType(collectionItem, MediaCollection)
             .MediaItemType = Type
             .MediaViewType = View
         End With

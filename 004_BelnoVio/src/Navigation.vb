@@ -26,8 +26,8 @@ Public Class NavigateListItem
     Public ParentItem As NavigateListItem
     Public ContainedItems As List(Of NavigateListItem)
 
-    Public MediaItemType As Globals.MediaItemTypeEnum
-    Public MediaViewType As Globals.MediaViewTypeEnum
+    Public MediaItemType As MediaItemTypeEnum
+    Public MediaViewType As MediaViewTypeEnum
     Public IsStatic As Boolean
     Public ContainsFolders As Boolean
 

@@ -24,7 +24,7 @@ Public Class SystemEvents
     Private Sub AppStatusNotificationHandler(ByVal AppInitialized As Boolean, ByVal TaskCompleted As Boolean, ByVal TaskProgress As Integer, ByVal TaskName As String)
         ' ID 0 is used because app status is not tied to a zone or source. TaskProgress goes out
         ' as text, so 45 becomes "45".
-        Dim evt As New CTNotificationEvent(0, LanraLorServiceGlobals.LanraLorCategoryEnum.AppStatus)
+        Dim evt As New CTNotificationEvent(0, LanraLorCategoryEnum.AppStatus)
         evt.Add("AppInitialized", AppInitialized)
         evt.Add("TaskCompleted", TaskCompleted)
         evt.Add("TaskProgress", CStr(TaskProgress))
@@ -33,15 +33,15 @@ Public Class SystemEvents
     End Sub
 
     Private Sub SystemChangedEventHandler(ByVal device As Devices.AVMatrixSwitch.AVMatrixSwitchBase, ByVal e As Remote.ConfigurationEventArgs)
-        Dim evt As New CTNotificationEvent(0, LanraLorServiceGlobals.LanraLorCategoryEnum.SystemChanged)
+        Dim evt As New CTNotificationEvent(0, LanraLorCategoryEnum.SystemChanged)
         Select Case e.ConfigurationChange
-            Case Remote.ConfigurationChangeEnum.Cleared, Remote.ConfigurationChangeEnum.Reset
+            Case Remote.ConfigurationChangeEnum.ConfigurationSettings
                 evt.Add("ReloadAppInfo", True)
-            Case Remote.ConfigurationChangeEnum.SystemChanged
+            Case Remote.ConfigurationChangeEnum.ControllerSettings
                 evt.Add("ReloadSysInfo", True)
-            Case Remote.ConfigurationChangeEnum.SourceChanged
+            Case Remote.ConfigurationChangeEnum.SourceSettings
                 evt.Add("ReloadSourceInfo", True)
-            Case Remote.ConfigurationChangeEnum.ZoneChanged
+            Case Remote.ConfigurationChangeEnum.ZoneSettings
                 evt.Add("ReloadZoneInfo", True)
         End Select
         ' Unlike the other handlers, this raises even when the change kind matched no case, so a
@@ -60,19 +60,15 @@ Public Class SystemEvents
         If svc.GetApplicationInfo.AppInitialized Then
             ' Progress ticks go out under the Source category, and every other player state goes
             ' out under MetaData.
-            If e.StatusChanged <> Devices.MediaPlayer.MediaPlayerStateChangeEnum.ProgressChange Then
-                evt = New CTNotificationEvent(sender.SourceID.Value, LanraLorServiceGlobals.LanraLorCategoryEnum.MetaData)
+            If e.StatusChanged <> Devices.MediaPlayer.MediaPlayerStateChangeEnum.SongPositionChange Then
+                evt = New CTNotificationEvent(sender.SourceID.Value, LanraLorCategoryEnum.MetaData)
             Else
-                evt = New CTNotificationEvent(sender.SourceID.Value, LanraLorServiceGlobals.LanraLorCategoryEnum.Source)
+                evt = New CTNotificationEvent(sender.SourceID.Value, LanraLorCategoryEnum.Source)
             End If
             ' States not listed below add nothing, so the count check later drops them.
             Select Case e.StatusChanged
-                Case Devices.MediaPlayer.MediaPlayerStateChangeEnum.Play, _
-                    Devices.MediaPlayer.MediaPlayerStateChangeEnum.Stop, _
-                    Devices.MediaPlayer.MediaPlayerStateChangeEnum.Pause, _
-                    Devices.MediaPlayer.MediaPlayerStateChangeEnum.Next, _
-                    Devices.MediaPlayer.MediaPlayerStateChangeEnum.Previous, _
-                    Devices.MediaPlayer.MediaPlayerStateChangeEnum.ChangeSong
+                Case Devices.MediaPlayer.MediaPlayerStateChangeEnum.PlayingStatusChange, _
+                    Devices.MediaPlayer.MediaPlayerStateChangeEnum.MetaDataChange
 
                     ' The now-playing item is rebuilt in full, so one Play or Next event carries
                     ' the whole player and queue state.
@@ -112,7 +108,7 @@ Public Class SystemEvents
                             Next
                         End With
                     End If
-                Case Devices.MediaPlayer.MediaPlayerStateChangeEnum.ProgressChange
+                Case Devices.MediaPlayer.MediaPlayerStateChangeEnum.SongPositionChange
                     evt.Add("Progress", player.Progress)
             End Select
             'Selected events can be used to build a NowPlayingItem on the fly
@@ -125,7 +121,7 @@ Public Class SystemEvents
 
     'Change in AV source properties
     Private Sub SourceChangedEventHandler(ByVal sender As Devices.AVMatrixSwitch.AVSource, ByVal e As Devices.BaseObjects.PropertyChangedEvent)
-        Dim evt As New CTNotificationEvent(sender.SourceID.Value, LanraLorServiceGlobals.LanraLorCategoryEnum.Source)
+        Dim evt As New CTNotificationEvent(sender.SourceID.Value, LanraLorCategoryEnum.Source)
         Dim GetNowPlayItem As Boolean = False
         Select Case e.PropertyName
             Case "Name"
@@ -193,7 +189,7 @@ Public Class SystemEvents
     Public Sub MultiZoneGroupChangedEventHandler(ByVal sender As Devices.AVMatrixSwitch.MultiZoneGroup, ByVal e As Devices.BaseObjects.PropertyChangedEvent)
         ' Group 3 goes out as ID 1003 under the Zone category, so group and zone notifications
         ' stay apart only while zone IDs stay below 1000.
-        Dim evt As New CTNotificationEvent(sender.ZoneGroupID.Value + 1000, LanraLorServiceGlobals.LanraLorCategoryEnum.Zone)   'group id starts with 1000 to differentiate from zone id
+        Dim evt As New CTNotificationEvent(sender.ZoneGroupID.Value + 1000, LanraLorCategoryEnum.Zone)   'group id starts with 1000 to differentiate from zone id
 
         Select Case e.PropertyName
             Case "Power"
@@ -222,7 +218,7 @@ Public Class SystemEvents
 
     'Event called when a zone parameter changes
     Public Sub ZoneChangedEventHandler(ByVal sender As Devices.AVMatrixSwitch.AVZone, ByVal e As Devices.BaseObjects.PropertyChangedEvent)
-        Dim evt As New CTNotificationEvent(sender.ZoneID.Value, LanraLorServiceGlobals.LanraLorCategoryEnum.Zone)
+        Dim evt As New CTNotificationEvent(sender.ZoneID.Value, LanraLorCategoryEnum.Zone)
 
         Select Case e.PropertyName
             Case "Name"

@@ -187,7 +187,7 @@ Partial Public Class SystemSvc
 
         Dim matrix As Devices.AVMatrixSwitch.AVMatrixSwitchBase = CurrentMatrix.Matrix
         If Not (matrix Is Nothing) AndAlso (ZoneID < matrix.NumberOfZones.Value) Then
-            Dim z As AVZone = matrix.Zones.Item(ZoneID)
+            Dim z As AVZone = matrix.Zones(ZoneID)
             ziz = New ZoneInfo
             With ziz
                 .Balance = z.Balance.Value
@@ -215,7 +215,7 @@ Partial Public Class SystemSvc
                 .FixedVolume = z.FixedVolumeLevel.Value
                 .FixedVolumeEnabled = z.EnableFixedVolume.Value
                 If (z.EnableFixedVolume.Value) Then
-                    .VolumeControlType = Devices.AVMatrixSwitch.VolumeControlType.FixedInput
+                    .VolumeControlType = Remote.VolumeControlTypeEnum.NonAdjustable
                 Else
                     .VolumeControlType = z.VolumeControlType.Value
                 End If
@@ -321,7 +321,7 @@ Partial Public Class SystemSvc
             Exit Sub
         End If
 
-        Diagnostics.Debug.WriteLine("SleepEvent Handler: " & Now.ToLongTimeString)
+        System.Diagnostics.Debug.WriteLine("SleepEvent Handler: " & Now.ToLongTimeString)
 
         If (e.ZoneID < ZoneGroupOffset) Then
             z = Zone(e.ZoneID)
@@ -342,7 +342,7 @@ Partial Public Class SystemSvc
         Dim zg As MultiZoneGroup = Nothing
         Dim IsZoneGroup As Boolean = False
 
-        Diagnostics.Debug.WriteLine("WakeupZoneEvent handler: " & Now.ToLongTimeString)
+        System.Diagnostics.Debug.WriteLine("WakeupZoneEvent handler: " & Now.ToLongTimeString)
 
         If (e.ZoneID < ZoneGroupOffset) Then
             'If wake up for a grouped zone then ignore group and handle the wakeup schedule for the zone. All grouped zones should have
@@ -405,7 +405,7 @@ Partial Public Class SystemSvc
                 Dim ldList As List(Of MediaLibrarySelection) = ctPlaylists.PlayLanraLorPlaylist(e.Schedule.PlayListID.Value)
                 'send the loaded music to the zone
 
-                CType(Source(e.Schedule.SourceID.Value), AVSource_AudioPlayer).Player.AddToNowPlayingList(ldList, Remote.AddToQueueEnum.ReplaceQueue, True)
+                CType(Source(e.Schedule.SourceID.Value), AVSource_AudioPlayer).Player.AddToNowPlayingList(ldList, Remote.AddToQueueEnum.ReplaceAndPlayNow, True)
 
             End If
         End If
@@ -471,7 +471,7 @@ Partial Public Class SystemSvc
 
             If (ZoneID < ZoneGroupOffset) Then
                 If ((ZoneID >= 0) And (ZoneID < matrix.NumberOfZones.Value)) Then
-                    sList = matrix.Zones.Item(ZoneID).WakeupSchedule2
+                    sList = matrix.Zones(ZoneID).WakeupSchedule2
                 End If
             Else
                 For Each mzg As MultiZoneGroup In matrix.MultiZoneGroups
@@ -524,8 +524,8 @@ Partial Public Class SystemSvc
             Dim sItemContainer As SchedulerItemContainer2 = Nothing
             If (ZoneID < ZoneGroupOffset) Then
                 If ((ZoneID >= 0) And (ZoneID < matrix.NumberOfZones.Value)) Then
-                    sList = matrix.Zones.Item(ZoneID).WakeupSchedule2
-                    sItemContainer = matrix.Zones.Item(ZoneID).WakeupScheduleContainer2
+                    sList = matrix.Zones(ZoneID).WakeupSchedule2
+                    sItemContainer = matrix.Zones(ZoneID).WakeupScheduleContainer2
                 End If
             Else
                 For Each mzg As MultiZoneGroup In matrix.MultiZoneGroups
@@ -541,7 +541,7 @@ Partial Public Class SystemSvc
                 si.Init()
                 PopulateWakeupScheduleItemToSchedulerItem2(Item, si)
             End If
-            matrix.NotifyConfigChanged(Remote.ConfigurationChangeEnum.ZoneWakeupSchedulerChanged2)
+            matrix.NotifyConfigChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
         End If
 
     End Sub
@@ -553,7 +553,7 @@ Partial Public Class SystemSvc
             Dim sList As List(Of SchedulerItem2) = Nothing
             If (ZoneID < ZoneGroupOffset) Then
                 If ((ZoneID >= 0) And (ZoneID < matrix.NumberOfZones.Value)) Then
-                    sList = matrix.Zones.Item(ZoneID).WakeupSchedule2
+                    sList = matrix.Zones(ZoneID).WakeupSchedule2
                 End If
             Else
                 For Each mzg As MultiZoneGroup In matrix.MultiZoneGroups
@@ -569,7 +569,7 @@ Partial Public Class SystemSvc
                     PopulateWakeupScheduleItemToSchedulerItem2(Item, si)
                 End If
             End If
-            matrix.NotifyConfigChanged(Remote.ConfigurationChangeEnum.ZoneWakeupSchedulerChanged2)
+            matrix.NotifyConfigChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
         End If
 
 
@@ -582,7 +582,7 @@ Partial Public Class SystemSvc
             Dim sList As List(Of SchedulerItem2) = Nothing
             If (ZoneID < ZoneGroupOffset) Then
                 If ((ZoneID >= 0) And (ZoneID < matrix.NumberOfZones.Value)) Then
-                    sList = matrix.Zones.Item(ZoneID).WakeupSchedule2
+                    sList = matrix.Zones(ZoneID).WakeupSchedule2
                 End If
             Else
                 For Each mzg As MultiZoneGroup In matrix.MultiZoneGroups
@@ -598,7 +598,7 @@ Partial Public Class SystemSvc
                     sList.RemoveAt(ItemIndex)
                 End If
             End If
-            matrix.NotifyConfigChanged(Remote.ConfigurationChangeEnum.ZoneWakeupSchedulerChanged2)
+            matrix.NotifyConfigChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
         End If
 
     End Sub
@@ -948,7 +948,7 @@ Partial Public Class SystemSvc
                 Dim z As AVZone = Zone(ZoneID)
                 If Not (z Is Nothing) Then
                     Select Case CurrentMatrix.Matrix.ManufacturerModel.Value
-                        Case AVMatrixSwitch.MatrixTypes.Russound_CAA_66, AVMatrixSwitch.MatrixTypes.Russound_CAA_66SE, AVMatrixSwitch.MatrixTypes.Russound_CAV_66, AVMatrixSwitch.MatrixTypes.Russound_CAV_66SE, AVMatrixSwitch.MatrixTypes.Russound_MCA_C3, AVMatrixSwitch.MatrixTypes.Russound_MCA_88x
+                        Case AVMatrixSwitch.MatrixTypes.Russound_CAA66, AVMatrixSwitch.MatrixTypes.Russound_CAV_6_6, AVMatrixSwitch.MatrixTypes.Russound_CAM_6_6, AVMatrixSwitch.MatrixTypes.Russound_MCA_C5, AVMatrixSwitch.MatrixTypes.Russound_ACA_E5
                             CType(z, Devices.AVMatrixSwitch.Russound_CAV_6_6_Zone).PartyMode.Value = PartyMode
                     End Select
                 End If
@@ -984,20 +984,19 @@ Partial Public Class SystemSvc
                         RaiseEvent VirtualKeypadPress(CurrentMatrix.Matrix, New KeypadEventArgs(ZoneID, CurrentMatrix.Matrix.Zones(ZoneID).Source.Value, CType(KeypadCode, Remote.AVKeypadButtons)))
 
                         Select Case CurrentMatrix.Matrix.ManufacturerModel.Value
-                            Case AVMatrixSwitch.MatrixTypes.Russound_CAA_66, _
-                                    AVMatrixSwitch.MatrixTypes.Russound_CAA_66SE, _
-                                    AVMatrixSwitch.MatrixTypes.Russound_MCA_C3, _
-                                    AVMatrixSwitch.MatrixTypes.Russound_MCA_88x
-
-                                CType(CurrentMatrix.Matrix, Devices.AVMatrixSwitch.Russound_CAA_66).SendKeypadMessage(ZoneID, CType(KeypadCode, Remote.AVKeypadButtons))
-
-                            Case AVMatrixSwitch.MatrixTypes.Russound_CAV_66, _
-                                    AVMatrixSwitch.MatrixTypes.Russound_CAV_66SE
+                            Case AVMatrixSwitch.MatrixTypes.Russound_CAA66, _
+                                    AVMatrixSwitch.MatrixTypes.Russound_MCA_C5, _
+                                    AVMatrixSwitch.MatrixTypes.Russound_ACA_E5
 
                                 CType(CurrentMatrix.Matrix, Devices.AVMatrixSwitch.Russound_CAV_6_6).SendKeypadMessage(ZoneID, CType(KeypadCode, Remote.AVKeypadButtons))
 
-                            Case AVMatrixSwitch.MatrixTypes.NuVo_Essentia, _
-                                    AVMatrixSwitch.MatrixTypes.NuVo_Grand_Concerto
+                            Case AVMatrixSwitch.MatrixTypes.Russound_CAV_6_6, _
+                                    AVMatrixSwitch.MatrixTypes.Russound_CAM_6_6
+
+                                CType(CurrentMatrix.Matrix, Devices.AVMatrixSwitch.Russound_CAV_6_6).SendKeypadMessage(ZoneID, CType(KeypadCode, Remote.AVKeypadButtons))
+
+                            Case AVMatrixSwitch.MatrixTypes.NUVO_Essentia_E6G, _
+                                    AVMatrixSwitch.MatrixTypes.NUVO_Grand_Concerto
 
                                 CType(CurrentMatrix.Matrix, Devices.AVMatrixSwitch.NUVO_Grand_Concerto).SendKeypadMessage(ZoneID, CType(KeypadCode, Remote.AVKeypadButtons))
 
@@ -1057,7 +1056,7 @@ Partial Public Class SystemSvc
                 Dim z As AVZone = Zone(ZoneID)
                 If Not (z Is Nothing) Then
                     Select Case CurrentMatrix.Matrix.ManufacturerModel.Value
-                        Case AVMatrixSwitch.MatrixTypes.LanraLorXL_2, AVMatrixSwitch.MatrixTypes.LanraLorXL_12, AVMatrixSwitch.MatrixTypes.LanraLorXL_CloudTS
+                        Case AVMatrixSwitch.MatrixTypes.LanraLorXLe_Matrix, AVMatrixSwitch.MatrixTypes.LanraLorXLi_Matrix, AVMatrixSwitch.MatrixTypes.LanraLorDemo_Matrix
                             CType(z, Devices.AVMatrixSwitch.LanraLorXL_Zone).EnableZonePageMute.Value = Enable
                     End Select
                 End If
@@ -1083,10 +1082,10 @@ Partial Public Class SystemSvc
                 Dim z As AVZone = Zone(ZoneID)
                 If Not (z Is Nothing) Then
                     Select Case CurrentMatrix.Matrix.ManufacturerModel.Value
-                        Case AVMatrixSwitch.MatrixTypes.LanraLorXL_2, AVMatrixSwitch.MatrixTypes.LanraLorXL_6, AVMatrixSwitch.MatrixTypes.LanraLorXL_CloudTS
+                        Case AVMatrixSwitch.MatrixTypes.LanraLorXLe_Matrix, AVMatrixSwitch.MatrixTypes.LanraLorXLi_Matrix, AVMatrixSwitch.MatrixTypes.LanraLorDemo_Matrix
                             CType(z, Devices.AVMatrixSwitch.LanraLorXL_Zone).PageVolume.Value = PageVolume
 
-                        Case AVMatrixSwitch.MatrixTypes.NuVo_Grand_Concerto, AVMatrixSwitch.MatrixTypes.NuVo_Essentia
+                        Case AVMatrixSwitch.MatrixTypes.NUVO_Grand_Concerto, AVMatrixSwitch.MatrixTypes.NUVO_Essentia_E6G
                             CType(z, Devices.AVMatrixSwitch.NUVO_Grand_Concerto_Zone).PageVolume.Value = PageVolume
 
                     End Select
@@ -1100,13 +1099,13 @@ Partial Public Class SystemSvc
                 Dim z As AVZone = Zone(ZoneID)
                 If Not (z Is Nothing) Then
                     Select Case CurrentMatrix.Matrix.ManufacturerModel.Value
-                        Case AVMatrixSwitch.MatrixTypes.LanraLorXL_2, AVMatrixSwitch.MatrixTypes.LanraLorXL_12, AVMatrixSwitch.MatrixTypes.LanraLorXL_CloudTS
+                        Case AVMatrixSwitch.MatrixTypes.LanraLorXLe_Matrix, AVMatrixSwitch.MatrixTypes.LanraLorXLi_Matrix, AVMatrixSwitch.MatrixTypes.LanraLorDemo_Matrix
                             CType(z, Devices.AVMatrixSwitch.LanraLorXL_Zone).TurnOnVolume.Value = PowerOnVolume
 
-                        Case AVMatrixSwitch.MatrixTypes.NuVo_Grand_Concerto, AVMatrixSwitch.MatrixTypes.NuVo_Essentia
+                        Case AVMatrixSwitch.MatrixTypes.NUVO_Grand_Concerto, AVMatrixSwitch.MatrixTypes.NUVO_Essentia_E6G
                             CType(z, Devices.AVMatrixSwitch.NUVO_Grand_Concerto_Zone).TurnOnVolume.Value = PowerOnVolume
 
-                        Case AVMatrixSwitch.MatrixTypes.Russound_CAA_66, AVMatrixSwitch.MatrixTypes.Russound_CAA_66SE, AVMatrixSwitch.MatrixTypes.Russound_CAV_66, AVMatrixSwitch.MatrixTypes.Russound_CAV_66SE, AVMatrixSwitch.MatrixTypes.Russound_MCA_C3, AVMatrixSwitch.MatrixTypes.Russound_MCA_88x
+                        Case AVMatrixSwitch.MatrixTypes.Russound_CAA66, AVMatrixSwitch.MatrixTypes.Russound_CAV_6_6, AVMatrixSwitch.MatrixTypes.Russound_CAM_6_6, AVMatrixSwitch.MatrixTypes.Russound_MCA_C5, AVMatrixSwitch.MatrixTypes.Russound_ACA_E5
                             CType(z, Devices.AVMatrixSwitch.Russound_CAV_6_6_Zone).TurnOnVolume.Value = PowerOnVolume
                     End Select
                 End If
@@ -1120,10 +1119,10 @@ Partial Public Class SystemSvc
                 Dim z As AVZone = Zone(ZoneID)
                 If Not (z Is Nothing) Then
                     Select Case CurrentMatrix.Matrix.ManufacturerModel.Value
-                        Case AVMatrixSwitch.MatrixTypes.LanraLorXL_2, AVMatrixSwitch.MatrixTypes.LanraLorXL_6, AVMatrixSwitch.MatrixTypes.LanraLorXL_CloudTS
+                        Case AVMatrixSwitch.MatrixTypes.LanraLorXLe_Matrix, AVMatrixSwitch.MatrixTypes.LanraLorXLi_Matrix, AVMatrixSwitch.MatrixTypes.LanraLorDemo_Matrix
                             CType(z, Devices.AVMatrixSwitch.LanraLorXL_Zone).ResetVolumeOnPowerOn.Value = ResetVolumeOnPower
 
-                        Case AVMatrixSwitch.MatrixTypes.NuVo_Grand_Concerto, AVMatrixSwitch.MatrixTypes.NuVo_Essentia
+                        Case AVMatrixSwitch.MatrixTypes.NUVO_Grand_Concerto, AVMatrixSwitch.MatrixTypes.NUVO_Essentia_E6G
                             CType(z, Devices.AVMatrixSwitch.NUVO_Grand_Concerto_Zone).VolumeReset.Value = ResetVolumeOnPower
                     End Select
                 End If
@@ -1162,11 +1161,11 @@ Partial Public Class SystemSvc
                 If Not (z Is Nothing) Then
                     If (AdjustVolumeBy > 0) Then
                         For i As Integer = 1 To AdjustVolumeBy
-                            z.VolumeUp(ChangedByEnum.SystemEvent)
+                            z.VolumeUp.Invoke(ChangedByEnum.Program)
                         Next
                     ElseIf (AdjustVolumeBy < 0) Then
                         For i As Integer = AdjustVolumeBy To -1
-                            z.VolumeDown(ChangedByEnum.SystemEvent)
+                            z.VolumeDown.Invoke(ChangedByEnum.Program)
                         Next
 
                     End If
@@ -1280,7 +1279,7 @@ Partial Public Class SystemSvc
         Dim matrix As AVMatrixSwitchBase = CurrentMatrix.Matrix()
         If (Not matrix Is Nothing) Then
             For i As Integer = 0 To matrix.NumberOfZones.Value - 1
-                Dim z As AVZone = matrix.Zones.Item(i)
+                Dim z As AVZone = matrix.Zones(i)
                 If (z.Power.Value = True) Then
                     Return True
                 End If
@@ -1303,7 +1302,7 @@ Partial Public Class SystemSvc
                     If Not (zg Is Nothing) Then
 
                         For i As Integer = 0 To matrix.NumberOfZones.Value - 1
-                            Dim z As AVZone = matrix.Zones.Item(i)
+                            Dim z As AVZone = matrix.Zones(i)
                             If (z.Power.Value = True) Then
                                 If minvol = -1 Then
                                     minvol = z.Volume.Value
@@ -1423,31 +1422,31 @@ Partial Public Class SystemSvc
         If Not (src Is Nothing) Then
             si = New SourceInfo()
             With src
-                If src.SourceType.Value = AVSourceTypes.None Then
+                If src.SourceType.Value = SourceTypeDef.None Then
                     si.Hidden = True
                 End If
                 si.IsShared = .IsSharedSource
                 si.Name = .DisplayName.Value
                 si.SourceID = .SourceID.Value
                 Select Case (src.SourceType.Value)
-                    Case AVSourceTypes.AM, AVSourceTypes.FM
+                    Case SourceTypeDef.RussoundAMFMTuner, SourceTypeDef.NuvoAMFMTuner, SourceTypeDef.XantechAMFMTuner, SourceTypeDef.NuvoAMFM_T2SR
                         'The tuner devices
-                        si.Type = SourceTypeEnum.iNetMediaTuner
-                        si.MediaTypesSupported = MediaItemTypeEnum.InternetRadio Or MediaItemTypeEnum.FM Or MediaItemTypeEnum.AM
+                        si.Type = SourceCategoryTypeEnum.TunerType
+                        si.MediaTypesSupported = MediaItemTypeEnum.iNetRadio Or MediaItemTypeEnum.FM Or MediaItemTypeEnum.AM
 
-                    Case AVSourceTypes.XMAudioDevice
-                        si.Type = SourceTypeEnum.iNetMediaTuner
-                        si.MediaTypesSupported = MediaItemTypeEnum.InternetRadio Or MediaItemTypeEnum.XM
+                    Case SourceTypeDef.RussoundXMTuner, SourceTypeDef.NuvoXMTuner
+                        si.Type = SourceCategoryTypeEnum.TunerType
+                        si.MediaTypesSupported = MediaItemTypeEnum.iNetRadio Or MediaItemTypeEnum.XM
 
                     Case AVSourceTypes.Tivo
                         'Special case for myHD - treat it as a cable box. Add if any other tuner type sources appear in the future
-                        si.Type = SourceTypeEnum.iNetTuner
+                        si.Type = SourceCategoryTypeEnum.ExternalDeviceType
                     Case AVSourceTypes.AppleTV
-                        si.Type = SourceTypeEnum.GoogleTV
+                        si.Type = SourceCategoryTypeEnum.BrowserControlledDeviceType
 
                     Case Else
                         If (src.IsTunerDevice()) Then
-                            si.Type = SourceTypeEnum.iNetMediaTuner
+                            si.Type = SourceCategoryTypeEnum.TunerType
                             Dim tuner As AVSource_Tuner = CType(src, AVSource_Tuner)
                             si.MediaTypesSupported = tuner.TunerTypesConfigured()
                         End If
@@ -1461,7 +1460,7 @@ Partial Public Class SystemSvc
         If (IsAppReadyAndLicenseValid()) Then
             Dim src As AVSource = Source(SourceID)
             If Not (src Is Nothing) Then
-                src.SourceType.Value = AVSourceTypes.None
+                src.SourceType.Value = SourceTypeDef.None
 
             End If
         End If
@@ -1611,7 +1610,7 @@ Partial Public Class SystemSvc
     Public Function GetVolumeLevels(ByVal ZoneID As Integer) As Integer Implements ISystemSvc.GetVolumeLevels
         Try
             Dim src As AVSource = SourceByZoneID(ZoneID)
-            If (src.SourceType.Value = AVSourceTypes.iNETRadio) Then
+            If (src.SourceType.Value = SourceTypeDef.WMPDevice) Then
                 Return CType(src, AVSource_AudioPlayer).Player.GetVolumeLevels()
             End If
         Catch ex As Exception
@@ -2120,7 +2119,7 @@ Partial Public Class SystemSvc
             If Not (player Is Nothing) Then
                 If (player.NowPlaying.GetNowPlayingListCount() > 0) Then
                     NextIndex = player.GetNowPlayingSongIndex() + 1
-                    If ((NextIndex < player.GetNowPlayingListCount()) Or (player.Repeat <> RepeatModeEnum.None)) Then
+                    If ((NextIndex < player.GetNowPlayingListCount()) Or (player.Repeat <> RepeatModeEnum.RepeatOff)) Then
                         If (NextIndex >= player.GetNowPlayingListCount()) Then
                             NextIndex = 0
                         End If
@@ -2156,7 +2155,7 @@ Partial Public Class SystemSvc
     Public Shared Function IsNextTrackEnabled(ByVal player As Devices.MediaPlayer.Player) As Boolean
         If Not (player Is Nothing) Then
             If (player.NowPlaying.GetNowPlayingListCount() > 0) Then
-                If ((player.Repeat <> RepeatModeEnum.None) Or (player.NowPlayingSongIndex + 1 < player.NowPlaying.GetNowPlayingListCount())) Then
+                If ((player.Repeat <> RepeatModeEnum.RepeatOff) Or (player.NowPlayingSongIndex + 1 < player.NowPlaying.GetNowPlayingListCount())) Then
                     Return True
                 End If
             End If
@@ -2167,7 +2166,7 @@ Partial Public Class SystemSvc
     Public Shared Function IsPrevTrackEnabled(ByVal player As Devices.MediaPlayer.Player) As Boolean
         If Not (player Is Nothing) Then
             If (player.NowPlaying.GetNowPlayingListCount() > 0) Then
-                If ((player.Repeat <> RepeatModeEnum.None) Or (player.NowPlayingSongIndex > 0)) Then
+                If ((player.Repeat <> RepeatModeEnum.RepeatOff) Or (player.NowPlayingSongIndex > 0)) Then
                     Return True
                 End If
             End If
@@ -2389,11 +2388,11 @@ Partial Public Class SystemSvc
 
                         Select Case RepeatMode
                             Case 0
-                                CType(Source, AVSource_AudioPlayer).Player.Repeat = RepeatModeEnum.None
+                                CType(Source, AVSource_AudioPlayer).Player.Repeat = RepeatModeEnum.RepeatOff
                             Case 1
-                                CType(Source, AVSource_AudioPlayer).Player.Repeat = RepeatModeEnum.RepeatAll
+                                CType(Source, AVSource_AudioPlayer).Player.Repeat = RepeatModeEnum.RepeatOn
                             Case 2
-                                CType(Source, AVSource_AudioPlayer).Player.Repeat = RepeatModeEnum.RepeatOne
+                                CType(Source, AVSource_AudioPlayer).Player.Repeat = RepeatModeEnum.RepeatOnceOnly
 
                         End Select
                     End If
@@ -2619,7 +2618,7 @@ Partial Public Class SystemSvc
         If (IsAppReadyAndLicenseValid()) Then
             Try
                 Dim src As AVSource = SourceByZoneID(ZoneID)
-                If (src.SourceType.Value = AVSourceTypes.iNETRadio) Then
+                If (src.SourceType.Value = SourceTypeDef.WMPDevice) Then
                     If (CType(src, AVSource_AudioPlayer).iNetRadioMode.Value = True) Then
                         With CType(src, AVSource_AudioPlayer)
                             If Not (.Player Is Nothing) Then
@@ -2630,7 +2629,7 @@ Partial Public Class SystemSvc
                                         ms.RateTrackOrStreamOrStation(CStr(mItem.ID)) = Rating
 
                                         If (Rating <= 0) Then
-                                            If ((ms.Config.PlayerSettings And PlayerSettingsEnum.RateTrack2State) = PlayerSettingsEnum.RateTrack2State) Then
+                                            If ((ms.Config.PlayerSettings And PlayerSettingsEnum.SupportsThumbsUpDown) = PlayerSettingsEnum.SupportsThumbsUpDown) Then
                                                 Me.NextSong(ZoneID)
                                             End If
                                         End If
@@ -2656,7 +2655,7 @@ Partial Public Class SystemSvc
                             With station
                                 .Category = "Other"
                                 Select Case tuner.StationBand.Value
-                                    Case SourceBandType.AM
+                                    Case Remote.MediaItemTypeEnum.AM
                                         .Description = tuner.StationSetting.Value & " AM"
                                     Case Else
                                         .Description = tuner.StationSetting.Value & " FM"
@@ -3071,14 +3070,14 @@ Partial Public Class SystemSvc
 
             Dim MaxWaitTime As Integer = MaxWaitForImageDownload
             Dim CacheStatus As ArtworkCacheStatus = Devices.WMPInterface.MediaLibrary.Artwork.Cache.AddArtworkFromURLToCache(URL)
-            If (CacheStatus = ArtworkCacheStatus.DownloadInProgress) Then
-                While ((MaxWaitTime > 0) And (CacheStatus = ArtworkCacheStatus.DownloadInProgress))
+            If (CacheStatus = ArtworkCacheStatus.InProcess) Then
+                While ((MaxWaitTime > 0) And (CacheStatus = ArtworkCacheStatus.InProcess))
                     System.Threading.Thread.Sleep(100)
                     MaxWaitTime = MaxWaitTime - 100
                     CacheStatus = Devices.WMPInterface.MediaLibrary.Artwork.Cache.isArtworkInCache(URL)
                 End While
             End If
-            If (CacheStatus = ArtworkCacheStatus.Cached) Then
+            If (CacheStatus = ArtworkCacheStatus.Available) Then
                 Dim ai As ArtworkInfo = Devices.WMPInterface.MediaLibrary.Artwork.Cache.GetArtworkInfoFromCache(URL)
                 If Not (ai Is Nothing) Then
                     Dim retVal As New Artwork
@@ -3196,7 +3195,7 @@ Partial Public Class SystemSvc
 
     Public Function SearchMediaCollection(ByVal CollectionID As String, ByVal StartIndex As Integer, ByVal MaxItems As Integer, ByVal SearchText As String, ByVal SearchType As Integer, ByVal IncludeAttributes As List(Of KeyValueElem)) As MediaCollection Implements ISystemSvc.SearchMediaCollection
         If (IsAppReadyAndLicenseValid()) Then
-            Return Music.SearchForMediaServiceItems(CollectionID, StartIndex, MaxItems, SearchText, SearchTypeEnum.MediaServiceType, SearchByAttributeEnum.DefaultFilter, IncludeAttributes)
+            Return Music.SearchForMediaServiceItems(CollectionID, StartIndex, MaxItems, SearchText, SearchTypeEnum.ByDisc Or SearchTypeEnum.ByRadio, SearchByAttributeEnum.SearchAll, IncludeAttributes)
         End If
         Return Nothing
     End Function

@@ -95,7 +95,8 @@ Public Class BitwiseService
                 DiscoveryInProcess = True
 
                 Dim d As New UdpClient()
-                Dim ep1 As New IPEndPoint(IPAddress.Broadcast, BcxUdpDiscoveryPort)
+                ' The appSetting BitwiseDiscoveryAddress replaces the broadcast address.
+                Dim ep1 As New IPEndPoint(If(System.Configuration.ConfigurationManager.AppSettings("BitwiseDiscoveryAddress") Is Nothing, IPAddress.Broadcast, IPAddress.Parse(System.Configuration.ConfigurationManager.AppSettings("BitwiseDiscoveryAddress"))), BcxUdpDiscoveryPort)
                 d.EnableBroadcast = True
                 ' The byte count uses the string length, which matches because the command is
                 ' ASCII.

@@ -18,7 +18,7 @@ Partial Public Class MainApp
     Private SerRemoteAPIObj As Devices.SerialRemote.SerialAPI
     Private SerRemoteObj As Devices.SerialRemote.CommInterface
     Private CTKeypads As Keypads.LanraLor.ConfigureCTKeypads
-    Private USBDeviceManagerObj As USBDeviceManager
+    Private USBDeviceManagerObj As Devices.USBDeviceManager
     Private MusicServicesManager As MSManager
     Private NuvoNetConfig As NuvoNet.NUVONetConfig
     Private RussKeypad As Russound.RussoundKeypad
@@ -266,7 +266,7 @@ Partial Public Class MainApp
 
             For i As Integer = 0 To 3
                 Source = CType(sources(i), Remote.SourceSettings)
-                Source.Type = Remote.SourceTypeEnum.LanraLor
+                Source.Type = Remote.SourceTypeEnum.WindowsMediaPlayer
                 Source.SoundDevice = GetLanraLorXLSoundDevice()
                 Source.Speakers = CType(i, Remote.SoundDeviceSpeakersEnum)
                 Source.EnableSpeakerSelection = True
@@ -282,9 +282,9 @@ Partial Public Class MainApp
 
                     'Setup Vista Free HP Out Player as Player 5
                     Dim Source5 As Remote.SourceSettings = CType(sources(4), Remote.SourceSettings)
-                    Source5.Type = Remote.SourceTypeEnum.LanraLor
+                    Source5.Type = Remote.SourceTypeEnum.WindowsMediaPlayer
                     Source5.SoundDevice = GetLanraLorXLHPSoundDevice()
-                    Source5.Speakers = Remote.SoundDeviceSpeakersEnum.NotInstalled
+                    Source5.Speakers = Remote.SoundDeviceSpeakersEnum.Speakers_Ignore
                     Source5.EnableSpeakerSelection = False
                     Source5.Name = "Player 5"
                     Source5 = Nothing

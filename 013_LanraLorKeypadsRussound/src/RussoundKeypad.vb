@@ -1,5 +1,5 @@
 Imports System.Text
-Imports LanraLor.Remote
+Imports Remote
 
 Public Enum RNET_PeripheralEventCode
     Pause = 30
@@ -65,9 +65,9 @@ Public Class RussoundKeypad
                 If _svc IsNot Nothing Then
                     Dim info As BelnoVio.NowPlayingMediaItem2 = _svc.GetCurrentSongBySource3(source)
                     If info IsNot Nothing Then
-                        If info.Status = BelnoVio.LanraLorEngine.PlayerEvents.PAUSED Then
+                        If info.Status = Remote.NowPlayingStatusEnum.Paused Then
                             Return "Paused"
-                        ElseIf info.Status = BelnoVio.LanraLorEngine.PlayerEvents.STOPPED Then
+                        ElseIf info.Status = Remote.NowPlayingStatusEnum.Stopped Then
                             Return "Stopped"
                         End If
 
@@ -158,7 +158,7 @@ Public Class RussoundKeypad
                         'Special case for activiting playlist
                         If DisplayedPlaylistID IsNot Nothing And SourceID = DisplayedSourceID Then
                             Dim playlistssvc As New BelnoVio.CTPlaylists
-                            playlistssvc.PlayLanraLorPlaylist2(SourceID, DisplayedPlaylistID, Remote.AddToQueueEnum.REPLACE_QUEUE)
+                            playlistssvc.PlayLanraLorPlaylist2(SourceID, DisplayedPlaylistID, Remote.AddToQueueEnum.ReplaceAndPlayNow)
                             ' Cleared so the next Pause on this source acts as plain play/pause
                             ' again.
                             DisplayedPlaylistID = Nothing
@@ -167,9 +167,9 @@ Public Class RussoundKeypad
                             'Standard case for play/pause
                             Dim info As BelnoVio.NowPlayingMediaItem2 = _svc.GetCurrentSongBySource3(source)
                             If info IsNot Nothing Then
-                                If info.Status = BelnoVio.LanraLorEngine.PlayerEvents.STOPPED Or info.Status = BelnoVio.LanraLorEngine.PlayerEvents.PAUSED Then
+                                If info.Status = Remote.NowPlayingStatusEnum.Stopped Or info.Status = Remote.NowPlayingStatusEnum.Paused Then
                                     _svc.PlaySong(source)
-                                ElseIf (info.Controls And BelnoVio.LanraLorEngine.PlayerControl.PAUSE) = 0 Then
+                                ElseIf (info.Controls And BelnoVio.NowPlayingControlsEnum.CanPause) = 0 Then
                                     _svc.StopSong(source)
                                 Else
                                     _svc.PauseSong(source)

@@ -51,12 +51,12 @@ Public Class SerialAPI
 
     Private Sub MediaPlayerStatusChangedHandler(ByVal sender As AVMatrixSwitch.AVSource, ByVal e As MediaPlayerChangeEventArgs)
         Try
-            ' Only the Playing transition is reported, and only while metadata is enabled. Any
+            ' Only a playing-status change is reported, and only while metadata is enabled. Any
             ' failure is swallowed so it does not reach the player that raised the event.
             If Me.EnableMetaData Then
-                If e.StatusChanged = MediaPlayerStateChangeEnum.Playing Then
+                If e.StatusChanged = MediaPlayerStateChangeEnum.PlayingStatusChange Then
                     Dim nowPlayingItem As NowPlayingMediaItem2 = svc.GetCurrentSongBySource3(sender)
-                    Me.SendNowPlayingInfo(sender.SourceID, nowPlayingItem)
+                    Me.SendNowPlayingInfo(sender.SourceID.Value, nowPlayingItem)
                 End If
             End If
         Catch ex As Exception
@@ -125,7 +125,7 @@ Public Class SerialAPI
 
         Select Case MyPropertyName
             Case "power", "toggle mute", "volume", "input source"
-                Me.GetZoneInfo(sender.ZoneGroupID)
+                Me.GetZoneInfo(sender.ZoneGroupID.Value)
         End Select
     End Sub
 
@@ -140,11 +140,11 @@ Public Class SerialAPI
         ' Property names are compared in lower case, so the event may use any case.
         Select Case MyPropertyName
             Case "power", "toggle mute", "volume", "input source"
-                Me.GetZoneInfo(sender.ZoneID)
+                Me.GetZoneInfo(sender.ZoneID.Value)
             Case "dnd", "master", "lock", "enable party mode"
-                Me.GetExZoneInfo(sender.ZoneID)
+                Me.GetExZoneInfo(sender.ZoneID.Value)
             Case "volumeadjusted"
-                Me.SendVolumeLevelAdjust(sender.ZoneID, e.NewValue)
+                Me.SendVolumeLevelAdjust(sender.ZoneID.Value, e.NewValue)
         End Select
     End Sub
     ''' <summary>
@@ -638,7 +638,7 @@ Public Class SerialAPI
     ''' the list. The caller's list is changed in place and keeps its own zones first.
     ''' </summary>
     Private Sub AddZonesForSources(ByVal ZoneList As List(Of Integer), ByVal SourceID As Integer)
-        For Each zoneinfo As BelnoVio.ZoneInfo In svc.GetAllZoneInfo()
+        For Each zoneinfo As BelnoVio.ZoneInfo In svc.GetAllZonesInfo()
             If zoneinfo.ZoneID < 1000 AndAlso zoneinfo.SourceID = SourceID Then
                 If Not ZoneList.Contains(zoneinfo.ZoneID) Then
                     ZoneList.Add(zoneinfo.ZoneID)
@@ -661,7 +661,7 @@ Public Class SerialAPI
     Private Sub SendNowPlayingInfo(ByVal SourceID As Integer, ByVal npItem As BelnoVio.NowPlayingMediaItem2)
         Try
             Dim NowPlayingLine() As String = {"", "", "", "", "", "", ""}
-            Dim nowPlayingStatus As Remote.NowPlayingStatusEnum = Remote.NowPlayingStatusEnum.NotSpecified
+            Dim nowPlayingStatus As Remote.NowPlayingStatusEnum = Remote.NowPlayingStatusEnum.Stopped
 
             If Not npItem Is Nothing Then
                 nowPlayingStatus = CType(npItem.Status, Remote.NowPlayingStatusEnum)
@@ -732,7 +732,7 @@ Public Class SerialAPI
 
     Private Sub SavePreset(ByVal ZoneIDs As List(Of Integer), ByVal PresetName As String)
         Try
-            Dim AllZoneInfo As List(Of BelnoVio.ZoneInfo) = svc.GetAllZoneInfo
+            Dim AllZoneInfo As List(Of BelnoVio.ZoneInfo) = svc.GetAllZonesInfo
             If Not System.IO.Directory.Exists(Me.GetPresetFolder) Then
                 System.IO.Directory.CreateDirectory(Me.GetPresetFolder)
             End If
@@ -808,7 +808,7 @@ Public Class SerialAPI
 
     Private Function GetIndexByZoneGroupID(ByVal ZoneGroupID As Integer) As Integer
         Dim CurrentIndex As Integer = 0
-        Dim AllZoneInfo As System.Collections.Generic.List(Of BelnoVio.ZoneInfo) = svc.GetAllZoneInfo
+        Dim AllZoneInfo As System.Collections.Generic.List(Of BelnoVio.ZoneInfo) = svc.GetAllZonesInfo
         For Each z As BelnoVio.ZoneInfo In AllZoneInfo
             If z.ZoneID >= 1000 Then
                 If z.ZoneID = ZoneGroupID Then
@@ -822,12 +822,12 @@ Public Class SerialAPI
 
     ''' <summary>
     ''' Counts only entries with ZoneID of 1000 or more, so Index 0 is the first group in
-    ''' GetAllZoneInfo order. Returns -1 when there are fewer groups, and the ZGP parser then adds
+    ''' GetAllZonesInfo order. Returns -1 when there are fewer groups, and the ZGP parser then adds
     ''' nothing.
     ''' </summary>
     Private Function GetGroupZoneIDByIndex(ByVal Index As Integer) As Integer
         Dim CurrentIndex As Integer = 0
-        Dim AllZoneInfo As System.Collections.Generic.List(Of BelnoVio.ZoneInfo) = svc.GetAllZoneInfo
+        Dim AllZoneInfo As System.Collections.Generic.List(Of BelnoVio.ZoneInfo) = svc.GetAllZonesInfo
         For Each z As BelnoVio.ZoneInfo In AllZoneInfo
             If z.ZoneID >= 1000 Then
                 If Index = CurrentIndex Then

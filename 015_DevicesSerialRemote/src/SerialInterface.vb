@@ -1,6 +1,6 @@
 Imports System.Text
 Imports System.IO.Ports
-Imports LanraLor_Common.Remote
+Imports Remote
 Imports System.Threading
 Imports LanraLor
 Imports System.Configuration

@@ -31,11 +31,11 @@ Public Module Keypad
         If Not matrix Is Nothing Then
 
             For k As Integer = 0 To matrix.NumberOfSources.Value - 1
-                If (matrix.Capabilities And MatrixCapabilitiesEnum.DisplayKeypadMenu) = MatrixCapabilitiesEnum.DisplayKeypadMenu Then
+                If (matrix.Capabilities And MatrixCapabilityFlags.Display_Keypad_Message) = MatrixCapabilityFlags.Display_Keypad_Message Then
                     If matrix.Sources(k).IsWMPDevice Or matrix.Sources(k).IsExstreamerDevice Or matrix.Sources(k).IsCatalogedSource Then
                         Dim keypad As New KeypadDisplayDevice(matrix, k)
                         Dim scrollingDisplay As Boolean = False
-                        If (keypad.Matrix.Capabilities And MatrixCapabilitiesEnum.HasDisplayFull) = MatrixCapabilitiesEnum.HasDisplayFull Or (keypad.Matrix.Capabilities And MatrixCapabilitiesEnum.HasDisplayIconsOnly) = MatrixCapabilitiesEnum.HasDisplayIconsOnly Then scrollingDisplay = True
+                        If (keypad.Matrix.Capabilities And MatrixCapabilityFlags.Multi_Line_Display) = MatrixCapabilityFlags.Multi_Line_Display Or (keypad.Matrix.Capabilities And MatrixCapabilityFlags.Keypad_DisplayTrackStatus) = MatrixCapabilityFlags.Keypad_DisplayTrackStatus Then scrollingDisplay = True
                         ' Both timing values are converted from milliseconds to refresh-timer
                         ' ticks. With a 250 ms interval they are 4 and 12 ticks.
                         keypad.ScrollMessage = New ScrollDisplayMessage(scrollingDisplay, "", matrix.KeypadWidth.Value, 2, 2, 1000 / ApplicationGlobals.Globals.glbRefreshKeypadInterval, 3000 / ApplicationGlobals.Globals.glbRefreshKeypadInterval)
@@ -90,7 +90,7 @@ Public Module Keypad
 
             For Each keypad As KeypadDisplayDevice In KeypadDisplayDevices
                 Select Case keypad.Source.SourceType.Value
-                    Case SourceTypeEnum.VideoPlayer, SourceTypeEnum.AudioPlayer
+                    Case SourceTypeDef.WMPDevice, SourceTypeDef.BarixExstreamer
                         '   Check to see if active (music is playing)
                         If Not keypad.MediaServer Is Nothing Then
                             ' Keypads whose source is not currently in use are left untouched.
@@ -149,11 +149,11 @@ Public Module Keypad
                                             UpdateKeypadDisplay(keypad)
 
                                         Else
-                                            ' Only matrices without the DisplayKeypadMessage
-                                            ' capability scroll here. Text is sent only when the
+                                            ' Only matrices without Display_Auto_Scroll (whose
+                                            ' keypads scroll themselves) scroll here. Text is sent only when the
                                             ' scroller reports a change, so unchanged frames are
                                             ' not resent.
-                                            If (keypad.Matrix.Capabilities And MatrixCapabilitiesEnum.DisplayKeypadMessage) = 0 Then
+                                            If (keypad.Matrix.Capabilities And MatrixCapabilityFlags.Display_Auto_Scroll) = 0 Then
                                                 If Not keypad.ScrollMessage Is Nothing Then
                                                     Dim s As String = keypad.ScrollMessage.Next()
                                                     If keypad.ScrollMessage.TextChanged Then
@@ -185,9 +185,9 @@ Public Module Keypad
     ''' </summary>
     Private Sub UpdateKeypadDisplay(ByVal keypad As KeypadDisplayDevice)
         Select Case keypad.Matrix.ManufacturerModel.Value
-            Case MatrixTypes.NUVO_Grand_Concerto, MatrixTypes.AtlonaAT82SP
+            Case MatrixTypes.NUVO_Grand_Concerto
                 DirectCast(keypad.Matrix, NUVO_Grand_Concerto).DisplayKeypadMessageList(keypad.SourceID, keypad.DisplayMessages)
-            Case MatrixTypes.Russound_MCA_C5, MatrixTypes.Russound_MCA_C3
+            Case MatrixTypes.Russound_MCA_C5
                 DirectCast(keypad.Matrix, Russound_CAV_6_6).DisplayKeypadMessageList(keypad.SourceID, keypad.DisplayMessages)
             Case Else
                 ' Asterisks are trimmed from both ends of the line before it is scrolled.
@@ -248,16 +248,16 @@ Public Module Keypad
     Public Function TranslateKey(ByVal matrix As Devices.AVMatrixSwitch.AVMatrixSwitchBase, ByVal sourceID As Integer, ByVal key As Remote.AVKeypadButtons) As Remote.AVKeypadButtons
 
         Select Case matrix.ManufacturerModel.Value
-            Case Devices.AVMatrixSwitch.MatrixTypes.Russound_CAV6_6, Devices.AVMatrixSwitch.MatrixTypes.Russound_CAM6_6
+            Case Devices.AVMatrixSwitch.MatrixTypes.Russound_CAV_6_6, Devices.AVMatrixSwitch.MatrixTypes.Russound_CAM_6_6
                 ' On these Russound keypad types Forward and Back become Menu and Exit, which
                 ' KeypadEventHandler maps to Select and Cancel. Every other key passes through
                 ' unchanged.
                 If DirectCast(matrix, Devices.AVMatrixSwitch.Russound_CAV_6_6).KeypadType.Value = 1 Or DirectCast(matrix, Devices.AVMatrixSwitch.Russound_CAV_6_6).KeypadType.Value = 2 Then
                     Select Case key
-                        Case AVKeypadButtons.Forward
-                            Return AVKeypadButtons.Menu
-                        Case AVKeypadButtons.Back
-                            Return AVKeypadButtons.Exit
+                        Case AVKeypadButtons.KP_Forward
+                            Return AVKeypadButtons.KP_Menu
+                        Case AVKeypadButtons.KP_Rewind
+                            Return AVKeypadButtons.KP_MenuExit
                     End Select
                 End If
         End Select
@@ -272,7 +272,7 @@ Public Module Keypad
 
         Dim mat As AVMatrixSwitchBase = sender
         Select Case mat.Sources(e.Source).SourceType.Value
-            Case Devices.AVMatrixSwitch.SourceTypeEnum.AudioPlayer, Devices.AVMatrixSwitch.SourceTypeEnum.VideoPlayer
+            Case Devices.AVMatrixSwitch.SourceTypeDef.WMPDevice, Devices.AVMatrixSwitch.SourceTypeDef.BarixExstreamer
                 Dim MediaServer As KeypadMenuController = Nothing
                 ' BuildKeypadList adds at most one keypad per source, so the first match is the
                 ' only one.
@@ -288,21 +288,21 @@ Public Module Keypad
 
                     keypadActivated = True
                     Select Case e.Key
-                        Case AVKeypadButtons.Forward
+                        Case AVKeypadButtons.KP_Forward
                             MediaServer.Forward()
-                        Case AVKeypadButtons.Back
+                        Case AVKeypadButtons.KP_Rewind
                             MediaServer.Back()
-                        Case AVKeypadButtons.Enter, AVKeypadButtons.Menu
+                        Case AVKeypadButtons.KP_Enter, AVKeypadButtons.KP_Menu
                             MediaServer.Select()
-                        Case AVKeypadButtons.Cancel, AVKeypadButtons.Exit
+                        Case AVKeypadButtons.KP_MenuExit
                             MediaServer.Cancel()
-                        Case AVKeypadButtons.Previous, AVKeypadButtons.Left
+                        Case AVKeypadButtons.KP_Previous, AVKeypadButtons.KP_MenuLeft
                             MediaServer.Previous()
-                        Case AVKeypadButtons.Next, AVKeypadButtons.Right
+                        Case AVKeypadButtons.KP_Next, AVKeypadButtons.KP_MenuRight
                             MediaServer.Next()
-                        Case AVKeypadButtons.Pause
+                        Case AVKeypadButtons.KP_Pause
                             MediaServer.Pause()
-                        Case AVKeypadButtons.Play
+                        Case AVKeypadButtons.KP_Play
                             'Media Server treats play as a toggle
                     End Select
                 End If
@@ -312,7 +312,7 @@ Public Module Keypad
         ' if the device generates its own events then we do not want to generate
         '   keypad events from here.
         Dim Device As AVMatrixSwitchBase = sender
-        If (Device.Capabilities And MatrixCapabilitiesEnum.GeneratesKeypadEvents) = 0 Then
+        If (Device.Capabilities And MatrixCapabilityFlags.Keypad_Echos_KeypadEvent) = 0 Then
             ' A new args object is passed, so the key translation, which overwrites e.Key, leaves
             ' the sender's arguments as they were.
             Dim ev As New Devices.AVMatrixSwitch.KeypadEventArgs(e.Zone, e.Source, e.Key)
@@ -403,14 +403,14 @@ Partial Public Class KeypadMenuController
                 Dim nps As NowPlayingMediaItem2 = _svc.GetCurrentSongBySource2(_src)
                 If Not nps Is Nothing Then
                     Select Case nps.Status
-                        Case NowPlayingStatusEnum.Playing
+                        Case Remote.NowPlayingStatusEnum.Playing
                             If Not nps.MediaItem Is Nothing Then
                                 If GetMetaDataForSource(newMetaData, _src) Then
                                     MetaData = newMetaData
                                     Return True
                                 End If
                             End If
-                        Case NowPlayingStatusEnum.Paused
+                        Case Remote.NowPlayingStatusEnum.Paused
                             newMetaData.Add("Paused...")
                         Case Else
                             newMetaData.Add(_src.DisplayName.Value)
@@ -646,7 +646,7 @@ Partial Public Class KeypadMenuController
                     Case MenuActionEnum.DisplayLastMenu
                     Case MenuActionEnum.DisplayParentMenu
                         _CurrentMenuItem = _CurrentMenuItem.Parent
-                    Case MenuActionEnum.DisplayMainMenu
+                    Case MenuActionEnum.HideMenu
                         DeactivateMenus()
                 End Select
             End If
@@ -696,7 +696,7 @@ Partial Public Class KeypadMenuController
     Public Function IsPlaying() As Boolean
         Dim s As NowPlayingMediaItem2 = _svc.GetCurrentSongBySource2(_src)
         If Not s Is Nothing Then
-            If s.Status = NowPlayingStatusEnum.Playing Then Return True
+            If s.Status = Remote.NowPlayingStatusEnum.Playing Then Return True
         End If
         Return False
     End Function

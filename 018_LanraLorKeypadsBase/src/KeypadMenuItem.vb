@@ -1,4 +1,4 @@
-Imports LanraLor.Remote
+Imports Remote
 Imports BelnoVio
 Imports System.Configuration
 Imports Devices
@@ -67,7 +67,7 @@ Public Class KeypadMenuItem
         ' HasChildren. Special items must be switched by hand through IsLeafNode.
         If mi IsNot Nothing Then
             'Most of the time we're setting not to be leaf nodes when they have child nodes...
-            If ((_MediaItem.Flags And BelnoVio.MediaItemFlags.HasChildren) = BelnoVio.MediaItemFlags.HasChildren) Then
+            If ((_MediaItem.Flags And BelnoVio.MediaItem2FlagsEnum.MediaCollection) = BelnoVio.MediaItem2FlagsEnum.MediaCollection) Then
                 _IsLeafNode = False
             End If
         End If
@@ -153,13 +153,13 @@ Public Class KeypadMenuItem
     End Property
 
     ''' <summary>
-    ''' Any one of PlayNow, PlayAlwaysReplaces, PlayReplaces or PlayAppends makes the item
-    ''' playable. PlayAlwaysAppends alone does not, and items without a MediaItem never are.
+    ''' AllowSelect or AllowAddToQueue makes the item playable; items without a MediaItem never
+    ''' are.
     ''' </summary>
     Public ReadOnly Property Playable() As Boolean
         Get
             If _MediaItem IsNot Nothing Then
-                If (_MediaItem.Flags And BelnoVio.MediaItemFlags.PlayNow) = BelnoVio.MediaItemFlags.PlayNow Or (_MediaItem.Flags And BelnoVio.MediaItemFlags.PlayAlwaysReplaces) = BelnoVio.MediaItemFlags.PlayAlwaysReplaces Or (_MediaItem.Flags And BelnoVio.MediaItemFlags.PlayReplaces) = BelnoVio.MediaItemFlags.PlayReplaces Or (_MediaItem.Flags And BelnoVio.MediaItemFlags.PlayAppends) = BelnoVio.MediaItemFlags.PlayAppends Then
+                If (_MediaItem.Flags And BelnoVio.MediaItem2FlagsEnum.AllowSelect) = BelnoVio.MediaItem2FlagsEnum.AllowSelect Or (_MediaItem.Flags And BelnoVio.MediaItem2FlagsEnum.AllowAddToQueue) = BelnoVio.MediaItem2FlagsEnum.AllowAddToQueue Then
                     Return True
                 End If
             End If
@@ -169,13 +169,13 @@ Public Class KeypadMenuItem
     End Property
 
     ''' <summary>
-    ''' Unlike Playable, this also accepts PlayAlwaysAppends. A playable item that fails this
-    ''' test is always sent as ReplaceAndPlay.
+    ''' Only AllowAddToQueue lets an item append. A playable item that fails this test is always
+    ''' sent as ReplaceAndPlayNow.
     ''' </summary>
     Public ReadOnly Property CanAppend() As Boolean
         Get
             If _MediaItem IsNot Nothing Then
-                If (_MediaItem.Flags And BelnoVio.MediaItemFlags.PlayAppends) = BelnoVio.MediaItemFlags.PlayAppends Or (_MediaItem.Flags And BelnoVio.MediaItemFlags.PlayAlwaysAppends) = BelnoVio.MediaItemFlags.PlayAlwaysAppends Then
+                If (_MediaItem.Flags And BelnoVio.MediaItem2FlagsEnum.AllowAddToQueue) = BelnoVio.MediaItem2FlagsEnum.AllowAddToQueue Then
                     Return True
                 End If
             End If
@@ -393,10 +393,10 @@ Public MustInherit Class KeypadMenuSvc
                     _KeypadDefaultBehavior = AddToQueueEnum.AddToQueue
 
                 Case "addandplaynow"
-                    _KeypadDefaultBehavior = AddToQueueEnum.AddAndPlay
+                    _KeypadDefaultBehavior = AddToQueueEnum.AddAndPlayNow
 
                 Case "replaceandplaynow"
-                    _KeypadDefaultBehavior = AddToQueueEnum.ReplaceAndPlay
+                    _KeypadDefaultBehavior = AddToQueueEnum.ReplaceAndPlayNow
 
             End Select
         End If
@@ -526,7 +526,7 @@ Public MustInherit Class KeypadMenuSvc
                 If Src.IsMediaPlayerDevice Then
                     ' Clear All is left out under ReplaceAndPlay, and when present it comes
                     ' first, before the media items.
-                    If _KeypadDefaultBehavior <> Remote.AddToQueueEnum.ReplaceAndPlay Then
+                    If _KeypadDefaultBehavior <> Remote.AddToQueueEnum.ReplaceAndPlayNow Then
                         RetVal.Add("Clear All Songs", SpecialMenuIDs(SpecialMenuIDEnum.ClearQueue_MenuItemID))
                     End If
                 End If
@@ -557,13 +557,13 @@ Public MustInherit Class KeypadMenuSvc
                     ' The children are added in the order On, Off, Once. Only the one matching
                     ' the player's current repeat mode is checked.
                     tmp2 = tmp.Add("On", SpecialMenuIDs(SpecialMenuIDEnum.RepeatMode_On_MenuItemID))
-                    If mpd.Repeat.Value = BelnoVio.RepeatMode.RepeatAll Then tmp2.IsChecked = True
+                    If mpd.RepeatEx.Value = Devices.AVMatrixSwitch.RepeatModeEnum.RepeatOn Then tmp2.IsChecked = True
                     tmp2 = tmp.Add("Off", SpecialMenuIDs(SpecialMenuIDEnum.RepeatMode_Off_MenuItemID))
-                    If mpd.Repeat.Value = BelnoVio.RepeatMode.RepeatOff Then
+                    If mpd.RepeatEx.Value = Devices.AVMatrixSwitch.RepeatModeEnum.RepeatOff Then
                         tmp2.IsChecked = True
                     End If
                     tmp2 = tmp.Add("Once", SpecialMenuIDs(SpecialMenuIDEnum.RepeatMode_Once_MenuItemID))
-                    If mpd.Repeat.Value = BelnoVio.RepeatMode.RepeatOnce Then tmp2.IsChecked = True
+                    If mpd.RepeatEx.Value = Devices.AVMatrixSwitch.RepeatModeEnum.RepeatOnceOnly Then tmp2.IsChecked = True
                     tmp.IsLeafNode = False
                 End If
             End If
@@ -597,7 +597,7 @@ Public MustInherit Class KeypadMenuSvc
 
                     ' [Play All] reuses the parent's own media item and takes ItemIndex 0. For
                     ' example, with it present, three children get ItemIndex 1, 2 and 3.
-                    If (MediaItem.Flags And BelnoVio.MediaItemFlags.PlayAlwaysAppends) = BelnoVio.MediaItemFlags.PlayAlwaysAppends Then
+                    If (MediaItem.Flags And BelnoVio.MediaItem2FlagsEnum.AllowAddToQueue) = BelnoVio.MediaItem2FlagsEnum.AllowAddToQueue Then
                         mt = ParentKeypadMenu.Add("[Play All]", MediaItem)
                         mt.IsLeafNode = True
                         mt.ItemIndex = i
@@ -660,7 +660,7 @@ Public MustInherit Class KeypadMenuSvc
                 If kpmItem.Playable Then
                     beh = _KeypadDefaultBehavior
                     If Not kpmItem.CanAppend Then
-                        beh = Remote.AddToQueueEnum.ReplaceAndPlay
+                        beh = Remote.AddToQueueEnum.ReplaceAndPlayNow
                     End If
 
                     ' ct is the number of tracks the service reports. The message picked below
@@ -669,15 +669,15 @@ Public MustInherit Class KeypadMenuSvc
 
                     Select Case ct
                         Case 0
-                            Me.DisplayStatusMessage(ZoneID, SourceID, "No music added", "No music selected", StatusMessageDisplayTimeEnum.StatusMessageDwellShort)
+                            Me.DisplayStatusMessage(ZoneID, SourceID, "No music added", "No music selected", StatusMessageDisplayTimeEnum.Short)
                         Case 1
                             If kpmItem.CanAppend Then   'Example of breakdown here...appendable item (a single track) was selected...
-                                Me.DisplayStatusMessage(ZoneID, SourceID, "One track added", "Added one track", StatusMessageDisplayTimeEnum.StatusMessageDwellShort)
+                                Me.DisplayStatusMessage(ZoneID, SourceID, "One track added", "Added one track", StatusMessageDisplayTimeEnum.Short)
                             Else                        'Presumably only order item I know that might return one track and would not append...Mood Station...
-                                Me.DisplayStatusMessage(ZoneID, SourceID, "Tuning...", "Tuning to station", StatusMessageDisplayTimeEnum.StatusMessageDwellShort)
+                                Me.DisplayStatusMessage(ZoneID, SourceID, "Tuning...", "Tuning to station", StatusMessageDisplayTimeEnum.Short)
                             End If
                         Case Else
-                            Me.DisplayStatusMessage(ZoneID, SourceID, "All songs added", "Added " & ct & " tracks", StatusMessageDisplayTimeEnum.StatusMessageDwellShort)
+                            Me.DisplayStatusMessage(ZoneID, SourceID, "All songs added", "Added " & ct & " tracks", StatusMessageDisplayTimeEnum.Short)
                     End Select
 
                     'The [Play All] one should return back to the calling menu, which is the parent menu...not the previous menu...
@@ -692,7 +692,7 @@ Public MustInherit Class KeypadMenuSvc
                     Select Case kpmItem.SpecialMenuID
                         Case SpecialMenuIDs(SpecialMenuIDEnum.ClearQueue_MenuItemID)
                             _svc.DeleteQueue(Src)
-                            Me.DisplayStatusMessage(ZoneID, SourceID, "Songs Cleared", "All Songs Cleared", StatusMessageDisplayTimeEnum.StatusMessageDwellShort)
+                            Me.DisplayStatusMessage(ZoneID, SourceID, "Songs Cleared", "All Songs Cleared", StatusMessageDisplayTimeEnum.Short)
                             RetValue = MenuActionEnum.DisplayLastMenu
 
                         Case SpecialMenuIDs(SpecialMenuIDEnum.ShuffleMode_On_MenuItemID), SpecialMenuIDs(SpecialMenuIDEnum.ShuffleMode_Off_MenuItemID)
@@ -711,7 +711,7 @@ Public MustInherit Class KeypadMenuSvc
                                 shuffleMsg = "Shuffle Off"
                             End If
 
-                            Me.DisplayStatusMessage(ZoneID, SourceID, shuffleMsg, shuffleMsg, StatusMessageDisplayTimeEnum.StatusMessageDwellShort)
+                            Me.DisplayStatusMessage(ZoneID, SourceID, shuffleMsg, shuffleMsg, StatusMessageDisplayTimeEnum.Short)
                             RetValue = MenuActionEnum.DisplayParentMenu
 
                         Case SpecialMenuIDs(SpecialMenuIDEnum.RepeatMode_On_MenuItemID), SpecialMenuIDs(SpecialMenuIDEnum.RepeatMode_Off_MenuItemID), SpecialMenuIDs(SpecialMenuIDEnum.RepeatMode_Once_MenuItemID)
@@ -722,17 +722,17 @@ Public MustInherit Class KeypadMenuSvc
                             ' than "On" or "Once" sets RepeatOff.
                             Select Case kpmItem.Text
                                 Case "On"
-                                    _svc.SetQueueRepeatMode(Src, BelnoVio.RepeatMode.RepeatAll)
+                                    _svc.SetQueueRepeatMode(Src, BelnoVio.RepeatModeEnum.RepeatOn)
                                     repeatMsg = "Repeat On"
                                 Case "Once"
-                                    _svc.SetQueueRepeatMode(Src, BelnoVio.RepeatMode.RepeatOnce)
+                                    _svc.SetQueueRepeatMode(Src, BelnoVio.RepeatModeEnum.RepeatOnceOnly)
                                     repeatMsg = "Repeat Once"
                                 Case Else
-                                    _svc.SetQueueRepeatMode(Src, BelnoVio.RepeatMode.RepeatOff)
+                                    _svc.SetQueueRepeatMode(Src, BelnoVio.RepeatModeEnum.RepeatOff)
                                     repeatMsg = "Repeat Off"
                             End Select
 
-                            Me.DisplayStatusMessage(ZoneID, SourceID, repeatMsg, repeatMsg, StatusMessageDisplayTimeEnum.StatusMessageDwellShort)
+                            Me.DisplayStatusMessage(ZoneID, SourceID, repeatMsg, repeatMsg, StatusMessageDisplayTimeEnum.Short)
                             RetValue = MenuActionEnum.DisplayParentMenu
 
                         Case SpecialMenuIDs(SpecialMenuIDEnum.Empty_MenuItemID)

@@ -36,9 +36,9 @@ Public Class CTKeypadInterface
     End Sub
 
     Public Sub MediaPlayerStatusChangeHandler(ByVal sender As AVMatrixSwitch.AVSource, ByVal e As MediaPlayer.MediaPlayerChangeEventArgs)
-        ' Only a change to the Active state raises SongChanged. Every other player status
+        ' Only a metadata change (a new song) raises SongChanged. Every other player status
         ' change is dropped here.
-        If (e.StatusChanged = Devices.MediaPlayer.MediaPlayerStateChangeEnum.Active) Then
+        If (e.StatusChanged = Devices.MediaPlayer.MediaPlayerStateChangeEnum.MetaDataChange) Then
             RaiseEvent SongChanged(sender, e)
         End If
     End Sub
@@ -82,13 +82,13 @@ Public Class CTKeypadInterface
         End Select
     End Sub
 
-    Public Function GetZones() As List(Of ZoneInfo)
-        Dim MyCurrentZones As List(Of ZoneInfo)
-        MyCurrentZones = _svc.GetAllZoneInfo
+    Public Function GetZones() As List(Of BelnoVio.ZoneInfo)
+        Dim MyCurrentZones As List(Of BelnoVio.ZoneInfo)
+        MyCurrentZones = _svc.GetAllZonesInfo
         Return MyCurrentZones
     End Function
 
-    Public Function GetSystemInfo() As SystemInfo
+    Public Function GetSystemInfo() As BelnoVio.SystemInfo
         Return _svc.GetSystemInfo
     End Function
 
@@ -108,7 +108,7 @@ Public Class CTKeypadInterface
     ''' </summary>
     Default Public Property [Power](ByVal ZoneID As Integer) As Boolean
         Get
-            Dim MyZoneInfo As ZoneInfo
+            Dim MyZoneInfo As BelnoVio.ZoneInfo
             MyZoneInfo = _svc.GetZoneInfo(ZoneID)
             If (MyZoneInfo IsNot Nothing) Then
                 Return MyZoneInfo.Power
@@ -133,7 +133,7 @@ Public Class CTKeypadInterface
 
     Public Property Mute(ByVal ZoneID As Integer) As Boolean
         Get
-            Dim MyZoneInfo As ZoneInfo
+            Dim MyZoneInfo As BelnoVio.ZoneInfo
             MyZoneInfo = _svc.GetZoneInfo(ZoneID)
             If (MyZoneInfo IsNot Nothing) Then
                 Return MyZoneInfo.Mute
@@ -147,7 +147,7 @@ Public Class CTKeypadInterface
 
     Public Property DND(ByVal ZoneID As Integer) As Boolean
         Get
-            Dim MyZoneInfo As ZoneInfo
+            Dim MyZoneInfo As BelnoVio.ZoneInfo
             MyZoneInfo = _svc.GetZoneInfo(ZoneID)
             If (MyZoneInfo IsNot Nothing) Then
                 Return MyZoneInfo.DND
@@ -161,7 +161,7 @@ Public Class CTKeypadInterface
 
     Public ReadOnly Property WakeUp(ByVal ZoneID As Integer) As Boolean
         Get
-            Dim MyZoneInfo As ZoneInfo
+            Dim MyZoneInfo As BelnoVio.ZoneInfo
             MyZoneInfo = _svc.GetZoneInfo(ZoneID)
             If (MyZoneInfo IsNot Nothing) Then
                 Return MyZoneInfo.WakeupScheduled
@@ -172,7 +172,7 @@ Public Class CTKeypadInterface
 
     Public ReadOnly Property Master(ByVal ZoneID As Integer) As Boolean
         Get
-            Dim MyZoneInfo As ZoneInfo
+            Dim MyZoneInfo As BelnoVio.ZoneInfo
             MyZoneInfo = _svc.GetZoneInfo(ZoneID)
             If (MyZoneInfo IsNot Nothing) Then
                 Return MyZoneInfo.MasterMode
@@ -183,7 +183,7 @@ Public Class CTKeypadInterface
 
     Public ReadOnly Property Lock(ByVal ZoneID As Integer) As Boolean
         Get
-            Dim MyZoneInfo As ZoneInfo
+            Dim MyZoneInfo As BelnoVio.ZoneInfo
             MyZoneInfo = _svc.GetZoneInfo(ZoneID)
             If (MyZoneInfo IsNot Nothing) Then
                 Return MyZoneInfo.KeypadLock
@@ -193,7 +193,7 @@ Public Class CTKeypadInterface
     End Property
 
     Public Function IsEQSettingsSupported() As Boolean
-        Dim MySystemInfo As SystemInfo
+        Dim MySystemInfo As BelnoVio.SystemInfo
         MySystemInfo = _svc.GetSystemInfo()
         ' EQ support requires bit 16384 (bit 14) of ControllerFeatures. If no system info is
         ' returned, this gives False.
@@ -204,7 +204,7 @@ Public Class CTKeypadInterface
     End Function
 
     Public Function IsAbsoluteVolumeSupported(ByVal ZoneID As Integer) As Boolean
-        Dim MyZoneInfo As ZoneInfo
+        Dim MyZoneInfo As BelnoVio.ZoneInfo
         MyZoneInfo = _svc.GetZoneInfo(ZoneID)
         ' Absolute volume requires the lowest bit of VolumeControlType. An unknown zone gives
         ' False.
@@ -216,7 +216,7 @@ Public Class CTKeypadInterface
 
     Public Property Balance(ByVal ZoneID As Integer) As Integer
         Get
-            Dim MyZoneInfo As ZoneInfo
+            Dim MyZoneInfo As BelnoVio.ZoneInfo
             MyZoneInfo = _svc.GetZoneInfo(ZoneID)
             If (MyZoneInfo IsNot Nothing) Then
                 Return MyZoneInfo.Balance
@@ -230,7 +230,7 @@ Public Class CTKeypadInterface
 
     Public Property Bass(ByVal ZoneID As Integer) As Integer
         Get
-            Dim MyZoneInfo As ZoneInfo
+            Dim MyZoneInfo As BelnoVio.ZoneInfo
             MyZoneInfo = _svc.GetZoneInfo(ZoneID)
             If (MyZoneInfo IsNot Nothing) Then
                 Return MyZoneInfo.Bass
@@ -245,7 +245,7 @@ Public Class CTKeypadInterface
 
     Public Property Treble(ByVal ZoneID As Integer) As Integer
         Get
-            Dim MyZoneInfo As ZoneInfo
+            Dim MyZoneInfo As BelnoVio.ZoneInfo
             MyZoneInfo = _svc.GetZoneInfo(ZoneID)
             If (MyZoneInfo IsNot Nothing) Then
                 Return MyZoneInfo.Treble
@@ -259,7 +259,7 @@ Public Class CTKeypadInterface
 
     Public Property Loudness(ByVal ZoneID As Integer) As Boolean
         Get
-            Dim MyZoneInfo As ZoneInfo
+            Dim MyZoneInfo As BelnoVio.ZoneInfo
             MyZoneInfo = _svc.GetZoneInfo(ZoneID)
             If (MyZoneInfo IsNot Nothing) Then
                 Return MyZoneInfo.Loudness
@@ -285,7 +285,7 @@ Public Class CTKeypadInterface
 
     Public Property Volume(ByVal ZoneID As Integer) As Integer
         Get
-            Dim MyZoneInfo As ZoneInfo
+            Dim MyZoneInfo As BelnoVio.ZoneInfo
             MyZoneInfo = _svc.GetZoneInfo(ZoneID)
             If (MyZoneInfo IsNot Nothing) Then
                 Return MyZoneInfo.Volume
@@ -299,7 +299,7 @@ Public Class CTKeypadInterface
 
     Public Property Source(ByVal ZoneID As Integer) As Integer
         Get
-            Dim MyZoneInfo As ZoneInfo
+            Dim MyZoneInfo As BelnoVio.ZoneInfo
             MyZoneInfo = _svc.GetZoneInfo(ZoneID)
             If (MyZoneInfo IsNot Nothing) Then
                 Return MyZoneInfo.SourceID
@@ -347,17 +347,17 @@ Public Class CTKeypadInterface
         Try
             ' Source(ZoneID) is read before the current song. Any exception from either lookup
             ' or from the skip call is swallowed, so callers never see an error.
-            Dim SourceInfo As SourceInfo = _svc.GetSourceInfo(Source(ZoneID))
+            Dim SourceInfo As BelnoVio.SourceInfo = _svc.GetSourceInfo(Source(ZoneID))
             Dim CurrentSong As NowPlayingMediaItem2 = _svc.GetCurrentSong3(ZoneID)
             If (CurrentSong IsNot Nothing) Then
                 Select Case SourceInfo.Type
-                    Case SourceCategoryTypeEnum.Music
+                    Case SourceCategoryTypeEnum.MediaPlayerType
                         ' On music sources the skip is sent only when bit 32 of the song's
                         ' Controls is set. Otherwise nothing happens.
                         If ((CurrentSong.Controls And 32) = 32) Then
                             _svc.NextSong(ZoneID)
                         End If
-                    Case SourceCategoryTypeEnum.Tuner
+                    Case SourceCategoryTypeEnum.TunerType
                         ' On tuner sources, bit 4 of Controls chooses seeking over stepping.
                         ' Source types other than Music and Tuner do nothing.
                         If ((CurrentSong.Controls And 4) = 4) Then
@@ -373,17 +373,17 @@ Public Class CTKeypadInterface
 
     Public Sub PreviousTrack(ByVal ZoneID As Integer)
         Try
-            Dim SourceInfo As SourceInfo = _svc.GetSourceInfo(Source(ZoneID))
+            Dim SourceInfo As BelnoVio.SourceInfo = _svc.GetSourceInfo(Source(ZoneID))
             Dim CurrentSong As NowPlayingMediaItem2 = _svc.GetCurrentSong3(ZoneID)
             If (CurrentSong IsNot Nothing) Then
                 Select Case SourceInfo.Type
-                    Case SourceCategoryTypeEnum.Music
+                    Case SourceCategoryTypeEnum.MediaPlayerType
                         ' This mirrors NextTrack, using bit 64 for music and bit 8 for tuner
                         ' seeking. The tuner calls pass False where NextTrack passes True.
                         If ((CurrentSong.Controls And 64) = 64) Then
                             _svc.PreviousSong(ZoneID)
                         End If
-                    Case SourceCategoryTypeEnum.Tuner
+                    Case SourceCategoryTypeEnum.TunerType
                         If ((CurrentSong.Controls And 8) = 8) Then
                             _svc.TunerSeek2(ZoneID, -1, False)
                         Else
@@ -397,7 +397,7 @@ Public Class CTKeypadInterface
 
     Public Function GetNextSource(ByVal ZoneID As Integer) As String
         Dim SourceID As Integer
-        Dim SourceInfo As List(Of SourceInfo)
+        Dim SourceInfo As List(Of BelnoVio.SourceInfo)
 
         SourceID = Source(ZoneID)
         SourceInfo = _svc.GetAllSourcesInfo()
@@ -416,7 +416,7 @@ Public Class CTKeypadInterface
     End Function
 
     Public Function GetZoneName(ByVal ZoneID As Integer) As String
-        Dim MyZoneInfo As ZoneInfo
+        Dim MyZoneInfo As BelnoVio.ZoneInfo
 
         MyZoneInfo = _svc.GetZoneInfo(ZoneID)
         If (MyZoneInfo IsNot Nothing) Then
@@ -455,7 +455,7 @@ Public Class CTKeypadInterface
         srcProgress.PreviousState = srcProgress.State
         ' If there is no current song the state becomes Stopped. Position, duration, repeat
         ' and shuffle then keep their earlier values.
-        srcProgress.State = NowPlayingStatusEnum.Stopped
+        srcProgress.State = Remote.NowPlayingStatusEnum.Stopped
         CurrentSong = _svc.GetCurrentSong3(ZoneID)
         If (CurrentSong IsNot Nothing) Then
             srcProgress.State = CurrentSong.Status

@@ -1,4 +1,4 @@
-Imports KeypadBase
+Imports Devices
 Imports ApplicationGlobals
 Imports System.IO
 Imports System.IO.Ports
@@ -46,7 +46,7 @@ Public Class USBxKeypadHub
         ReceiveMessageQueue = Queue.Synchronized(New Queue) 'Queue that holds broadcast information on the user stack in fifo
     End Sub
 #Region " Constants "
-    Private Const USBxBaudRate As Integer = 112500
+    Private Const USBxBaudRate As Integer = 115200
     Private Const SOFB1 As Integer = 170 '(0xAA)
     Private Const SOFB2 As Integer = 85 '(0x55)
     Private Const MAX_KEYPAD_ID As Byte = 6
@@ -182,7 +182,7 @@ Public Class USBxKeypadHub
             ' exception leaves the hub marked for reopening rather than Closed, which Close
             ' has just set.
             Status = USBxStatusEnum.ReOpenRequired
-            SerialPort = My.Computer.Ports.OpenSerialPort("Com" & COMPort, _
+            SerialPort = My.Computer.Ports.OpenSerialPort(Devices.SerialInterface.DotNetSerialPort.PortName(COMPort), _
                                                     USBxBaudRate, _
                                                     Parity.None, 8, StopBits.One)
             If Not SerialPort Is Nothing Then

@@ -68,7 +68,7 @@ Public Class NUVO_NetAdapter
         SourceKeypadContent.Clear()
         ' Handlers index this list directly by zero-based source ID, so it must be rebuilt
         ' before any display call. Clearing it also drops cached lines and artwork.
-        For i As Integer = 0 To _Matrix.NumberOfSources - 1
+        For i As Integer = 0 To _Matrix.NumberOfSources.Value - 1
             SourceKeypadContent.Add(New KeypadContent)
         Next
 
@@ -84,7 +84,7 @@ Public Class NUVO_NetAdapter
 
 
     Private Sub DisplayInitializing()
-        For SourceID As Integer = 0 To _Matrix.NumberOfSources - 1
+        For SourceID As Integer = 0 To _Matrix.NumberOfSources.Value - 1
             If _Matrix.Sources(SourceID).IsMediaPlayerDevice Then
                 _Matrix.DisplayKeypadMessage(SourceID, "", 1)
                 _Matrix.DisplayKeypadMessage(SourceID, "", 2)
@@ -120,13 +120,13 @@ Public Class NUVO_NetAdapter
     Private Function GetSourcesForAdapter() As String
         'Get a string that can be passed to the Nuvo controlled to specify which sources are media players
         Dim SourcesForAdapter As String = ""
-        For SourceID As Integer = 0 To _Matrix.NumberOfSources - 1
+        For SourceID As Integer = 0 To _Matrix.NumberOfSources.Value - 1
             If _Matrix.Sources(SourceID).IsMediaPlayerDevice Then
                 SourcesForAdapter &= "1"
             Else
                 SourcesForAdapter &= "0"
             End If
-            If SourceID < _Matrix.NumberOfSources - 1 Then SourcesForAdapter &= ","
+            If SourceID < _Matrix.NumberOfSources.Value - 1 Then SourcesForAdapter &= ","
         Next
         Return SourcesForAdapter
     End Function
@@ -139,7 +139,7 @@ Public Class NUVO_NetAdapter
         'Send resources list
         SendCommandResponse("*SNUMBERS" & GetSourcesForAdapter() & vbCr)
 
-        For SourceID As Integer = 0 To _Matrix.NumberOfSources - 1
+        For SourceID As Integer = 0 To _Matrix.NumberOfSources.Value - 1
             If _Matrix.Sources(SourceID).IsMediaPlayerDevice Then
                 _Matrix.SourceSetNuvoNet(SourceID, True)
             End If
@@ -148,7 +148,7 @@ Public Class NUVO_NetAdapter
         'send root menu and send favorites to all sources
         UpdateTopMenuAndFavorites()
 
-        For SourceID As Integer = 0 To _Matrix.NumberOfSources - 1
+        For SourceID As Integer = 0 To _Matrix.NumberOfSources.Value - 1
             If _Matrix.Sources(SourceID).IsMediaPlayerDevice Then
                 DirectCast(_Matrix.Sources(SourceID), AVSource_AudioPlayer).Player.UpdateSongInfo()
                 RefreshKeypadDisplay(SourceID)
@@ -160,14 +160,14 @@ Public Class NUVO_NetAdapter
     End Sub
 
     ''' <summary>
-    ''' The numbers don't grow with the dwell time: Longest maps to 0, Shortest to 2, and every
-    ''' other value, including SmallDwellTime, maps to 1.
+    ''' The numbers don't grow with the dwell time: Long maps to 0, Short to 2, and every other
+    ''' value, including Normal, maps to 1.
     ''' </summary>
     Private Function LookupDwellTime(ByVal dwell As StatusMessageDisplayTimeEnum) As Integer
         Select Case dwell
-            Case StatusMessageDisplayTimeEnum.ShortestDwellTime
+            Case StatusMessageDisplayTimeEnum.Short
                 Return 2
-            Case StatusMessageDisplayTimeEnum.LongestDwellTime
+            Case StatusMessageDisplayTimeEnum.Long
                 Return 0
             Case Else
                 Return 1    'default medium short dwell time
@@ -344,7 +344,7 @@ Public Class NUVO_NetAdapter
     Public Sub UpdateTopMenuAndFavorites()
         _NuvoKeypadMenus = Nothing
 
-        For SourceID As Integer = 0 To _Matrix.NumberOfSources - 1
+        For SourceID As Integer = 0 To _Matrix.NumberOfSources.Value - 1
             If _Matrix.Sources(SourceID).IsMediaPlayerDevice Then
                 If _NuvoKeypadMenus Is Nothing Then _NuvoKeypadMenus = GetMusicMenuForSource(_Matrix.Sources(SourceID))
 
@@ -377,7 +377,7 @@ Public Class NUVO_NetAdapter
     Private Sub RefreshNuvoFavorites()
         Dim NuvoFavorites As ArrayList = GetFavorites()
 
-        For SourceID As Integer = 0 To _Matrix.NumberOfSources - 1
+        For SourceID As Integer = 0 To _Matrix.NumberOfSources.Value - 1
             If _Matrix.Sources(SourceID).IsMediaPlayerDevice Then
                 Dim NuvoFavMenuItems As Integer = Math.Min(MAXMENUITEMS, NuvoFavorites.Count)
                 Dim CmdList As ArrayList = NewGroupCommand()
@@ -651,8 +651,8 @@ Public Class NUVO_NetAdapter
         Debug.WriteLine("ZoneID = " & zoneID & " sourceID = " & sourceID & " menuID = " & menuID & " up = " & up & " location = " & location.ToString & " menuItemIndex = " & menuItemIndex)
 
         If up = 0 Then
-            ' A menuID of -1 stands for the root menu.
-            If menuID = -1 Then
+            ' The root menu is sent as -1, which goes out as 0xFFFFFFFF and comes back as 4294967295.
+            If menuID = -1 Or menuID = &HFFFFFFFFL Then
                 Parent = _NuvoKeypadMenus
             Else
                 Parent = _NuvoKeypadMenus.ItemByID(menuID)
@@ -720,8 +720,8 @@ Public Class NUVO_NetAdapter
                         Case ButtonEnum.Next
                             _svc.NextSong(AudioSource)
                             Dim Handled As Boolean
-                            ' SmallDwellTime maps to dwell code 1 in LookupDwellTime.
-                            DisplayStatusMessageHandler(zoneID, sourceID, "Playing next song...", Devices.AVMatrixSwitch.StatusMessageDisplayTimeEnum.SmallDwellTime, Handled)
+                            ' Normal maps to dwell code 1 in LookupDwellTime.
+                            DisplayStatusMessageHandler(zoneID, sourceID, "Playing next song...", Devices.AVMatrixSwitch.StatusMessageDisplayTimeEnum.Normal, Handled)
                         Case ButtonEnum.OK
                             Exit Select
                         Case ButtonEnum.PlayPause
@@ -730,48 +730,48 @@ Public Class NUVO_NetAdapter
                                 ' Only a Stopped song is started, and any other status calls
                                 ' PauseSong. Nothing happens when the source has no current
                                 ' song.
-                                If MediaItem.Status = BelnoVio.NowPlayingQueueItemStatus.Stopped Then
+                                If MediaItem.Status = Remote.NowPlayingStatusEnum.Stopped Then
                                     _svc.PlaySong(AudioSource)
                                     Dim Handled As Boolean
-                                    DisplayStatusMessageHandler(zoneID, sourceID, "Playing song...", Devices.AVMatrixSwitch.StatusMessageDisplayTimeEnum.SmallDwellTime, Handled)
+                                    DisplayStatusMessageHandler(zoneID, sourceID, "Playing song...", Devices.AVMatrixSwitch.StatusMessageDisplayTimeEnum.Normal, Handled)
                                 Else
                                     _svc.PauseSong(AudioSource)
                                     Dim Handled As Boolean
-                                    DisplayStatusMessageHandler(zoneID, sourceID, "Pausing...", Devices.AVMatrixSwitch.StatusMessageDisplayTimeEnum.SmallDwellTime, Handled)
+                                    DisplayStatusMessageHandler(zoneID, sourceID, "Pausing...", Devices.AVMatrixSwitch.StatusMessageDisplayTimeEnum.Normal, Handled)
                                 End If
                             End If
                         Case ButtonEnum.Prev
                             _svc.PreviousSong(AudioSource)
                             Dim Handled As Boolean
-                            DisplayStatusMessageHandler(zoneID, sourceID, "Playing previous song...", Devices.AVMatrixSwitch.StatusMessageDisplayTimeEnum.SmallDwellTime, Handled)
+                            DisplayStatusMessageHandler(zoneID, sourceID, "Playing previous song...", Devices.AVMatrixSwitch.StatusMessageDisplayTimeEnum.Normal, Handled)
                         Case ButtonEnum.ShuffleToggle
                             If DirectCast(_Matrix.Sources(sourceID), AVSource_AudioPlayer).Shuffle.Value Then
                                 Dim handled As Boolean
                                 ' Shuffle and repeat are set on the zone's queue, chosen from
                                 ' the source's current value.
                                 _svc.SetQueueShuffleMode(zoneID, False)
-                                DisplayStatusMessageHandler(zoneID, sourceID, "Shuffle is off", Devices.AVMatrixSwitch.StatusMessageDisplayTimeEnum.SmallDwellTime, handled)
+                                DisplayStatusMessageHandler(zoneID, sourceID, "Shuffle is off", Devices.AVMatrixSwitch.StatusMessageDisplayTimeEnum.Normal, handled)
                             Else
                                 Dim handled As Boolean
                                 _svc.SetQueueShuffleMode(zoneID, True)
-                                DisplayStatusMessageHandler(zoneID, sourceID, "Shuffle is on", Devices.AVMatrixSwitch.StatusMessageDisplayTimeEnum.SmallDwellTime, handled)
+                                DisplayStatusMessageHandler(zoneID, sourceID, "Shuffle is on", Devices.AVMatrixSwitch.StatusMessageDisplayTimeEnum.Normal, handled)
                             End If
                         Case ButtonEnum.RepeatToggle
                             Select Case DirectCast(_Matrix.Sources(sourceID), AVSource_AudioPlayer).RepeatEx.Value()
-                                ' Repeat cycles from NONE to REPEATALLTRACKS to REPEATONCE and
-                                ' back to NONE.
-                                Case RepeatSetting.RepeatMode.NONE
+                                ' Repeat cycles from RepeatOff to RepeatOn to RepeatOnceOnly and
+                                ' back to RepeatOff.
+                                Case Devices.AVMatrixSwitch.RepeatModeEnum.RepeatOff
                                     Dim handled As Boolean
-                                    _svc.SetQueueRepeatMode(zoneID, RepeatSetting.RepeatMode.REPEATALLTRACKS)
-                                    DisplayStatusMessageHandler(zoneID, sourceID, "Repeat is on", Devices.AVMatrixSwitch.StatusMessageDisplayTimeEnum.SmallDwellTime, handled)
-                                Case RepeatSetting.RepeatMode.REPEATALLTRACKS
+                                    _svc.SetQueueRepeatMode(zoneID, BelnoVio.RepeatModeEnum.RepeatOn)
+                                    DisplayStatusMessageHandler(zoneID, sourceID, "Repeat is on", Devices.AVMatrixSwitch.StatusMessageDisplayTimeEnum.Normal, handled)
+                                Case Devices.AVMatrixSwitch.RepeatModeEnum.RepeatOn
                                     Dim handled As Boolean
-                                    _svc.SetQueueRepeatMode(zoneID, RepeatSetting.RepeatMode.REPEATONCE)
-                                    DisplayStatusMessageHandler(zoneID, sourceID, "Repeat once", Devices.AVMatrixSwitch.StatusMessageDisplayTimeEnum.SmallDwellTime, handled)
-                                Case RepeatSetting.RepeatMode.REPEATONCE
-                                    _svc.SetQueueRepeatMode(zoneID, RepeatSetting.RepeatMode.NONE)
+                                    _svc.SetQueueRepeatMode(zoneID, BelnoVio.RepeatModeEnum.RepeatOnceOnly)
+                                    DisplayStatusMessageHandler(zoneID, sourceID, "Repeat once", Devices.AVMatrixSwitch.StatusMessageDisplayTimeEnum.Normal, handled)
+                                Case Devices.AVMatrixSwitch.RepeatModeEnum.RepeatOnceOnly
+                                    _svc.SetQueueRepeatMode(zoneID, BelnoVio.RepeatModeEnum.RepeatOff)
                                     Dim handled As Boolean
-                                    DisplayStatusMessageHandler(zoneID, sourceID, "Repeat is off", Devices.AVMatrixSwitch.StatusMessageDisplayTimeEnum.SmallDwellTime, handled)
+                                    DisplayStatusMessageHandler(zoneID, sourceID, "Repeat is off", Devices.AVMatrixSwitch.StatusMessageDisplayTimeEnum.Normal, handled)
                             End Select
                     End Select
                 End If
@@ -811,10 +811,10 @@ Public Class NUVO_NetAdapter
                             SendMenuItems(ZoneID, SourceID, False, kpmItem, 0, MAXMENUITEMS)
                         Else
                             Select Case ProcessMenuSelection(ZoneID, SourceID, kpmItem)
-                                ' For ShowMenu and LoadNewMenu the menu stays up for the
+                                ' For DisplayLastMenu and DisplayParentMenu the menu stays up for the
                                 ' command that follows. Every other result closes the menu on
                                 ' the keypad.
-                                Case Base.MenuActionEnum.ShowMenu, Base.MenuActionEnum.LoadNewMenu
+                                Case Base.MenuActionEnum.DisplayLastMenu, Base.MenuActionEnum.DisplayParentMenu
                                     'leave the old menu up until the MS command executes
                                 Case Else
                                     MenuExit(ZoneID, SourceID)

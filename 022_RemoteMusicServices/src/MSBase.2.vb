@@ -1,4 +1,4 @@
-Imports Remote.Configuration
+Imports Remote.MusicServices
 Imports Devices.WMPInterface
 Imports Remote
 Imports System.Xml.Linq
@@ -32,7 +32,7 @@ Public Class MSiNetCustom
             .IsMusicService = True
             .GetMetaDataFromStream = True
             .LibraryName = "My Stations"
-            .LibraryType = Remote.MediaItemTypeEnum.InternetStream
+            .LibraryType = Remote.MediaItemTypeEnum.iNetRadio
             .MediaItemDeleg = AddressOf GetiNetCustomMediaItem
             .GroupName = "Internet Music"
         End With
@@ -66,17 +66,17 @@ Public Class MSiNetCustom
             If Value Then
                 ' Add Library
                 Devices.WMPInterface.MediaLibrary.RegisterMusicServicesLibrary(_iNetCustomLibDefinition)
-                NotifyLibraryChanged(_iNetCustomLibDefinition, MediaLibraryChangeReasonEnum.Online)
+                NotifyLibraryChanged(_iNetCustomLibDefinition, MediaLibraryChangeReasonEnum.LibraryAdded)
             Else
                 ' Remove Library
                 Devices.WMPInterface.MediaLibrary.DeregisterMusicServicesLibrary(_iNetCustomLibDefinition.LibraryID)
-                NotifyLibraryChanged(_iNetCustomLibDefinition, MediaLibraryChangeReasonEnum.DisabledOrOffline)
+                NotifyLibraryChanged(_iNetCustomLibDefinition, MediaLibraryChangeReasonEnum.LibraryRemoved)
             End If
         End Set
     End Property
 
     Public Overrides Sub Init()
-        AddHandler ConfigChanged, AddressOf ConfigChangedHandler
+        AddHandler ConfigChangedEvent, AddressOf ConfigChangedHandler
         Enable = Config.Enabled
     End Sub
     Public Sub ConfigChangedHandler(ByVal sender As MSBase, ByVal e As System.EventArgs)
@@ -86,7 +86,7 @@ Public Class MSiNetCustom
     End Sub
     Default Public Overrides Property RateTrackOrStreamOrStation(ByVal ID As String) As Integer
         Get
-            Dim stn As RadioLibrary.Radio.RadioStation = glbRadioDB.GetStationByStationID(MediaItemTypeEnum.InternetStream, ID)
+            Dim stn As RadioLibrary.Radio.RadioStation = glbRadioDB.GetStationByStationID(MediaItemTypeEnum.iNetRadio, ID)
             If Not stn Is Nothing Then
                 ' CInt(True) is -1 in Visual Basic, so a favourite reads as -1 here, and a
                 ' non-favourite or unknown station reads as 0.
@@ -96,7 +96,7 @@ Public Class MSiNetCustom
             End If
         End Get
         Set(ByVal Value As Integer)
-            Dim stn As RadioLibrary.Radio.RadioStation = glbRadioDB.GetStationByStationID(MediaItemTypeEnum.InternetStream, ID)
+            Dim stn As RadioLibrary.Radio.RadioStation = glbRadioDB.GetStationByStationID(MediaItemTypeEnum.iNetRadio, ID)
             If Not stn Is Nothing Then
                 ' Any nonzero value marks the station as a favourite, and 0 clears it. Unknown
                 ' IDs are ignored.
@@ -155,7 +155,7 @@ Public Class MSiNetCustom
         Else
             s = ID
         End If
-        Dim stn As RadioLibrary.Radio.RadioStation = glbRadioDB.GetStationByStationID(MediaItemTypeEnum.InternetStream, s)
+        Dim stn As RadioLibrary.Radio.RadioStation = glbRadioDB.GetStationByStationID(MediaItemTypeEnum.iNetRadio, s)
         If Not stn Is Nothing Then
             ' Deleted or hidden stations return Nothing, the same as an unknown ID.
             If Not (stn.Deleted Or stn.Hidden) Then
@@ -169,7 +169,7 @@ Public Class MSiNetCustom
         Dim mt As New Devices.WMPInterface.MusicServiceStreamItem(iNetCustomLibID)
         With mt
             .ServiceType = ServiceType
-            .Type = MediaItemTypeEnum.InternetStream
+            .Type = MediaItemTypeEnum.iNetRadio
             .FileOrStreamURL = stn.Setting
             .Genres = stn.Category
             If stn.Favorite Then
@@ -201,7 +201,7 @@ Public Class MSiNetCustom
             mcItem = New Devices.WMPInterface.MusicServiceCollectionItem(iNetCustomLibID)
             With mcItem
                 .CollectionFlags = 0
-                .Type = MediaItemTypeEnum.InternetStream
+                .Type = MediaItemTypeEnum.iNetRadio
                 .ServiceType = ServiceType
                 .MediaItems = New List(Of Devices.WMPInterface.MediaItemBase)
                 .ID = ID
@@ -234,14 +234,14 @@ Public Class MSiNetCustom
                     Select Case tmp
                         Case TopMenuItemID(0)
                             If Not glbRadioDB Is Nothing Then
-                                list = glbRadioDB.GetStationFavorites(MediaItemTypeEnum.InternetStream, True)
+                                list = glbRadioDB.GetStationFavorites(MediaItemTypeEnum.iNetRadio, True)
                                 MediaItems = CreateItemsFromRadioStationList(list, Nothing)
                             End If
                         Case TopMenuItemID(1)
-                            list = glbRadioDB.GetCategories(MediaItemTypeEnum.InternetStream)
+                            list = glbRadioDB.GetCategories(MediaItemTypeEnum.iNetRadio)
                             MediaItems = CreateItemsFromCateogryList(list)
                         Case TopMenuItemID(2)
-                            list = glbRadioDB.GetStationsByCategory(MediaItemTypeEnum.InternetStream, Nothing)
+                            list = glbRadioDB.GetStationsByCategory(MediaItemTypeEnum.iNetRadio, Nothing)
                             MediaItems = CreateItemsFromRadioStationList(list, Nothing)
                         ' Genre IDs are stored with the prefix, so the full ID is looked up
                         ' here, not tmp.
@@ -252,7 +252,7 @@ Public Class MSiNetCustom
                             If _SearchByGenreID.Contains(ID) Then
                                 Dim genre As String
                                 genre = CStr(_SearchByGenreID(ID))
-                                list = glbRadioDB.GetStationsByCategory(MediaItemTypeEnum.InternetStream, genre)
+                                list = glbRadioDB.GetStationsByCategory(MediaItemTypeEnum.iNetRadio, genre)
                                 MediaItems = CreateItemsFromRadioStationList(list, Nothing)
                             End If
                     End Select
@@ -296,7 +296,7 @@ Public Class MSiNetCustom
                 .ServiceType = ServiceType
                 .Title = tmp
                 .TotalItemsAvailable = -1
-                .Type = MediaItemTypeEnum.InternetStream
+                .Type = MediaItemTypeEnum.iNetRadio
             End With
             ' Each genre name gets a random ID once, kept in both Shared lists for the life of
             ' the process. This keeps the same genre on the same ID across browses and lets
@@ -318,11 +318,11 @@ Public Class MSiNetCustom
     ''' used.
     ''' </summary>
     Public Overrides Function PlayMediaCollectionOrItem(ByVal ID As String, ByVal Filter As String) As List(Of MediaLibrarySelection)
-        Dim mls As New MediaLibrarySelection(MediaItemTypeEnum.InternetStream)
+        Dim mls As New MediaLibrarySelection(MediaItemTypeEnum.iNetRadio)
         With mls
             .ItemID = ID
             .MediaLibraryID = iNetCustomLibID
-            .SelectionType = MediaLibrarySelectionEnum.Station
+            .SelectionType = MediaLibrarySelectionEnum.ByItem
             .StationID = ID
         End With
         Dim mlsList As New List(Of MediaLibrarySelection)
@@ -335,13 +335,13 @@ Public Class MSiNetCustom
             Dim mc As Devices.WMPInterface.MusicServiceCollectionItem = New Devices.WMPInterface.MusicServiceCollectionItem(iNetCustomLibID)
             With mc
                 .CollectionFlags = 0
-                .Type = MediaItemTypeEnum.InternetStream
+                .Type = MediaItemTypeEnum.iNetRadio
                 .Title = "Search Results"
                 .ID = ID
                 .MediaItems = New List(Of Devices.WMPInterface.MediaItemBase)
             End With
             ' Search terms are split on single spaces, so repeated spaces produce empty terms.
-            Dim list As ArrayList = glbRadioDB.SearchStations(MediaItemTypeEnum.InternetStream, SearchText.Split(" "c))
+            Dim list As ArrayList = glbRadioDB.SearchStations(MediaItemTypeEnum.iNetRadio, SearchText.Split(" "c))
             If Not list Is Nothing Then
                 For idx As Integer = 0 To list.Count - 1
                     ' StartIndex counts raw results, deleted and hidden ones included. Skipped
@@ -463,7 +463,7 @@ Public Class MSiPod
     Private Sub UpdateIPodConfigHandler(ByVal e As Devices.iPod.iPodEventArgs)
 
         If e.Docked Then
-            If e.DeviceType = Devices.iPod.iPodDeviceTypeEnum.iPod Then
+            If e.DeviceType = Devices.iPod.iPodDeviceTypeEnum.Standard Then
                 ' Only a docked device of type iPod sets the Enabled flag. Undocking never
                 ' clears it here.
                 Config.PlayerSettings = Config.PlayerSettings Or PlayerSettingsEnum.Enabled
@@ -475,7 +475,7 @@ Public Class MSiPod
     Public Overrides Property Enable() As Boolean
         Get
             ' Reports the media library's state, not Config.Enabled.
-            Return Devices.WMPInterface.MediaLibrary.EnableMediaLibrary(MediaItemTypeEnum.iPodLibrary)
+            Return Devices.WMPInterface.MediaLibrary.EnableMediaLibrary(MediaItemTypeEnum.iPod)
         End Get
         Set(ByVal Value As Boolean)
             Devices.iPod.iPodDevice.Enabled = Value
@@ -488,16 +488,16 @@ Public Class MSiPod
                         glbiPod.Open()
                     End If
                 End If
-                Devices.WMPInterface.MediaLibrary.EnableMediaLibrary(MediaItemTypeEnum.iPodLibrary) = True
+                Devices.WMPInterface.MediaLibrary.EnableMediaLibrary(MediaItemTypeEnum.iPod) = True
             Else
-                Devices.WMPInterface.MediaLibrary.EnableMediaLibrary(MediaItemTypeEnum.iPodLibrary) = False
+                Devices.WMPInterface.MediaLibrary.EnableMediaLibrary(MediaItemTypeEnum.iPod) = False
             End If
         End Set
     End Property
 
     Public Overrides Sub Init()
         ' Hardware based music service
-        AddHandler ConfigChanged, AddressOf ConfigChangedHandler
+        AddHandler ConfigChangedEvent, AddressOf ConfigChangedHandler
         Enable = Config.Enabled
     End Sub
 
@@ -511,7 +511,7 @@ Public Class MSiPod
             glbiPod.Close()
         End If
         ' The library is closed even when no device was ever created.
-        Devices.WMPInterface.MediaLibrary.Close(MediaItemTypeEnum.iPodLibrary)
+        Devices.WMPInterface.MediaLibrary.Close(MediaItemTypeEnum.iPod)
     End Sub
 
     Public Overrides Sub EjectDevice(ByVal LibID As String)
@@ -522,7 +522,7 @@ Public Class MSiPod
 
     Public Overrides Sub Refresh(ByVal LibID As String)
         ' Passes the current library-enabled state read through Enable.
-        Devices.WMPInterface.MediaLibrary.RefreshMediaLibrary(MediaItemTypeEnum.iPodLibrary, LibID, Enable)
+        Devices.WMPInterface.MediaLibrary.RefreshMediaLibrary(MediaItemTypeEnum.iPod, LibID, Enable)
     End Sub
 
     Public Overrides Function IsMusicServiceItemID(ByVal ID As String) As Boolean

@@ -2,9 +2,10 @@ Imports System.IO
 Imports System.Xml.Linq
 
 Imports Remote
-Imports Remote.Devices.WMPInterface
-Imports Remote.Devices.RadioInterface
-Imports Remote.ApplicationGlobals
+Imports Devices.WMPInterface
+Imports Devices
+Imports ApplicationGlobals
+Imports Globals = ApplicationGlobals.Globals
 
 Imports Lastfm
 Imports Lastfm.Services
@@ -48,7 +49,7 @@ Public Class MSLastFm
         ' Only the first instance runs this block and becomes _Me. Later instances skip it, so the
         ' shared library definition and its delegates stay bound to the first instance.
         If (_Me Is Nothing) Then
-            Me.Type = MusicServiceTypeEnum.last_fm
+            Me.Type = MusicServiceTypeEnum.LastFm
             Me.Config = New LastFmConfig
 
             _LastFmLibDefinition = New MediaLibraryDefinition(LastFmLibraryID, Config.PlayerSettings)
@@ -698,7 +699,7 @@ Public Class MSLastFm
         MediaSel = New MediaLibrarySelection(MediaItemTypeEnum.MusicService)
         With MediaSel
             .MediaLibraryID = LastFmLibraryID
-            .SelectionType = MediaLibrarySelectionEnum.StreamItem
+            .SelectionType = MediaLibrarySelectionEnum.ByItem
             .ItemID = ID
 
             ' When playing an LFM Station from a MSC, the Item ID will be a valid Station URL...

@@ -7,6 +7,7 @@ Imports Devices.WMPInterface
 Imports LanraLor
 Imports LanraLor.AppStatusNotification
 Imports ApplicationGlobals
+Imports Globals = ApplicationGlobals.Globals
 
 ''' <summary>
 ''' Music service adapter for the locker. The first instance created becomes _Me and owns the
@@ -82,14 +83,14 @@ Public Class MSMP3Tunes
                 ' library is deregistered and reported as Offline.
                 If Not _MP3Login Is Nothing AndAlso _MP3Login.VerifyLoginStatus Then
                     Devices.WMPInterface.MediaLibrary.RegisterMusicServicesLibrary(_MP3TunesLibDefinition)
-                    NotifyLibraryChanged(_MP3TunesLibDefinition, MediaLibraryChangeReasonEnum.Online)
+                    NotifyLibraryChanged(_MP3TunesLibDefinition, MediaLibraryChangeReasonEnum.LibraryAdded)
                 Else
                     Devices.WMPInterface.MediaLibrary.DeregisterMusicServicesLibrary(_MP3TunesLibDefinition.LibraryID)
-                    NotifyLibraryChanged(_MP3TunesLibDefinition, MediaLibraryChangeReasonEnum.Offline)
+                    NotifyLibraryChanged(_MP3TunesLibDefinition, MediaLibraryChangeReasonEnum.LibraryRemoved)
                 End If
             Else
                 Devices.WMPInterface.MediaLibrary.DeregisterMusicServicesLibrary(_MP3TunesLibDefinition.LibraryID)
-                NotifyLibraryChanged(_MP3TunesLibDefinition, MediaLibraryChangeReasonEnum.Offline)
+                NotifyLibraryChanged(_MP3TunesLibDefinition, MediaLibraryChangeReasonEnum.LibraryRemoved)
             End If
         End Set
     End Property
@@ -388,7 +389,7 @@ Public Class MSMP3Tunes
     Private Function ConvertMP3TrackToMediaItem(ByVal ID As String, ByVal Track As MP3Track) As MediaItemTrackOrStream
         Dim itmTrack As MediaItemTrack = Nothing
         If Not Track Is Nothing Then
-            itmTrack = New MediaItemTrackOrStream(MP3TunesLibraryID, MediaItemFlagsEnum.Playable)
+            itmTrack = New MediaItemTrackOrStream(MP3TunesLibraryID, MediaItemFlagsEnum.TrackItem)
             With CType(itmTrack, MediaItemTrackOrStream)
                 .Album = Track.AlbumTitle
                 .Artists = Track.ArtistName
@@ -420,7 +421,7 @@ Public Class MSMP3Tunes
             Dim iIndex As Integer
             Dim itmCollection As New List(Of MediaItemBase)     'the list of items to be added to the collection
 
-            itmc.CollectionFlags = MusicServiceCollectionFlagsEnum.HasChildren
+            itmc.CollectionFlags = MusicServiceCollectionFlagsEnum.MediaCollection
             itmc.Type = MediaItemTypeEnum.MusicService
             itmc.ServiceType = ServiceType
             itmc.MediaItems = New List(Of MediaItemBase)
@@ -437,7 +438,7 @@ Public Class MSMP3Tunes
                         If iIndex = 0 Then
                             ' Only the first entry, Albums, gets these flags. The other top
                             ' entries keep the flags the constructor gives them.
-                            .CollectionFlags = MusicServiceCollectionFlagsEnum.HasChildren Or MusicServiceCollectionFlagsEnum.HasUserActions Or MusicServiceCollectionFlagsEnum.HasSearchActions Or MusicServiceCollectionFlagsEnum.HasSessionDependentContent
+                            .CollectionFlags = MusicServiceCollectionFlagsEnum.MediaCollection Or MusicServiceCollectionFlagsEnum.AllowSelect Or MusicServiceCollectionFlagsEnum.AllowRefresh
                         End If
                         ' Top entries become "[MPID]album/0" and so on: result set 0 with no
                         ' filter.
@@ -501,7 +502,7 @@ Public Class MSMP3Tunes
                             For Each album In albumList
                                 Dim newItm As New MusicServiceCollectionItem(MP3TunesLibraryID)
                                 With newItm
-                                    .CollectionFlags = MusicServiceCollectionFlagsEnum.HasChildren Or MusicServiceCollectionFlagsEnum.HasUserActions Or MusicServiceCollectionFlagsEnum.HasSearchActions Or MusicServiceCollectionFlagsEnum.HasSessionDependentContent
+                                    .CollectionFlags = MusicServiceCollectionFlagsEnum.MediaCollection Or MusicServiceCollectionFlagsEnum.AllowSelect Or MusicServiceCollectionFlagsEnum.AllowRefresh
                                     ' Albums drill into tracks filtered by album_id, artists
                                     ' into albums filtered by artist_id, and playlists into
                                     ' tracks filtered by playlist_id.
@@ -527,7 +528,7 @@ Public Class MSMP3Tunes
                             End If
 
                         End If
-                        itmc.CollectionFlags = MusicServiceCollectionFlagsEnum.HasChildren Or MusicServiceCollectionFlagsEnum.HasSessionDependentContent
+                        itmc.CollectionFlags = MusicServiceCollectionFlagsEnum.MediaCollection Or MusicServiceCollectionFlagsEnum.AllowRefresh
 
                     Case "artist"
                         itmc.Title = "Artists"
@@ -539,7 +540,7 @@ Public Class MSMP3Tunes
                             For Each artist In artistList
                                 Dim newItm As New MusicServiceCollectionItem(MP3TunesLibraryID)
                                 With newItm
-                                    .CollectionFlags = MusicServiceCollectionFlagsEnum.HasChildren Or MusicServiceCollectionFlagsEnum.HasSessionDependentContent
+                                    .CollectionFlags = MusicServiceCollectionFlagsEnum.MediaCollection Or MusicServiceCollectionFlagsEnum.AllowRefresh
                                     .ID = MP3TunesIdentifier & String.Format("album/0/artist_id={0}", artist.ID)
                                     .Title = artist.Name
                                 End With
@@ -561,7 +562,7 @@ Public Class MSMP3Tunes
                             End If
 
                         End If
-                        itmc.CollectionFlags = MusicServiceCollectionFlagsEnum.HasChildren
+                        itmc.CollectionFlags = MusicServiceCollectionFlagsEnum.MediaCollection
 
 
                     Case "playlist"
@@ -577,7 +578,7 @@ Public Class MSMP3Tunes
                                 If playlist.Count > 0 Then
                                     Dim newItm As New MusicServiceCollectionItem(MP3TunesLibraryID)
                                     With newItm
-                                        .CollectionFlags = MusicServiceCollectionFlagsEnum.HasChildren Or MusicServiceCollectionFlagsEnum.HasUserActions Or MusicServiceCollectionFlagsEnum.HasSearchActions Or MusicServiceCollectionFlagsEnum.HasSessionDependentContent
+                                        .CollectionFlags = MusicServiceCollectionFlagsEnum.MediaCollection Or MusicServiceCollectionFlagsEnum.AllowSelect Or MusicServiceCollectionFlagsEnum.AllowRefresh
                                         .ID = MP3TunesIdentifier & String.Format("track/0/playlist_id={0}", playlist.ID)
                                         .Title = playlist.Title
                                     End With
@@ -598,7 +599,7 @@ Public Class MSMP3Tunes
                                 itmCollection.Add(nextMPSet)
                             End If
                         End If
-                        itmc.CollectionFlags = MusicServiceCollectionFlagsEnum.HasChildren
+                        itmc.CollectionFlags = MusicServiceCollectionFlagsEnum.MediaCollection
 
 
                     Case "track"
@@ -627,7 +628,7 @@ Public Class MSMP3Tunes
 
                         itmc.Title = sTitle
                         itmc.Description = "MP3tunes - Your Music Everywhere"
-                        itmc.CollectionFlags = MusicServiceCollectionFlagsEnum.HasChildren Or MusicServiceCollectionFlagsEnum.HasUserActions Or MusicServiceCollectionFlagsEnum.HasSearchActions Or MusicServiceCollectionFlagsEnum.HasSessionDependentContent
+                        itmc.CollectionFlags = MusicServiceCollectionFlagsEnum.MediaCollection Or MusicServiceCollectionFlagsEnum.AllowSelect Or MusicServiceCollectionFlagsEnum.AllowRefresh
 
                 End Select
             End If
@@ -671,7 +672,7 @@ Public Class MSMP3Tunes
                             ' query the same filter again. For example:
                             ' "[MPID]item/0/album_id=5/123".
                             .ID = MP3TunesIdentifier & String.Format("item/{0}/{1}/{2}", ResultSetParam, mpTrackFilter, track.ID)
-                            .Flags = .Flags Or MediaItemFlagsEnum.Streamable
+                            .Flags = .Flags Or MediaItemFlagsEnum.StreamItem
                             .Title = track.Title
                             .Album = track.AlbumTitle
                             .Artists = track.ArtistName
@@ -727,7 +728,7 @@ Public Class MSMP3Tunes
                     For Each album In foundAlbums
                         Dim newItm As New MusicServiceCollectionItem(MP3TunesLibraryID)
                         With newItm
-                            .CollectionFlags = MusicServiceCollectionFlagsEnum.HasChildren Or MusicServiceCollectionFlagsEnum.HasUserActions Or MusicServiceCollectionFlagsEnum.HasSearchActions Or MusicServiceCollectionFlagsEnum.HasSessionDependentContent
+                            .CollectionFlags = MusicServiceCollectionFlagsEnum.MediaCollection Or MusicServiceCollectionFlagsEnum.AllowSelect Or MusicServiceCollectionFlagsEnum.AllowRefresh
                             .ID = MP3TunesIdentifier & String.Format("track/0/album_id={0}", album.ID)
                             .Title = album.Title
                             .Description = album.ArtistName
@@ -742,7 +743,7 @@ Public Class MSMP3Tunes
                     For Each artist In foundArtists
                         Dim newItm As New MusicServiceCollectionItem(MP3TunesLibraryID)
                         With newItm
-                            .CollectionFlags = MusicServiceCollectionFlagsEnum.HasChildren Or MusicServiceCollectionFlagsEnum.HasUserActions Or MusicServiceCollectionFlagsEnum.HasSearchActions Or MusicServiceCollectionFlagsEnum.HasSessionDependentContent
+                            .CollectionFlags = MusicServiceCollectionFlagsEnum.MediaCollection Or MusicServiceCollectionFlagsEnum.AllowSelect Or MusicServiceCollectionFlagsEnum.AllowRefresh
                             .ID = MP3TunesIdentifier & String.Format("album/0/artist_id={0}", artist.ID)
                             .Title = artist.Name
                             .Type = MediaItemTypeEnum.MusicService
@@ -853,7 +854,7 @@ Public Class MSMP3Tunes
         Dim mls As New MediaLibrarySelection(MediaItemTypeEnum.MusicService)
         With mls
             .MediaLibraryID = MP3TunesLibraryID
-            .SelectionType = MediaLibrarySelectionEnum.MusicService
+            .SelectionType = MediaLibrarySelectionEnum.ByItem
             .ItemID = ID
             .StationID = .ItemID
 

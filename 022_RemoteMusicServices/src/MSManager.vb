@@ -13,7 +13,7 @@ Public Class MSManager
     ''' Master radio station list, downloaded on first initialisation even when a local copy has
     ''' already loaded.
     ''' </summary>
-    Private Const RadioStationURL As String = "http://radio-data.example/other/radio/radiostations.xml"
+    Private Shared ReadOnly RadioStationURL As String = If(ConfigurationManager.AppSettings("RadioStationsURL"), "http://radio-data.example/other/radio/radiostations.xml")
     Public Shared Event MusicServicesInitCompleteEvent(ByVal sender As MSManager, ByVal e As EventArgs)
     Private Shared _MusicServices As List(Of MSBase) = Nothing
     ''' <summary>
@@ -116,7 +116,7 @@ Public Class MSManager
                     Select Case Type
 
                         ' Types not listed here are ignored when loading.
-                        Case MusicServiceTypeEnum.MediaLibraryAudioLocal, _
+                        Case MusicServiceTypeEnum.WindowsMedia, _
                              MusicServiceTypeEnum.MediaLibraryVideoLocal, _
                              MusicServiceTypeEnum.MediaLibraryPictureLocal, _
                              MusicServiceTypeEnum.iTunes, _
@@ -124,7 +124,7 @@ Public Class MSManager
                              MusicServiceTypeEnum.LastFM, _
                              MusicServiceTypeEnum.MP3Tunes, _
                              MusicServiceTypeEnum.ShoutCast, _
-                             MusicServiceTypeEnum.iNetRadio, _
+                             MusicServiceTypeEnum.iNetCustom, _
                              MusicServiceTypeEnum.RadioTime
 
                             Me.GetMusicServiceByType(Type).LoadConfigFromXML(MSElement)
@@ -285,13 +285,13 @@ Public Class MSManager
                     If String.Equals(MSShoutcast.MusicServiceID, MediaLibraryID) Then
                         Return MusicService
                     End If
-                Case MusicServiceTypeEnum.iNetRadio
+                Case MusicServiceTypeEnum.iNetCustom
                     If String.Equals(MSiNetCustom.MusicServiceID, MediaLibraryID) Then
                         Return MusicService
                     End If
 
-                Case MusicServiceTypeEnum.MediaLibraryAudioLocal
-                    Dim MS As ArrayList = Devices.WMPInterface.MediaLibrary.GetMediaLibrarylistByType(MediaItemTypeEnum.Audio)
+                Case MusicServiceTypeEnum.WindowsMedia
+                    Dim MS As ArrayList = Devices.WMPInterface.MediaLibrary.GetMediaLibrarylistByType(MediaItemTypeEnum.WM)
 
                     For j As Integer = 0 To MS.Count - 1
                         If String.Equals(CType(MS.Item(j), MediaLibraryDefinition).LibraryID, MediaLibraryID) Then
@@ -483,7 +483,7 @@ Public Class MSManager
                                 retval.Add(ML)
                             Next
 
-                        Case MusicServiceTypeEnum.iNetRadio
+                        Case MusicServiceTypeEnum.iNetCustom
                             Dim MSL As List(Of MediaLibraryDefinition) = Remote.MusicServices.MSiNetCustom.GetMediaLibraryDefinitions
                             For Each ML As MediaLibraryDefinition In MSL
                                 retval.Add(ML)
@@ -494,8 +494,8 @@ Public Class MSManager
                                 retval.Add(ML)
                             Next
 
-                        Case MusicServiceTypeEnum.MediaLibraryAudioLocal
-                            Dim MSA As ArrayList = Devices.WMPInterface.MediaLibrary.GetMediaLibrarylistByType(MediaItemTypeEnum.Audio)
+                        Case MusicServiceTypeEnum.WindowsMedia
+                            Dim MSA As ArrayList = Devices.WMPInterface.MediaLibrary.GetMediaLibrarylistByType(MediaItemTypeEnum.WM)
 
                             For j As Integer = 0 To MSA.Count - 1
                                 retval.Add(CType(MSA.Item(j), MediaLibraryDefinition))

@@ -28,18 +28,20 @@ Public Class MSRadioTime
     ''' </summary>
     Private Const RTIdentifier As String = "[RTID]"
 
-    Private Const DescribeURL As String = "http://opml.radiotime.com/Describe.ashx?partnerId=YOUR_PARTNER_ID"
-    Private Const BrowseURL As String = "http://opml.radiotime.com/Browse.ashx?filters=wma,mp3,aac,ogg&partnerId=YOUR_PARTNER_ID"
-    Private Const SearchURL As String = "http://opml.radiotime.com/Search.ashx?partnerId=YOUR_PARTNER_ID"
-    Private Const PresetURL As String = "http://opml.radiotime.com/Preset.ashx?partnerId=YOUR_PARTNER_ID"
-    Private Const SecurePresetURL As String = "https://opml.radiotime.com/Preset.ashx?partnerId=YOUR_PARTNER_ID"
+    Private Shared ReadOnly RTBaseURL As String = If(System.Configuration.ConfigurationManager.AppSettings("RadioTimeBaseURL"), "http://opml.radiotime.com/")
+    Private Shared ReadOnly RTSecureBaseURL As String = If(System.Configuration.ConfigurationManager.AppSettings("RadioTimeSecureBaseURL"), "https://opml.radiotime.com/")
+    Private Shared ReadOnly DescribeURL As String = RTBaseURL & "Describe.ashx?partnerId=YOUR_PARTNER_ID"
+    Private Shared ReadOnly BrowseURL As String = RTBaseURL & "Browse.ashx?filters=wma,mp3,aac,ogg&partnerId=YOUR_PARTNER_ID"
+    Private Shared ReadOnly SearchURL As String = RTBaseURL & "Search.ashx?partnerId=YOUR_PARTNER_ID"
+    Private Shared ReadOnly PresetURL As String = RTBaseURL & "Preset.ashx?partnerId=YOUR_PARTNER_ID"
+    Private Shared ReadOnly SecurePresetURL As String = RTSecureBaseURL & "Preset.ashx?partnerId=YOUR_PARTNER_ID"
     ''' <summary>
     ''' The guide id is appended directly after "&amp;id=".
     ''' </summary>
-    Private Const TuneURL As String = "http://opml.radiotime.com/Tune.ashx?partnerId=YOUR_PARTNER_ID&id="
-    Private Const ReportURL As String = "http://opml.radiotime.com/Report.ashx?partnerId=YOUR_PARTNER_ID"
+    Private Shared ReadOnly TuneURL As String = RTBaseURL & "Tune.ashx?partnerId=YOUR_PARTNER_ID&id="
+    Private Shared ReadOnly ReportURL As String = RTBaseURL & "Report.ashx?partnerId=YOUR_PARTNER_ID"
 
-    Private Const AccountURL As String = "https://opml.radiotime.com/Account.ashx?partnerId=YOUR_PARTNER_ID&c=auth"
+    Private Shared ReadOnly AccountURL As String = RTSecureBaseURL & "Account.ashx?partnerId=YOUR_PARTNER_ID&c=auth"
 
     ''' <summary>
     ''' Also used as the library name, the group name and the root collection title.
@@ -97,7 +99,7 @@ Public Class MSRadioTime
                 _Enabled = value
                 If value Then
                     ' The music services library was updated.  Request the MediaLibraries to update
-                    NotifyLibraryChanged(_RTLibDefinition, MediaLibraryChangeReasonEnum.LibraryDefinitionChanged)
+                    NotifyLibraryChanged(_RTLibDefinition, MediaLibraryChangeReasonEnum.LibraryChanged)
                 Else
                     NotifyLibraryChanged(_RTLibDefinition, MediaLibraryChangeReasonEnum.LibraryRemoved)
                 End If
@@ -112,9 +114,9 @@ Public Class MSRadioTime
             If VerifyMusicServiceCredentials(.Username, .Password, Nothing, Nothing) Then
                 ' Only the favourites bit is set or cleared; other player settings bits are
                 ' kept.
-                Config.PlayerSettings = Config.PlayerSettings Or PlayerSettingsEnum.AllowFavoritesOnStreams
+                Config.PlayerSettings = Config.PlayerSettings Or PlayerSettingsEnum.SupportsFavorites
             Else
-                Config.PlayerSettings = Config.PlayerSettings And Not PlayerSettingsEnum.AllowFavoritesOnStreams
+                Config.PlayerSettings = Config.PlayerSettings And Not PlayerSettingsEnum.SupportsFavorites
             End If
         End With
     End Sub
@@ -637,7 +639,7 @@ Public Class MSRadioTime
         With Selection
             .ItemID = ID
             .MediaLibraryID = RTLibraryID
-            .SelectionType = MediaLibrarySelectionEnum.StationID
+            .SelectionType = MediaLibrarySelectionEnum.ByItem
             .StationID = ID
         End With
         PlayMediaCollectionOrItem = New List(Of MediaLibrarySelection)
@@ -666,7 +668,7 @@ Public Class MSRadioTime
                     If i >= StartIndex And Collection.MediaItems.Count < MaxItems Then
                         ' Items whose Flags are not exactly Collection are cast to stream
                         ' items.
-                        If MediaItems(i).Flags = MediaItemFlagsEnum.Collection Then
+                        If MediaItems(i).Flags = MediaItemFlagsEnum.CollectionItem Then
                             CType(MediaItems(i), MusicServiceCollectionItem).GroupName = ServiceType
                         Else
                             CType(MediaItems(i), MusicServiceStreamItem).GroupName = ServiceType
@@ -730,7 +732,7 @@ Public Class MSRadioTime
                     Case "link"
                         Dim Collection As New MusicServiceCollectionItem(RTLibraryID)
                         With CType(Collection, MusicServiceCollectionItem)
-                            .CollectionFlags = MusicServiceCollectionFlagsEnum.NoFlags
+                            .CollectionFlags = MusicServiceCollectionFlagsEnum.None
                             .Description = element.@subtext
                             ' The collection ID is the prefix plus the link URL, so
                             ' GetMediaCollection can strip the prefix and fetch the URL

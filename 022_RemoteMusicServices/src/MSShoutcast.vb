@@ -6,6 +6,7 @@ Imports RadioLibrary.Radio
 Imports Devices
 Imports Devices.WMPInterface
 Imports ApplicationGlobals
+Imports Globals = ApplicationGlobals.Globals
 
 Public Class MSShoutcast
     Inherits MSBase
@@ -128,7 +129,8 @@ Public Class MSShoutcast
     Private Const ShoutCastID As String = "[SCID]:"
     Private Const SHOUTcastLibID As String = "E699D409-DA6A-4cc2-ACFE-5ACE24DDE129"
     Private Const SHOUTcastDevID As String = "YOUR_SHOUTCAST_DEV_ID"
-    Private Const SHOUTcastTuneURL As String = "http://yp.shoutcast.com/sbin/tunein-station.pls?k=YOUR_SHOUTCAST_DEV_ID" & _
+    Private Shared ReadOnly SHOUTcastBaseURL As String = If(System.Configuration.ConfigurationManager.AppSettings("SHOUTcastBaseURL"), "http://api.shoutcast.com/")
+    Private Shared ReadOnly SHOUTcastTuneURL As String = If(System.Configuration.ConfigurationManager.AppSettings("SHOUTcastTuneBaseURL"), "http://yp.shoutcast.com/") & "sbin/tunein-station.pls?k=YOUR_SHOUTCAST_DEV_ID" & _
                                                 "&id="
 #End Region
 
@@ -166,7 +168,7 @@ Public Class MSShoutcast
             .IsMusicService = True
             .GetMetaDataFromStream = True
             .LibraryName = ServiceType
-            .LibraryType = MediaItemTypeEnum.SHOUTcast
+            .LibraryType = MediaItemTypeEnum.MusicService
             .MediaItemDeleg = AddressOf GetSHOUTcastMediaItem
             .GroupName = "Internet Music"
         End With
@@ -190,7 +192,7 @@ Public Class MSShoutcast
                 .MinBitRate = Globals.glbMigratedConfigSettings.SHOUTcastMinBitRate
                 .MinListenerCount = Globals.glbMigratedConfigSettings.SHOUTcastMinListenerCount
                 If Globals.glbMigratedConfigSettings.SHOUTcastSortByPopularity Then
-                    .SortBy = SHOUTcastSortByEnum.Popularity
+                    .SortBy = SHOUTcastSortByEnum.ListenerCount
                 Else
                     .SortBy = SHOUTcastSortByEnum.ListenerCount
                 End If
@@ -221,15 +223,15 @@ Public Class MSShoutcast
                         _MinBitRate = .MinBitRate
                         _MaxBitRate = .MaxBitRate
                         _MinListenerCount = .MinListenerCount
-                        If .SortBy = SHOUTcastSortByEnum.Popularity Then
+                        If .SortBy = SHOUTcastSortByEnum.ListenerCount Then
                             _SortByPopular = True
                         Else
                             _SortByPopular = False
                         End If
                     End With
-                    NotifyLibraryChanged(_SCLibDefinition, MediaLibraryChangeReasonEnum.Refresh)
+                    NotifyLibraryChanged(_SCLibDefinition, MediaLibraryChangeReasonEnum.LibraryChanged)
                 Else
-                    NotifyLibraryChanged(_SCLibDefinition, MediaLibraryChangeReasonEnum.RemoveAll)
+                    NotifyLibraryChanged(_SCLibDefinition, MediaLibraryChangeReasonEnum.LibraryRemoved)
                 End If
             End If
 
@@ -354,7 +356,7 @@ Public Class MSShoutcast
     End Sub
 
     Public Overrides Sub LoadConfigFromXML(ByVal ConfigElem As System.Xml.Linq.XElement)
-        MyBase.SaveConfigAsXml(ConfigElem)
+        MyBase.LoadConfigFromXML(ConfigElem)
         With DirectCast(Config, SHOUTcastConfig)
             ' Child elements other than these four are ignored. A non-numeric value or an unknown
             ' SortBy name throws.
@@ -430,7 +432,7 @@ Public Class MSShoutcast
             Dim Items As New List(Of WMPInterface.MediaItemBase)
             Dim MusicCollection As New WMPInterface.MusicServiceCollectionItem(SHOUTcastLibID)
             With MusicCollection
-                .CollectionFlags = MusicServiceCollectionFlagsEnum.None : .Type = MediaItemTypeEnum.SHOUTcast
+                .CollectionFlags = MusicServiceCollectionFlagsEnum.None : .Type = MediaItemTypeEnum.MusicService
                 .ServiceType = ServiceType : .MediaItems = New List(Of WMPInterface.MediaItemBase): .ID = ID
             End With
             If ID = SHOUTcastLibID Then
@@ -519,13 +521,13 @@ Public Class MSShoutcast
     End Function
 
     Public Overrides Function PlayMediaCollectionOrItem(ByVal ID As String, ByVal Filter As String) As List(Of MediaLibrarySelection)
-        Dim Selection As New MediaLibrarySelection(MediaItemTypeEnum.SHOUTcast)
+        Dim Selection As New MediaLibrarySelection(MediaItemTypeEnum.MusicService)
         Dim Selections As List(Of MediaLibrarySelection)
         With Selection
             ' A station ID serves as both the item ID and the station ID.
             .ItemID = ID
             .MediaLibraryID = SHOUTcastLibID
-            .SelectionType = MediaLibrarySelectionEnum.Station
+            .SelectionType = MediaLibrarySelectionEnum.ByItem
             .StationID = ID
         End With
         Selections = New List(Of MediaLibrarySelection)
@@ -539,7 +541,7 @@ Public Class MSShoutcast
         If SearchText IsNot Nothing Then
             MusicCollection = New WMPInterface.MusicServiceCollectionItem(SHOUTcastLibID)
             With MusicCollection
-                .CollectionFlags = MusicServiceCollectionFlagsEnum.None : .Type = MediaItemTypeEnum.SHOUTcast
+                .CollectionFlags = MusicServiceCollectionFlagsEnum.None : .Type = MediaItemTypeEnum.MusicService
                 .Title = "Search Results" : .ID = ID : .MediaItems = New List(Of WMPInterface.MediaItemBase)
             End With
 
@@ -577,20 +579,20 @@ Public Class MSShoutcast
         Select Case QueryType
             Case SHOUTcastQueryTypeEnum.SearchStations
                 ' Only & is escaped; the rest of the text goes into the URL as given.
-                QueryURL = "http://api.shoutcast.com/legacy/stationsearch?k=" & SHOUTcastDevID & "&search=" & _
+                QueryURL = SHOUTcastBaseURL & "legacy/stationsearch?k=" & SHOUTcastDevID & "&search=" & _
                             GenreOrSearch.Replace("&", "%26")
             Case SHOUTcastQueryTypeEnum.Top500
-                QueryURL = "http://api.shoutcast.com/legacy/Top500?k=" & SHOUTcastDevID & "&limit=" & CStr(StartIndex) & _
+                QueryURL = SHOUTcastBaseURL & "legacy/Top500?k=" & SHOUTcastDevID & "&limit=" & CStr(StartIndex) & _
                             "," & CStr(MAX_ITEMS_TO_QUERY)
             Case SHOUTcastQueryTypeEnum.Random
                 ' The fixed limit of 50 must equal MAX_ITEMS_TO_QUERY, which decides whether a
                 ' More Stations item follows. StartIndex is not sent, so More Stations fetches
                 ' another random set.
-                QueryURL = "http://api.shoutcast.com/station/randomstations?f=xml&limit=50&k=" & SHOUTcastDevID
+                QueryURL = SHOUTcastBaseURL & "station/randomstations?f=xml&limit=50&k=" & SHOUTcastDevID
             Case SHOUTcastQueryTypeEnum.PrimaryGenres
-                QueryURL = "http://api.shoutcast.com/genre/primary?f=xml&k=" & SHOUTcastDevID
+                QueryURL = SHOUTcastBaseURL & "genre/primary?f=xml&k=" & SHOUTcastDevID
             Case SHOUTcastQueryTypeEnum.SecondaryGenres
-                QueryURL = "http://api.shoutcast.com/genre/secondary?f=xml&k=" & SHOUTcastDevID & "&parentid=" & CStr(GenreID)
+                QueryURL = SHOUTcastBaseURL & "genre/secondary?f=xml&k=" & SHOUTcastDevID & "&parentid=" & CStr(GenreID)
             Case Else
                  ReplacementStr = GenreOrSearch.IndexOf("&")
                 If ReplacementStr <> -1 And ReplacementStr > 1 Then
@@ -605,7 +607,7 @@ Public Class MSShoutcast
                 ' Ampersands are escaped and slashes become spaces, so "Rock/Pop" is sent as "Rock
                 ' Pop". This branch also serves StationsByPrimaryGenre and
                 ' StationsBySecondaryGenre.
-                QueryURL = "http://api.shoutcast.com/legacy/genresearch?k=" & SHOUTcastDevID & "&genre=" & GenreOrSearch.Replace("&", "%26").Replace("/", " ") & "&limit=" & _
+                QueryURL = SHOUTcastBaseURL & "legacy/genresearch?k=" & SHOUTcastDevID & "&genre=" & GenreOrSearch.Replace("&", "%26").Replace("/", " ") & "&limit=" & _
                             CStr(StartIndex) & "," & CStr(MAX_ITEMS_TO_QUERY)
         End Select
 
@@ -693,7 +695,7 @@ Public Class MSShoutcast
             For Each Station As XElement In stations
                 Dim SC_Station As New WMPInterface.MusicServiceStreamItem(SHOUTcastLibID)
                 With SC_Station
-                    .Type = MediaItemTypeEnum.SHOUTcast
+                    .Type = MediaItemTypeEnum.MusicService
                     .ServiceType = ServiceType
                     For Each Att As XAttribute In Station.Attributes
                         Select Case Att.Name
@@ -760,7 +762,7 @@ Public Class MSShoutcast
         Dim CollectionItem As New WMPInterface.MusicServiceCollectionItem(SHOUTcastLibID)
         With CollectionItem
             .CollectionFlags = WMPInterface.MusicServiceCollectionFlagsEnum.None : .Title = "More Stations" : .ID = Qry
-            .ServiceType = ServiceType : .Type = MediaItemTypeEnum.SHOUTcast : .TotalItemsAvailable = -1
+            .ServiceType = ServiceType : .Type = MediaItemTypeEnum.MusicService : .TotalItemsAvailable = -1
             .GroupName = GroupName
         End With
         Return CollectionItem

@@ -1,6 +1,6 @@
-Imports Remote.Configuration
-Imports Remote.Devices
-Imports Remote.Devices.WMPInterface
+Imports Remote.MusicServices
+Imports Devices
+Imports Devices.WMPInterface
 Imports System.Xml.Linq
 
 ''' <summary>
@@ -20,10 +20,10 @@ Public Class MSWindowsMedia
 
     Public Overrides Property Enable() As Boolean
       Get
-        Return WMPInterface.MediaLibrary.EnableMediaLibrary(MediaItemTypeEnum.MusicLibrary)
+        Return WMPInterface.MediaLibrary.EnableMediaLibrary(MediaItemTypeEnum.WM)
       End Get
       Set(ByVal value As Boolean)
-        WMPInterface.MediaLibrary.EnableMediaLibrary(MediaItemTypeEnum.MusicLibrary) = value
+        WMPInterface.MediaLibrary.EnableMediaLibrary(MediaItemTypeEnum.WM) = value
       End Set
     End Property
 
@@ -48,14 +48,14 @@ Public Class MSWindowsMedia
 
     'Close the music service
     Public Overrides Sub Close()
-      Remote.Devices.WMPInterface.MediaLibrary.Close(MediaItemTypeEnum.MusicLibrary)
+      Devices.WMPInterface.MediaLibrary.Close(MediaItemTypeEnum.WM)
     End Sub
 
     'Refresh the music library
     Public Overrides Sub Refresh(ByVal LibID As String)
       ' LibID is not used; the refresh always targets the music library with its current enabled
       ' state.
-      Remote.Devices.WMPInterface.MediaLibrary.RefreshMediaLibrary(MediaItemTypeEnum.MusicLibrary, Enable)
+      Devices.WMPInterface.MediaLibrary.RefreshMediaLibrary(MediaItemTypeEnum.WM, Enable)
       'Need to extract the list of playlists from WMPInterface.PlaylistCollection into the service to allow them to be displayed in config
       DirectCast(Config, WindowsMediaConfig).Playlists = WMPlaylistCollection.UnfilteredPlaylists
     End Sub

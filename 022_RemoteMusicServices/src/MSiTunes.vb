@@ -47,7 +47,7 @@ Public Class MSiTunes
 
     Public Overrides Property Enable() As Boolean
         Get
-            Return Devices.WMPInterface.MediaLibrary.EnableMediaLibrary(MediaItemTypeEnum.MusicTrackiTunes)
+            Return Devices.WMPInterface.MediaLibrary.EnableMediaLibrary(MediaItemTypeEnum.iTunes)
         End Get
         Set(value As Boolean)
 
@@ -118,7 +118,7 @@ Public Class MSiTunes
                             Devices.WMPInterface.MediaLibrary.LanraLorSyncAggregate = cService.AggregateLibraries
                             Devices.WMPInterface.MediaLibrary.LanraLorSyncFolder = cService.SyncFolder
 
-                            Devices.WMPInterface.MediaLibrary.EnableMediaLibrary(MediaItemTypeEnum.MusicTrackiTunes) = True
+                            Devices.WMPInterface.MediaLibrary.EnableMediaLibrary(MediaItemTypeEnum.iTunes) = True
 
                         End If
 
@@ -129,21 +129,21 @@ Public Class MSiTunes
                 End If
 
             Else
-                Devices.WMPInterface.MediaLibrary.EnableMediaLibrary(MediaItemTypeEnum.MusicTrackiTunes) = False
+                Devices.WMPInterface.MediaLibrary.EnableMediaLibrary(MediaItemTypeEnum.iTunes) = False
             End If
 
         End Set
     End Property
 
     Public Overrides Sub Init()
-        AddHandler ConfigChanged, AddressOf ConfigChangedHandler
+        AddHandler ConfigChangedEvent, AddressOf ConfigChangedHandler
         Enable = Config.Enabled
     End Sub
     Sub ConfigChangedHandler(sender As MSBase, e As EventArgs)
         Enable = Config.Enabled
     End Sub
     Public Overrides Sub Close()
-        Devices.WMPInterface.MediaLibrary.Close(MediaItemTypeEnum.MusicTrackiTunes)
+        Devices.WMPInterface.MediaLibrary.Close(MediaItemTypeEnum.iTunes)
     End Sub
 
     Private Function CreateLanraLorSyncShare(Path As String) As Integer
@@ -162,7 +162,7 @@ Public Class MSiTunes
     End Function
 
     Public Overrides Sub Refresh(LibID As String)
-        Devices.WMPInterface.MediaLibrary.RefreshMediaLibrary(MediaItemTypeEnum.MusicTrackiTunes, LibID, Enable)
+        Devices.WMPInterface.MediaLibrary.RefreshMediaLibrary(MediaItemTypeEnum.iTunes, LibID, Enable)
     End Sub
 
 #Region "Config XML"

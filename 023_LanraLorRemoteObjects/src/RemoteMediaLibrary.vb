@@ -1,18 +1,18 @@
 Imports Microsoft.VisualBasic
 Imports System
-Imports LanraLor.Remote
+Imports Remote
 Imports System.Collections.Generic
-Imports LanraLor.Devices.WMPInterface
-Imports LanraLor.ApplicationGlobals
-Imports LanraLor.Devices.iPod
-Imports LanraLor.Remote.MusicServices
+Imports Devices.WMPInterface
+Imports ApplicationGlobals
+Imports Devices.iPod
+Imports Remote.MusicServices
 Imports System.Drawing
 Imports System.Drawing.Imaging
 Imports System.IO
 
-Imports LanraLor.Devices
+Imports Devices
 Imports System.Configuration
-Imports LanraLor.Devices.AVMatrixSwitch
+Imports Devices.AVMatrixSwitch
 
 Public Class RemoteMediaLibrary
   Inherits MarshalByRefObject
@@ -41,10 +41,10 @@ Public Class RemoteMediaLibrary
   End Function
   Function PlaySelections(ByVal sourceID As Int32, ByVal SelectionList As MediaLibrarySelection, ByVal AddToQueue As Boolean) As Integer Implements iMediaLibrary.PlaySelections
     If matrix IsNot Nothing Then
-      Dim source As AVMatrixSwitch.AVSource = matrix.Sources.Item(sourceID)
+      Dim source As AVMatrixSwitch.AVSource = matrix.Sources(sourceID)
 
       Select Case SelectionList.MediaType
-        Case MediaItemTypeEnum.InternetRadio, MediaItemTypeEnum.AMRadio, MediaItemTypeEnum.FMRadio, MediaItemTypeEnum.XMRadio, MediaItemTypeEnum.SiriusRadio
+        Case MediaItemTypeEnum.iNetRadio, MediaItemTypeEnum.AM, MediaItemTypeEnum.FM, MediaItemTypeEnum.XM, MediaItemTypeEnum.Sirius
           Dim radioDB As RadioLibrary.Radio.RadioDataBase = glbRadioDB
           If radioDB Is Nothing = False Then
             Dim station As RadioLibrary.Radio.RadioStation = radioDB.GetStationByStationID(SelectionList.MediaType, SelectionList.StationID)
@@ -99,9 +99,9 @@ Public Class RemoteMediaLibrary
       filter = Selection.Filter.ToLower
     End If
     Select Case Selection.SelectionType
-      Case MediaLibrarySelectionEnum.AlbumTracks, _
-           MediaLibrarySelectionEnum.AlbumTracksArtist, _
-           MediaLibrarySelectionEnum.AlbumTracksGenre
+      Case MediaLibrarySelectionEnum.ByAlbum, _
+           MediaLibrarySelectionEnum.AlbumsByArtist, _
+           MediaLibrarySelectionEnum.AlbumsByGenre
         'Display Album Listings
         Dim albums As System.Collections.ArrayList = Devices.WMPInterface.MediaLibrary.GetMediaLibraryByID(Selection.MediaLibraryID).GetMediaLibraryObjects2(Selection.SelectionType, Selection.Album, Selection.Artist, Selection.Genre, filter, StartIndex, NumItems, StartWithChar)
         For Each aInfo As AlbumInfo In albums
@@ -110,11 +110,11 @@ Public Class RemoteMediaLibrary
             result.Add(album)
           End If
         Next
-      Case MediaLibrarySelectionEnum.Artist, _
-           MediaLibrarySelectionEnum.ArtistGenre
+      Case MediaLibrarySelectionEnum.ByArtist, _
+           MediaLibrarySelectionEnum.ByGenre
 
         Select Case Selection.MediaType
-          Case MediaItemTypeEnum.InternetRadio, MediaItemTypeEnum.AMRadio, MediaItemTypeEnum.Radio, MediaItemTypeEnum.SiriusRadio, MediaItemTypeEnum.FMRadio, MediaItemTypeEnum.XMRadio
+          Case MediaItemTypeEnum.iNetRadio, MediaItemTypeEnum.AM, MediaItemTypeEnum.AllRadio, MediaItemTypeEnum.Sirius, MediaItemTypeEnum.FM, MediaItemTypeEnum.XM
             'Virtual Genres (Categories)
             Dim radioDB As RadioLibrary.Radio.RadioDataBase = glbRadioDB
             Dim categories As System.Collections.ArrayList = radioDB.GetCategories(Selection.MediaType, StartIndex, NumItems, StartWithChar)
@@ -133,17 +133,17 @@ Public Class RemoteMediaLibrary
 
         End Select
 
-      Case MediaLibrarySelectionEnum.Genres
-        If Selection.MediaType = MediaItemTypeEnum.Radio Then
+      Case MediaLibrarySelectionEnum.ByAllGenres
+        If Selection.MediaType = MediaItemTypeEnum.AllRadio Then
           Dim radioDB As RadioLibrary.Radio.RadioDataBase = glbRadioDB
           Dim genres As System.Collections.ArrayList = radioDB.GetAllCategories(Selection.MediaType, StartIndex, NumItems, StartWithChar)
           For Each genre As String In genres
             result.Add(New MediaLibraryContainer(genre))
           Next
         End If
-      Case MediaLibrarySelectionEnum.RadioStationFavorites
+      Case MediaLibrarySelectionEnum.ByFavorites
         Select Case Selection.MediaType
-          Case MediaItemTypeEnum.InternetRadio, MediaItemTypeEnum.AMRadio, MediaItemTypeEnum.Radio, MediaItemTypeEnum.SiriusRadio, MediaItemTypeEnum.FMRadio, MediaItemTypeEnum.XMRadio
+          Case MediaItemTypeEnum.iNetRadio, MediaItemTypeEnum.AM, MediaItemTypeEnum.AllRadio, MediaItemTypeEnum.Sirius, MediaItemTypeEnum.FM, MediaItemTypeEnum.XM
             Dim radioDB As RadioLibrary.Radio.RadioDataBase = glbRadioDB
             If glbRadioDB Is Nothing = False Then
               Dim stations As System.Collections.ArrayList = radioDB.GetStationFavorites(Selection.MediaType, True)
@@ -157,9 +157,9 @@ Public Class RemoteMediaLibrary
           Case Else
         End Select
 
-      Case MediaLibrarySelectionEnum.Stations
+      Case MediaLibrarySelectionEnum.ByItem
         Select Case Selection.MediaType
-          Case MediaItemTypeEnum.Radio, MediaItemTypeEnum.InternetRadio, MediaItemTypeEnum.AMRadio, MediaItemTypeEnum.SiriusRadio, MediaItemTypeEnum.FMRadio, MediaItemTypeEnum.XMRadio
+          Case MediaItemTypeEnum.AllRadio, MediaItemTypeEnum.iNetRadio, MediaItemTypeEnum.AM, MediaItemTypeEnum.Sirius, MediaItemTypeEnum.FM, MediaItemTypeEnum.XM
             Dim radioDB As RadioLibrary.Radio.RadioDataBase = glbRadioDB
             If glbRadioDB Is Nothing = False Then
               Dim stations As System.Collections.ArrayList = radioDB.GetStationsByCategory(Selection.MediaType, Selection.Genre)
@@ -205,7 +205,7 @@ Public Class RemoteMediaLibrary
             End If
 
         End Select
-      Case MediaLibrarySelectionEnum.Playlists
+      Case MediaLibrarySelectionEnum.ByPlaylist
         result = AddPlaylists(Devices.WMPInterface.MediaLibrary.GetMediaLibraryByID(Selection.MediaLibraryID).PlaylistCollection, filter, StartWithChar, NumItems, StartIndex)
     End Select
     Return result
@@ -247,7 +247,7 @@ Public Class RemoteMediaLibrary
         mi.Duration = CInt(.Duration(MediaObj))
         mi.GenreOrCategory = .Genre(MediaObj)
 
-        If Type <> MediaItemTypeEnum.Radio Then
+        If Type <> MediaItemTypeEnum.AllRadio Then
           mi.LocationOrUrl = .Location(MediaObj)
         End If
 
@@ -270,7 +270,7 @@ Public Class RemoteMediaLibrary
         .SongOrTitle = stn.Description
         .StationID = stn.StationID
         .StationDescription = stn.Description
-        If stn.RadioType <> MediaItemTypeEnum.Radio Then
+        If stn.RadioType <> MediaItemTypeEnum.AllRadio Then
           .LocationOrUrl = stn.Setting
           .StationSetting = stn.Setting
         End If
@@ -288,17 +288,17 @@ Public Class RemoteMediaLibrary
       filter = Selection.Filter.ToLower
     End If
     Select Case Selection.SelectionType
-      Case MediaLibrarySelectionEnum.AlbumTracks, _
-           MediaLibrarySelectionEnum.AlbumTracksArtist, _
-           MediaLibrarySelectionEnum.AlbumTracksGenre
+      Case MediaLibrarySelectionEnum.ByAlbum, _
+           MediaLibrarySelectionEnum.AlbumsByArtist, _
+           MediaLibrarySelectionEnum.AlbumsByGenre
         'Display Album Listings
         Dim albums As System.Collections.ArrayList = Devices.WMPInterface.MediaLibrary.GetMediaLibraryByID(Selection.MediaLibraryID).GetMediaLibraryObjects(Selection.SelectionType, Selection.Album, Selection.Artist, Selection.Genre, filter)
         Return albums.Count
-      Case MediaLibrarySelectionEnum.Artist, _
-           MediaLibrarySelectionEnum.ArtistGenre
+      Case MediaLibrarySelectionEnum.ByArtist, _
+           MediaLibrarySelectionEnum.ByGenre
 
         Select Case Selection.MediaType
-          Case MediaItemTypeEnum.InternetRadio, MediaItemTypeEnum.AMRadio, MediaItemTypeEnum.Radio, MediaItemTypeEnum.SiriusRadio, MediaItemTypeEnum.FMRadio, MediaItemTypeEnum.XMRadio
+          Case MediaItemTypeEnum.iNetRadio, MediaItemTypeEnum.AM, MediaItemTypeEnum.AllRadio, MediaItemTypeEnum.Sirius, MediaItemTypeEnum.FM, MediaItemTypeEnum.XM
             Dim radioDB As RadioLibrary.Radio.RadioDataBase = glbRadioDB
             If Selection.Genre Is Nothing = False Then
               Dim catList As System.Collections.ArrayList = radioDB.GetCategories(Selection.MediaType)
@@ -306,16 +306,16 @@ Public Class RemoteMediaLibrary
                 Return catList.Count
               End If
             End If
-          Case MediaItemTypeEnum.Stream_MP3, MediaItemTypeEnum.Stream_WAV, MediaItemTypeEnum.Stream_WMA
+          Case MediaItemTypeEnum.WM, MediaItemTypeEnum.iTunes, MediaItemTypeEnum.iPod
             Dim mediaitems As System.Collections.ArrayList = Devices.WMPInterface.MediaLibrary.GetMediaLibraryByID(Selection.MediaLibraryID).GetMediaLibraryObjects(Selection.SelectionType, Selection.Album, Selection.Artist, Selection.Genre, filter)
             Return mediaitems.Count
           Case Else
 
         End Select
 
-      Case MediaLibrarySelectionEnum.RadioStationFavorites
+      Case MediaLibrarySelectionEnum.ByFavorites
         Select Case Selection.MediaType
-          Case MediaItemTypeEnum.InternetRadio, MediaItemTypeEnum.AMRadio, MediaItemTypeEnum.Radio, MediaItemTypeEnum.SiriusRadio, MediaItemTypeEnum.FMRadio, MediaItemTypeEnum.XMRadio
+          Case MediaItemTypeEnum.iNetRadio, MediaItemTypeEnum.AM, MediaItemTypeEnum.AllRadio, MediaItemTypeEnum.Sirius, MediaItemTypeEnum.FM, MediaItemTypeEnum.XM
             Dim radioDB As RadioLibrary.Radio.RadioDataBase = glbRadioDB
             If glbRadioDB Is Nothing = False Then
               Dim stations As System.Collections.ArrayList = radioDB.GetStationFavorites(Selection.MediaType, True)
@@ -327,9 +327,9 @@ Public Class RemoteMediaLibrary
           Case Else
         End Select
 
-      Case MediaLibrarySelectionEnum.Stations
+      Case MediaLibrarySelectionEnum.ByItem
         Select Case Selection.MediaType
-          Case MediaItemTypeEnum.InternetRadio, MediaItemTypeEnum.AMRadio, MediaItemTypeEnum.Radio, MediaItemTypeEnum.SiriusRadio, MediaItemTypeEnum.FMRadio, MediaItemTypeEnum.XMRadio
+          Case MediaItemTypeEnum.iNetRadio, MediaItemTypeEnum.AM, MediaItemTypeEnum.AllRadio, MediaItemTypeEnum.Sirius, MediaItemTypeEnum.FM, MediaItemTypeEnum.XM
             Dim radioDB As RadioLibrary.Radio.RadioDataBase = glbRadioDB
             If glbRadioDB Is Nothing = False Then
               Dim stations As System.Collections.ArrayList = radioDB.GetStationsByCategory(Selection.MediaType, Selection.Genre)
@@ -338,7 +338,7 @@ Public Class RemoteMediaLibrary
               End If
             End If
 
-          Case MediaItemTypeEnum.Stream_MP3, MediaItemTypeEnum.Stream_WAV, MediaItemTypeEnum.Stream_WMA
+          Case MediaItemTypeEnum.WM, MediaItemTypeEnum.iTunes, MediaItemTypeEnum.iPod
             If Selection.Playlist Is Nothing Then
               Dim mediaitems As System.Collections.ArrayList = Devices.WMPInterface.MediaLibrary.GetMediaLibraryByID(Selection.MediaLibraryID).GetMediaLibraryObjects(Selection.SelectionType, Selection.Album, Selection.Artist, Selection.Genre, filter)
               Return mediaitems.Count
@@ -358,13 +358,13 @@ Public Class RemoteMediaLibrary
               End If
             End If
         End Select
-      Case MediaLibrarySelectionEnum.Playlists
+      Case MediaLibrarySelectionEnum.ByPlaylist
         Return Devices.WMPInterface.MediaLibrary.GetMediaLibraryByID(Selection.MediaLibraryID).PlaylistCollection.GetMyPlaylists(filter).Count
     End Select
     Return 0
   End Function
 
-  Public Sub RefreshMediaLibrary(ByVal mediaType As MediaItemTypeEnum) Implements ILanraLorOI.RefreshMediaLibrary
+  Public Sub RefreshMediaLibrary(ByVal mediaType As MediaItemTypeEnum) Implements iMediaLibrary.RefreshMediaLibrary
     If ConfigurationManager.AppSettings.Item("LanraLorDebug") Is Nothing = False Then
       If CBool(ConfigurationManager.AppSettings.Item("LanraLorDebug")) Then
         Dim mat As AVMatrixSwitchBase = CurrentMatrix.Matrix
@@ -405,11 +405,11 @@ Public Class RemoteMediaLibrary
     Return Devices.WMPInterface.MediaLibrary.Artwork.Cache.GetArtworkFromCache(AlbumCoverArtID)
   End Function
 
-  Public Function GetAlbumInfoForMediaLibraryItems(ByVal Items As System.Collections.ArrayList, ByVal MLID As String, ByVal Type As MediaItemTypeEnum) As System.Collections.ArrayList
+  Public Function GetAlbumInfoForMediaLibraryItems(ByVal Items As System.Collections.ArrayList, ByVal MLID As String, ByVal Type As MediaItemTypeEnum) As System.Collections.ArrayList Implements iMediaLibrary.GetAlbumInfoForMediaLibraryItems
     Dim result As New System.Collections.ArrayList
     Select Case Type
-      Case MediaItemTypeEnum.InternetRadio, MediaItemTypeEnum.AMRadio, MediaItemTypeEnum.FMRadio
-      Case MediaItemTypeEnum.Stream_MP3, MediaItemTypeEnum.Stream_WAV, MediaItemTypeEnum.Stream_WMA
+      Case MediaItemTypeEnum.iNetRadio, MediaItemTypeEnum.AM, MediaItemTypeEnum.FM
+      Case MediaItemTypeEnum.WM, MediaItemTypeEnum.iTunes, MediaItemTypeEnum.iPod
         Dim library As Devices.WMPInterface.MediaLibraryBase = Devices.WMPInterface.MediaLibrary.GetMediaLibraryByID(MLID)
         For Each Item As MediaItem In Items
           Dim aInfo As AlbumInfo = library.GetAlbumInfo(Item.Album, Item.Artist, Item.LocationOrUrl)
@@ -493,7 +493,7 @@ Public Class RemoteMediaLibrary
     Return Nothing
   End Function
 
-  Public Sub RefreshMediaLibraryByID(ByVal MediaLibraryID As String) Implements ILanraLorOI.RefreshMediaLibraryByID
+  Public Sub RefreshMediaLibraryByID(ByVal MediaLibraryID As String) Implements iMediaLibrary.RefreshMediaLibraryByID
     If ConfigurationManager.AppSettings.Item("LanraLorDebug") Is Nothing = False Then
       If CBool(ConfigurationManager.AppSettings.Item("LanraLorDebug")) Then
         Dim mat As AVMatrixSwitchBase = CurrentMatrix.Matrix

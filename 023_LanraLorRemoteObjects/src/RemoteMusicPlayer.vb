@@ -76,7 +76,7 @@ Public Class RemoteMusicPlayer
 
 					Dim mi As MediaItemTrackOrStream = source.Player.GetNowPlayingitem(source.Player.GetNowPlayingSongIndex)
 					If Not mi Is Nothing Then
-						Dim mp As New MediaItem
+						Dim mp As New Remote.MediaItem
 
 						With mp
 							.Album = mi.Album
@@ -93,7 +93,7 @@ Public Class RemoteMusicPlayer
 
 							'Set flags based on media type
 							Select Case mi.Flags
-								Case MediaItemFlagsEnum.VideoStream, MediaItemFlagsEnum.AudioStream
+								Case MediaItemFlagsEnum.StreamItem, MediaItemFlagsEnum.StreamItem Or MediaItemFlagsEnum.AllowAddToQueue
 									.Features = MediaItemFeaturesEnum.Streamed
 
 									' A stream flag requires the item to be a
@@ -107,7 +107,7 @@ Public Class RemoteMusicPlayer
 										'to the station description as well
 										If .Description = "" Then mp.StationDescription = .StationName
 									End With
-								Case MediaItemFlagsEnum.AudioCD, MediaItemFlagsEnum.MP3Song, MediaItemFlagsEnum.WMAudio, MediaItemFlagsEnum.MusicService
+								Case MediaItemFlagsEnum.TrackItem, MediaItemFlagsEnum.TrackItem Or MediaItemFlagsEnum.AllowAddToQueue
 									' Items whose flags match neither case keep the default
 									' Features, location, year and track.
 									.LocationOrUrl = mi.FileOrStreamURL
@@ -116,7 +116,7 @@ Public Class RemoteMusicPlayer
 							End Select
 
 							Select Case mi.Type
-								Case MediaItemTypeEnum.MusicServiceTrack
+								Case Remote.MediaItemTypeEnum.MusicService
 									'This information is only available for LanraLor internet radio.  For now the only way to find out what music
 									'services are available are by listing the music services in the library.  This list is not comprehensive when
 									'allowing the addition of unsupported music servies that have been purchased by LanraLor, but it is the only
@@ -141,7 +141,7 @@ Public Class RemoteMusicPlayer
 
 									'CT deprecated the Internet Radio library, so all internet radio will be found in the Music Services library
 									If DirectCast(mi, MusicServiceStreamItem).Rating > 0 Then mp.IsFavorite = True
-								Case MediaItemTypeEnum.InternetRadio, MediaItemTypeEnum.NotSet, MediaItemTypeEnum.LastFM
+								Case Remote.MediaItemTypeEnum.iNetRadio, Remote.MediaItemTypeEnum.Unknown
 									mp.Controls = CType((PlayerControlsEnum.Play Or PlayerControlsEnum.Pause Or PlayerControlsEnum.StartOver Or PlayerControlsEnum.NextSong Or PlayerControlsEnum.PreviousSong Or PlayerControlsEnum.Shuffle Or PlayerControlsEnum.Repeat), PlayerControlsEnum)
 									' Seek is offered only when the player reports a positive
 									' duration, so a zero-duration item gets no seek control.
@@ -175,7 +175,7 @@ Public Class RemoteMusicPlayer
 					' Tuner sources are answered by RemoteTuner with station info in place of
 					' a track.
 					Dim rt As New RemoteTuner
-					Dim stationInfo As MediaItem = rt.TunerGetStationInfo(sourceID)
+					Dim stationInfo As Remote.MediaItem = rt.TunerGetStationInfo(sourceID)
 
 					Return stationInfo
 

@@ -182,7 +182,7 @@ Public Class RemoteMusicQueue
 	''' <remarks>
 	''' </remarks>
 	''' -----------------------------------------------------------------------------
-	Public Function MQGetItem(ByVal SourceID As Integer, ByVal ItemID As Integer) As MediaItem Implements Remote.iMusicQueue.MQGetItem
+	Public Function MQGetItem(ByVal SourceID As Integer, ByVal ItemID As Integer) As Remote.MediaItem Implements Remote.iMusicQueue.MQGetItem
 		Try
 			Dim mi As MediaItemTrackOrStream
 			Dim source As AVSource_AudioPlayer = GetSource(SourceID)
@@ -203,8 +203,8 @@ Public Class RemoteMusicQueue
 	''' IsFavorite, and copies StationName into StationSetting. An empty description stays
 	''' empty. Nothing in gives Nothing out.
 	''' </summary>
-	Public Function CreateMusicPlayerItem(ByVal mItem As MediaItemTrackOrStream) As MediaItem
-		Dim mp As New MediaItem
+	Public Function CreateMusicPlayerItem(ByVal mItem As MediaItemTrackOrStream) As Remote.MediaItem
+		Dim mp As New Remote.MediaItem
 
 		If Not mItem Is Nothing Then
 			With mp
@@ -220,7 +220,7 @@ Public Class RemoteMusicQueue
 				.ServiceType = mItem.ServiceType
 
 				Select Case mItem.Flags
-					Case MediaItemFlagsEnum.VideoStream, MediaItemFlagsEnum.AudioStream
+					Case MediaItemFlagsEnum.StreamItem, MediaItemFlagsEnum.StreamItem Or MediaItemFlagsEnum.AllowAddToQueue
 						' Items flagged as streams must be MusicServiceStreamItem, and tracks
 						' must be MediaItemTrack. A mismatch throws to the caller instead of
 						' returning Nothing.
@@ -236,7 +236,7 @@ Public Class RemoteMusicQueue
 						End With
 
 						.Features = MediaItemFeaturesEnum.Streamed
-					Case MediaItemFlagsEnum.AudioCD, MediaItemFlagsEnum.MP3Song, MediaItemFlagsEnum.WMAudio, MediaItemFlagsEnum.MusicService
+					Case MediaItemFlagsEnum.TrackItem, MediaItemFlagsEnum.TrackItem Or MediaItemFlagsEnum.AllowAddToQueue
 						With DirectCast(mItem, MediaItemTrack)
 							mp.YearReleased = .Released
 							mp.Track = .Track

@@ -1,15 +1,15 @@
 Imports System.ComponentModel
 Imports Remote
 Imports LanraLor.RemoteObjects.RemoteRadioPlayer
-Imports LanraLor.Devices
+Imports Devices
 
 Imports System.Configuration
 Imports System.Drawing.Imaging
-Imports LanraLor.BelnoVio
+Imports BelnoVio
 Public Class RemoteTuner
     Inherits MarshalByRefObject
     Implements Remote.iTuner
-    Private Shared matrix As LanraLor.Devices.AVMatrixSwitch.AVMatrixSwitchBase
+    Private Shared matrix As Devices.AVMatrixSwitch.AVMatrixSwitchBase
 
     Public Sub New()
         ' The handler writes a Shared field, so whichever instance receives
@@ -29,7 +29,7 @@ Public Class RemoteTuner
     ''' Sources lookup throws. Exceptions only reach Debug output, so callers must treat Nothing
     ''' as the only failure signal.
     ''' </summary>
-    Private Function GetSource(ByVal sourceID As Integer) As LanraLor.Devices.AVMatrixSwitch.AVSource_Tuner
+    Private Function GetSource(ByVal sourceID As Integer) As Devices.AVMatrixSwitch.AVSource_Tuner
         Try
             If Not matrix Is Nothing Then
                 If matrix.Sources(sourceID).IsTunerDevice Then Return DirectCast(matrix.Sources(sourceID), Devices.AVMatrixSwitch.AVSource_Tuner)
@@ -123,7 +123,7 @@ Public Class RemoteTuner
 
                         .IsFavorite = StationInfo.Favorite
 
-                        .Features = Remote.MediaItemFeaturesEnum.Favorites
+                        .Features = Remote.MediaItemFeaturesEnum.FavoriteSelectable
 
                     ElseIf source.StationSetting.Value.Length > 0 Then
 
@@ -158,7 +158,7 @@ Public Class RemoteTuner
         If Not source Is Nothing Then source.TunerScan(start)
     End Sub
 
-    Public Sub TunerSeek(ByVal sourceID As Integer, ByVal up As Boolean)
+    Public Sub TunerSeek(ByVal sourceID As Integer, ByVal up As Boolean) Implements iTuner.TunerSeek
 
         Dim source As AVMatrixSwitch.AVSource_Tuner = GetSource(sourceID)
 
@@ -166,7 +166,7 @@ Public Class RemoteTuner
 
     End Sub
 
-    Public Sub TunerTuneDirect(ByVal sourceID As Integer, ByVal station As String)
+    Public Sub TunerTuneDirect(ByVal sourceID As Integer, ByVal station As String) Implements iTuner.TunerTuneDirect
 
         Dim source As AVMatrixSwitch.AVSource_Tuner = GetSource(sourceID)
 
@@ -174,7 +174,7 @@ Public Class RemoteTuner
 
     End Sub
 
-    Public Sub TunerTunePreset(ByVal sourceID As Integer, ByVal BankID As Integer, ByVal PresetID As Integer)
+    Public Sub TunerTunePreset(ByVal sourceID As Integer, ByVal BankID As Integer, ByVal PresetID As Integer) Implements iTuner.TunerTunePreset
 
         Dim source As AVMatrixSwitch.AVSource_Tuner = GetSource(sourceID)
 
@@ -182,7 +182,7 @@ Public Class RemoteTuner
 
     End Sub
 
-    Public Sub TunerTuneStep(ByVal sourceID As Integer, ByVal Up As Boolean)
+    Public Sub TunerTuneStep(ByVal sourceID As Integer, ByVal Up As Boolean) Implements iTuner.TunerTuneStep
 
         Dim source As AVMatrixSwitch.AVSource_Tuner = GetSource(sourceID)
 
@@ -229,7 +229,7 @@ Public Class RemoteRadioPlayer
     ''' Unlike the tuner version, this returns any source type. The result is Nothing only when
     ''' matrix is unset or the lookup throws.
     ''' </summary>
-    Private Function GetSource(ByVal sourceID As Integer) As LanraLor.Devices.AVMatrixSwitch.AVSource
+    Private Function GetSource(ByVal sourceID As Integer) As Devices.AVMatrixSwitch.AVSource
 
         Try
             If Not matrix Is Nothing Then
@@ -278,7 +278,7 @@ Public Class RemoteRadioPlayer
                     End Select
                     .Favorite = True
                     .RadioType = radioType
-                    If Not radioType = Remote.MediaItemTypeEnum.wmp Then .Setting = stationSetting
+                    If Not radioType = Remote.MediaItemTypeEnum.iNetRadio Then .Setting = stationSetting
                 End With
 
                 RadioLibrary.Radio.RadioDataBase.StationEntries.Add(Station)
@@ -307,7 +307,7 @@ Public Class RemoteRadioPlayer
 
         radioType = GetRadioType(SourceID)
 
-        If Not radioType = Remote.MediaItemTypeEnum.none Then
+        If Not radioType = Remote.MediaItemTypeEnum.Unknown Then
 
             If Not RadioDB Is Nothing Then
 
@@ -348,7 +348,7 @@ Public Class RemoteRadioPlayer
 
 
         radioType = GetRadioType(SourceID)
-        If Not radioType = Remote.MediaItemTypeEnum.none Then
+        If Not radioType = Remote.MediaItemTypeEnum.Unknown Then
 
             If Not RadioDB Is Nothing Then
 
@@ -423,8 +423,8 @@ Public Class RemoteRadioPlayer
                 item.Locked = .Master
                 item.Deleted = .Deleted
                 item.Type = .RadioType
-                ' wmp stations leave Value unset. Locked mirrors the station's Master flag.
-                If Not .RadioType = Remote.MediaItemTypeEnum.wmp Then item.Value = .Setting
+                ' iNetRadio stations leave Value unset. Locked mirrors the station's Master flag.
+                If Not .RadioType = Remote.MediaItemTypeEnum.iNetRadio Then item.Value = .Setting
             End With
 
         End If
@@ -438,7 +438,7 @@ Public Class RemoteRadioPlayer
 
         radioType = GetRadioType(SourceID)
 
-        If Not radioType = Remote.MediaItemTypeEnum.none Then
+        If Not radioType = Remote.MediaItemTypeEnum.Unknown Then
             ' Passes Nothing as the category. Which stations that selects is decided by
             ' RadioDataBase.GetStationsByCategory.
             Return PrvGetStationsByCategory(radioType, Nothing, startIndex, NumberOfStations)
@@ -453,7 +453,7 @@ Public Class RemoteRadioPlayer
 
         radioType = GetRadioType(SourceID)
 
-        If Not radioType = Remote.MediaItemTypeEnum.none Then
+        If Not radioType = Remote.MediaItemTypeEnum.Unknown Then
             Return PrvGetStationsByCategory(radioType, category, startIndex, NumberOfStations)
         End If
 
@@ -473,7 +473,7 @@ Public Class RemoteRadioPlayer
             If Not Station Is Nothing Then
 
                 ' Tuner sources only tune am, fm, xm, sirius and itunes stations, and WMP
-                ' sources only queue wmp stations. Any other pairing, or any other source
+                ' sources only queue iNetRadio stations. Any other pairing, or any other source
                 ' type, does nothing.
                 If matrix.Sources(sourceID).IsTunerDevice Then
 
@@ -485,14 +485,13 @@ Public Class RemoteRadioPlayer
 
                 ElseIf matrix.Sources(sourceID).IsWMPDevice Then
 
-                    If Station.RadioType = Remote.MediaItemTypeEnum.wmp Then
+                    If Station.RadioType = Remote.MediaItemTypeEnum.iNetRadio Then
                         Dim msel As New Remote.MediaLibrarySelection
                         With msel
-                            .MediaType = Remote.MediaItemTypeEnum.wmp
+                            .MediaType = Remote.MediaItemTypeEnum.iNetRadio
                             .StationID = StationID
                         End With
-                        ' The WMP player receives the StationID, not the setting, because wmp
-                        ' stations carry no Setting.
+                        ' The WMP player receives the StationID, not the setting.
                         DirectCast(matrix.Sources(sourceID), Devices.AVMatrixSwitch.AVSource_WMP).Player.AddToNowPlayingList(msel, False, True)
                     End If
 
@@ -548,16 +547,16 @@ Public Class RemoteRadioPlayer
         If Not source Is Nothing Then
 
             If source.IsTunerDevice Then
-                If DirectCast(source, AVMatrixSwitch.AVSource_Tuner).AMFM Then Return Remote.MediaItemTypeEnum.amfm
+                If DirectCast(source, AVMatrixSwitch.AVSource_Tuner).AMFM Then Return Remote.MediaItemTypeEnum.AM Or Remote.MediaItemTypeEnum.FM
                 If DirectCast(source, AVMatrixSwitch.AVSource_Tuner).XM Then Return Remote.MediaItemTypeEnum.xm
                 If DirectCast(source, AVMatrixSwitch.AVSource_Tuner).Sirius Then Return Remote.MediaItemTypeEnum.sirius
             ElseIf source.IsMediaPlayerDevice Then
-                Return Remote.MediaItemTypeEnum.wmp
+                Return Remote.MediaItemTypeEnum.iNetRadio
             End If
 
         End If
 
-        Return Remote.MediaItemTypeEnum.none
+        Return Remote.MediaItemTypeEnum.Unknown
 
     End Function
 
@@ -579,7 +578,7 @@ Public Class RemoteRadioPlayer
 
         If Categories.Count > 0 Then
 
-            Do
+            For Tries As Integer = 1 To Categories.Count
 
                 If Categories.Contains(Category) Then
 
@@ -612,10 +611,10 @@ Public Class RemoteRadioPlayer
                 If Stations.Count > 0 Then Return CreateRadioLibraryItem(Stations(0))
 
                 ' When the chosen category has no stations, the search continues from it in
-                ' the same direction.
+                ' the same direction, once round the categories at most.
                 Category = ThisCat
 
-            Loop
+            Next
 
         End If
 

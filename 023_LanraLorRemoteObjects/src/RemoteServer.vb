@@ -23,7 +23,7 @@ Public Class RemoteServer : Inherits MarshalByRefObject : Implements iSysInfo
 
     Private Shared _matrix As AVMatrixSwitchBase
     Private Shared _SystemInfo As SystemInfo
-    Public Shared _status As New AppStatus
+    Public Shared _status As New Remote.AppStatus
 
     Public Sub New()
         MyBase.New()
@@ -75,14 +75,14 @@ Public Class RemoteServer : Inherits MarshalByRefObject : Implements iSysInfo
                         .SystemCapabilities = Remote.SystemCapabilitiesEnum.Remote Or Remote.SystemCapabilitiesEnum.Thermostat
                     Case Remote.ControllerTypeEnum.Rio, Remote.ControllerTypeEnum.NUVONE
                         .SystemCapabilities = Remote.SystemCapabilitiesEnum.RFIR
-                    Case Remote.ControllerTypeEnum.NUVO
-                        .SystemCapabilities = Remote.SystemCapabilitiesEnum.Remote Or Remote.SystemCapabilitiesEnum.LockUnlock Or Remote.SystemCapabilitiesEnum.PartyMode Or Remote.SystemCapabilitiesEnum.GroupMaster Or Remote.SystemCapabilitiesEnum.RFIR
-                    Case Remote.ControllerTypeEnum.NUVO_Grand_Concerto, Remote.ControllerTypeEnum.Russound_CAM_6_6_Plus
-                        .SystemCapabilities = Remote.SystemCapabilitiesEnum.Remote Or Remote.SystemCapabilitiesEnum.LockUnlock Or Remote.SystemCapabilitiesEnum.RFIR
-                    Case Remote.ControllerTypeEnum.Russound, Remote.ControllerTypeEnum.Russound_CAA_6_6, Remote.ControllerTypeEnum.SpeakerCraft, Remote.ControllerTypeEnum.SpeakerCraft_MZC_6_6
-                        .SystemCapabilities = Remote.SystemCapabilitiesEnum.Remote Or Remote.SystemCapabilitiesEnum.LockUnlock Or Remote.SystemCapabilitiesEnum.PartyMode Or Remote.SystemCapabilitiesEnum.GroupMaster
-                    Case Remote.ControllerTypeEnum.Control4, Remote.ControllerTypeEnum.LanraLorXL_CV32, Remote.ControllerTypeEnum.LanraLorXL_FusionPro
-                        .SystemCapabilities = Remote.SystemCapabilitiesEnum.Remote Or Remote.SystemCapabilitiesEnum.LockUnlock Or Remote.SystemCapabilitiesEnum.GroupMaster Or Remote.SystemCapabilitiesEnum.Connectors Or Remote.SystemCapabilitiesEnum.RFIR
+                    Case Remote.ControllerTypeEnum.NUVO_Concerto, Remote.ControllerTypeEnum.NUVO_Essentia
+                        .SystemCapabilities = Remote.SystemCapabilitiesEnum.Remote Or Remote.SystemCapabilitiesEnum.SupportHardwareKeypadLock Or Remote.SystemCapabilitiesEnum.SupportHardwarePartyMode Or Remote.SystemCapabilitiesEnum.SupportHardwareMasterMode Or Remote.SystemCapabilitiesEnum.RFIR
+                    Case Remote.ControllerTypeEnum.NUVO_Grand_Concerto, Remote.ControllerTypeEnum.NUVO_Essentia_E6G
+                        .SystemCapabilities = Remote.SystemCapabilitiesEnum.Remote Or Remote.SystemCapabilitiesEnum.SupportHardwareKeypadLock Or Remote.SystemCapabilitiesEnum.RFIR
+                    Case Remote.ControllerTypeEnum.Russound_CAV_6_6, Remote.ControllerTypeEnum.Russound_CAM_6_6, Remote.ControllerTypeEnum.Russound_CAA66, Remote.ControllerTypeEnum.Russound_CAS44
+                        .SystemCapabilities = Remote.SystemCapabilitiesEnum.Remote Or Remote.SystemCapabilitiesEnum.SupportHardwareKeypadLock Or Remote.SystemCapabilitiesEnum.SupportHardwarePartyMode Or Remote.SystemCapabilitiesEnum.SupportHardwareMasterMode
+                    Case Remote.ControllerTypeEnum.LanraLorXLe, Remote.ControllerTypeEnum.LanraLorXLi, Remote.ControllerTypeEnum.LanraLorDemo
+                        .SystemCapabilities = Remote.SystemCapabilitiesEnum.Remote Or Remote.SystemCapabilitiesEnum.SupportHardwareKeypadLock Or Remote.SystemCapabilitiesEnum.SupportHardwareMasterMode Or Remote.SystemCapabilitiesEnum.Connectors Or Remote.SystemCapabilitiesEnum.RFIR
                 End Select
 
                 'get vendor name and image resource IDs
@@ -137,9 +137,9 @@ Public Class RemoteServer : Inherits MarshalByRefObject : Implements iSysInfo
                     .Lock = zone.Lock.Value
                     ' Fixed volume overrides whatever volume control type is configured.
                     If (zone.EnableFixedVolume.Value) Then
-                        .VolumeControlType = Remote.iVolumeControlType.NonAdjustable
+                        .VolumeControlType = Remote.VolumeControlTypeEnum.NonAdjustable
                     Else
-                        .VolumeControlType = CType(zone.VolumeControlType.Value, Remote.iVolumeControlType)
+                        .VolumeControlType = CType(zone.VolumeControlType.Value, Remote.VolumeControlTypeEnum)
                     End If
                     .LastZoneChangeID = zone.GetLastZoneChangeID
 
@@ -150,10 +150,10 @@ Public Class RemoteServer : Inherits MarshalByRefObject : Implements iSysInfo
 
                         ' These per-zone flags are set apart from
                         ' SystemInfo.SystemCapabilities and are not the same set. For example,
-                        ' the XL types and Control4 get no RFIR here, and LanraLor gets no
+                        ' the XL types get no RFIR here, and LanraLor gets no
                         ' Thermostat.
-                        Case Remote.ControllerTypeEnum.LanraLorXL_CV32, Remote.ControllerTypeEnum.Control4, Remote.ControllerTypeEnum.LanraLorXL_FusionPro
-                            .SysCapabilities = Remote.SystemCapabilitiesEnum.Remote Or Remote.SystemCapabilitiesEnum.LockUnlock Or Remote.SystemCapabilitiesEnum.GroupMaster Or Remote.SystemCapabilitiesEnum.Connectors
+                        Case Remote.ControllerTypeEnum.LanraLorXLe, Remote.ControllerTypeEnum.LanraLorXLi, Remote.ControllerTypeEnum.LanraLorDemo
+                            .SysCapabilities = Remote.SystemCapabilitiesEnum.Remote Or Remote.SystemCapabilitiesEnum.SupportHardwareKeypadLock Or Remote.SystemCapabilitiesEnum.SupportHardwareMasterMode Or Remote.SystemCapabilitiesEnum.Connectors
 
                         Case Remote.ControllerTypeEnum.Rio, Remote.ControllerTypeEnum.NUVONE
                             .SysCapabilities = Remote.SystemCapabilitiesEnum.RFIR
@@ -161,24 +161,24 @@ Public Class RemoteServer : Inherits MarshalByRefObject : Implements iSysInfo
                         Case Remote.ControllerTypeEnum.LanraLor
                             .SysCapabilities = Remote.SystemCapabilitiesEnum.Remote
 
-                        Case Remote.ControllerTypeEnum.NUVO
+                        Case Remote.ControllerTypeEnum.NUVO_Concerto, Remote.ControllerTypeEnum.NUVO_Essentia
                             ' Party mode here is derived, not read: e.g. Master True and DND
                             ' False gives True, while Master True and DND True gives False.
                             .PartyMode = newZone.Master And (newZone.DND = False)
-                            .SysCapabilities = Remote.SystemCapabilitiesEnum.Remote Or Remote.SystemCapabilitiesEnum.LockUnlock Or Remote.SystemCapabilitiesEnum.PartyMode Or Remote.SystemCapabilitiesEnum.GroupMaster Or Remote.SystemCapabilitiesEnum.RFIR
+                            .SysCapabilities = Remote.SystemCapabilitiesEnum.Remote Or Remote.SystemCapabilitiesEnum.SupportHardwareKeypadLock Or Remote.SystemCapabilitiesEnum.SupportHardwarePartyMode Or Remote.SystemCapabilitiesEnum.SupportHardwareMasterMode Or Remote.SystemCapabilitiesEnum.RFIR
 
-                        Case Remote.ControllerTypeEnum.NUVO_Grand_Concerto, Remote.ControllerTypeEnum.Russound_CAM_6_6_Plus
+                        Case Remote.ControllerTypeEnum.NUVO_Grand_Concerto, Remote.ControllerTypeEnum.NUVO_Essentia_E6G
                             ' This cast throws InvalidCastException unless the matrix for
                             ' these models builds NUVO_Grand_Concerto_Zone objects for every
                             ' zone.
                             .Group = CType(zone, Devices.AVMatrixSwitch.NUVO_Grand_Concerto_Zone).Group.Value
-                            .SysCapabilities = Remote.SystemCapabilitiesEnum.Remote Or Remote.SystemCapabilitiesEnum.LockUnlock Or Remote.SystemCapabilitiesEnum.RFIR
+                            .SysCapabilities = Remote.SystemCapabilitiesEnum.Remote Or Remote.SystemCapabilitiesEnum.SupportHardwareKeypadLock Or Remote.SystemCapabilitiesEnum.RFIR
 
-                        Case Remote.ControllerTypeEnum.Russound, Remote.ControllerTypeEnum.Russound_CAA_6_6, Remote.ControllerTypeEnum.SpeakerCraft, Remote.ControllerTypeEnum.SpeakerCraft_MZC_6_6
-                            ' This cast relies on Russound and SpeakerCraft matrices building
+                        Case Remote.ControllerTypeEnum.Russound_CAV_6_6, Remote.ControllerTypeEnum.Russound_CAM_6_6, Remote.ControllerTypeEnum.Russound_CAA66, Remote.ControllerTypeEnum.Russound_CAS44
+                            ' This cast relies on Russound matrices building
                             ' Russound_CAV_6_6_Zone objects for every zone.
                             .PartyMode = CType(zone, Devices.AVMatrixSwitch.Russound_CAV_6_6_Zone).PartyMode.Value
-                            .SysCapabilities = Remote.SystemCapabilitiesEnum.Remote Or Remote.SystemCapabilitiesEnum.LockUnlock Or Remote.SystemCapabilitiesEnum.PartyMode Or Remote.SystemCapabilitiesEnum.GroupMaster
+                            .SysCapabilities = Remote.SystemCapabilitiesEnum.Remote Or Remote.SystemCapabilitiesEnum.SupportHardwareKeypadLock Or Remote.SystemCapabilitiesEnum.SupportHardwarePartyMode Or Remote.SystemCapabilitiesEnum.SupportHardwareMasterMode
 
                     End Select
                 End With
@@ -272,9 +272,9 @@ Public Class RemoteServer : Inherits MarshalByRefObject : Implements iSysInfo
             ' Only the models listed send a hardware keypad message. For all other models, the
             ' press only raises the event.
             Select Case _matrix.ManufacturerModel.Value
-                Case Remote.ControllerTypeEnum.Russound, Remote.ControllerTypeEnum.Russound_CAA_6_6, Remote.ControllerTypeEnum.SpeakerCraft, Remote.ControllerTypeEnum.SpeakerCraft_MZC_6_6
+                Case Remote.ControllerTypeEnum.Russound_CAV_6_6, Remote.ControllerTypeEnum.Russound_CAM_6_6, Remote.ControllerTypeEnum.Russound_CAA66, Remote.ControllerTypeEnum.Russound_CAS44
                     CType(_matrix, Devices.AVMatrixSwitch.Russound_CAV_6_6).SendKeypadMessage(zoneID, CType(key, Remote.AVKeypadButtons))
-                Case Remote.ControllerTypeEnum.NUVO_Grand_Concerto, Remote.ControllerTypeEnum.Russound_CAM_6_6_Plus
+                Case Remote.ControllerTypeEnum.NUVO_Grand_Concerto, Remote.ControllerTypeEnum.NUVO_Essentia_E6G
                     CType(_matrix, Devices.AVMatrixSwitch.NUVO_Grand_Concerto).SendKeypadMessage(zoneID, CType(key, Remote.AVKeypadButtons))
             End Select
 
@@ -304,7 +304,7 @@ Public Class RemoteServer : Inherits MarshalByRefObject : Implements iSysInfo
 
         Return _status
     End Function
-    Public Function GetApplicationStatus() As AppStatus Implements iSysInfo.GetApplicationStatus
+    Public Function GetApplicationStatus() As Remote.AppStatus Implements iSysInfo.GetApplicationStatus
         Return UpdateAppStatus()
     End Function
 
@@ -342,9 +342,9 @@ Public Class RemoteServer : Inherits MarshalByRefObject : Implements iSysInfo
                 If Up Then
                     ' Single zones use the zone's own up and down commands, tagged as changed
                     ' by Remote.
-                    _matrix.Zones(ZoneOrZoneGroupID).VolumeUp.Invoke(BaseObjects.ChangedByEnum.Remote)
+                    _matrix.Zones(ZoneOrZoneGroupID).VolumeUp.Invoke(BaseObjects.ChangedByEnum.Program)
                 Else
-                    _matrix.Zones(ZoneOrZoneGroupID).VolumeDown.Invoke(BaseObjects.ChangedByEnum.Remote)
+                    _matrix.Zones(ZoneOrZoneGroupID).VolumeDown.Invoke(BaseObjects.ChangedByEnum.Program)
                 End If
             End If
         End If
@@ -506,11 +506,11 @@ Public Class RemoteServer : Inherits MarshalByRefObject : Implements iSysInfo
                 ' Only the models listed support a keypad lock. All others read False, and
                 ' setting the value does nothing.
                 Select Case _matrix.ManufacturerModel.Value
-                    Case Remote.ControllerTypeEnum.NUVO
+                    Case Remote.ControllerTypeEnum.NUVO_Concerto, Remote.ControllerTypeEnum.NUVO_Essentia
                         Return CType(_matrix.Zones(zoneID), Devices.AVMatrixSwitch.NUVOZone).Lock.Value
-                    Case Remote.ControllerTypeEnum.NUVO_Grand_Concerto, Remote.ControllerTypeEnum.Russound_CAM_6_6_Plus
+                    Case Remote.ControllerTypeEnum.NUVO_Grand_Concerto, Remote.ControllerTypeEnum.NUVO_Essentia_E6G
                         Return CType(_matrix.Zones(zoneID), Devices.AVMatrixSwitch.NUVO_Grand_Concerto_Zone).Lock.Value
-                    Case Remote.ControllerTypeEnum.LanraLorXL_CV32, Remote.ControllerTypeEnum.Control4, Remote.ControllerTypeEnum.LanraLorXL_FusionPro
+                    Case Remote.ControllerTypeEnum.LanraLorXLe, Remote.ControllerTypeEnum.LanraLorXLi, Remote.ControllerTypeEnum.LanraLorDemo
                         Return CType(_matrix.Zones(zoneID), Devices.AVMatrixSwitch.LanraLorXL_Zone).Lock.Value
                 End Select
             End If
@@ -520,11 +520,11 @@ Public Class RemoteServer : Inherits MarshalByRefObject : Implements iSysInfo
         Set(ByVal value As Boolean)
             If Not _matrix Is Nothing Then
                 Select Case _matrix.ManufacturerModel.Value
-                    Case Remote.ControllerTypeEnum.NUVO
+                    Case Remote.ControllerTypeEnum.NUVO_Concerto, Remote.ControllerTypeEnum.NUVO_Essentia
                         CType(_matrix.Zones(zoneID), Devices.AVMatrixSwitch.NUVOZone).Lock.Value = value
-                    Case Remote.ControllerTypeEnum.NUVO_Grand_Concerto, Remote.ControllerTypeEnum.Russound_CAM_6_6_Plus
+                    Case Remote.ControllerTypeEnum.NUVO_Grand_Concerto, Remote.ControllerTypeEnum.NUVO_Essentia_E6G
                         CType(_matrix.Zones(zoneID), Devices.AVMatrixSwitch.NUVO_Grand_Concerto_Zone).Lock.Value = value
-                    Case Remote.ControllerTypeEnum.LanraLorXL_CV32, Remote.ControllerTypeEnum.Control4, Remote.ControllerTypeEnum.LanraLorXL_FusionPro
+                    Case Remote.ControllerTypeEnum.LanraLorXLe, Remote.ControllerTypeEnum.LanraLorXLi, Remote.ControllerTypeEnum.LanraLorDemo
                         CType(_matrix.Zones(zoneID), Devices.AVMatrixSwitch.LanraLorXL_Zone).Lock.Value = value
                 End Select
             End If
@@ -534,10 +534,10 @@ Public Class RemoteServer : Inherits MarshalByRefObject : Implements iSysInfo
     Public Property PartyMode(ByVal zoneID As Integer) As Boolean Implements Remote.iSysInfo.PartyMode
         Get
             If Not _matrix Is Nothing Then
-                ' Party mode is stored per zone only on Russound and SpeakerCraft models.
+                ' Party mode is stored per zone only on Russound models.
                 ' Other models read False and ignore the setter.
                 Select Case _matrix.ManufacturerModel.Value
-                    Case Remote.ControllerTypeEnum.Russound, Remote.ControllerTypeEnum.Russound_CAA_6_6, Remote.ControllerTypeEnum.SpeakerCraft, Remote.ControllerTypeEnum.SpeakerCraft_MZC_6_6
+                    Case Remote.ControllerTypeEnum.Russound_CAV_6_6, Remote.ControllerTypeEnum.Russound_CAM_6_6, Remote.ControllerTypeEnum.Russound_CAA66, Remote.ControllerTypeEnum.Russound_CAS44
                         Return CType(_matrix.Zones(zoneID), Devices.AVMatrixSwitch.Russound_CAV_6_6_Zone).PartyMode.Value
                 End Select
             End If
@@ -547,7 +547,7 @@ Public Class RemoteServer : Inherits MarshalByRefObject : Implements iSysInfo
         Set(ByVal value As Boolean)
             If Not _matrix Is Nothing Then
                 Select Case _matrix.ManufacturerModel.Value
-                    Case Remote.ControllerTypeEnum.Russound, Remote.ControllerTypeEnum.Russound_CAA_6_6, Remote.ControllerTypeEnum.SpeakerCraft, Remote.ControllerTypeEnum.SpeakerCraft_MZC_6_6
+                    Case Remote.ControllerTypeEnum.Russound_CAV_6_6, Remote.ControllerTypeEnum.Russound_CAM_6_6, Remote.ControllerTypeEnum.Russound_CAA66, Remote.ControllerTypeEnum.Russound_CAS44
                         CType(_matrix.Zones(zoneID), Devices.AVMatrixSwitch.Russound_CAV_6_6_Zone).PartyMode.Value = value
                 End Select
             End If
@@ -557,13 +557,13 @@ Public Class RemoteServer : Inherits MarshalByRefObject : Implements iSysInfo
     Public Property Master(ByVal ZoneID As Integer) As Boolean Implements Remote.iSysInfo.Master
         Get
             If Not _matrix Is Nothing Then
-                ' Russound, SpeakerCraft and NUVO keep Master on the zone itself. Every other
+                ' Russound and NUVO keep Master on the zone itself. Every other
                 ' model keeps it on the zone's entry in its zone group.
                 Select Case _matrix.ManufacturerModel.Value
-                    Case Remote.ControllerTypeEnum.Russound, Remote.ControllerTypeEnum.Russound_CAA_6_6, Remote.ControllerTypeEnum.SpeakerCraft, Remote.ControllerTypeEnum.SpeakerCraft_MZC_6_6
+                    Case Remote.ControllerTypeEnum.Russound_CAV_6_6, Remote.ControllerTypeEnum.Russound_CAM_6_6, Remote.ControllerTypeEnum.Russound_CAA66, Remote.ControllerTypeEnum.Russound_CAS44
                         'Russound in Zone Group Master mode, controls Master property at zone level
                         Return CType(_matrix.Zones(ZoneID), Devices.AVMatrixSwitch.Russound_CAV_6_6_Zone).Master.Value
-                    Case Remote.ControllerTypeEnum.NUVO
+                    Case Remote.ControllerTypeEnum.NUVO_Concerto, Remote.ControllerTypeEnum.NUVO_Essentia
                         'NUVO in PartyMode, zones are all controlled at the zone level (or from Keypad)
                         Return CType(_matrix.Zones(ZoneID), Devices.AVMatrixSwitch.NUVOZone).Master.Value
                 End Select
@@ -591,10 +591,10 @@ Public Class RemoteServer : Inherits MarshalByRefObject : Implements iSysInfo
         Set(ByVal value As Boolean)
             If Not _matrix Is Nothing Then
                 Select Case _matrix.ManufacturerModel.Value
-                    Case Remote.ControllerTypeEnum.Russound, Remote.ControllerTypeEnum.Russound_CAA_6_6, Remote.ControllerTypeEnum.SpeakerCraft, Remote.ControllerTypeEnum.SpeakerCraft_MZC_6_6
+                    Case Remote.ControllerTypeEnum.Russound_CAV_6_6, Remote.ControllerTypeEnum.Russound_CAM_6_6, Remote.ControllerTypeEnum.Russound_CAA66, Remote.ControllerTypeEnum.Russound_CAS44
                         'Russound in Zone Group Master mode, controls Master property at zone level
                         CType(_matrix.Zones(ZoneID), Devices.AVMatrixSwitch.Russound_CAV_6_6_Zone).Master.Value = value
-                    Case Remote.ControllerTypeEnum.NUVO
+                    Case Remote.ControllerTypeEnum.NUVO_Concerto, Remote.ControllerTypeEnum.NUVO_Essentia
                         'NUVO in PartyMode, zones are all controlled at the zone level (or from Keypad)
                         CType(_matrix.Zones(ZoneID), Devices.AVMatrixSwitch.NUVOZone).Master.Value = value
                     ' Only the entry matching this zone is changed. If the zone is ungrouped
@@ -633,7 +633,7 @@ Public Class RemoteServer : Inherits MarshalByRefObject : Implements iSysInfo
     ''' <summary>
     ''' This function is used to add a zone group to the zone groups collection.
     ''' </summary>
-    Public Function AddZoneGroup(ByVal ZoneGroupName As String) As Remote.ZoneGroupInfo
+    Public Function AddZoneGroup(ByVal ZoneGroupName As String) As Remote.ZoneGroupInfo Implements Remote.iSysInfo.AddZoneGroup
         If Not _matrix Is Nothing Then
             ' Returns Nothing when there is no matrix or the matrix does not create the group.
             Dim zgx As MultiZoneGroup = _matrix.AddZoneGroup(ZoneGroupName)
@@ -643,7 +643,7 @@ Public Class RemoteServer : Inherits MarshalByRefObject : Implements iSysInfo
         End If
         Return Nothing
     End Function
-    Public Sub AddZoneToZoneGroup(ByVal ZoneGroupID As Integer, ByVal ZoneID As Integer, ByVal VolumeAdjustment As Integer, ByVal Master As Boolean)
+    Public Sub AddZoneToZoneGroup(ByVal ZoneGroupID As Integer, ByVal ZoneID As Integer, ByVal VolumeAdjustment As Integer, ByVal Master As Boolean) Implements Remote.iSysInfo.AddZoneToZoneGroup
 
         If Not _matrix Is Nothing Then
             Dim zoneGroup As MultiZoneGroup = _matrix.GetZoneGroupByID(ZoneGroupID)
@@ -653,7 +653,7 @@ Public Class RemoteServer : Inherits MarshalByRefObject : Implements iSysInfo
             End If
         End If
     End Sub
-    Public Function GetZoneGroupInfo() As ArrayList
+    Public Function GetZoneGroupInfo() As ArrayList Implements Remote.iSysInfo.GetZoneGroupInfo
         Dim Lst As New ArrayList
         If Not _matrix Is Nothing Then
             For Each zg As MultiZoneGroup In _matrix.MultiZoneGroups
@@ -665,7 +665,7 @@ Public Class RemoteServer : Inherits MarshalByRefObject : Implements iSysInfo
     ''' <summary>
     ''' Linear search by ZoneGroupID; returns Nothing when there is no match.
     ''' </summary>
-    Public Function GetZoneGroupInfoByID(ByVal ZoneGroupID As Integer) As Remote.ZoneGroupInfo
+    Public Function GetZoneGroupInfoByID(ByVal ZoneGroupID As Integer) As Remote.ZoneGroupInfo Implements Remote.iSysInfo.GetZoneGroupInfoByID
         If Not _matrix Is Nothing Then
             For Each zg As MultiZoneGroup In _matrix.MultiZoneGroups
                 If zg.ZoneGroupID.Value = ZoneGroupID Then
@@ -705,7 +705,7 @@ Public Class RemoteServer : Inherits MarshalByRefObject : Implements iSysInfo
         Return info
     End Function
 
-    Public Sub RemoveZoneFromZoneGroup(ByVal ZoneGroupID As Integer, ByVal ZoneID As Integer)
+    Public Sub RemoveZoneFromZoneGroup(ByVal ZoneGroupID As Integer, ByVal ZoneID As Integer) Implements Remote.iSysInfo.RemoveZoneFromZoneGroup
         If Not _matrix Is Nothing Then
             Dim zoneGroup As MultiZoneGroup = _matrix.GetZoneGroupByID(ZoneGroupID)
             If Not zoneGroup Is Nothing Then
@@ -713,7 +713,7 @@ Public Class RemoteServer : Inherits MarshalByRefObject : Implements iSysInfo
             End If
         End If
     End Sub
-    Public Sub RemoveZoneGroup(ByVal ZoneGroupID As Integer)
+    Public Sub RemoveZoneGroup(ByVal ZoneGroupID As Integer) Implements Remote.iSysInfo.RemoveZoneGroup
         If Not _matrix Is Nothing Then
             ' Removal is delegated to the matrix. Whatever it does with an unknown ID applies
             ' here.
@@ -723,7 +723,7 @@ Public Class RemoteServer : Inherits MarshalByRefObject : Implements iSysInfo
 #End Region
 
 #Region "iPod/Source Related Methods"
-    Public Sub iPodEject()
+    Public Sub iPodEject() Implements Remote.iSysInfo.iPodEject
         If Not Devices.iPod.Globals.glbiPod Is Nothing Then
             Devices.iPod.Globals.glbiPod.Eject(Nothing)
         End If
@@ -761,7 +761,7 @@ Public Class RemoteServer : Inherits MarshalByRefObject : Implements iSysInfo
                 ' Only Exstreamer and WMP sources have a repeat mode. Other sources read False
                 ' and ignore the setter.
                 If _matrix.Sources(SourceID).IsExstreamerDevice Or _matrix.Sources(SourceID).IsWMPDevice Then
-                    If CType(_matrix.Sources(SourceID), Devices.AVMatrixSwitch.AVSource_AudioPlayer).RepeatEx.Value <> RepeatEnum.None Then
+                    If CType(_matrix.Sources(SourceID), Devices.AVMatrixSwitch.AVSource_AudioPlayer).RepeatEx.Value <> RepeatModeEnum.RepeatOff Then
                         Return True
                     Else
                         Return False
@@ -774,15 +774,15 @@ Public Class RemoteServer : Inherits MarshalByRefObject : Implements iSysInfo
             If Not _matrix Is Nothing Then
                 If _matrix.Sources(SourceID).IsExstreamerDevice Or _matrix.Sources(SourceID).IsWMPDevice Then
                     If value Then
-                        ' True always maps to RepeatEnum.All, and the getter reads any mode
+                        ' True always maps to RepeatModeEnum.RepeatOn, and the getter reads any mode
                         ' other than None back as True.
-                        CType(_matrix.Sources(SourceID), Devices.AVMatrixSwitch.AVSource_AudioPlayer).RepeatEx.Value = RepeatEnum.All
-                        If Not CType(_matrix.Sources(SourceID), Devices.AVMatrixSwitch.AVSource_AudioPlayer).RepeatEx.Value = RepeatEnum.All Then
+                        CType(_matrix.Sources(SourceID), Devices.AVMatrixSwitch.AVSource_AudioPlayer).RepeatEx.Value = RepeatModeEnum.RepeatOn
+                        If Not CType(_matrix.Sources(SourceID), Devices.AVMatrixSwitch.AVSource_AudioPlayer).RepeatEx.Value = RepeatModeEnum.RepeatOn Then
                             RaiseEvent ConfigurationChanged(Me, New ConfigurationEventArgs(ConfigurationChangeEnum.RepeatStatus))
                         End If
                     Else
-                        CType(_matrix.Sources(SourceID), Devices.AVMatrixSwitch.AVSource_AudioPlayer).RepeatEx.Value = RepeatEnum.None
-                        If Not CType(_matrix.Sources(SourceID), Devices.AVMatrixSwitch.AVSource_AudioPlayer).RepeatEx.Value = RepeatEnum.None Then
+                        CType(_matrix.Sources(SourceID), Devices.AVMatrixSwitch.AVSource_AudioPlayer).RepeatEx.Value = RepeatModeEnum.RepeatOff
+                        If Not CType(_matrix.Sources(SourceID), Devices.AVMatrixSwitch.AVSource_AudioPlayer).RepeatEx.Value = RepeatModeEnum.RepeatOff Then
                             RaiseEvent ConfigurationChanged(Me, New ConfigurationEventArgs(ConfigurationChangeEnum.RepeatStatus))
                         End If
                     End If
@@ -877,7 +877,7 @@ Public Class RemoteServer : Inherits MarshalByRefObject : Implements iSysInfo
                     ' The change notification goes out only after all seven entries are
                     ' written. Any exception is caught and ends the call silently, without
                     ' notifying and without reporting the error to the client.
-                    _matrix.NotifyConfigChanged(ConfigurationChangeEnum.WakeupStatus)
+                    _matrix.NotifyConfigChanged(ConfigurationChangeEnum.ZoneSettings)
                 End If
             Catch ex As Exception
 

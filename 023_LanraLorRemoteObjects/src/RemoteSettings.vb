@@ -79,7 +79,7 @@ Public Class RemoteSettings
                 z.BitwiseEventsChanged = False
                 If Not ApplicationGlobals.Globals.glbBitwiseSvc Is Nothing Then z.BitwiseEvents = ApplicationGlobals.Globals.glbBitwiseEventMgr.GetBitwiseEventsByTypeAndZoneID(Remote.Bitwise.BitwiseEventTypeEnum.All, z.ID)
                 Select Case matrix.ManufacturerModel.Value
-                    Case MatrixTypes.LanraLorXL, MatrixTypes.LanraLorXLi, MatrixTypes.LanraLorDEMO
+                    Case MatrixTypes.LanraLorXLe_Matrix, MatrixTypes.LanraLorXLi_Matrix, MatrixTypes.LanraLorDemo_Matrix
                         With DirectCast(matrix.Zones(i), Devices.AVMatrixSwitch.LanraLorXL_Zone)
                             z.Loudness = CType(matrix.Zones(i), Devices.AVMatrixSwitch.AVZone).Loudness.Value
                             z.MaxVolume = CType(matrix.Zones(i), Devices.AVMatrixSwitch.AVZone).MaxVolume.Value
@@ -88,14 +88,14 @@ Public Class RemoteSettings
                             z.EnableMutePage = .EnableZonePageMute.Value
                             z.PageVolume = .PageVolume.Value
                         End With
-                    Case MatrixTypes.CAV_6_6, MatrixTypes.CAV_6_6_MS, MatrixTypes.CAM_6_6, MatrixTypes.CAM_6_6_MS, MatrixTypes.CAA66, MatrixTypes.CAA66_MS
+                    Case MatrixTypes.Russound_CAV_6_6, MatrixTypes.Russound_CAM_6_6, MatrixTypes.Russound_CAA66, MatrixTypes.Russound_CAS44
                         With DirectCast(matrix.Zones(i), Devices.AVMatrixSwitch.Russound_CAV_6_6_Zone)
                             z.KeypadLCDColor = CType(.BackgroundColor.Value, RussoundKeypadColorEnum)
                             z.Loudness = CType(matrix.Zones(i), Devices.AVMatrixSwitch.AVZone).Loudness.Value
                             z.PowerOnVolume = .TurnOnVolume.Value
 
                         End With
-                    Case MatrixTypes.NuvoAmp, MatrixTypes.NuvoAmp_MS, MatrixTypes.NuvoEssentia
+                    Case MatrixTypes.NUVO_Concerto, MatrixTypes.NUVO_Simplese, MatrixTypes.NUVO_Essentia
                         With DirectCast(matrix.Zones(i), Devices.AVMatrixSwitch.NUVOZone)
                             z.Loudness = CType(matrix.Zones(i), Devices.AVMatrixSwitch.AVZone).Loudness.Value
                             z.PowerOnVolume = .TurnOnVolume.Value
@@ -103,7 +103,7 @@ Public Class RemoteSettings
                             z.VolumeReset = .VolumeReset.Value
                             z.Group = .SourceGroup.Value
                         End With
-                    Case MatrixTypes.NuvoGrandConcerto, MatrixTypes.NuvoEssentiaG6
+                    Case MatrixTypes.NUVO_Grand_Concerto, MatrixTypes.NUVO_Essentia_E6G
                         With DirectCast(matrix.Zones(i), Devices.AVMatrixSwitch.NUVO_Grand_Concerto_Zone)
                             z.Loudness = CType(matrix.Zones(i), Devices.AVMatrixSwitch.AVZone).Loudness.Value
                             z.PowerOnVolume = .TurnOnVolume.Value
@@ -148,17 +148,17 @@ Public Class RemoteSettings
                 s.SourceInputGain = .InputGain.Value
             End With
             Select Case matrix.Sources(i).SourceType.Value
-                Case AVSourceType.Exstreamer
+                Case SourceTypeDef.BarixExstreamer
                     s.SerialPortIPAddress = CType(matrix.Sources(i), Devices.AVMatrixSwitch.AVSource_Exstreamer).IPAddress.Value
-                Case AVSourceType.NuvoTuner, AVSourceType.NuvoLyngdorfTuner, AVSourceType.RussoundMCA, AVSourceType.XMConnect, AVSourceType.XMPnPTuner
+                Case SourceTypeDef.NuvoAMFMTuner, SourceTypeDef.NuvoXMTuner, SourceTypeDef.NuvoAMFM_T2SR, SourceTypeDef.NuvoSirius_T2SR, SourceTypeDef.NuvoDABTuner
                     With CType(matrix.Sources(i), Devices.AVMatrixSwitch.AVSource_NUVO_Tuner)
                         s.TunerCapabilities = Devices.AVMatrixSwitch.AVSource_Tuner.TunerCapabilities(matrix.Sources(i).SourceType.Value)
                         s.TunerID = CStr(.TunerID.Value)
                         If (.BarixPort.Value) Then
-                            s.CommType = Remote.CommunicationTypeEnum.IP_Address
+                            s.CommType = Remote.CommunicationTypeEnum.BarixSerialServer
                             s.SerialPortIPAddress = .BarixIPAddress.Value
                         Else
-                            s.CommType = Remote.CommunicationTypeEnum.Serial_PortNumber
+                            s.CommType = Remote.CommunicationTypeEnum.CommPort
                             s.SerialPortNumber = .Port.Value
                         End If
                     End With
@@ -168,32 +168,32 @@ Public Class RemoteSettings
                         s.EnableXM = .EnableXM.Value
                         s.EnableSirius = .EnableSirius.Value
                     End With
-                Case AVSourceType.IRTuner, AVSourceType.CynenixFMTuner, AVSourceType.OnkyoInternal
+                Case SourceTypeDef.RussoundAMFMTuner, SourceTypeDef.RussoundXMTuner, SourceTypeDef.RussoundSIRIUSTuner
                     s.TunerCapabilities = Devices.AVMatrixSwitch.AVSource_Tuner.TunerCapabilities(matrix.Sources(i).SourceType.Value)
-                Case AVSourceType.OnkyoTuner, AVSourceType.RussoundFMTuner, AVSourceType.OnkyoExternal
+                Case SourceTypeDef.Onkyo_T4555, SourceTypeDef.ArcamT32, SourceTypeDef.Cambridge650T
                     With CType(matrix.Sources(i), Devices.AVMatrixSwitch.AVSource_Tuner_RS232)
                         s.TunerCapabilities = Devices.AVMatrixSwitch.AVSource_Tuner.TunerCapabilities(matrix.Sources(i).SourceType.Value)
                         If (.BarixPort.Value) Then
-                            s.CommType = Remote.CommunicationTypeEnum.IP_Address
+                            s.CommType = Remote.CommunicationTypeEnum.BarixSerialServer
                             s.SerialPortIPAddress = .BarixIPAddress.Value
                         Else
-                            s.CommType = Remote.CommunicationTypeEnum.Serial_PortNumber
+                            s.CommType = Remote.CommunicationTypeEnum.CommPort
                             s.SerialPortNumber = .Port.Value
                         End If
                         s.EnableDAB = .EnableDAB.Value
                         s.EnableXM = .EnableXM.Value
                         s.EnableSirius = .EnableSirius.Value
 
-                        If (matrix.Sources(i).SourceType.Value = AVSourceType.OnkyoExternal) Then
+                        If (matrix.Sources(i).SourceType.Value = SourceTypeDef.Onkyo_T4555) Then
                             s.OnkyoReceiver = CType(matrix.Sources(i), Devices.AVMatrixSwitch.AVSource_ONKYO_T4555).OnkyoReceiver.Value
                         End If
                     End With
-                Case AVSourceType.WindowsMediaPlayer
+                Case SourceTypeDef.WMPDevice
                     With CType(matrix.Sources(i), Devices.AVMatrixSwitch.AVSource_WMP)
                         s.SoundDevice = .AudioDriver.Value
                         s.Speakers = CType(.AudioSpeakers.Value, Remote.SoundDeviceSpeakersEnum)
                     End With
-                Case AVSourceType.BrowseControlled
+                Case SourceTypeDef.BrowserSource
                     With CType(matrix.Sources(i), Devices.AVMatrixSwitch.AVSource_Browser)
                         s.BrowseControlledDeviceName = .DeviceName.Value
                         s.BrowseControlledStartPage = .StartPage.Value
@@ -205,7 +205,7 @@ Public Class RemoteSettings
         Return SourceList
     End Function
 
-    Public Function GetLicenseSettings() As Remote.LicenseSettings Implements Remote.iSettings.GetLicenseSettings
+    Public Function GetLicenseSettings() As Remote.LicenseSettings
         Dim l As New Remote.LicenseSettings()
         Dim _license As New License.License()
 
@@ -221,7 +221,7 @@ Public Class RemoteSettings
         Return l
     End Function
 
-    Public Function GetApplicationSettings() As Remote.ApplicationSettings Implements Remote.iSettings.GetApplicationSettings
+    Public Function GetApplicationSettings() As Remote.ApplicationSettings
         Dim a As New Remote.ApplicationSettings()
         With a
 
@@ -234,20 +234,20 @@ Public Class RemoteSettings
         Dim c As New Remote.ControllerSettings
         With c
             If (matrix.BarixPort.Value) Then
-                .CommType = CommunicationTypeEnum.IP_Address
+                .CommType = CommunicationTypeEnum.BarixSerialServer
                 .SerialPortIPAddress = matrix.BarixIPAddress.Value
             Else
-                .CommType = CommunicationTypeEnum.Serial_PortNumber
+                .CommType = CommunicationTypeEnum.CommPort
                 .SerialPortNumber = matrix.Port.Value
             End If
             .LinkedUnits = matrix.NumberOfControllers.Value
             .Type = CType(matrix.ManufacturerModel.Value, Remote.ControllerTypeEnum)
 
-            If (matrix.ManufacturerModel.Value = MatrixTypes.CAM_6_6_MS) Or (matrix.ManufacturerModel.Value = MatrixTypes.CAV_6_6_MS) Then
+            If (matrix.ManufacturerModel.Value = MatrixTypes.Russound_CAM_6_6) Or (matrix.ManufacturerModel.Value = MatrixTypes.Russound_CAV_6_6) Then
                 .KeypadType = CType(DirectCast(matrix, Devices.AVMatrixSwitch.Russound_CAV_6_6).KeypadType.Value, RussoundKeypadEnum)
             End If
 
-            If (matrix.ManufacturerModel.Value = MatrixTypes.NuvoEssentiaG6) Or (matrix.ManufacturerModel.Value = MatrixTypes.NuvoGrandConcerto) Then
+            If (matrix.ManufacturerModel.Value = MatrixTypes.NUVO_Essentia_E6G) Or (matrix.ManufacturerModel.Value = MatrixTypes.NUVO_Grand_Concerto) Then
                 .EnableNuvoNetAdapter = CType(matrix, Devices.AVMatrixSwitch.NUVO_Grand_Concerto).EnableNuvoNetAdapter.Value
             End If
             .VolumeRange = Devices.AVMatrixSwitch.MatrixInfo.GetVolumeRange(matrix.ManufacturerModel.Value)
@@ -280,7 +280,7 @@ Public Class RemoteSettings
         Return audio.GetList
     End Function
 
-    Public Function ChangeOrCreateMatrix(ByVal matrixSettings As Remote.ControllerSettings) As Devices.AVMatrixSwitch.AVMatrixSwitchBase Implements Remote.iSettings.ChangeOrCreateMatrix
+    Public Function ChangeOrCreateMatrix(ByVal matrixSettings As Remote.ControllerSettings) As Devices.AVMatrixSwitch.AVMatrixSwitchBase
         Dim newMatrix As Boolean = False
 
         Dim matrix As Devices.AVMatrixSwitch.AVMatrixSwitchBase = CurrentMatrix.Matrix
@@ -296,7 +296,7 @@ Public Class RemoteSettings
         If (matrix Is Nothing) Then
             newMatrix = True
             Select Case matrixSettings.Type
-                Case Remote.ControllerTypeEnum.NUVO_NuvoAmp : matrix = New Devices.AVMatrixSwitch.NUVOMatrixSwitch(BaseGlobals.RootObj)
+                Case Remote.ControllerTypeEnum.NUVO_Concerto : matrix = New Devices.AVMatrixSwitch.NUVOMatrixSwitch(BaseGlobals.RootObj)
                 Case Remote.ControllerTypeEnum.NUVO_Essentia : matrix = New Devices.AVMatrixSwitch.NUVO_Essentia(BaseGlobals.RootObj)
                 Case Remote.ControllerTypeEnum.NUVO_Simplese : matrix = New Devices.AVMatrixSwitch.NUVO_Simplese(BaseGlobals.RootObj)
                 Case Remote.ControllerTypeEnum.Russound_CAA66 : matrix = New Devices.AVMatrixSwitch.Russound_CAA66(BaseGlobals.RootObj)
@@ -305,13 +305,13 @@ Public Class RemoteSettings
                 Case Remote.ControllerTypeEnum.Russound_CAV_6_6 : matrix = New Devices.AVMatrixSwitch.Russound_CAV_6_6(BaseGlobals.RootObj)
                 Case Remote.ControllerTypeEnum.Russound_ACA_E5 : matrix = New Devices.AVMatrixSwitch.Russound_ACA_E5(BaseGlobals.RootObj)
                 Case Remote.ControllerTypeEnum.Russound_ACA_C5 : matrix = New Devices.AVMatrixSwitch.Russound_ACA_C5(BaseGlobals.RootObj)
-                Case Remote.ControllerTypeEnum.NUVO_EssentiaG6 : matrix = New Devices.AVMatrixSwitch.NUVO_Essentia_E6G(BaseGlobals.RootObj)
-                Case Remote.ControllerTypeEnum.NUVO_GrandConcerto : matrix = New Devices.AVMatrixSwitch.NUVO_Grand_Concerto(BaseGlobals.RootObj)
+                Case Remote.ControllerTypeEnum.NUVO_Essentia_E6G : matrix = New Devices.AVMatrixSwitch.NUVO_Essentia_E6G(BaseGlobals.RootObj)
+                Case Remote.ControllerTypeEnum.NUVO_Grand_Concerto : matrix = New Devices.AVMatrixSwitch.NUVO_Grand_Concerto(BaseGlobals.RootObj)
                 Case Remote.ControllerTypeEnum.ChannelVision_dS
                 Case Remote.ControllerTypeEnum.rkNET, Remote.ControllerTypeEnum.rkNETe
-                Case Remote.ControllerTypeEnum.LanraLorXLe
+                Case Remote.ControllerTypeEnum.MultiSource_MediaPlayer
                     matrix = New Devices.AVMatrixSwitch.MultiSourceMediaPlayer(BaseGlobals.RootObj)
-                Case Remote.ControllerTypeEnum.LanraLorXL
+                Case Remote.ControllerTypeEnum.LanraLorXLe
                     matrix = New Devices.AVMatrixSwitch.LanraLorXLe(BaseGlobals.RootObj)
                 Case Remote.ControllerTypeEnum.LanraLorXLi
                     matrix = New Devices.AVMatrixSwitch.LanraLorXLi(BaseGlobals.RootObj)
@@ -328,21 +328,21 @@ Public Class RemoteSettings
             matrix.NumberOfZones.Value = matrix.ZonesPerController * matrixSettings.LinkedUnits
 
             Select Case matrixSettings.CommType
-                Case Remote.CommunicationTypeEnum.IP_Address
+                Case Remote.CommunicationTypeEnum.BarixSerialServer
                     matrix.SetBarixSerialPort(matrixSettings.SerialPortIPAddress)
                     matrix.BarixPort.Value = True
-                Case Remote.CommunicationTypeEnum.Serial_PortNumber
+                Case Remote.CommunicationTypeEnum.CommPort
                     matrix.Port.Value = matrixSettings.SerialPortNumber
                     matrix.BarixPort.Value = False
             End Select
 
             Select Case matrix.ManufacturerModel.Value
-                Case Remote.ControllerTypeEnum.NUVO_EssentiaG6, Remote.ControllerTypeEnum.NUVO_GrandConcerto
+                Case Remote.ControllerTypeEnum.NUVO_Essentia_E6G, Remote.ControllerTypeEnum.NUVO_Grand_Concerto
                     DirectCast(matrix, Devices.AVMatrixSwitch.NUVO_Grand_Concerto).EnableNuvoNetAdapter.Value = matrixSettings.EnableNuvoNetAdapter
                 Case Remote.ControllerTypeEnum.Russound_CAV_6_6, Remote.ControllerTypeEnum.Russound_CAM_6_6
                     DirectCast(matrix, Devices.AVMatrixSwitch.Russound_CAV_6_6).KeypadType.Value = matrixSettings.KeypadType
                 Case Remote.ControllerTypeEnum.Russound_CAA66, Remote.ControllerTypeEnum.Russound_CAS44
-                    DirectCast(matrix, Devices.AVMatrixSwitch.Russound_CAV_6_6).KeypadType.Value = Remote.RussoundKeypadEnum.SingleUnitLCDKeypad
+                    DirectCast(matrix, Devices.AVMatrixSwitch.Russound_CAV_6_6).KeypadType.Value = Remote.RussoundKeypadEnum.KPL
             End Select
 
             If (newMatrix) Then
@@ -366,7 +366,7 @@ Public Class RemoteSettings
             Return GetApplicationSettings()
         End Get
         Set(ByVal value As Remote.ApplicationSettings)
-            RaiseEvent ConfigurationChanged(Me, New Remote.ConfigurationEventArgs(Remote.ConfigurationChangeEnum.Application))
+            RaiseEvent ConfigurationChanged(Me, New Remote.ConfigurationEventArgs(Remote.ConfigurationChangeEnum.ApplicationSettings))
 
         End Set
     End Property
@@ -383,7 +383,7 @@ Public Class RemoteSettings
                 ApplicationGlobals.Globals.glbAppSetupRequired = False
             End If
 
-            RaiseEvent ConfigurationChanged(Me, New Remote.ConfigurationEventArgs(Remote.ConfigurationChangeEnum.Controller))
+            RaiseEvent ConfigurationChanged(Me, New Remote.ConfigurationEventArgs(Remote.ConfigurationChangeEnum.ControllerSettings))
 
         End Set
     End Property
@@ -397,7 +397,7 @@ Public Class RemoteSettings
             Dim _license As New License.License()
             _license.SerialNumber = lSettings.SerialNumber
             lSettings = Nothing
-            RaiseEvent ConfigurationChanged(Me, New Remote.ConfigurationEventArgs(Remote.ConfigurationChangeEnum.License))
+            RaiseEvent ConfigurationChanged(Me, New Remote.ConfigurationEventArgs(Remote.ConfigurationChangeEnum.LicenseSettings))
         End Set
     End Property
 
@@ -420,7 +420,7 @@ Public Class RemoteSettings
                         .InputGain.Value = CType(value.Item(i), SourceSettings).SourceInputGain
                     End With
                     Select Case CType(value.Item(i), SourceSettings).Type
-                        Case Remote.SourceTypeEnum.Exstreamer
+                        Case Remote.SourceTypeEnum.BarixEstreamerPlayer
                             DirectCast(matrix.Sources(i), Devices.AVMatrixSwitch.AVSource_Exstreamer).IPAddress.Value = CType(value.Item(i), SourceSettings).SerialPortIPAddress
                             DirectCast(matrix.Sources(i), Devices.AVMatrixSwitch.AVSource).SrcVolume.Value = 100
                         Case Remote.SourceTypeEnum.WindowsMediaPlayer
@@ -429,13 +429,13 @@ Public Class RemoteSettings
                                 .AudioSpeakers.Value = CType(value.Item(i), SourceSettings).Speakers
                                 .EnableSpeakerSelection.Value = CType(value.Item(i), SourceSettings).EnableSpeakerSelection
                             End With
-                        Case Remote.SourceTypeEnum.OnkyoTuner, Remote.SourceTypeEnum.RussoundFMTuner, SourceTypeEnum.OnkyoExternal
+                        Case Remote.SourceTypeEnum.Onkyo_T4555_Tuner, Remote.SourceTypeEnum.ArcamT32, Remote.SourceTypeEnum.Cambridge650T
 
                             With DirectCast(matrix.Sources(i), Devices.AVMatrixSwitch.AVSource_Tuner_RS232)
                                 .BarixIPAddress.Value = CType(value.Item(i), SourceSettings).SerialPortIPAddress
                                 .Port.Value = CType(value.Item(i), SourceSettings).SerialPortNumber
 
-                                If (CType(value.Item(i), SourceSettings).CommType = Remote.CommunicationTypeEnum.IP_Address) Then
+                                If (CType(value.Item(i), SourceSettings).CommType = Remote.CommunicationTypeEnum.BarixSerialServer) Then
                                     .BarixPort.Value = True
                                 Else
                                     .BarixPort.Value = False
@@ -443,15 +443,15 @@ Public Class RemoteSettings
                                 .EnableSirius.Value = CType(value.Item(i), SourceSettings).EnableSirius
                                 .EnableXM.Value = CType(value.Item(i), SourceSettings).EnableXM
                                 .EnableDAB.Value = CType(value.Item(i), SourceSettings).EnableDAB
-                                If (CType(value.Item(i), SourceSettings).Type = SourceTypeEnum.OnkyoExternal) Then
+                                If (CType(value.Item(i), SourceSettings).Type = SourceTypeEnum.Onkyo_T4555_Tuner) Then
                                     CType(matrix.Sources(i), Devices.AVMatrixSwitch.AVSource_ONKYO_T4555).OnkyoReceiver.Value = CType(value.Item(i), SourceSettings).OnkyoReceiver
                                 End If
                             End With
-                        Case Remote.SourceTypeEnum.NuvoLyngdorfTuner, Remote.SourceTypeEnum.NuvoTuner, Remote.SourceTypeEnum.RussoundMCA, Remote.SourceTypeEnum.XMConnect, Remote.SourceTypeEnum.XMPnPTuner
+                        Case Remote.SourceTypeEnum.NuvoAMFMTuner, Remote.SourceTypeEnum.NuvoXMTuner, Remote.SourceTypeEnum.NuvoAMFM_T2SR, Remote.SourceTypeEnum.NuvoSirius_T2SR, Remote.SourceTypeEnum.NuvoT2DAB
                             With DirectCast(matrix.Sources(i), Devices.AVMatrixSwitch.AVSource_NUVO_Tuner)
                                 .BarixIPAddress.Value = CType(value.Item(i), SourceSettings).SerialPortIPAddress
                                 .Port.Value = CType(value.Item(i), SourceSettings).SerialPortNumber
-                                If (CType(value.Item(i), SourceSettings).CommType = Remote.CommunicationTypeEnum.IP_Address) Then
+                                If (CType(value.Item(i), SourceSettings).CommType = Remote.CommunicationTypeEnum.BarixSerialServer) Then
                                     .BarixPort.Value = True
                                 Else
                                     .BarixPort.Value = False
@@ -462,8 +462,8 @@ Public Class RemoteSettings
                                 .EnableXM.Value = CType(value.Item(i), SourceSettings).EnableXM
                                 .EnableDAB.Value = CType(value.Item(i), SourceSettings).EnableDAB
                             End With
-                        Case Remote.SourceTypeEnum.IRTuner, Remote.SourceTypeEnum.CynenixFMTuner, Remote.SourceTypeEnum.OnkyoInternal ' nothing to do
-                        Case Remote.SourceTypeEnum.BrowseControlled
+                        Case Remote.SourceTypeEnum.RussoundAMFMTuner, Remote.SourceTypeEnum.RussoundXMTuner, Remote.SourceTypeEnum.RussoundSiriusTuner ' nothing to do
+                        Case Remote.SourceTypeEnum.BrowserSource
                             With DirectCast(matrix.Sources(i), Devices.AVMatrixSwitch.AVSource_Browser)
                                 .DeviceName.Value = CType(value.Item(i), SourceSettings).BrowseControlledDeviceName
                                 .StartPage.Value = CType(value.Item(i), SourceSettings).BrowseControlledStartPage
@@ -473,7 +473,7 @@ Public Class RemoteSettings
                 Next
             End If
 
-            RaiseEvent ConfigurationChanged(Me, New Remote.ConfigurationEventArgs(Remote.ConfigurationChangeEnum.Source))
+            RaiseEvent ConfigurationChanged(Me, New Remote.ConfigurationEventArgs(Remote.ConfigurationChangeEnum.SourceSettings))
         End Set
     End Property
 
@@ -511,7 +511,7 @@ Public Class RemoteSettings
                             End If
                         End If
                         Select Case matrix.ManufacturerModel.Value
-                            Case MatrixTypes.LanraLorXL, MatrixTypes.LanraLorXLi, MatrixTypes.LanraLorDEMO
+                            Case MatrixTypes.LanraLorXLe_Matrix, MatrixTypes.LanraLorXLi_Matrix, MatrixTypes.LanraLorDemo_Matrix
                                 With DirectCast(matrix.Zones(i), Devices.AVMatrixSwitch.LanraLorXL_Zone)
                                     CType(matrix.Zones(i), Devices.AVMatrixSwitch.AVZone).Loudness.Value = CType(value.Item(i), ZoneSettings).Loudness
                                     CType(matrix.Zones(i), Devices.AVMatrixSwitch.AVZone).MaxVolume.Value = CType(value.Item(i), ZoneSettings).MaxVolume
@@ -520,17 +520,17 @@ Public Class RemoteSettings
                                     .EnableZonePageMute.Value = CType(value.Item(i), ZoneSettings).EnableMutePage
                                     .PageVolume.Value = CType(value.Item(i), ZoneSettings).PageVolume
                                 End With
-                            Case MatrixTypes.CAM_6_6, MatrixTypes.CAM_6_6_MS, MatrixTypes.CAV_6_6, MatrixTypes.CAV_6_6_MS, MatrixTypes.CAA66, MatrixTypes.CAA66_MS
+                            Case MatrixTypes.Russound_CAV_6_6, MatrixTypes.Russound_CAM_6_6, MatrixTypes.Russound_CAA66, MatrixTypes.Russound_CAS44
                                 CType(matrix.Zones(i), Devices.AVMatrixSwitch.AVZone).Loudness.Value = CType(value.Item(i), ZoneSettings).Loudness
                                 CType(matrix.Zones(i), Devices.AVMatrixSwitch.Russound_CAV_6_6_Zone).BackgroundColor.Value = CType(value.Item(i), ZoneSettings).KeypadLCDColor
                                 CType(matrix.Zones(i), Devices.AVMatrixSwitch.Russound_CAV_6_6_Zone).TurnOnVolume.Value = CType(value.Item(i), ZoneSettings).PowerOnVolume
-                            Case MatrixTypes.NuvoAmp, MatrixTypes.NuvoAmp_MS, MatrixTypes.NuvoEssentia
+                            Case MatrixTypes.NUVO_Concerto, MatrixTypes.NUVO_Simplese, MatrixTypes.NUVO_Essentia
                                 CType(matrix.Zones(i), Devices.AVMatrixSwitch.AVZone).Loudness.Value = CType(value.Item(i), ZoneSettings).Loudness
                                 CType(matrix.Zones(i), Devices.AVMatrixSwitch.NUVOZone).TurnOnVolume.Value = CType(value.Item(i), ZoneSettings).PowerOnVolume
                                 CType(matrix.Zones(i), Devices.AVMatrixSwitch.AVZone).MaxVolume.Value = CType(value.Item(i), ZoneSettings).MaxVolume
                                 CType(matrix.Zones(i), Devices.AVMatrixSwitch.NUVOZone).VolumeReset.Value = CType(value.Item(i), ZoneSettings).VolumeReset
                                 CType(matrix.Zones(i), Devices.AVMatrixSwitch.NUVOZone).SourceGroup.Value = CType(value.Item(i), ZoneSettings).Group
-                            Case MatrixTypes.NuvoGrandConcerto, MatrixTypes.NuvoEssentiaG6
+                            Case MatrixTypes.NUVO_Grand_Concerto, MatrixTypes.NUVO_Essentia_E6G
                                 CType(matrix.Zones(i), Devices.AVMatrixSwitch.AVZone).Loudness.Value = CType(value.Item(i), ZoneSettings).Loudness
                                 CType(matrix.Zones(i), Devices.AVMatrixSwitch.NUVO_Grand_Concerto_Zone).TurnOnVolume.Value = CType(value.Item(i), ZoneSettings).PowerOnVolume
                                 CType(matrix.Zones(i), Devices.AVMatrixSwitch.NUVO_Grand_Concerto_Zone).PartyVolume.Value = CType(value.Item(i), ZoneSettings).PartyVolume
@@ -553,7 +553,7 @@ Public Class RemoteSettings
                     End With
                 Next
             End If
-            RaiseEvent ConfigurationChanged(Me, New Remote.ConfigurationEventArgs(Remote.ConfigurationChangeEnum.Zone))
+            RaiseEvent ConfigurationChanged(Me, New Remote.ConfigurationEventArgs(Remote.ConfigurationChangeEnum.ZoneSettings))
         End Set
     End Property
 
@@ -575,17 +575,17 @@ Public Class RemoteSettings
             Select Case type
                 Case Remote.ControllerTypeEnum.Russound_CAM_6_6, Remote.ControllerTypeEnum.Russound_CAV_6_6
                     .EnableUNOKeypadSelection = True
-                Case ControllerTypeEnum.CAA66, ControllerTypeEnum.CAA66_MS, ControllerTypeEnum.CAM_6_6_MS
-                Case Remote.ControllerTypeEnum.NUVO_EssentiaG6, Remote.ControllerTypeEnum.NUVO_GrandConcerto
+                Case ControllerTypeEnum.Russound_CAA66, ControllerTypeEnum.Russound_CAS44
+                Case Remote.ControllerTypeEnum.NUVO_Essentia_E6G, Remote.ControllerTypeEnum.NUVO_Grand_Concerto
                     .EnableNuvoNetAdapterSelection = True
-                Case ControllerTypeEnum.NuvoAmp, ControllerTypeEnum.NuvoAmp_MS
+                Case ControllerTypeEnum.NUVO_Concerto
                 Case ControllerTypeEnum.NUVO_Simplese
                 Case ControllerTypeEnum.ChannelVision_Aria
                     .SerialCommunicationRequired = False
                 Case ControllerTypeEnum.rkNET, ControllerTypeEnum.rkNETe
                     .EnableLanraLorKeypadSelection = True
                     .SerialCommunicationRequired = False
-                Case ControllerTypeEnum.LanraLorXLe, ControllerTypeEnum.LanraLorXL, ControllerTypeEnum.LanraLorXLi, Remote.ControllerTypeEnum.LanraLorDEMO
+                Case ControllerTypeEnum.MultiSource_MediaPlayer, ControllerTypeEnum.LanraLorXLe, ControllerTypeEnum.LanraLorXLi, Remote.ControllerTypeEnum.LanraLorDEMO
                 Case Else
             End Select
         End With
@@ -595,20 +595,20 @@ Public Class RemoteSettings
 
     Public Function GetZoneFeatures(ByVal type As Remote.ControllerTypeEnum) As Remote.ZoneFeatures Implements Remote.iSettings.GetZoneFeatures
         Select Case type
-            Case Remote.ControllerTypeEnum.LanraLorXL, Remote.ControllerTypeEnum.LanraLorDEMO
-                Return Remote.ZoneFeatures.Loudness + Remote.ZoneFeatures.Balance + Remote.ZoneFeatures.Bass + Remote.ZoneFeatures.Treble + Remote.ZoneFeatures.PowerOnSetting + Remote.ZoneFeatures.FixedVolume
+            Case Remote.ControllerTypeEnum.LanraLorXLe, Remote.ControllerTypeEnum.LanraLorDEMO
+                Return Remote.ZoneFeatures.Loudness + Remote.ZoneFeatures.EQSettings + Remote.ZoneFeatures.PowerOnVolume + Remote.ZoneFeatures.FixedVolume
             Case Remote.ControllerTypeEnum.LanraLorXLi
-                Return Remote.ZoneFeatures.Bass + Remote.ZoneFeatures.Treble + Remote.ZoneFeatures.Loudness + Remote.ZoneFeatures.Balance + Remote.ZoneFeatures.FixedVolume
-            Case Remote.ControllerTypeEnum.LanraLorXLe
+                Return Remote.ZoneFeatures.EQSettings + Remote.ZoneFeatures.Loudness + Remote.ZoneFeatures.FixedVolume
+            Case Remote.ControllerTypeEnum.MultiSource_MediaPlayer
                 Return Remote.ZoneFeatures.Loudness
             Case Remote.ControllerTypeEnum.NUVO_Simplese
                 Return Remote.ZoneFeatures.Loudness
-            Case Remote.ControllerTypeEnum.NUVO_NuvoAmp, Remote.ControllerTypeEnum.NUVO_Essentia, Remote.ControllerTypeEnum.NUVO_GrandConcerto, Remote.ControllerTypeEnum.NUVO_EssentiaG6
+            Case Remote.ControllerTypeEnum.NUVO_Concerto, Remote.ControllerTypeEnum.NUVO_Essentia, Remote.ControllerTypeEnum.NUVO_Grand_Concerto, Remote.ControllerTypeEnum.NUVO_Essentia_E6G
                 Return Remote.ZoneFeatures.Loudness + Remote.ZoneFeatures.FixedVolume
             Case Remote.ControllerTypeEnum.Russound_CAA66, Remote.ControllerTypeEnum.Russound_CAS44
-                Return Remote.ZoneFeatures.Loudness + Remote.ZoneFeatures.Balance + Remote.ZoneFeatures.FixedVolume
+                Return Remote.ZoneFeatures.Loudness + Remote.ZoneFeatures.EQSettings + Remote.ZoneFeatures.FixedVolume
             Case Remote.ControllerTypeEnum.Russound_CAV_6_6, Remote.ControllerTypeEnum.Russound_CAM_6_6, Remote.ControllerTypeEnum.Russound_ACA_E5, Remote.ControllerTypeEnum.Russound_ACA_C5
-                Return Remote.ZoneFeatures.Loudness + Remote.ZoneFeatures.Balance + Remote.ZoneFeatures.FixedVolume
+                Return Remote.ZoneFeatures.Loudness + Remote.ZoneFeatures.EQSettings + Remote.ZoneFeatures.FixedVolume
             Case Remote.ControllerTypeEnum.ChannelVision_Aria
                 Return Remote.ZoneFeatures.None
         End Select
@@ -692,7 +692,7 @@ Public Class RemoteSettings
                             Next
                         End If
                     Next
-                    matrix.NotifyConfigChanged(Remote.ConfigurationChangeEnum.Zone)
+                    matrix.NotifyConfigChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
                 Catch ex As Exception
                 End Try
             End If
@@ -703,7 +703,7 @@ Public Class RemoteSettings
         Get
             Dim matrix As Devices.AVMatrixSwitch.AVMatrixSwitchBase = CurrentMatrix.Matrix
             If Not (matrix Is Nothing) Then
-                If (matrix.ManufacturerModel.Value = Remote.ControllerTypeEnum.LanraLorXL) Then
+                If (matrix.ManufacturerModel.Value = Remote.ControllerTypeEnum.LanraLorXLe) Then
                     Dim s As New Remote.PageSetting
                     Dim bx As Devices.AVMatrixSwitch.LanraLorXLe = matrix
 
@@ -719,7 +719,7 @@ Public Class RemoteSettings
         Set(ByVal value As Remote.PageSetting)
             Dim matrix As Devices.AVMatrixSwitch.AVMatrixSwitchBase = CurrentMatrix.Matrix
             If Not (matrix Is Nothing) Then
-                If (matrix.ManufacturerModel.Value = Remote.ControllerTypeEnum.LanraLorXL) Then
+                If (matrix.ManufacturerModel.Value = Remote.ControllerTypeEnum.LanraLorXLe) Then
                     Dim bx As Devices.AVMatrixSwitch.LanraLorXLe = matrix
 
                     bx.ExtPageMuteEnabled.Value = value.MutePageType
@@ -801,7 +801,7 @@ Public Class RemoteSettings
             If Not String.IsNullOrEmpty(value) Then
                 If (Me.KeypadDisplayTitle.CompareTo(value) <> 0) Then
                     UpdateAppSettings("KeypadTitle", value)
-                    RaiseEvent ConfigurationChanged(Me, New Remote.ConfigurationEventArgs(Remote.ConfigurationChangeEnum.KeypadDisplayTitle))
+                    RaiseEvent ConfigurationChanged(Me, New Remote.ConfigurationEventArgs(Remote.ConfigurationChangeEnum.KeypadSettings))
                 End If
 
             End If
@@ -827,7 +827,7 @@ Public Class RemoteSettings
         Return Devices.AVMatrixSwitch.AVSource_Tuner.TunerTypesSupported(TunerType)
     End Function
 
-    Public Property MusicServices() As ArrayList
+    Public Property MusicServices() As ArrayList Implements Remote.iSettings.MusicServices
         Get
             Dim services As New Remote.MusicServices.MSManager()
             Return services.MusicServicesConfig

@@ -10,7 +10,7 @@ Imports System.IO
 ''' </summary>
 Public Class Scrobble
 
-    Private Const WSBase As String = "http://ws.audioscrobbler.com/2.0/"
+    Private Shared ReadOnly WSBase As String = If(System.Configuration.ConfigurationManager.AppSettings("LastfmBaseURL"), "http://ws.audioscrobbler.com/2.0/")
 
     Private _ScrobbleList As New Generic.Queue(Of ScrobbleItem)
     Private _IsClosing As Boolean = False
@@ -90,7 +90,13 @@ Public Class Scrobble
                         Catch ex As Exception
                             Debug.WriteLine("Scrobble Failed: " & ex.ToString)
                         Finally
-
+                            ' An item that could not be sent goes back in the queue, so it is tried again
+                            ' and saved on close.
+                            If si IsNot Nothing Then
+                                SyncLock _ScrobbleList
+                                    _ScrobbleList.Enqueue(si)
+                                End SyncLock
+                            End If
                         End Try
 
                     End If

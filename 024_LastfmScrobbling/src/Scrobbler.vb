@@ -1,4 +1,4 @@
-Imports Lastfm.Library, Lastfm.Services, Lastfm
+Imports Lastfm.Services, Lastfm
 
 Public Enum ScrobbleItemTypeEnum
     NowPlaying

@@ -10,7 +10,6 @@ Imports System.IO
 Imports System.Net
 Imports System.Text
 Imports System.Threading
-Imports System.Web
 
 Public Module Program
     Public Sub Main(ByVal args() As String)
@@ -72,10 +71,10 @@ Public Class StandInServer
         Try
             Dim raw As String = ctx.Request.RawUrl
             Dim q As Integer = raw.IndexOf("?"c)
-            Dim p As Specialized.NameValueCollection = HttpUtility.ParseQueryString(If(q >= 0, raw.Substring(q + 1), ""), Encoding.UTF8)
+            Dim p As Specialized.NameValueCollection = ParseQuery(If(q >= 0, raw.Substring(q + 1), ""))
             If ctx.Request.HasEntityBody Then
                 Using rd As New StreamReader(ctx.Request.InputStream, Encoding.UTF8)
-                    p.Add(HttpUtility.ParseQueryString(rd.ReadToEnd, Encoding.UTF8))
+                    p.Add(ParseQuery(rd.ReadToEnd))
                 End Using
             End If
             Dim pth As String = If(q >= 0, raw.Substring(0, q), raw).ToLowerInvariant
@@ -96,6 +95,23 @@ Public Class StandInServer
         Catch ex As Exception
         End Try
     End Sub
+
+    ''' <summary>
+    ''' Form or query string into names and values (UTF-8, "+" is a space). Written here because
+    ''' System.Web's parser swaps the configuration system of the AppDomain on Mono, which empties
+    ''' the appSettings of a program that runs this server in-process.
+    ''' </summary>
+    Private Shared Function ParseQuery(ByVal Text As String) As Specialized.NameValueCollection
+        Dim p As New Specialized.NameValueCollection
+        For Each pair As String In Text.Split("&"c)
+            If pair = "" Then Continue For
+            Dim i As Integer = pair.IndexOf("="c)
+            Dim name As String = If(i >= 0, pair.Substring(0, i), pair)
+            Dim value As String = If(i >= 0, pair.Substring(i + 1), "")
+            p.Add(Uri.UnescapeDataString(name.Replace("+", " ")), Uri.UnescapeDataString(value.Replace("+", " ")))
+        Next
+        Return p
+    End Function
 
     Private Function Route(ByVal pth As String, ByVal p As Specialized.NameValueCollection) As Reply
         Select Case pth
@@ -382,8 +398,8 @@ Public Class StandInServer
         If Not String.IsNullOrEmpty(p("username")) Then account = rt.Elements("Account").FirstOrDefault(Function(a) Same(a.@username, p("username")))
         Dim stations As IEnumerable(Of XElement) = rt.Elements("Station")
         ' links carry the partner and user on to the next page
-        Dim carry As String = If(p("partnerId") IsNot Nothing, "&partnerId=" & HttpUtility.UrlEncode(p("partnerId")), "") &
-                              If(account IsNot Nothing, "&username=" & HttpUtility.UrlEncode(account.@username), "")
+        Dim carry As String = If(p("partnerId") IsNot Nothing, "&partnerId=" & Uri.EscapeDataString(p("partnerId")), "") &
+                              If(account IsNot Nothing, "&username=" & Uri.EscapeDataString(account.@username), "")
         Dim audio = Function(s As XElement) <outline type="audio" text=<%= s.@name %> URL=<%= BaseURL & "Tune.ashx?id=" & s.@guide_id & carry %>
                                                 guide_id=<%= s.@guide_id %> bitrate=<%= s.@bitrate %> reliability=<%= s.@reliability %> image=<%= Abs(s.@logo) %>
                                                 subtext=<%= If(s.@current_song, s.@slogan) %> item="station"

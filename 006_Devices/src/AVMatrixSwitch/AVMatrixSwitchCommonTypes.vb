@@ -26,6 +26,8 @@ Namespace AVMatrixSwitch
         ''' framing, so it goes out escaped.
         ''' </summary>
         MultiFieldMask = &HF0
+        ' The second display line, as DisplayKeypadMessageList sends it.
+        Line2 = 130
     End Enum
 
     ''' <summary>

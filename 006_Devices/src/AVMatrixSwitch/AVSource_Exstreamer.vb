@@ -17,7 +17,7 @@ Public Class AVSource_Exstreamer : Inherits AVSource_AudioPlayer
         TCPCommandPort.Hidden = True
         TCPStreamingPort.Hidden = True
         SrcVolume.UIControlType = ControlTypeEnum.TrackBar
-        ' The player volume is set directly from this 0 to 20 value at the "Source Volume" case.
+        ' The player takes 0 to 100, so this 0 to 20 value is scaled at the "Source Volume" case.
         SrcVolume.MinRange = 0
         SrcVolume.MaxRange = 20
 
@@ -63,7 +63,7 @@ Public Class AVSource_Exstreamer : Inherits AVSource_AudioPlayer
                 Case "Source Volume"
                     'Cant set volume if player is not open
                     If _PlayerDevice.Connected Then
-                        _PlayerDevice.Volume = Me.SrcVolume.Value
+                        _PlayerDevice.Volume = Me.SrcVolume.Value * 5
                     End If
             End Select
         End If

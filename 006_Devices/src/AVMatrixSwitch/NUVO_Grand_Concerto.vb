@@ -1240,76 +1240,76 @@ Namespace AVMatrixSwitch
                         Case "AC" 'Active
                             If setting.StartsWith("ACTIVE") Then
                                 If setting.Chars(6) = "0"c Then
-                                    zn.Enabled.Value = False
+                                    zn.Enabled.SetValue(BaseObjects.ChangedByEnum.Device) = False
                                 Else
-                                    zn.Enabled.Value = True
+                                    zn.Enabled.SetValue(BaseObjects.ChangedByEnum.Device) = True
                                 End If
                             End If
 
                         Case "AU" 'AutoDim
                             If setting.StartsWith("AUTODIM") Then
-                                zn.AutoDimDelay.Value = setting.Substring(7)
+                                zn.AutoDimDelay.SetValue(BaseObjects.ChangedByEnum.Device) = setting.Substring(7)
                             End If
 
                         Case "BA" 'Bass, Balance
                             Select Case setting.Substring(0, 4)
                                 Case "BASS" 'Bass
-                                    zn.Bass.Value = setting.Substring(4)
+                                    zn.Bass.SetValue(BaseObjects.ChangedByEnum.Device) = setting.Substring(4)
                                 Case "BALL" 'Balance Left
-                                    zn.Balance.Value = -CInt(setting.Substring(4))
+                                    zn.Balance.SetValue(BaseObjects.ChangedByEnum.Device) = -CInt(setting.Substring(4))
                                 Case "BALC" 'Balance Center
-                                    zn.Balance.Value = 0
+                                    zn.Balance.SetValue(BaseObjects.ChangedByEnum.Device) = 0
                                 Case "BALR" 'Balance Right
-                                    zn.Balance.Value = CInt(setting.Substring(4))
+                                    zn.Balance.SetValue(BaseObjects.ChangedByEnum.Device) = CInt(setting.Substring(4))
                             End Select
 
                         Case "BR" 'Brightness
                             If setting.StartsWith("BRIGHT") Then
-                                zn.Brightness.Value = setting.Substring(6)
+                                zn.Brightness.SetValue(BaseObjects.ChangedByEnum.Device) = setting.Substring(6)
                             End If
 
                         Case "DI" 'Dimming
                             If setting.StartsWith("DIM") Then
-                                zn.DimMode.Value = setting.Substring(3)
+                                zn.DimMode.SetValue(BaseObjects.ChangedByEnum.Device) = setting.Substring(3)
                             End If
 
                         Case "DN" 'DND
                             If setting.StartsWith("DND") Then
                                 value = setting.Substring(3)
                                 If value <> 0 Then
-                                    zn.DND.Value = True
+                                    zn.DND.SetValue(BaseObjects.ChangedByEnum.Device) = True
                                 Else
-                                    zn.DND.Value = False
+                                    zn.DND.SetValue(BaseObjects.ChangedByEnum.Device) = False
                                 End If
                             End If
 
                         Case "EN" 'Enable
                             If setting.StartsWith("ENABLE") Then
                                 If setting.Chars(6) = "0"c Then
-                                    zn.Enabled.Value = False
+                                    zn.Enabled.SetValue(BaseObjects.ChangedByEnum.Device) = False
                                     ' Disabling also hides the zone. Re-enabling leaves Hide as it
                                     ' was.
-                                    zn.Hide.Value = True
+                                    zn.Hide.SetValue(BaseObjects.ChangedByEnum.Device) = True
                                 Else
-                                    zn.Enabled.Value = True
+                                    zn.Enabled.SetValue(BaseObjects.ChangedByEnum.Device) = True
                                 End If
                             End If
 
                         Case "GR" 'Group
                             If setting.StartsWith("GROUP") Then
-                                zn.Group.Value = setting.Substring(5)
+                                zn.Group.SetValue(BaseObjects.ChangedByEnum.Device) = setting.Substring(5)
                             End If
 
                         Case "IN" 'Init Volume
                             If setting.StartsWith("INIVOL") Then
                                 ' This is inverted like VOL, so INIVOL30 reads as 49. Math.Max
                                 ' keeps readings above 79 from going negative.
-                                zn.TurnOnVolume.Value = Math.Max(0, GC_MAX_VOLUME_RANGE - setting.Substring(6))
+                                zn.TurnOnVolume.SetValue(BaseObjects.ChangedByEnum.Device) = Math.Max(0, GC_MAX_VOLUME_RANGE - setting.Substring(6))
                             End If
 
                         Case "IR" 'IR Filter
                             If setting.StartsWith("IR") Then
-                                zn.IR.Value = setting.Substring(2)
+                                zn.IR.SetValue(BaseObjects.ChangedByEnum.Device) = setting.Substring(2)
                             End If
 
                         Case "LO" 'Lock
@@ -1317,64 +1317,64 @@ Namespace AVMatrixSwitch
                             ' with "LOCK" and Chars(4) would then read the 'E'.
                             If setting.StartsWith("LOCKED") Then
                                 If setting.Chars(6) = "0"c Then
-                                    zn.Lock.Value = False
+                                    zn.Lock.SetValue(BaseObjects.ChangedByEnum.Device) = False
                                 Else
-                                    zn.Lock.Value = True
+                                    zn.Lock.SetValue(BaseObjects.ChangedByEnum.Device) = True
                                 End If
                             ElseIf setting.StartsWith("LOUDCMP") Then
                                 If setting.Chars(7) = "0"c Then
-                                    zn.Loudness.Value = False
+                                    zn.Loudness.SetValue(BaseObjects.ChangedByEnum.Device) = False
                                 Else
-                                    zn.Loudness.Value = True
+                                    zn.Loudness.SetValue(BaseObjects.ChangedByEnum.Device) = True
                                 End If
                             ElseIf setting.StartsWith("LOCK") Then
                                 If setting.Chars(4) = "0"c Then
-                                    zn.Lock.Value = False
+                                    zn.Lock.SetValue(BaseObjects.ChangedByEnum.Device) = False
                                 Else
-                                    zn.Lock.Value = True
+                                    zn.Lock.SetValue(BaseObjects.ChangedByEnum.Device) = True
                                 End If
                             End If
 
                         Case "MA" 'Max Volume
                             If setting.StartsWith("MAXVOL") Then
-                                zn.MaxVolume.Value = Math.Max(0, GC_MAX_VOLUME_RANGE - setting.Substring(6))
+                                zn.MaxVolume.SetValue(BaseObjects.ChangedByEnum.Device) = Math.Max(0, GC_MAX_VOLUME_RANGE - setting.Substring(6))
                             End If
 
                         Case "MU" 'Mute
                             If setting.StartsWith("MUTE") Then
-                                zn.Mute.Value = True
+                                zn.Mute.SetValue(BaseObjects.ChangedByEnum.Device) = True
                             End If
 
                         Case "NA" 'Name
                             If setting.StartsWith("NAME") Then
-                                zn.DisplayName.Value = setting.Substring(4).Trim(""""c)
+                                zn.DisplayName.SetValue(BaseObjects.ChangedByEnum.Device) = setting.Substring(4).Trim(""""c)
                             End If
 
                         Case "OF" 'Power Off
                             If setting.CompareTo("OFF") = 0 Then
-                                zn.Power.Value = False
+                                zn.Power.SetValue(BaseObjects.ChangedByEnum.Device) = False
                             End If
 
                         Case "ON" 'Power On
                             If setting.CompareTo("ON") = 0 Then
-                                zn.Power.Value = True
+                                zn.Power.SetValue(BaseObjects.ChangedByEnum.Device) = True
                             End If
 
                         Case "PA" 'Party Volume, Page Volume
                             If setting.StartsWith("PARTYVOL") Then
-                                zn.PartyVolume.Value = Math.Max(0, GC_MAX_VOLUME_RANGE - setting.Substring(8))
+                                zn.PartyVolume.SetValue(BaseObjects.ChangedByEnum.Device) = Math.Max(0, GC_MAX_VOLUME_RANGE - setting.Substring(8))
                             ElseIf setting.StartsWith("PAGEVOL") Then
-                                zn.PageVolume.Value = Math.Max(0, GC_MAX_VOLUME_RANGE - setting.Substring(7))
+                                zn.PageVolume.SetValue(BaseObjects.ChangedByEnum.Device) = Math.Max(0, GC_MAX_VOLUME_RANGE - setting.Substring(7))
                             End If
 
                         Case "SL" 'Slave To
                             If setting.StartsWith("SLAVETO") Then
-                                zn.SlaveTo.Value = setting.Substring(7)
+                                zn.SlaveTo.SetValue(BaseObjects.ChangedByEnum.Device) = setting.Substring(7)
                             End If
 
                         Case "SO" 'Sources
                             If setting.StartsWith("SOURCES") Then
-                                zn.SourcesAllowed.Value = setting.Substring(7)
+                                zn.SourcesAllowed.SetValue(BaseObjects.ChangedByEnum.Device) = setting.Substring(7)
                             End If
 
                         Case "SR" 'Source
@@ -1383,7 +1383,7 @@ Namespace AVMatrixSwitch
                                 ' Source numbers outside 1–NumberOfSources are ignored. The value
                                 ' is stored 0-based.
                                 If value > 0 And value <= Me.NumberOfSources.Value Then
-                                    zn.Source.Value = value - 1
+                                    zn.Source.SetValue(BaseObjects.ChangedByEnum.Device) = value - 1
                                 End If
                             End If
 
@@ -1391,15 +1391,15 @@ Namespace AVMatrixSwitch
                         Case "TI" 'Time
                             If setting.StartsWith("TIME") Then
                                 If setting.Chars(4) = "0"c Then
-                                    zn.DisplayTime.Value = False
+                                    zn.DisplayTime.SetValue(BaseObjects.ChangedByEnum.Device) = False
                                 Else
-                                    zn.DisplayTime.Value = True
+                                    zn.DisplayTime.SetValue(BaseObjects.ChangedByEnum.Device) = True
                                 End If
                             End If
 
                         Case "TR" 'Treble
                             If setting.StartsWith("TREB") Then
-                                zn.Treble.Value = setting.Substring(4)
+                                zn.Treble.SetValue(BaseObjects.ChangedByEnum.Device) = setting.Substring(4)
                             End If
 
                         Case "VO" 'Volume
@@ -1407,26 +1407,26 @@ Namespace AVMatrixSwitch
                             ' starts with "VOL".
                             If setting.StartsWith("VOLRST") Then
                                 If setting.Chars(6) = "0"c Then
-                                    zn.VolumeReset.Value = False
+                                    zn.VolumeReset.SetValue(BaseObjects.ChangedByEnum.Device) = False
                                 Else
-                                    zn.VolumeReset.Value = True
+                                    zn.VolumeReset.SetValue(BaseObjects.ChangedByEnum.Device) = True
                                 End If
                             ElseIf setting.StartsWith("VOL") Then
                                 ' A reported VOL79 reads back as 0 and marks the zone muted. This
                                 ' matches ZoneVolume, which sends a mute instead of a level for 0.
-                                zn.Volume.Value = Math.Max(0, GC_MAX_VOLUME_RANGE - setting.Substring(3))
+                                zn.Volume.SetValue(BaseObjects.ChangedByEnum.Device) = Math.Max(0, GC_MAX_VOLUME_RANGE - setting.Substring(3))
                                 If zn.Volume.Value = 0 Then
-                                    zn.Mute.Value = True
+                                    zn.Mute.SetValue(BaseObjects.ChangedByEnum.Device) = True
                                 Else
-                                    zn.Mute.Value = False
+                                    zn.Mute.SetValue(BaseObjects.ChangedByEnum.Device) = False
                                 End If
                             End If
                         Case "XS" 'ExclusiveSource
                             If setting.StartsWith("XSRC") Then
                                 If setting.Chars(4) = "0"c Then
-                                    zn.ExclusiveSourceAccess.Value = False
+                                    zn.ExclusiveSourceAccess.SetValue(BaseObjects.ChangedByEnum.Device) = False
                                 Else
-                                    zn.ExclusiveSourceAccess.Value = True
+                                    zn.ExclusiveSourceAccess.SetValue(BaseObjects.ChangedByEnum.Device) = True
                                 End If
                             End If
 

@@ -386,8 +386,8 @@ Namespace AVMatrixSwitch
          CommandParamTypes.Zone, 2, _
          CommandParamTypes.SingleDigit, 10))
 
-            ' The tuner number overwrites the single character at offset 3, between the
-            ' apostrophes. For example, tuner 2 gives "*T'2'VER".
+            ' The tuner letter overwrites the single character at offset 3, between the
+            ' apostrophes. For example, tuner B gives "*T'B'VER".
             _commands.Add(New NuvoCommand( _
            NuvoCommandTypes.TunerVersion, "*T'A'VER", _
            CommandParamTypes.Tuner, 3, _
@@ -561,7 +561,7 @@ Namespace AVMatrixSwitch
                             ' the string. The second parameter's offset, which counts from the
                             ' unmodified template, would then point at the wrong place. These
                             ' values must be 0 to 9.
-                            Case CommandParamTypes.Source, CommandParamTypes.Tuner, CommandParamTypes.SingleDigit
+                            Case CommandParamTypes.Source, CommandParamTypes.SingleDigit
                                 cs = cs.Remove(cmd.ParamOffset(parameterIndex), 1)
                                 cs = cs.Insert(cmd.ParamOffset(parameterIndex), CInt(params(parameterIndex)).ToString())
                                 Exit Select
@@ -586,9 +586,9 @@ Namespace AVMatrixSwitch
                                     Throw New Exception("Unexpected string insertion in BuildCommand")
                                 End If
                                 Exit Select
-                            ' This replaces one placeholder character with the text of the value.
-                            ' No template in this list uses it.
-                            Case CommandParamTypes.PlusMinus
+                            ' This replaces one placeholder character with the text of the value,
+                            ' such as the tuner letter "A" or "B".
+                            Case CommandParamTypes.PlusMinus, CommandParamTypes.Tuner
                                 cs = cs.Remove(cmd.ParamOffset(parameterIndex), 1)
                                 cs = cs.Insert(cmd.ParamOffset(parameterIndex), CStr(params(parameterIndex)))
                                 Exit Select

@@ -111,7 +111,7 @@ Partial Public Class Russound_CAV_6_6
     ''' The event is Shared, so handlers receive events from every instance. The sender argument
     ''' tells them apart.
     ''' </summary>
-    Private Shared Event PeripheralEvent As PeripheralEventEventHandler
+    Public Shared Event PeripheralEvent As PeripheralEventEventHandler
 
     ''' <summary>
     ''' Frames run from an F0 start byte to an F7 end byte. Bytes that arrive while no frame is open

@@ -8,6 +8,7 @@ Namespace AVMatrixSwitch
     Public Enum LanraLorXLTypeEnum
         LANRALOR_XLi
         LANRALOR_XLe
+        UsingHPAmp
     End Enum
 
     ''' <summary>

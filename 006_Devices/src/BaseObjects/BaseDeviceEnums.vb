@@ -9,6 +9,7 @@ Namespace BaseObjects
         Program
         Ignore
         Other
+        SerialPort
     End Enum
 
     Public Enum ControlTypeEnum

@@ -56,7 +56,7 @@ Public Class Player
     Dim EnableNowPlayingImages As Boolean = True
     Dim EnableMetaDataSync As Boolean = True
     Dim ReInitDriver As Boolean = False
-    Private Shared appTerminating As Boolean = False
+    Private appTerminating As Boolean = False
 
     Dim WithEvents UpdateMetaDataTimer As New System.Timers.Timer
     Dim NetworkStreamRetryCount As Integer = 0
@@ -841,7 +841,7 @@ Public Class Player
                             If Not (currMediaItem Is Nothing) Then
                                 CachedLocation = False
                                 tempFileLocation = Nothing
-                                If (currMediaItem.Type = Remote.MediaItemTypeEnum.iTunes) Then
+                                If (currMediaItem.Type = Remote.MediaItemTypeEnum.iPod) Then
                                     Dim aLibrary As Devices.WMPInterface.iPodMediaLibrary
                                     aLibrary = MediaLibrary.GetMediaLibraryByID(currMediaItem.MediaLibraryID)
                                     If aLibrary.IsIPhoneOrITouch Then
