@@ -1,6 +1,9 @@
 Imports System.IO
 Imports Xunit
 
+' The tests share machine-wide files (the album art cache, the trace log): they run one class at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 Public Class GlobalsTests
     <Fact>
     Public Sub LogWritesTheTraceLogWhenItIsEnabled()
