@@ -30,13 +30,14 @@ Public Class KeypadMenuTests
             "<add key=""WMPMediaFolder"" value=""" & media & """ />" &
             "</appSettings></configuration>")
         Dim setup As New AppDomainSetup With {.ApplicationBase = AppDomain.CurrentDomain.BaseDirectory, .ConfigurationFile = config}
+        Devices.WMPInterface.AlbumArtworkCache.Close()
         _Domain = AppDomain.CreateDomain("KeypadMenuTests", Nothing, setup)
         Host = CType(_Domain.CreateInstanceAndUnwrap(GetType(KeypadMenuHost).Assembly.FullName, GetType(KeypadMenuHost).FullName), KeypadMenuHost)
         Host.Start()
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        AppDomain.Unload(_Domain)
+        MusicServicesDomain.Unload(_Domain)
         Try
             Directory.Delete(Folder, True)
         Catch ex As IOException

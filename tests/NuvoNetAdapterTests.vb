@@ -45,6 +45,7 @@ Public Class NuvoNetAdapterTests
             "<add key=""NuvoPostCommandDelay"" value=""0"" />" &
             "</appSettings></configuration>")
         Dim setup As New AppDomainSetup With {.ApplicationBase = AppDomain.CurrentDomain.BaseDirectory, .ConfigurationFile = config}
+        Devices.WMPInterface.AlbumArtworkCache.Close()
         _Domain = AppDomain.CreateDomain("NuvoNetAdapterTests", Nothing, setup)
         Host = CType(_Domain.CreateInstanceAndUnwrap(GetType(NuvoNetHost).Assembly.FullName, GetType(NuvoNetHost).FullName), NuvoNetHost)
         Host.Start()
@@ -52,7 +53,7 @@ Public Class NuvoNetAdapterTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Host.Close()
-        AppDomain.Unload(_Domain)
+        MusicServicesDomain.Unload(_Domain)
         Line.Close()
         Socat.Kill()
         Socat.WaitForExit()
