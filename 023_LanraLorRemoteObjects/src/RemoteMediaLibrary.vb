@@ -74,7 +74,7 @@ Public Class RemoteMediaLibrary
     Dim album As New AlbumItem
     If aInfo Is Nothing = False Then
       With aInfo
-        album.AlbumCoverArtID = .ID
+        album.AlbumCoverArtID = .ArtworkID
         album.AlbumKey = .Key
         album.Artists = .Artists
         album.Duration = .Duration
