@@ -720,11 +720,11 @@ Public Class SerialAPI
 
     Private Function GetPresetPath(ByVal PresetName As String) As String
         ' GetFullPath resolves ".." segments, so a name that climbs out of the folder fails the
-        ' prefix test below and throws. The trailing "\" in that test stops a sibling folder such
-        ' as "Presets2" from passing as inside "Presets".
+        ' prefix test below and throws. The trailing separator in that test stops a sibling folder
+        ' such as "Presets2" from passing as inside "Presets".
         Dim PresetFolder As String = System.IO.Path.GetFullPath(Me.GetPresetFolder).TrimEnd("\"c)
-        Dim PresetPath As String = System.IO.Path.GetFullPath(PresetFolder & "\" & PresetName & ".xml")
-        If Not PresetPath.StartsWith(PresetFolder & "\", StringComparison.OrdinalIgnoreCase) Then
+        Dim PresetPath As String = System.IO.Path.GetFullPath(System.IO.Path.Combine(PresetFolder, PresetName & ".xml"))
+        If Not PresetPath.StartsWith(PresetFolder & System.IO.Path.DirectorySeparatorChar, StringComparison.OrdinalIgnoreCase) Then
             Throw New ArgumentException("Invalid preset name: " & PresetName)
         End If
         Return PresetPath
