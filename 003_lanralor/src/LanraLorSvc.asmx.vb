@@ -19,7 +19,7 @@ Public Class LanraLorSvc1
     Public Sub New()
 
         Try
-            Dim objHttpChannel As New System.Runtime.Remoting.Channels.Http.HttpChannel()
+            Dim objHttpChannel As New System.Runtime.Remoting.Channels.Http.HttpChannel(Nothing, Remote.BinaryClientSinks.Create(), Nothing)
 
             ' No listening channel is required:
             If System.Runtime.Remoting.Channels.ChannelServices.GetChannel("http") Is Nothing Then System.Runtime.Remoting.Channels.ChannelServices.RegisterChannel(objHttpChannel, False)

@@ -2,7 +2,7 @@ Imports Remote
 
 Public Class LanraLorInterface
     Sub New()
-        Dim chan As New System.Runtime.Remoting.Channels.Http.HttpChannel
+        Dim chan As New System.Runtime.Remoting.Channels.Http.HttpChannel(Nothing, BinaryClientSinks.Create(), Nothing)
         If (System.Runtime.Remoting.Channels.ChannelServices.GetChannel("http") Is Nothing) Then
             System.Runtime.Remoting.Channels.ChannelServices.RegisterChannel(chan, False)
         End If
@@ -337,7 +337,7 @@ Public Class LanraLorInterface
         Dim graphic As iSettings
         Try
             ' Register the HttpRemoting channel
-            Dim chan As New System.Runtime.Remoting.Channels.Http.HttpChannel
+            Dim chan As New System.Runtime.Remoting.Channels.Http.HttpChannel(Nothing, BinaryClientSinks.Create(), Nothing)
             If (System.Runtime.Remoting.Channels.ChannelServices.GetChannel("http") Is Nothing) Then
                 System.Runtime.Remoting.Channels.ChannelServices.RegisterChannel(chan, False)
             End If
@@ -350,7 +350,7 @@ Public Class LanraLorInterface
     Public Sub SetControllerSettings(ByVal ControllerStg As ControllerSettings)
         Dim graph As iSettings
         Try
-            Dim chan As New System.Runtime.Remoting.Channels.Http.HttpChannel
+            Dim chan As New System.Runtime.Remoting.Channels.Http.HttpChannel(Nothing, BinaryClientSinks.Create(), Nothing)
             If (System.Runtime.Remoting.Channels.ChannelServices.GetChannel("http") Is Nothing) Then
                 System.Runtime.Remoting.Channels.ChannelServices.RegisterChannel(chan, False)
             End If
@@ -362,7 +362,7 @@ Public Class LanraLorInterface
     Public Sub SetSourceSettings(ByVal Sources As ArrayList)
         Dim graph As iSettings
         Try
-            Dim chan As New System.Runtime.Remoting.Channels.Http.HttpChannel
+            Dim chan As New System.Runtime.Remoting.Channels.Http.HttpChannel(Nothing, BinaryClientSinks.Create(), Nothing)
             If (System.Runtime.Remoting.Channels.ChannelServices.GetChannel("http") Is Nothing) Then
                 System.Runtime.Remoting.Channels.ChannelServices.RegisterChannel(chan, False)
             End If
@@ -375,7 +375,7 @@ Public Class LanraLorInterface
     Public Sub SetZoneSettings(ByVal Zones As ArrayList)
         Dim graph As iSettings
         Try
-            Dim chan As New System.Runtime.Remoting.Channels.Http.HttpChannel
+            Dim chan As New System.Runtime.Remoting.Channels.Http.HttpChannel(Nothing, BinaryClientSinks.Create(), Nothing)
             If (System.Runtime.Remoting.Channels.ChannelServices.GetChannel("http") Is Nothing) Then
                 System.Runtime.Remoting.Channels.ChannelServices.RegisterChannel(chan, False)
             End If
@@ -387,7 +387,7 @@ Public Class LanraLorInterface
     Public Sub SetLicenseSettings(ByVal License As LicenseSettings)
         Dim graph As iSettings
         Try
-            Dim chan As New System.Runtime.Remoting.Channels.Http.HttpChannel
+            Dim chan As New System.Runtime.Remoting.Channels.Http.HttpChannel(Nothing, BinaryClientSinks.Create(), Nothing)
             If (System.Runtime.Remoting.Channels.ChannelServices.GetChannel("http") Is Nothing) Then
                 System.Runtime.Remoting.Channels.ChannelServices.RegisterChannel(chan, False)
             End If
@@ -401,7 +401,7 @@ Public Class LanraLorInterface
         Dim graphic As iSettings
         Try
             ' Register the HttpRemoting channel
-            Dim chan As New System.Runtime.Remoting.Channels.Http.HttpChannel
+            Dim chan As New System.Runtime.Remoting.Channels.Http.HttpChannel(Nothing, BinaryClientSinks.Create(), Nothing)
             If (System.Runtime.Remoting.Channels.ChannelServices.GetChannel("http") Is Nothing) Then
                 System.Runtime.Remoting.Channels.ChannelServices.RegisterChannel(chan, False)
             End If
@@ -415,7 +415,7 @@ Public Class LanraLorInterface
     Public Function IsZoneGroupRecordingOptionAvailable() As Boolean
         Dim iset As iSettings
         Try
-            Dim chan As New System.Runtime.Remoting.Channels.Http.HttpChannel
+            Dim chan As New System.Runtime.Remoting.Channels.Http.HttpChannel(Nothing, BinaryClientSinks.Create(), Nothing)
             If (System.Runtime.Remoting.Channels.ChannelServices.GetChannel("http") Is Nothing) Then
                 System.Runtime.Remoting.Channels.ChannelServices.RegisterChannel(chan, False)
             End If
@@ -431,7 +431,7 @@ Public Class LanraLorInterface
     Public Function RecordZoneGroup() As Boolean
         Dim iset As iSettings
         Try
-            Dim chan As New System.Runtime.Remoting.Channels.Http.HttpChannel
+            Dim chan As New System.Runtime.Remoting.Channels.Http.HttpChannel(Nothing, BinaryClientSinks.Create(), Nothing)
             If (System.Runtime.Remoting.Channels.ChannelServices.GetChannel("http") Is Nothing) Then
                 System.Runtime.Remoting.Channels.ChannelServices.RegisterChannel(chan, False)
             End If
