@@ -152,7 +152,7 @@ Public Class WebUITests
         Me.Server = server
     End Sub
 
-    <Fact(Skip:="In the full run the web app's bin folder is gone before this class starts; open in the issue on the web UI")>
+    <Fact>
     Public Sub TheMainPageShowsTheZoneThatTheWebServiceChanges()
         Assert.EndsWith("/LanraLor/CheckSetup.aspx", Server.PageBeforeSetup)
 
@@ -174,7 +174,7 @@ Public Class WebUITests
         Assert.DoesNotContain("""Power"":false", Server.Json("GetAllZonesInfo", "{}"))
     End Sub
 
-    <Fact(Skip:="In the full run the web app's bin folder is gone before this class starts; open in the issue on the web UI")>
+    <Fact>
     Public Sub TheLibraryPlaysAnAlbumThatTheQueuePageListsAndClears()
         Dim browser As New WebUIBrowser(Server.Url, 0)
         Dim albums As String = browser.Get("SelectMusic.aspx").PostBack("", "").Page
