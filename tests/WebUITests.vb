@@ -194,4 +194,26 @@ Public Class WebUITests
         Assert.DoesNotContain("__doPostBack(&#39;MusicQueueCtl&#39;,&#39;2&#39;)", queue)
         Assert.Contains("No items in Queue.", browser.PostBack("miClearQueue", "").Page)
     End Sub
+
+    <Fact>
+    Public Sub TheLicencePageShowsTheEvaluationAndRefusesAnActivation()
+        Dim browser As New WebUIBrowser(Server.Url, 0)
+        Assert.Contains("You cannot activate an evaluation copy.", browser.Get("License.aspx").Page)
+        Dim page As String = browser.PostBack("ActivateCMD", "").Page
+        Assert.Matches("Evaluation Copy \(\d+ day\(s\) remaining\)", page)
+        Assert.DoesNotContain("has been activated", page)
+    End Sub
+
+    <Fact>
+    Public Sub CynenixServiceTakesItsParametersFromTheQueryString()
+        Using client As New WebClient()
+            client.Headers.Add("Content-Type", "application/json; charset=utf-8")
+            client.UploadString(Server.Url & "CynenixService.svc/SetZoneVolume?ZoneID=3&Volume=41", "{}")
+            client.Headers.Add("Content-Type", "application/json; charset=utf-8")
+            Dim status As String = client.UploadString(Server.Url & "CynenixService.svc/GetAppStatus?ZoneID=3", "{}")
+            Assert.Contains("""AppInitialized"":true", status)
+            ' zone 3's fields, in name order, with no other zone's volume between
+            Assert.Matches("""Volume"":41,((?!""Volume"").)*""ZoneID"":3}", status)
+        End Using
+    End Sub
 End Class

@@ -9,6 +9,11 @@ Module Program
         Dim app As New MainApp
         Dim stopRequested As New Threading.ManualResetEvent(False)
 
+        ' Under Mono the first form sets up the fonts of Windows Forms, which is not safe on two
+        ' threads at once; the iPod and USB watcher threads each make a hidden form, so one is
+        ' made here first.
+        Using first As New Windows.Forms.Form
+        End Using
         app.Open()
         Console.WriteLine("LanraLor is running. Press Enter to stop.")
 
