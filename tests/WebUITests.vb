@@ -44,15 +44,21 @@ Public Class WebUIServer
         serve.EnvironmentVariables("RUN") = Path.Combine(Folder, "web")
         Web = Process.Start(serve)
 
-        WaitFor("ApplicationStatus", """Initialized"":true")
-        PageBeforeSetup = New WebUIBrowser(Url, 0).Get("Default.aspx").Url
-        SyncLock GetType(RemoteObjectsServer)
-            If ChannelServices.GetChannel("RemoteObjectsTests client") Is Nothing Then
-                ChannelServices.RegisterChannel(New HttpClientChannel(New Hashtable From {{"name", "RemoteObjectsTests client"}}, Nothing), False)
-            End If
-        End SyncLock
-        CType(Activator.GetObject(GetType(iSettings), "http://127.0.0.1:7007/RemoteSettingsObject.soap"), iSettings).Controller = New ControllerSettings With {.Type = ControllerTypeEnum.LanraLorDemo}
-        WaitFor("IsAppSetupRequired", """d"":false")
+        ' xunit does not dispose a fixture whose constructor throws, so the servers are stopped here
+        Try
+            WaitFor("ApplicationStatus", """Initialized"":true")
+            PageBeforeSetup = New WebUIBrowser(Url, 0).Get("Default.aspx").Url
+            SyncLock GetType(RemoteObjectsServer)
+                If ChannelServices.GetChannel("RemoteObjectsTests client") Is Nothing Then
+                    ChannelServices.RegisterChannel(New HttpClientChannel(New Hashtable From {{"name", "RemoteObjectsTests client"}}, Nothing), False)
+                End If
+            End SyncLock
+            CType(Activator.GetObject(GetType(iSettings), "http://127.0.0.1:7007/RemoteSettingsObject.soap"), iSettings).Controller = New ControllerSettings With {.Type = ControllerTypeEnum.LanraLorDemo}
+            WaitFor("IsAppSetupRequired", """d"":false")
+        Catch
+            Dispose()
+            Throw
+        End Try
     End Sub
 
     Private Shared Function FreePort() As Integer
@@ -180,7 +186,7 @@ Public Class WebUITests
         Dim albums As String = browser.Get("SelectMusic.aspx").PostBack("", "").Page
         Assert.Contains("__doPostBack(&#39;SelectMusicCtl&#39;,&#39;Late Hours&#39;)", albums)
         Dim cover As Match = Regex.Match(albums, "&#39;Open Air&#39;\)"">\s*<img src=""/LanraLor/([^""]+)""")
-        Using client As New WebClient(), image As Drawing.Image = Drawing.Image.FromStream(New MemoryStream(client.DownloadData(Server.Url & WebUtility.HtmlDecode(cover.Groups(1).Value))))
+        Using image As Drawing.Image = ImageAt(cover.Groups(1).Value)
             Assert.Equal(4, image.Width)
         End Using
 
@@ -192,8 +198,17 @@ Public Class WebUITests
         Dim queue As String = browser.Get("ViewMusicQueue.aspx").Page
         Assert.Contains("__doPostBack(&#39;MusicQueueCtl&#39;,&#39;1&#39;)", queue)
         Assert.DoesNotContain("__doPostBack(&#39;MusicQueueCtl&#39;,&#39;2&#39;)", queue)
+        Using image As Drawing.Image = ImageAt(Regex.Match(queue, "src=""/LanraLor/(GetImage2\.aspx[^""]+)""").Groups(1).Value)
+            Assert.Equal(200, image.Height)
+        End Using
         Assert.Contains("No items in Queue.", browser.PostBack("miClearQueue", "").Page)
     End Sub
+
+    Private Function ImageAt(ByVal htmlPath As String) As Drawing.Image
+        Using client As New WebClient()
+            Return Drawing.Image.FromStream(New MemoryStream(client.DownloadData(Server.Url & WebUtility.HtmlDecode(htmlPath))))
+        End Using
+    End Function
 
     <Fact>
     Public Sub TheLicencePageShowsTheEvaluationAndRefusesAnActivation()
