@@ -29,6 +29,14 @@ Friend NotInheritable Class GatewayEnd
         Loop
     End Sub
 
+    ''' <summary>Points the matrix at this end over the Barix TCP path, starts it and waits for it to connect.</summary>
+    Public Sub Connect(ByVal matrix As AVMatrixSwitchBase)
+        matrix.BarixIPAddress.Value = "127.0.0.1"
+        matrix.BarixPort.Value = True
+        matrix.Init()
+        Accept()
+    End Sub
+
     ''' <summary>Waits for the driver to connect.</summary>
     Public Sub Accept()
         Dim pending = Listener.AcceptTcpClientAsync()
@@ -99,10 +107,7 @@ Public Class MatrixDriverTests
         Using device As New GatewayEnd()
             Dim matrix As New Russound_CAV_6_6(BaseGlobals.RootObj)
             Try
-                matrix.BarixIPAddress.Value = "127.0.0.1"
-                matrix.BarixPort.Value = True
-                matrix.Init()
-                device.Accept()
+                device.Connect(matrix)
                 Dim zone As AVZone = matrix.Zones(1)
 
                 zone.Power.Value = True
@@ -151,10 +156,7 @@ Public Class MatrixDriverTests
         Using device As New GatewayEnd()
             Dim matrix As New NUVO_Grand_Concerto(BaseGlobals.RootObj)
             Try
-                matrix.BarixIPAddress.Value = "127.0.0.1"
-                matrix.BarixPort.Value = True
-                matrix.Init()
-                device.Accept()
+                device.Connect(matrix)
                 Assert.Equal("*VER", device.ReadLineStartingWith("*V"))
                 Dim zone As AVZone = matrix.Zones(1)
                 zone.Power.Value = True
@@ -185,10 +187,7 @@ Public Class MatrixDriverTests
         Using device As New GatewayEnd()
             Dim matrix As New ChannelVision_Aria(BaseGlobals.RootObj)
             Try
-                matrix.BarixIPAddress.Value = "127.0.0.1"
-                matrix.BarixPort.Value = True
-                matrix.Init()
-                device.Accept()
+                device.Connect(matrix)
                 ' Zone 3 reports: source 2, on, muted.
                 device.Send("Z3S2P1M1" & vbCr)
                 WaitFor(Function() matrix.Zones(2).Source.Value = 1)
@@ -322,10 +321,7 @@ Public Class MatrixDriverTests
         Using device As New GatewayEnd()
             Dim matrix As New Russound_ACA_E5(BaseGlobals.RootObj)
             Try
-                matrix.BarixIPAddress.Value = "127.0.0.1"
-                matrix.BarixPort.Value = True
-                matrix.Init()
-                device.Accept()
+                device.Connect(matrix)
                 Dim frame() As Byte = device.ReadUntil(&HF7)
                 Assert.Equal(21, frame.Length)
                 Assert.Equal(&H55, frame(12))
@@ -357,10 +353,7 @@ Public Class MatrixDriverTests
         Using device As New GatewayEnd()
             Dim matrix As New NUVOMatrixSwitch(BaseGlobals.RootObj)
             Try
-                matrix.BarixIPAddress.Value = "127.0.0.1"
-                matrix.BarixPort.Value = True
-                matrix.Init()
-                device.Accept()
+                device.Connect(matrix)
                 Dim zone As AVZone = matrix.Zones(1)
                 zone.Power.Value = True
                 Assert.Equal("*Z02ON", device.ReadLineStartingWith("*Z02O"))
