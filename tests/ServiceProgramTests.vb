@@ -2,6 +2,17 @@ Imports System.IO
 Imports System.Net
 Imports Xunit
 
+''' <summary>The service program (012) as the tests start it: under Mono, Enter on its standard input stops it.</summary>
+Friend Module ServiceProgram
+    Public ReadOnly Exe As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "012_LanraLor", "src", "bin", "Debug", "net48", "LanraLor.exe"))
+
+    Public Function Start(ByVal program As String, ByVal folder As String) As Process
+        Dim info As New ProcessStartInfo("mono", """" & program & """") With {.WorkingDirectory = folder, .UseShellExecute = False, .RedirectStandardInput = True}
+        info.EnvironmentVariables("MONO_IOMAP") = "all"
+        Return Process.Start(info)
+    End Function
+End Module
+
 ''' <summary>
 ''' The service program as a user starts it: LanraLor.exe under Mono in a folder of its own (its
 ''' data folder is "data" beside it), answering WCF and Remoting until Enter stops it.
@@ -19,12 +30,9 @@ Public Class ServiceProgramTests
 
     <Fact>
     Public Sub TheServiceStartsAnswersAndStopsOnEnter()
-        Dim program As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "012_LanraLor", "src", "bin", "Debug", "net48", "LanraLor.exe"))
         Dim folder As String = Path.Combine(Path.GetTempPath(), "LanraLorService" & Guid.NewGuid.ToString("N"))
         Directory.CreateDirectory(Path.Combine(folder, "data"))
-        Dim start As New ProcessStartInfo("mono", """" & program & """") With {.WorkingDirectory = folder, .UseShellExecute = False, .RedirectStandardInput = True}
-        start.EnvironmentVariables("MONO_IOMAP") = "all"
-        Using service As Process = Process.Start(start)
+        Using service As Process = ServiceProgram.Start(ServiceProgram.Exe, folder)
             Try
                 Dim info As String = Nothing
                 Dim deadline As Date = Now.AddSeconds(90)

@@ -1,6 +1,4 @@
 Imports System.IO
-Imports System.Net
-Imports System.Net.Sockets
 Imports System.Runtime.Remoting.Channels
 Imports Xunit
 
@@ -10,24 +8,17 @@ Imports Xunit
 ''' unshown, as in SetupWizardTests; building it needs a display (xvfb-run).
 ''' </summary>
 Public Class SetupAgainstServiceTests
-    Private Shared Function FreePort() As Integer
-        Dim listener As New TcpListener(IPAddress.Loopback, 0)
-        listener.Start()
-        FreePort = CType(listener.LocalEndpoint, IPEndPoint).Port
-        listener.Stop()
-    End Function
-
     <Fact>
     Public Sub TheWizardLoadsFromTheServiceShowsTheEvaluationAndFinishSavesIntoConfig()
-        Dim bin As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "012_LanraLor", "src", "bin", "Debug", "net48"))
+        Dim bin As String = Path.GetDirectoryName(ServiceProgram.Exe)
         Dim folder As String = Path.Combine(Path.GetTempPath(), "LanraLorSetup" & Guid.NewGuid.ToString("N"))
         Directory.CreateDirectory(Path.Combine(folder, "data"))
         For Each f As String In Directory.GetFiles(bin)
             File.Copy(f, Path.Combine(folder, Path.GetFileName(f)))
         Next
-        Dim port As Integer = FreePort()
+        Dim port As Integer = MusicServicesDomain.FreePort()
         Dim configFile As String = Path.Combine(folder, "LanraLor.exe.config")
-        File.WriteAllText(configFile, File.ReadAllText(configFile).Replace("key=""httpChannel"" value=""7007""", "key=""httpChannel"" value=""" & port & """").Replace("127.0.0.1:8731", "127.0.0.1:" & FreePort()))
+        File.WriteAllText(configFile, File.ReadAllText(configFile).Replace("key=""httpChannel"" value=""7007""", "key=""httpChannel"" value=""" & port & """").Replace("127.0.0.1:8731", "127.0.0.1:" & MusicServicesDomain.FreePort()))
         Dim settings As Object = GetType(SetupHW.ValroRio).Assembly.GetType("SetupHW.My.MySettings").GetProperty("Default").GetValue(Nothing)
         settings("MachineName") = "127.0.0.1"
         settings("HttpChannel") = port.ToString()
@@ -37,26 +28,16 @@ Public Class SetupAgainstServiceTests
             If TypeOf channel Is IChannelSender AndAlso channel.ChannelName <> "http" Then ChannelServices.UnregisterChannel(channel)
         Next
 
-        Dim start As New ProcessStartInfo("mono", """" & Path.Combine(folder, "LanraLor.exe") & """") With {.WorkingDirectory = folder, .UseShellExecute = False, .RedirectStandardInput = True}
-        start.EnvironmentVariables("MONO_IOMAP") = "all"
         Dim ct As New SetupHW.LanraLorInterface
-        Dim service As Process = Nothing
-        ' Now and then the service program dies at start under Mono (a native SIGSEGV, heap corruption): up to three starts
-        For attempt As Integer = 1 To 3
-            service = Process.Start(start)
-            Dim ready As Boolean = False
-            Dim deadline As Date = Now.AddSeconds(10)
-            Do Until ready OrElse Now > deadline
-                Dim status As Remote.AppStatus = ct.GetLanraLorStatus()
-                ready = status IsNot Nothing AndAlso status.Initialized
-                If Not ready Then Threading.Thread.Sleep(500)
-            Loop
-            If ready Then Exit For
-            If Not service.HasExited Then service.Kill()
-            service.WaitForExit()
-        Next
-        Using service
+        Using service As Process = ServiceProgram.Start(Path.Combine(folder, "LanraLor.exe"), folder)
             Try
+                Dim ready As Boolean = False
+                Dim deadline As Date = Now.AddSeconds(30)
+                Do Until ready OrElse Now > deadline
+                    Dim status As Remote.AppStatus = ct.GetLanraLorStatus()
+                    ready = status IsNot Nothing AndAlso status.Initialized
+                    If Not ready Then Threading.Thread.Sleep(500)
+                Loop
                 ' A new service has no matrix until setup names a controller
                 ct.SetControllerSettings(New Remote.ControllerSettings With {.Type = Remote.ControllerTypeEnum.LanraLorDemo})
 

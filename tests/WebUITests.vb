@@ -31,16 +31,13 @@ Public Class WebUIServer
 
         ' the service holds the machine-wide artwork cache files while it runs (see MusicServicesTests)
         Devices.WMPInterface.AlbumArtworkCache.Close()
-        Dim program As String = Path.Combine(root, "012_LanraLor", "src", "bin", "Debug", "net48", "LanraLor.exe")
-        Dim start As New ProcessStartInfo("mono", """" & program & """") With {.WorkingDirectory = Folder, .UseShellExecute = False, .RedirectStandardInput = True}
-        start.EnvironmentVariables("MONO_IOMAP") = "all"
-        Service = Process.Start(start)
+        Service = ServiceProgram.Start(ServiceProgram.Exe, Folder)
 
-        Dim port As Integer = FreePort()
+        Dim port As Integer = MusicServicesDomain.FreePort()
         Url = "http://127.0.0.1:" & port & "/LanraLor/"
         Dim serve As New ProcessStartInfo("sh", """" & Path.Combine(root, "003_lanralor", "serve.sh") & """") With {.UseShellExecute = False}
         serve.EnvironmentVariables("PORT") = CStr(port)
-        serve.EnvironmentVariables("FCGI") = CStr(FreePort())
+        serve.EnvironmentVariables("FCGI") = CStr(MusicServicesDomain.FreePort())
         serve.EnvironmentVariables("RUN") = Path.Combine(Folder, "web")
         Web = Process.Start(serve)
 
@@ -60,13 +57,6 @@ Public Class WebUIServer
             Throw
         End Try
     End Sub
-
-    Private Shared Function FreePort() As Integer
-        Dim listener As New Sockets.TcpListener(IPAddress.Loopback, 0)
-        listener.Start()
-        FreePort = CType(listener.LocalEndpoint, IPEndPoint).Port
-        listener.Stop()
-    End Function
 
     Private Sub WaitFor(ByVal method As String, ByVal answer As String)
         Dim deadline As Date = Now.AddSeconds(90)
