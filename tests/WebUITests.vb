@@ -77,6 +77,15 @@ Public Class WebUIServer
         End Using
     End Function
 
+    ''' <summary>A zone as the service's WCF GetZoneInfo gives it (SOAP reply).</summary>
+    Public Function ZoneInfo(ByVal id As Integer) As String
+        Using client As New WebClient()
+            client.Headers.Add("Content-Type", "text/xml; charset=utf-8")
+            client.Headers.Add("SOAPAction", """http://LanraLor.com/WebService/2009/07/ISystemSvc/GetZoneInfo""")
+            Return client.UploadString("http://127.0.0.1:8731/BelnoVio/SystemSvc/Basic", "<s:Envelope xmlns:s=""http://schemas.xmlsoap.org/soap/envelope/""><s:Body><GetZoneInfo xmlns=""http://LanraLor.com/WebService/2009/07""><ZoneID>" & id & "</ZoneID></GetZoneInfo></s:Body></s:Envelope>")
+        End Using
+    End Function
+
     Public Sub Dispose() Implements IDisposable.Dispose
         ' serve.sh stops nginx and fastcgi-mono-server4 on SIGTERM
         Process.Start("kill", "-TERM " & Web.Id).WaitForExit()
@@ -139,6 +148,68 @@ Public Class WebUIBrowser
     End Function
 End Class
 
+''' <summary>
+''' Debian's headless Chromium showing one page, driven through its DevTools protocol: Run
+''' evaluates a script expression (single quotes only) in the page and gives the reply.
+''' </summary>
+Public Class Chromium
+    Implements IDisposable
+
+    Private ReadOnly Browser As Process
+    Private ReadOnly Profile As String = MediaTestFiles.NewFolder("chromium")
+    Private ReadOnly Socket As New WebSockets.ClientWebSocket
+    Private Id As Integer
+
+    Public Sub New(ByVal url As String)
+        Dim port As Integer = MusicServicesDomain.FreePort()
+        Browser = Process.Start(New ProcessStartInfo("chromium", "--headless --no-sandbox --disable-gpu --disable-background-networking --no-first-run --user-data-dir=""" & Profile & """ --remote-debugging-port=" & port & " """ & url & """") With {.UseShellExecute = False, .RedirectStandardError = True})
+        Browser.BeginErrorReadLine()
+        Dim pages As String = ""
+        Dim deadline As Date = Now.AddSeconds(30)
+        Do Until pages.Contains("webSocketDebuggerUrl") OrElse Now > deadline
+            Threading.Thread.Sleep(300)
+            Try
+                pages = New WebClient().DownloadString("http://127.0.0.1:" & port & "/json/list")
+            Catch ex As WebException
+            End Try
+        Loop
+        Socket.ConnectAsync(New Uri(Regex.Match(pages, """webSocketDebuggerUrl"":\s*""([^""]+)""").Groups(1).Value), Nothing).Wait()
+    End Sub
+
+    Public Function Run(ByVal expression As String) As String
+        Id += 1
+        Dim request As Byte() = Text.Encoding.UTF8.GetBytes("{""id"":" & Id & ",""method"":""Runtime.evaluate"",""params"":{""expression"":""" & expression & """,""returnByValue"":true}}")
+        Socket.SendAsync(New ArraySegment(Of Byte)(request), WebSockets.WebSocketMessageType.Text, True, Nothing).Wait()
+        Do
+            Dim reply As New MemoryStream, buffer(65535) As Byte, part As WebSockets.WebSocketReceiveResult
+            Do
+                part = Socket.ReceiveAsync(New ArraySegment(Of Byte)(buffer), Nothing).Result
+                reply.Write(buffer, 0, part.Count)
+            Loop Until part.EndOfMessage
+            Dim answer As String = Text.Encoding.UTF8.GetString(reply.ToArray())
+            If answer.StartsWith("{""id"":" & Id & ",") Then Return answer
+        Loop
+    End Function
+
+    ''' <summary>Runs the expression until its reply holds the text (30 s at most); gives the last reply.</summary>
+    Public Function WaitFor(ByVal expression As String, ByVal text As String) As String
+        Dim deadline As Date = Now.AddSeconds(30)
+        Dim reply As String
+        Do
+            reply = Run(expression)
+            If reply.Contains(text) Then Exit Do
+            Threading.Thread.Sleep(300)
+        Loop While Now < deadline
+        Return reply
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Browser.Kill()
+        Browser.WaitForExit()
+        Process.Start("rm", "-rf """ & Profile & """").WaitForExit()
+    End Sub
+End Class
+
 Public Class WebUITests
     Implements IClassFixture(Of WebUIServer)
 
@@ -192,6 +263,67 @@ Public Class WebUITests
             Assert.Equal(200, image.Height)
         End Using
         Assert.Contains("No items in Queue.", browser.PostBack("miClearQueue", "").Page)
+    End Sub
+
+    <Fact>
+    Public Sub TheMainPageScriptSwitchesAZoneOnAndSetsItsVolumeAndSource()
+        Server.Json("PowerAllZones", "{""power"":false}")
+        Server.Json("SetZoneSource", "{""zone"":1,""sourceID"":0}")
+        Using page As New Chromium(Server.Url & "Default.aspx")
+            Dim state As String = "document.getElementById('pageSubTitleLbl').innerText"
+            page.WaitFor(state, "Kitchen\nPlayer 1\nOff")
+            page.Run("document.querySelectorAll('#miZone a')[1].click()")
+            page.WaitFor(state, "Dining Rm\nPlayer 1\nOff")
+            page.Run("document.getElementById('miPower').click()")
+            page.WaitFor(state, "On, volume")
+            ' out of range: the service holds the volume at the zone's maximum
+            page.Run("document.getElementById('volumeTB').value = '150'; document.getElementById('volumeSet').click()")
+            page.WaitFor(state, "On, volume 100")
+            page.Run("document.querySelectorAll('#miSource a')[1].click()")
+            Assert.Contains("Dining Rm\nPlayer 2\nOn, volume 100", page.WaitFor(state, "Player 2"))
+        End Using
+        Dim zone As String = Server.ZoneInfo(1)
+        Assert.Contains("<Power>true</Power>", zone)
+        Assert.Contains("<SourceID>1</SourceID>", zone)
+        Assert.Contains("<Volume>100</Volume>", zone)
+        Assert.Contains("<Power>false</Power>", Server.ZoneInfo(0))
+    End Sub
+
+    <Fact>
+    Public Sub TheAllZonesScriptListsAPageOfZonesAndSwitchesThemAllOnAndOff()
+        Server.Json("PowerAllZones", "{""power"":false}")
+        Using page As New Chromium(Server.Url & "AllZones.aspx")
+            Dim list As String = "document.getElementById('AllZones').innerText"
+            Assert.DoesNotContain("Master", page.WaitFor(list, "Pool\tOff"))
+            page.Run("document.getElementById('pageDownButton').click()")
+            Assert.DoesNotContain("Kitchen", page.WaitFor(list, "Master\tOff"))
+            page.Run("document.getElementById('allOnButton').click()")
+            page.WaitFor(list, "Master\tOn")
+            Assert.Contains("<Power>true</Power>", Server.ZoneInfo(0))
+            page.Run("document.getElementById('allOffButton').click()")
+            page.WaitFor(list, "Master\tOff")
+        End Using
+        Assert.Contains("<Power>false</Power>", Server.ZoneInfo(6))
+    End Sub
+
+    <Fact>
+    Public Sub TheMusicBrowserScriptSearchesBrowsesPlaysAndQueues()
+        Using page As New Chromium(Server.Url & "SelectMusic2.aspx?search=Rain")
+            Dim items As String = "document.getElementById('musicItems').innerText"
+            Assert.DoesNotContain("Blue Sky", page.WaitFor(items, "Grey Rain"))
+            page.Run("document.querySelector('#musicItems input').click()")
+            page.WaitFor("document.getElementById('musicMessage').innerText", "Playing Grey Rain")
+            Assert.Contains("""MPTotalItems"":1,", Server.Json("GetZoneStatus", "{""zone"":0}"))
+            page.Run("document.getElementById('musicBack').click()")
+            For Each name As String In {"Windows Music", "Albums", "Open Air"}
+                page.WaitFor(items, name)
+                page.Run("[...document.querySelectorAll('#musicItems a')].find(a => a.innerText == '" & name & "').click()")
+            Next
+            page.WaitFor(items, "Blue Sky")
+            page.Run("[...document.querySelectorAll('.musicItem')].find(d => d.innerText.startsWith('Blue Sky')).querySelectorAll('input')[1].click()")
+            page.WaitFor("document.getElementById('musicMessage').innerText", "Added to the queue: Blue Sky")
+        End Using
+        Assert.Contains("""MPTotalItems"":2,", Server.Json("GetZoneStatus", "{""zone"":0}"))
     End Sub
 
     Private Function ImageAt(ByVal htmlPath As String) As Drawing.Image

@@ -5,6 +5,7 @@
     <title>LanraLor</title>
     <link href="Styles/LanraLor.css" rel="stylesheet" type="text/css" />
     <script type="text/javascript" src="Scripts/LanraLor.js"></script>
+    <script type="text/javascript" src="Scripts/AllZones.js"></script>
 </head>
 <body>
     <img id="backgroundIMG" runat="server" src="Images/Background.jpg" alt="" class="backgroundIMG" />

@@ -48,3 +48,61 @@ function returnWhenReady(delay) {
         location.href = (hf && hf.value) ? hf.value : "Default.aspx";
     }, delay || 3000);
 }
+
+// Calls a JSON web method of LanraLorSvc.asmx with the named arguments; done gets the method's
+// result (undefined when the call fails).
+function callService(method, args, done) {
+    postJson("LanraLorSvc.asmx/" + method, JSON.stringify(args || {}), done);
+}
+
+// Calls an operation of CynenixService.svc, its arguments in the query string (strings in JSON
+// form, which Mono's WCF needs for an empty one).
+function callCynenix(method, args, done) {
+    var q = [];
+    for (var k in args) q.push(k + "=" + encodeURIComponent(typeof args[k] == "string" ? JSON.stringify(args[k]) : args[k]));
+    postJson("CynenixService.svc/" + method + "?" + q.join("&"), "{}", done);
+}
+
+function postJson(url, body, done) {
+    var x = new XMLHttpRequest();
+    x.open("POST", url, true);
+    x.setRequestHeader("Content-Type", "application/json; charset=utf-8");
+    x.onloadend = function () {
+        var d;
+        try { if (x.status == 200) d = JSON.parse(x.responseText).d; } catch (e) { }
+        if (done) done(d);
+    };
+    x.send(body);
+}
+
+// Runs fn(element, event) in place of the postback of a control with the given id (a button, a
+// spinner); the click goes no further.
+var clickHandlers = {};
+function handleClick(id, fn) { clickHandlers[id] = fn; }
+document.addEventListener("click", function (e) {
+    for (var el = e.target; el && el !== document; el = el.parentNode) {
+        if (el.id && clickHandlers[el.id]) {
+            e.preventDefault();
+            e.stopPropagation();
+            clickHandlers[el.id](el, e);
+            return;
+        }
+    }
+}, true);
+
+// The step a click on a spinner asks for: -1 on its left arrow, 1 on its right, 0 elsewhere.
+function spinnerStep(spinner, e) {
+    var arrows = spinner.getElementsByTagName("a");
+    if (arrows[0].contains(e.target)) return -1;
+    if (arrows[1].contains(e.target)) return 1;
+    return 0;
+}
+
+function htmlText(s) {
+    return String(s == null ? "" : s).replace(/&/g, "&amp;").replace(/</g, "&lt;").replace(/>/g, "&gt;");
+}
+
+// The zone the page was served for (its currentZone page variable).
+function pageZone() {
+    return parseInt(document.getElementById("currentZoneHF").value, 10) || 0;
+}
