@@ -4,7 +4,6 @@
 window.addEventListener("load", function () {
     var zone = pageZone(), zones = [], sources = [], status = null;
     var tunerTypes = [1, 2, 3, 4, 10, 11, 12, 13, 14, 15, 16];
-    var sleepSteps = [900, 1800, 3600, 5400];
     function $(id) { return document.getElementById(id); }
     function show(id, visible) { if ($(id)) $(id).style.display = visible ? "" : "none"; }
     function call(method, args) { callService(method, args, refresh); }
@@ -31,7 +30,6 @@ window.addEventListener("load", function () {
             status = st;
             var z = st.Zone, s = st.Source, tuner = tunerTypes.indexOf(s.SourceType) >= 0, player = s.SourceType == 6 || s.SourceType == 7;
             var state = z.Power ? "On, volume " + z.Volume + (z.Mute ? ", muted" : "") : "Off";
-            if (z.SleepDelay) state += ", sleep " + Math.round(z.SleepDelay / 60) + " min";
             if (z.Lock) state += ", locked";
             if (z.DND) state += ", DND";
             if (z.PartyMode) state += ", party";
@@ -88,12 +86,8 @@ window.addEventListener("load", function () {
     handleClick("tuneDown", function () { if (status) call("TunerTune", { sourceID: status.Source.ID, up: false }); });
     handleClick("tuneUp", function () { if (status) call("TunerTune", { sourceID: status.Source.ID, up: true }); });
     handleClick("tunerScan", function () { if (status) call("TunerScan", { sourceID: status.Source.ID, start: true }); });
-    // each click sets the next longer sleep delay, after the longest the shortest again
-    handleClick("sleepButton", function () {
-        var i = 0;
-        while (status && i < sleepSteps.length && sleepSteps[i] <= status.Zone.SleepDelay) i++;
-        call("SetSleepMode", { zoneID: zone, delay: sleepSteps[i % sleepSteps.length] });
-    });
+    // the zone goes off in 30 minutes (the delay is in seconds)
+    handleClick("sleepButton", function () { call("SetSleepMode", { zoneID: zone, delay: 1800 }); });
     handleClick("theiPodEjectButton", function () { call("iPodEject", {}); });
     handleClick("theAllZonesButton", function () { location.href = "AllZones.aspx"; });
     handleClick("miBackButton", function () { location.href = $("HFBackButtonURL").value; });
