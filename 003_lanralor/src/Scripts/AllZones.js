@@ -14,7 +14,7 @@ window.addEventListener("load", function () {
             for (var i = start; i < zones.length && i < start + pageSize; i++) {
                 var z = zones[i], source = "";
                 for (var j = 0; j < info.Sources.length; j++) if (info.Sources[j] && info.Sources[j].ID == z.SourceID) source = info.Sources[j].Name;
-                html += "<tr><td><a href='Default.aspx?zone=" + z.ID + "'>" + htmlText(z.Name) + "</a></td><td>" + (z.Power ? "On" : "Off") +
+                html += "<tr><td>" + htmlText(z.Name) + "</td><td>" + (z.Power ? "On" : "Off") +
                     "</td><td>" + htmlText(source) + "</td><td>" + z.Volume + (z.Mute ? " (muted)" : "") + "</td></tr>";
             }
             list.innerHTML = html + "</table>";

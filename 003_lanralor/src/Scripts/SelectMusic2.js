@@ -6,7 +6,7 @@ window.addEventListener("load", function () {
     function $(id) { return document.getElementById(id); }
     box.id = "musicBrowser";
     box.innerHTML = "<div><a href='Default.aspx'>Main Page</a> <a href='ViewMusicQueue.aspx'>View Queue</a> " +
-        "<input type='button' id='musicBack' value='Back'> <input type='text' id='searchTB'> <input type='button' id='searchButton' value='Search'></div>" +
+        "<input type='button' id='musicBack' value='Back'></div>" +
         "<div id='musicTitle' class='pageSubTitle'></div><div id='musicMessage'></div><div id='musicItems'></div>";
     $("selectMusicFrm").appendChild(box);
 
@@ -44,7 +44,6 @@ window.addEventListener("load", function () {
         }
     });
     handleClick("musicBack", function () { if (path.length) show(path.pop()); });
-    handleClick("searchButton", function () { search($("searchTB").value); });
 
     callCynenix("GetMusicServicesForZone2", { ZoneID: zone }, function (root) {
         show(root);
