@@ -467,3 +467,64 @@ Public Class SystemSvcGateInDomain
         Return served.ToArray()
     End Function
 End Class
+
+''' <summary>
+''' The service program (LanraLor.exe, its fixed ports) in a folder of its own: each start ends
+''' with Enter, after which its data/config.xml is read.
+''' </summary>
+Friend Module SavedConfig
+    Private ReadOnly Wcf As New ChannelFactory(Of ISystemSvc)(New BasicHttpBinding(), New EndpointAddress("http://127.0.0.1:8731/BelnoVio/SystemSvc/Basic"))
+
+    Public Function Svc() As ISystemSvc
+        Return Wcf.CreateChannel()
+    End Function
+
+    ''' <summary>A Remoting client of the service, as in RemoteObjectsTests.</summary>
+    Public Function Client(Of T)(ByVal uri As String) As T
+        SyncLock GetType(RemoteObjectsServer)
+            If Runtime.Remoting.Channels.ChannelServices.GetChannel("RemoteObjectsTests client") Is Nothing Then
+                Runtime.Remoting.Channels.ChannelServices.RegisterChannel(New Runtime.Remoting.Channels.Http.HttpClientChannel(New Hashtable From {{"name", "RemoteObjectsTests client"}}, Nothing), False)
+            End If
+        End SyncLock
+        Return CType(Activator.GetObject(GetType(T), "http://127.0.0.1:7007/" & uri), T)
+    End Function
+
+    ''' <summary>Starts the service in the folder, makes the change once it is up, stops it with Enter and returns config.xml.</summary>
+    Public Function After(ByVal folder As String, ByVal change As Action) As String
+        Using service As Process = ServiceProgram.Start(ServiceProgram.Exe, folder)
+            Try
+                Dim deadline As Date = Now.AddSeconds(60)
+                Do
+                    Try
+                        If Svc().GetApplicationInfo().AppInitialized Then Exit Do
+                    Catch ex As CommunicationException
+                    End Try
+                    Threading.Thread.Sleep(500)
+                Loop While Now < deadline
+                change()
+                service.StandardInput.WriteLine()
+                Assert.True(service.WaitForExit(30000))
+            Finally
+                If Not service.HasExited Then service.Kill()
+            End Try
+        End Using
+        Return File.ReadAllText(Directory.GetFiles(Path.Combine(folder, "data")).Single(Function(f) Path.GetFileName(f).ToLowerInvariant() = "config.xml"))
+    End Function
+
+    ''' <summary>A new folder whose service has had the Demo matrix chosen, as setup chooses it.</summary>
+    Public Function DemoFolder() As String
+        Dim folder As String = Path.Combine(Path.GetTempPath(), "LanraLorSaved" & Guid.NewGuid.ToString("N"))
+        Directory.CreateDirectory(Path.Combine(folder, "data"))
+        After(folder, Sub() Client(Of Remote.iSettings)("RemoteSettingsObject.soap").Controller = New Remote.ControllerSettings With {.Type = Remote.ControllerTypeEnum.LanraLorDemo})
+        Return folder
+    End Function
+End Module
+
+Public Class SystemSvcSavesTests
+    <Fact>
+    Public Sub AZoneRenamedThroughTheServiceIsInConfigAfterTheStop()
+        Dim folder As String = SavedConfig.DemoFolder()
+        Assert.Contains("<Name>Den</Name>", SavedConfig.After(folder, Sub() SavedConfig.Svc().SetZoneName(3, "Den")))
+        Directory.Delete(folder, True)
+    End Sub
+End Class

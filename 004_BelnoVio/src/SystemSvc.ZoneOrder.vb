@@ -9,6 +9,7 @@ Partial Public Class SystemSvc
             'Back to the default order; GetAllZonesInfo sorts the zones again and renumbers their sort indices.
             CurrentMatrix.Matrix.ZonesCustomSorted.Value = False
             GetAllZonesInfo()
+            NotifyConfigurationChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
         End If
     End Sub
 
@@ -41,6 +42,7 @@ Partial Public Class SystemSvc
 
                 RegenerateLocationSortIndices(SortTree)
             End If
+            NotifyConfigurationChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
         End If
     End Sub
 
@@ -69,6 +71,7 @@ Partial Public Class SystemSvc
                     RegenerateLocationSortIndices(SortTree)
                 End If
             End If
+            NotifyConfigurationChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
         End If
     End Sub
 

@@ -542,6 +542,7 @@ Partial Public Class SystemSvc
                 PopulateWakeupScheduleItemToSchedulerItem2(Item, si)
             End If
             matrix.NotifyConfigChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
+            NotifyConfigurationChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
         End If
 
     End Sub
@@ -570,6 +571,7 @@ Partial Public Class SystemSvc
                 End If
             End If
             matrix.NotifyConfigChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
+            NotifyConfigurationChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
         End If
 
 
@@ -599,6 +601,7 @@ Partial Public Class SystemSvc
                 End If
             End If
             matrix.NotifyConfigChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
+            NotifyConfigurationChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
         End If
 
     End Sub
@@ -710,6 +713,7 @@ Partial Public Class SystemSvc
                     End If
                 End If
             End If
+            NotifyConfigurationChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
         End If
 
     End Sub
@@ -725,6 +729,7 @@ Partial Public Class SystemSvc
                     End If
                 End If
             End If
+            NotifyConfigurationChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
         End If
 
     End Sub
@@ -737,6 +742,7 @@ Partial Public Class SystemSvc
                     z.DND.Value = DND
                 End If
             End If
+            NotifyConfigurationChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
         End If
     End Sub
 
@@ -748,6 +754,7 @@ Partial Public Class SystemSvc
                     z.Hide.Value = Hidden
                 End If
             End If
+            NotifyConfigurationChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
         End If
     End Sub
 
@@ -764,6 +771,7 @@ Partial Public Class SystemSvc
                     zg.Lock.Value = KeypadLock
                 End If
             End If
+            NotifyConfigurationChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
         End If
     End Sub
 
@@ -775,6 +783,7 @@ Partial Public Class SystemSvc
                     z.Loudness.Value = Loudness
                 End If
             End If
+            NotifyConfigurationChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
         End If
     End Sub
 
@@ -786,6 +795,7 @@ Partial Public Class SystemSvc
                     z.Master.Value = MasterMode
                 End If
             End If
+            NotifyConfigurationChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
         End If
     End Sub
 
@@ -916,6 +926,7 @@ Partial Public Class SystemSvc
 
                 RegenerateLocationSortIndices(SortTree)
             End If
+            NotifyConfigurationChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
         End If
     End Sub
 
@@ -938,6 +949,7 @@ Partial Public Class SystemSvc
                     End If
                 End If
             End If
+            NotifyConfigurationChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
         End If
 
     End Sub
@@ -1061,6 +1073,7 @@ Partial Public Class SystemSvc
                     End Select
                 End If
             End If
+            NotifyConfigurationChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
         End If
     End Sub
 
@@ -1072,6 +1085,7 @@ Partial Public Class SystemSvc
                     z.MaxVolume.Value = MaxVolume
                 End If
             End If
+            NotifyConfigurationChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
         End If
     End Sub
 
@@ -1091,6 +1105,7 @@ Partial Public Class SystemSvc
                     End Select
                 End If
             End If
+            NotifyConfigurationChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
         End If
     End Sub
     Public Sub SetZonePowerOnVolume(ByVal ZoneID As Integer, ByVal PowerOnVolume As Integer) Implements ISystemSvc.SetZonePowerOnVolume
@@ -1110,6 +1125,7 @@ Partial Public Class SystemSvc
                     End Select
                 End If
             End If
+            NotifyConfigurationChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
         End If
     End Sub
 
@@ -1127,6 +1143,7 @@ Partial Public Class SystemSvc
                     End Select
                 End If
             End If
+            NotifyConfigurationChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
         End If
     End Sub
 
@@ -1138,6 +1155,7 @@ Partial Public Class SystemSvc
                     z.SourcesEnabled.Value = SourcesEnabled
                 End If
             End If
+            NotifyConfigurationChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
         End If
     End Sub
 
@@ -1151,6 +1169,7 @@ Partial Public Class SystemSvc
                     End If
                 End If
             End If
+            NotifyConfigurationChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
         End If
     End Sub
 
@@ -1189,6 +1208,7 @@ Partial Public Class SystemSvc
                     End If
                 End If
             End If
+            NotifyConfigurationChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
         End If
     End Sub
 
@@ -1223,6 +1243,7 @@ Partial Public Class SystemSvc
             If Not (zg Is Nothing) Then
                 zg.AddZoneToZoneGroup(Item.ZoneID, Item.VolumeAdjustment, Item.Master, Item.KeypadLock)
             End If
+            NotifyConfigurationChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
         End If
     End Sub
 
@@ -1232,6 +1253,7 @@ Partial Public Class SystemSvc
             If Not (zg Is Nothing) Then
                 zg.RemoveZoneFromZoneGroup(ZoneID)
             End If
+            NotifyConfigurationChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
         End If
     End Sub
 
@@ -1271,6 +1293,7 @@ Partial Public Class SystemSvc
                     End If
                 Next
             End If
+            NotifyConfigurationChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
         End If
     End Sub
 
@@ -1315,6 +1338,7 @@ Partial Public Class SystemSvc
                             End If
                         Next i
                     End If
+                    NotifyConfigurationChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
 
 
                     Return GetZoneInfo(zg.ZoneGroupID.Value + ZoneGroupOffset)
@@ -1327,6 +1351,7 @@ Partial Public Class SystemSvc
     Public Sub DeleteZoneGroup(ByVal ZoneID As Integer) Implements ISystemSvc.DeleteZoneGroup
         If (IsAppReadyAndLicenseValid()) Then
             CurrentMatrix.Matrix.RemoveZoneGroup(ZoneID - ZoneGroupOffset)
+            NotifyConfigurationChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
         End If
     End Sub
 
@@ -1463,6 +1488,7 @@ Partial Public Class SystemSvc
                 src.SourceType.Value = SourceTypeDef.None
 
             End If
+            NotifyConfigurationChanged(Remote.ConfigurationChangeEnum.SourceSettings)
         End If
     End Sub
 
@@ -1472,6 +1498,7 @@ Partial Public Class SystemSvc
             If Not (src Is Nothing) Then
                 src.DisplayName.Value = Name
             End If
+            NotifyConfigurationChanged(Remote.ConfigurationChangeEnum.SourceSettings)
         End If
     End Sub
 
