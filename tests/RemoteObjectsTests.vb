@@ -306,3 +306,20 @@ Public Class RemoteObjectsTests
         Assert.Null(Server.Host.NextCategoryStation(MediaItemTypeEnum.DAB, "Pop", True))
     End Sub
 End Class
+
+''' <summary>Zone group changes through the service program's Remoting objects (see SavedConfig).</summary>
+Public Class RemoteGroupsSavedTests
+    <Fact>
+    Public Sub AGroupMadeThroughTheMatrixAndRenamedThroughTheSettingsIsInConfig()
+        Dim folder As String = SavedConfig.DemoFolder()
+        Assert.Contains("<Name>Upstairs</Name>", SavedConfig.After(folder, Sub() SavedConfig.Client(Of iSysInfo)("RemoteMatrixObject.soap").AddZoneGroup("Upstairs")))
+        Dim config As String = SavedConfig.After(folder, Sub()
+                                                             Dim settings As iSettings = SavedConfig.Client(Of iSettings)("RemoteSettingsObject.soap")
+                                                             Dim groups As ArrayList = settings.ZoneGroups
+                                                             CType(groups(0), ZoneGroupInfo).Name = "Landing"
+                                                             settings.ZoneGroups = groups
+                                                         End Sub)
+        Assert.Contains("<Name>Landing</Name>", config)
+        Directory.Delete(folder, True)
+    End Sub
+End Class

@@ -66,6 +66,7 @@ Partial Public Class MainApp
             FlushTimer.AutoReset = False
             AddHandler FlushTimer.Elapsed, AddressOf FlushFile
             AddHandler RemoteSettings.ConfigurationChanged, AddressOf SettingsChangedHandler
+            AddHandler RemoteServer.ConfigurationChanged, AddressOf SettingsChangedHandler
             AddHandler BelnoVio.SystemSvc.ConfigurationChanged, AddressOf SettingsChangedHandler
             AddHandler RemoteMediaLibrary.refreshLibraryEvent, AddressOf RefreshLibraryEventHandler
             AddHandler BelnoVio.MediaServicesNavigation.refreshLibraryEvent, AddressOf RefreshLibraryEventHandler

@@ -637,6 +637,7 @@ Public Class RemoteServer : Inherits MarshalByRefObject : Implements iSysInfo
         If Not _matrix Is Nothing Then
             ' Returns Nothing when there is no matrix or the matrix does not create the group.
             Dim zgx As MultiZoneGroup = _matrix.AddZoneGroup(ZoneGroupName)
+            RaiseEvent ConfigurationChanged(Me, New ConfigurationEventArgs(ConfigurationChangeEnum.ZoneSettings))
             If Not zgx Is Nothing Then
                 Return ConvertToZoneGroupInfo(zgx)
             End If
@@ -650,6 +651,7 @@ Public Class RemoteServer : Inherits MarshalByRefObject : Implements iSysInfo
             If Not zoneGroup Is Nothing Then
                 ' An unknown group ID is ignored.
                 zoneGroup.AddZoneToZoneGroup(ZoneID, VolumeAdjustment, Master, False)
+                RaiseEvent ConfigurationChanged(Me, New ConfigurationEventArgs(ConfigurationChangeEnum.ZoneSettings))
             End If
         End If
     End Sub
@@ -710,6 +712,7 @@ Public Class RemoteServer : Inherits MarshalByRefObject : Implements iSysInfo
             Dim zoneGroup As MultiZoneGroup = _matrix.GetZoneGroupByID(ZoneGroupID)
             If Not zoneGroup Is Nothing Then
                 zoneGroup.RemoveZoneFromZoneGroup(ZoneID)
+                RaiseEvent ConfigurationChanged(Me, New ConfigurationEventArgs(ConfigurationChangeEnum.ZoneSettings))
             End If
         End If
     End Sub
@@ -718,6 +721,7 @@ Public Class RemoteServer : Inherits MarshalByRefObject : Implements iSysInfo
             ' Removal is delegated to the matrix. Whatever it does with an unknown ID applies
             ' here.
             _matrix.RemoveZoneGroup(ZoneGroupID)
+            RaiseEvent ConfigurationChanged(Me, New ConfigurationEventArgs(ConfigurationChangeEnum.ZoneSettings))
         End If
     End Sub
 #End Region

@@ -693,6 +693,7 @@ Public Class RemoteSettings
                         End If
                     Next
                     matrix.NotifyConfigChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
+                    RaiseEvent ConfigurationChanged(Me, New Remote.ConfigurationEventArgs(Remote.ConfigurationChangeEnum.ZoneSettings))
                 Catch ex As Exception
                 End Try
             End If
