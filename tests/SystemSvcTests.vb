@@ -23,7 +23,7 @@ Public Class SystemSvcFixture
     Private ReadOnly _Socat As Process
     Private ReadOnly _TunerLine As FileStream
     Private ReadOnly _Domain As AppDomain
-    Private ReadOnly _Host As SystemSvcInDomain
+    Public ReadOnly Host As SystemSvcInDomain
     Private ReadOnly _Factory As ChannelFactory(Of ISystemSvc)
 
     Public Sub New()
@@ -84,9 +84,9 @@ Public Class SystemSvcFixture
             Devices.WMPInterface.AlbumArtworkCache.Close()
             Dim setup As New AppDomainSetup With {.ApplicationBase = AppDomain.CurrentDomain.BaseDirectory, .ConfigurationFile = config}
             _Domain = AppDomain.CreateDomain("SystemSvcTests", Nothing, setup)
-            _Host = CType(_Domain.CreateInstanceAndUnwrap(GetType(SystemSvcInDomain).Assembly.FullName, GetType(SystemSvcInDomain).FullName), SystemSvcInDomain)
+            Host = CType(_Domain.CreateInstanceAndUnwrap(GetType(SystemSvcInDomain).Assembly.FullName, GetType(SystemSvcInDomain).FullName), SystemSvcInDomain)
             Dim address As String = "http://127.0.0.1:" & port & "/LanraLor/"
-            _Host.Open(address)
+            Host.Open(address)
 
             _Factory = New ChannelFactory(Of ISystemSvc)(New BasicHttpBinding() With {.MaxReceivedMessageSize = 1000000}, New EndpointAddress(address & "Basic"))
             Svc = _Factory.CreateChannel()
@@ -149,7 +149,7 @@ Public Class SystemSvcFixture
     Public Sub Dispose() Implements IDisposable.Dispose
         ' (also called when the start failed half way)
         If _Factory IsNot Nothing Then _Factory.Abort()
-        If _Host IsNot Nothing Then _Host.Close()
+        If Host IsNot Nothing Then Host.Close()
         If _Domain IsNot Nothing Then AppDomain.Unload(_Domain)
         Events.Close()
         If _TunerLine IsNot Nothing Then _TunerLine.Close()
@@ -184,6 +184,11 @@ Public Class SystemSvcInDomain
         ' the service program reports itself initialized once it has started
         LanraLor.AppStatusNotification.NotifyAppStatus.AppInitialized = True
     End Sub
+
+    ''' <summary>The day masks of a zone's wakeup items as the matrix's scheduler holds them.</summary>
+    Public Function SchedulerDays(ByVal zoneID As Integer) As Integer()
+        Return Devices.AVMatrixSwitch.CurrentMatrix.Matrix.Zones(zoneID).WakeupSchedule2.Select(Function(si) si.DaysOfTheWeek.Value).ToArray()
+    End Function
 
     Public Overrides Function InitializeLifetimeService() As Object
         Return Nothing
@@ -294,7 +299,10 @@ Public Class SystemSvcTests
             .StartTime = New TimeSetting With {.Hour = 6, .Minute = 45}, .StartVolume = 10, .EndVolume = 35, .SourceID = 2,
             .EnabledEndTime = True, .EndTime = New TimeSetting With {.Hour = 7, .Minute = 30}}
         _Svc.AddZoneWakeupScheduleItem(6, item)
+        ' Monday to Friday in the scheduler's bits (Sunday = 1 ... Saturday = 64)
+        Assert.Equal({2 + 4 + 8 + 16 + 32}, _Fixture.Host.SchedulerDays(6))
         Dim saved As WakeupScheduleItem = Assert.Single(_Svc.GetZoneWakeupSchedule(6))
+        Assert.Equal(31, saved.DaysOfTheWeek)
         Assert.Equal("Weekdays", saved.Name)
         Assert.Equal(6, saved.StartTime.Hour)
         Assert.Equal(45, saved.StartTime.Minute)

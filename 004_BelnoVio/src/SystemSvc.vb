@@ -417,7 +417,8 @@ Partial Public Class SystemSvc
             wsi = New WakeupScheduleItem
             With wsi
                 .Name = item.DisplayName.Value
-                .DaysOfTheWeek = item.DaysOfTheWeek.Value
+                ' the scheduler's Sunday = 1 ... Saturday = 64 to the contract's Monday = 1 ... Sunday = 64
+                .DaysOfTheWeek = (item.DaysOfTheWeek.Value >> 1) Or ((item.DaysOfTheWeek.Value And 1) << 6)
                 .Enabled = item.Enabled.Value
                 .StartTime = New TimeSetting
                 .StartTime.Hour = item.StartHour.Value
@@ -439,7 +440,8 @@ Partial Public Class SystemSvc
         If Not wsi Is Nothing Then
             With wsi
                 CType(si, Devices.BaseObjects.BaseDevice).DisplayName.Value = .Name
-                si.DaysOfTheWeek.Value = .DaysOfTheWeek
+                ' the contract's Monday = 1 ... Sunday = 64 to the scheduler's Sunday = 1 ... Saturday = 64
+                si.DaysOfTheWeek.Value = ((.DaysOfTheWeek << 1) And 127) Or (.DaysOfTheWeek >> 6)
                 si.Enabled.Value = .Enabled
                 If Not wsi.StartTime Is Nothing Then
                     si.StartHour.Value = .StartTime.Hour
