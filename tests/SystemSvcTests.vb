@@ -299,6 +299,7 @@ Public Class SystemSvcTests
             .StartTime = New TimeSetting With {.Hour = 6, .Minute = 45}, .StartVolume = 10, .EndVolume = 35, .SourceID = 2,
             .EnabledEndTime = True, .EndTime = New TimeSetting With {.Hour = 7, .Minute = 30}}
         _Svc.AddZoneWakeupScheduleItem(6, item)
+        Assert.True(_Svc.GetZoneInfo(6).WakeupScheduled)
         ' Monday to Friday in the scheduler's bits (Sunday = 1 ... Saturday = 64)
         Assert.Equal({2 + 4 + 8 + 16 + 32}, _Fixture.Host.SchedulerDays(6))
         Dim saved As WakeupScheduleItem = Assert.Single(_Svc.GetZoneWakeupSchedule(6))
@@ -319,6 +320,7 @@ Public Class SystemSvcTests
 
         _Svc.DeleteZoneWakeupScheduleItem(6, 0)
         Assert.Null(_Svc.GetZoneWakeupSchedule(6))
+        Assert.False(_Svc.GetZoneInfo(6).WakeupScheduled)
     End Sub
 
     <Fact>

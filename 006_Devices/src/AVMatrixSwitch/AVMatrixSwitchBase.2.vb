@@ -405,12 +405,11 @@ Namespace AVMatrixSwitch
         End Sub
 
         ''' <summary>
-        ''' This expects all seven slots to be filled, which Init does. Calling it before Init
-        ''' throws on the empty slot.
+        ''' True when any of the zone's wakeup items (WakeupSchedule2) is enabled.
         ''' </summary>
         Function IsWakeupScheduled() As Boolean
-            For i As Integer = 0 To WakeupSchedule.Length - 1
-                If WakeupSchedule(i).Enabled.Value = True Then
+            For Each si As SchedulerItem2 In WakeupSchedule2
+                If si.Enabled.Value = True Then
                     Return True
                 End If
             Next
