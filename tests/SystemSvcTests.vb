@@ -324,6 +324,16 @@ Public Class SystemSvcTests
     End Sub
 
     <Fact>
+    Public Sub AHiddenSourceIsShownAgainAndHiddenAgain()
+        ' source 7 is one of the Demo matrix's unused external sources
+        Assert.True(_Svc.GetSourceInfo(7).Hidden)
+        _Svc.SetSourceHidden(7, False)
+        Assert.False(_Svc.GetSourceInfo(7).Hidden)
+        _Svc.SetSourceHidden(7, True)
+        Assert.True(_Svc.GetSourceInfo(7).Hidden)
+    End Sub
+
+    <Fact>
     Public Sub ArtworkComesBackTransformed()
         ' an ID with no cover art gets the NoCoverArtPath image, fitted into 60 x 60 on white
         Dim art As Artwork = _Svc.GetArtwork2("no-such-album", ImageModeEnum.AspectFit, 60, 60, 0, Color.White.ToArgb(), 0, 0)

@@ -1487,8 +1487,12 @@ Partial Public Class SystemSvc
         If (IsAppReadyAndLicenseValid()) Then
             Dim src As AVSource = Source(SourceID)
             If Not (src Is Nothing) Then
-                src.SourceType.Value = SourceTypeDef.None
-
+                ' a hidden source is one of type None; shown again, it is an other (external) source
+                If Hidden Then
+                    src.SourceType.Value = SourceTypeDef.None
+                ElseIf src.SourceType.Value = SourceTypeDef.None Then
+                    src.SourceType.Value = SourceTypeDef.Other
+                End If
             End If
             NotifyConfigurationChanged(Remote.ConfigurationChangeEnum.SourceSettings)
         End If
