@@ -1,5 +1,9 @@
 Public Class SaveOnExit
 
+    Private Sub SaveOnExit_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        DontPromptCB.Checked = Not My.Settings.PromptSaveOnExit
+    End Sub
+
     Private Sub OK_Button_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles OK_Button.Click
         ' OK has no designer DialogResult, so it is set here.
         Me.DialogResult = Windows.Forms.DialogResult.OK

@@ -16,5 +16,10 @@ Namespace My
         Protected Overrides Sub OnCreateMainForm()
             Me.MainForm = Global.Radio_Manager.SaveOnExit
         End Sub
+
+        'SaveOnExit is shown only while the user has not asked not to be prompted again.
+        Private Sub MyApplication_Startup(ByVal sender As Object, ByVal e As Global.Microsoft.VisualBasic.ApplicationServices.StartupEventArgs) Handles Me.Startup
+            e.Cancel = Not My.Settings.PromptSaveOnExit
+        End Sub
     End Class
 End Namespace
