@@ -23,7 +23,7 @@ Public Class SystemSvcFixture
     Private ReadOnly _Socat As Process
     Private ReadOnly _TunerLine As FileStream
     Private ReadOnly _Domain As AppDomain
-    Private ReadOnly _Host As SystemSvcInDomain
+    Public ReadOnly Host As SystemSvcInDomain
     Private ReadOnly _Factory As ChannelFactory(Of ISystemSvc)
 
     Public Sub New()
@@ -84,9 +84,9 @@ Public Class SystemSvcFixture
             Devices.WMPInterface.AlbumArtworkCache.Close()
             Dim setup As New AppDomainSetup With {.ApplicationBase = AppDomain.CurrentDomain.BaseDirectory, .ConfigurationFile = config}
             _Domain = AppDomain.CreateDomain("SystemSvcTests", Nothing, setup)
-            _Host = CType(_Domain.CreateInstanceAndUnwrap(GetType(SystemSvcInDomain).Assembly.FullName, GetType(SystemSvcInDomain).FullName), SystemSvcInDomain)
+            Host = CType(_Domain.CreateInstanceAndUnwrap(GetType(SystemSvcInDomain).Assembly.FullName, GetType(SystemSvcInDomain).FullName), SystemSvcInDomain)
             Dim address As String = "http://127.0.0.1:" & port & "/LanraLor/"
-            _Host.Open(address)
+            Host.Open(address)
 
             _Factory = New ChannelFactory(Of ISystemSvc)(New BasicHttpBinding() With {.MaxReceivedMessageSize = 1000000}, New EndpointAddress(address & "Basic"))
             Svc = _Factory.CreateChannel()
@@ -149,7 +149,7 @@ Public Class SystemSvcFixture
     Public Sub Dispose() Implements IDisposable.Dispose
         ' (also called when the start failed half way)
         If _Factory IsNot Nothing Then _Factory.Abort()
-        If _Host IsNot Nothing Then _Host.Close()
+        If Host IsNot Nothing Then Host.Close()
         If _Domain IsNot Nothing Then AppDomain.Unload(_Domain)
         Events.Close()
         If _TunerLine IsNot Nothing Then _TunerLine.Close()
@@ -184,6 +184,11 @@ Public Class SystemSvcInDomain
         ' the service program reports itself initialized once it has started
         LanraLor.AppStatusNotification.NotifyAppStatus.AppInitialized = True
     End Sub
+
+    ''' <summary>The day masks of a zone's wakeup items as the matrix's scheduler holds them.</summary>
+    Public Function SchedulerDays(ByVal zoneID As Integer) As Integer()
+        Return Devices.AVMatrixSwitch.CurrentMatrix.Matrix.Zones(zoneID).WakeupSchedule2.Select(Function(si) si.DaysOfTheWeek.Value).ToArray()
+    End Function
 
     Public Overrides Function InitializeLifetimeService() As Object
         Return Nothing
@@ -294,7 +299,11 @@ Public Class SystemSvcTests
             .StartTime = New TimeSetting With {.Hour = 6, .Minute = 45}, .StartVolume = 10, .EndVolume = 35, .SourceID = 2,
             .EnabledEndTime = True, .EndTime = New TimeSetting With {.Hour = 7, .Minute = 30}}
         _Svc.AddZoneWakeupScheduleItem(6, item)
+        Assert.True(_Svc.GetZoneInfo(6).WakeupScheduled)
+        ' Monday to Friday in the scheduler's bits (Sunday = 1 ... Saturday = 64)
+        Assert.Equal({2 + 4 + 8 + 16 + 32}, _Fixture.Host.SchedulerDays(6))
         Dim saved As WakeupScheduleItem = Assert.Single(_Svc.GetZoneWakeupSchedule(6))
+        Assert.Equal(31, saved.DaysOfTheWeek)
         Assert.Equal("Weekdays", saved.Name)
         Assert.Equal(6, saved.StartTime.Hour)
         Assert.Equal(45, saved.StartTime.Minute)
@@ -311,6 +320,17 @@ Public Class SystemSvcTests
 
         _Svc.DeleteZoneWakeupScheduleItem(6, 0)
         Assert.Null(_Svc.GetZoneWakeupSchedule(6))
+        Assert.False(_Svc.GetZoneInfo(6).WakeupScheduled)
+    End Sub
+
+    <Fact>
+    Public Sub AHiddenSourceIsShownAgainAndHiddenAgain()
+        ' source 7 is one of the Demo matrix's unused external sources
+        Assert.True(_Svc.GetSourceInfo(7).Hidden)
+        _Svc.SetSourceHidden(7, False)
+        Assert.False(_Svc.GetSourceInfo(7).Hidden)
+        _Svc.SetSourceHidden(7, True)
+        Assert.True(_Svc.GetSourceInfo(7).Hidden)
     End Sub
 
     <Fact>
@@ -466,4 +486,65 @@ Public Class SystemSvcGateInDomain
         svc.Close()
         Return served.ToArray()
     End Function
+End Class
+
+''' <summary>
+''' The service program (LanraLor.exe, its fixed ports) in a folder of its own: each start ends
+''' with Enter, after which its data/config.xml is read.
+''' </summary>
+Friend Module SavedConfig
+    Private ReadOnly Wcf As New ChannelFactory(Of ISystemSvc)(New BasicHttpBinding(), New EndpointAddress("http://127.0.0.1:8731/BelnoVio/SystemSvc/Basic"))
+
+    Public Function Svc() As ISystemSvc
+        Return Wcf.CreateChannel()
+    End Function
+
+    ''' <summary>A Remoting client of the service, as in RemoteObjectsTests.</summary>
+    Public Function Client(Of T)(ByVal uri As String) As T
+        SyncLock GetType(RemoteObjectsServer)
+            If Runtime.Remoting.Channels.ChannelServices.GetChannel("RemoteObjectsTests client") Is Nothing Then
+                Runtime.Remoting.Channels.ChannelServices.RegisterChannel(New Runtime.Remoting.Channels.Http.HttpClientChannel(New Hashtable From {{"name", "RemoteObjectsTests client"}}, Nothing), False)
+            End If
+        End SyncLock
+        Return CType(Activator.GetObject(GetType(T), "http://127.0.0.1:7007/" & uri), T)
+    End Function
+
+    ''' <summary>Starts the service in the folder, makes the change once it is up, stops it with Enter and returns config.xml.</summary>
+    Public Function After(ByVal folder As String, ByVal change As Action) As String
+        Using service As Process = ServiceProgram.Start(ServiceProgram.Exe, folder)
+            Try
+                Dim deadline As Date = Now.AddSeconds(60)
+                Do
+                    Try
+                        If Svc().GetApplicationInfo().AppInitialized Then Exit Do
+                    Catch ex As CommunicationException
+                    End Try
+                    Threading.Thread.Sleep(500)
+                Loop While Now < deadline
+                change()
+                service.StandardInput.WriteLine()
+                Assert.True(service.WaitForExit(30000))
+            Finally
+                If Not service.HasExited Then service.Kill()
+            End Try
+        End Using
+        Return File.ReadAllText(Directory.GetFiles(Path.Combine(folder, "data")).Single(Function(f) Path.GetFileName(f).ToLowerInvariant() = "config.xml"))
+    End Function
+
+    ''' <summary>A new folder whose service has had the Demo matrix chosen, as setup chooses it.</summary>
+    Public Function DemoFolder() As String
+        Dim folder As String = Path.Combine(Path.GetTempPath(), "LanraLorSaved" & Guid.NewGuid.ToString("N"))
+        Directory.CreateDirectory(Path.Combine(folder, "data"))
+        After(folder, Sub() Client(Of Remote.iSettings)("RemoteSettingsObject.soap").Controller = New Remote.ControllerSettings With {.Type = Remote.ControllerTypeEnum.LanraLorDemo})
+        Return folder
+    End Function
+End Module
+
+Public Class SystemSvcSavesTests
+    <Fact>
+    Public Sub AZoneRenamedThroughTheServiceIsInConfigAfterTheStop()
+        Dim folder As String = SavedConfig.DemoFolder()
+        Assert.Contains("<Name>Den</Name>", SavedConfig.After(folder, Sub() SavedConfig.Svc().SetZoneName(3, "Den")))
+        Directory.Delete(folder, True)
+    End Sub
 End Class

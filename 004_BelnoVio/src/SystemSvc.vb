@@ -417,7 +417,8 @@ Partial Public Class SystemSvc
             wsi = New WakeupScheduleItem
             With wsi
                 .Name = item.DisplayName.Value
-                .DaysOfTheWeek = item.DaysOfTheWeek.Value
+                ' the scheduler's Sunday = 1 ... Saturday = 64 to the contract's Monday = 1 ... Sunday = 64
+                .DaysOfTheWeek = (item.DaysOfTheWeek.Value >> 1) Or ((item.DaysOfTheWeek.Value And 1) << 6)
                 .Enabled = item.Enabled.Value
                 .StartTime = New TimeSetting
                 .StartTime.Hour = item.StartHour.Value
@@ -439,7 +440,8 @@ Partial Public Class SystemSvc
         If Not wsi Is Nothing Then
             With wsi
                 CType(si, Devices.BaseObjects.BaseDevice).DisplayName.Value = .Name
-                si.DaysOfTheWeek.Value = .DaysOfTheWeek
+                ' the contract's Monday = 1 ... Sunday = 64 to the scheduler's Sunday = 1 ... Saturday = 64
+                si.DaysOfTheWeek.Value = ((.DaysOfTheWeek << 1) And 127) Or (.DaysOfTheWeek >> 6)
                 si.Enabled.Value = .Enabled
                 If Not wsi.StartTime Is Nothing Then
                     si.StartHour.Value = .StartTime.Hour
@@ -542,6 +544,7 @@ Partial Public Class SystemSvc
                 PopulateWakeupScheduleItemToSchedulerItem2(Item, si)
             End If
             matrix.NotifyConfigChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
+            NotifyConfigurationChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
         End If
 
     End Sub
@@ -570,6 +573,7 @@ Partial Public Class SystemSvc
                 End If
             End If
             matrix.NotifyConfigChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
+            NotifyConfigurationChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
         End If
 
 
@@ -599,6 +603,7 @@ Partial Public Class SystemSvc
                 End If
             End If
             matrix.NotifyConfigChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
+            NotifyConfigurationChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
         End If
 
     End Sub
@@ -710,6 +715,7 @@ Partial Public Class SystemSvc
                     End If
                 End If
             End If
+            NotifyConfigurationChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
         End If
 
     End Sub
@@ -725,6 +731,7 @@ Partial Public Class SystemSvc
                     End If
                 End If
             End If
+            NotifyConfigurationChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
         End If
 
     End Sub
@@ -737,6 +744,7 @@ Partial Public Class SystemSvc
                     z.DND.Value = DND
                 End If
             End If
+            NotifyConfigurationChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
         End If
     End Sub
 
@@ -748,6 +756,7 @@ Partial Public Class SystemSvc
                     z.Hide.Value = Hidden
                 End If
             End If
+            NotifyConfigurationChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
         End If
     End Sub
 
@@ -764,6 +773,7 @@ Partial Public Class SystemSvc
                     zg.Lock.Value = KeypadLock
                 End If
             End If
+            NotifyConfigurationChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
         End If
     End Sub
 
@@ -775,6 +785,7 @@ Partial Public Class SystemSvc
                     z.Loudness.Value = Loudness
                 End If
             End If
+            NotifyConfigurationChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
         End If
     End Sub
 
@@ -786,6 +797,7 @@ Partial Public Class SystemSvc
                     z.Master.Value = MasterMode
                 End If
             End If
+            NotifyConfigurationChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
         End If
     End Sub
 
@@ -916,6 +928,7 @@ Partial Public Class SystemSvc
 
                 RegenerateLocationSortIndices(SortTree)
             End If
+            NotifyConfigurationChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
         End If
     End Sub
 
@@ -938,6 +951,7 @@ Partial Public Class SystemSvc
                     End If
                 End If
             End If
+            NotifyConfigurationChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
         End If
 
     End Sub
@@ -1061,6 +1075,7 @@ Partial Public Class SystemSvc
                     End Select
                 End If
             End If
+            NotifyConfigurationChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
         End If
     End Sub
 
@@ -1072,6 +1087,7 @@ Partial Public Class SystemSvc
                     z.MaxVolume.Value = MaxVolume
                 End If
             End If
+            NotifyConfigurationChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
         End If
     End Sub
 
@@ -1091,6 +1107,7 @@ Partial Public Class SystemSvc
                     End Select
                 End If
             End If
+            NotifyConfigurationChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
         End If
     End Sub
     Public Sub SetZonePowerOnVolume(ByVal ZoneID As Integer, ByVal PowerOnVolume As Integer) Implements ISystemSvc.SetZonePowerOnVolume
@@ -1110,6 +1127,7 @@ Partial Public Class SystemSvc
                     End Select
                 End If
             End If
+            NotifyConfigurationChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
         End If
     End Sub
 
@@ -1127,6 +1145,7 @@ Partial Public Class SystemSvc
                     End Select
                 End If
             End If
+            NotifyConfigurationChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
         End If
     End Sub
 
@@ -1138,6 +1157,7 @@ Partial Public Class SystemSvc
                     z.SourcesEnabled.Value = SourcesEnabled
                 End If
             End If
+            NotifyConfigurationChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
         End If
     End Sub
 
@@ -1151,6 +1171,7 @@ Partial Public Class SystemSvc
                     End If
                 End If
             End If
+            NotifyConfigurationChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
         End If
     End Sub
 
@@ -1189,6 +1210,7 @@ Partial Public Class SystemSvc
                     End If
                 End If
             End If
+            NotifyConfigurationChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
         End If
     End Sub
 
@@ -1223,6 +1245,7 @@ Partial Public Class SystemSvc
             If Not (zg Is Nothing) Then
                 zg.AddZoneToZoneGroup(Item.ZoneID, Item.VolumeAdjustment, Item.Master, Item.KeypadLock)
             End If
+            NotifyConfigurationChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
         End If
     End Sub
 
@@ -1232,6 +1255,7 @@ Partial Public Class SystemSvc
             If Not (zg Is Nothing) Then
                 zg.RemoveZoneFromZoneGroup(ZoneID)
             End If
+            NotifyConfigurationChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
         End If
     End Sub
 
@@ -1271,6 +1295,7 @@ Partial Public Class SystemSvc
                     End If
                 Next
             End If
+            NotifyConfigurationChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
         End If
     End Sub
 
@@ -1315,6 +1340,7 @@ Partial Public Class SystemSvc
                             End If
                         Next i
                     End If
+                    NotifyConfigurationChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
 
 
                     Return GetZoneInfo(zg.ZoneGroupID.Value + ZoneGroupOffset)
@@ -1327,6 +1353,7 @@ Partial Public Class SystemSvc
     Public Sub DeleteZoneGroup(ByVal ZoneID As Integer) Implements ISystemSvc.DeleteZoneGroup
         If (IsAppReadyAndLicenseValid()) Then
             CurrentMatrix.Matrix.RemoveZoneGroup(ZoneID - ZoneGroupOffset)
+            NotifyConfigurationChanged(Remote.ConfigurationChangeEnum.ZoneSettings)
         End If
     End Sub
 
@@ -1460,9 +1487,14 @@ Partial Public Class SystemSvc
         If (IsAppReadyAndLicenseValid()) Then
             Dim src As AVSource = Source(SourceID)
             If Not (src Is Nothing) Then
-                src.SourceType.Value = SourceTypeDef.None
-
+                ' a hidden source is one of type None; shown again, it is an other (external) source
+                If Hidden Then
+                    src.SourceType.Value = SourceTypeDef.None
+                ElseIf src.SourceType.Value = SourceTypeDef.None Then
+                    src.SourceType.Value = SourceTypeDef.Other
+                End If
             End If
+            NotifyConfigurationChanged(Remote.ConfigurationChangeEnum.SourceSettings)
         End If
     End Sub
 
@@ -1472,6 +1504,7 @@ Partial Public Class SystemSvc
             If Not (src Is Nothing) Then
                 src.DisplayName.Value = Name
             End If
+            NotifyConfigurationChanged(Remote.ConfigurationChangeEnum.SourceSettings)
         End If
     End Sub
 
