@@ -392,9 +392,9 @@ Namespace AVMatrixSwitch
         End Sub
 
         Public Function IsWakeupScheduled() As Boolean
-            ' This needs Init to have filled all seven slots; otherwise an element is Nothing.
-            For iCnt As Integer = 0 To WakeupSchedule.Length - 1
-                If WakeupSchedule(iCnt).Enabled.Value Then Return True
+            ' True when any of the group's wakeup items (WakeupSchedule2) is enabled.
+            For Each si As SchedulerItem2 In WakeupSchedule2
+                If si.Enabled.Value Then Return True
             Next
             Return False
         End Function
