@@ -126,6 +126,11 @@ Public Class MusicServicesTests
     End Sub
 
     <Fact>
+    Public Sub ArtistImagesUseTheLastfmKeyOfTheLoadedConfiguration()
+        Assert.True(_Services.LoadArtistImages("The Band"))
+    End Sub
+
+    <Fact>
     Public Sub MP3tunesListsAndSearchesTheLockerAndCredentialsAreVerified()
         Dim root As String = MSMP3Tunes.MusicServiceID
         Assert.Equal({"Albums", "Artists", "Playlists"}, _Services.Browse(root))
@@ -264,6 +269,10 @@ Public Class ServicesInDomain
     Public Function SyncFolderShared() As Boolean
         Dim sync As String = CType(MSManager.GetMusicServiceByType(MusicServiceTypeEnum.iTunes).Config, iTunesConfig).SyncFolder
         Return Global.Devices.NetShare.ShareExist(Nothing, "CynenixMusic") = sync
+    End Function
+
+    Public Function LoadArtistImages(ByVal Artist As String) As Boolean
+        Return LanraLor.MusicServices.MusicInfo.MusicInfo.GetArtistImages(Artist)
     End Function
 
     Public Function Verify(ByVal Type As MusicServiceTypeEnum, ByVal User As String, ByVal Password As String) As Boolean

@@ -142,6 +142,11 @@ Public Class MSManager
             For i As Integer = 0 To _MusicServices.Count - 1
                 _MusicServices(i).Init()
             Next
+            ' Artist images use the Last.fm key and secret from the loaded settings.
+            With CType(GetMusicServiceByType(MusicServiceTypeEnum.LastFM).Config, LastFmConfig)
+                LanraLor.MusicServices.MusicInfo.MusicInfo.LastFmAPIKey = .APIKey
+                LanraLor.MusicServices.MusicInfo.MusicInfo.LastFmAPISecret = .APISecret
+            End With
             RaiseEvent MusicServicesInitCompleteEvent(Me, EventArgs.Empty)
         End Try
     End Sub
