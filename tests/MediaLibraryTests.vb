@@ -121,6 +121,8 @@ Public Class WMMediaLibraryTests
         Assert.Equal({"Blue Sky", "Night"}, Names(library.GetMediaLibraryObjects(MediaViews.ByAlbum, Nothing, Nothing, Nothing, Nothing)))
         Assert.Equal({"Band, The", "Solo"}, Names(library.GetMediaLibraryObjects(MediaViews.ByArtist, Nothing, Nothing, Nothing, Nothing)))
         Assert.Equal({"Jazz", "Rock"}, Names(library.GetMediaLibraryObjects(MediaViews.ByGenre, Nothing, Nothing, Nothing, Nothing)))
+        ' an album's songs come in the order of their files' paths
+        Assert.Equal({"Morning", "Noon"}, library.GetMediaLibraryObjects(MediaViews.All, "Blue Sky", Nothing, Nothing, Nothing).Cast(Of Object).Select(Function(s) library.Title(s)).ToArray())
 
         Dim evening As PlaylistBase = library.PlaylistCollection.GetByName("evening")
         Assert.Equal({"Midnight", "Morning"}, evening.Cast(Of Object).Select(Function(s) library.Title(s)).ToArray())

@@ -298,8 +298,9 @@ Namespace Global.WMPLib
     End Class
 
     ''' <summary>
-    ''' The library of the media folder: one Media per audio file and per .m3u playlist. Refresh adds
-    ''' new files and drops removed ones; files already read keep their Media object.
+    ''' The library of the media folder: one Media per audio file (listed by path) and per .m3u
+    ''' playlist. Refresh adds new files and drops removed ones; files already read keep their Media
+    ''' object.
     ''' </summary>
     Friend Class MediaFolder
         Implements IWMPMediaCollection, IWMPPlaylistCollection
@@ -308,7 +309,7 @@ Namespace Global.WMPLib
         Private Shared _Current As MediaFolder
 
         Private ReadOnly _Folder As String
-        Private ReadOnly _Media As New Dictionary(Of String, Media)(StringComparer.OrdinalIgnoreCase)
+        Private ReadOnly _Media As New SortedDictionary(Of String, Media)(StringComparer.OrdinalIgnoreCase)
         Private ReadOnly _Playlists As New Dictionary(Of String, Playlist)(StringComparer.OrdinalIgnoreCase)
 
         Private Sub New(ByVal folder As String)
