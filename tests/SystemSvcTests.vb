@@ -332,12 +332,16 @@ Public Class SystemSvcTests
         Return _Svc.GetMediaCollection2(collection.MediaItems.First(Function(m) m.Name = name).ID, 0, 50, Nothing)
     End Function
 
-    <Fact>
-    Public Sub AnAlbumIsBrowsedFoundPlayedAndItsQueueControlled()
-        ' zone 1 listens to the Demo matrix's first player, whose collection is the folder of music
+    ''' <summary>Zone 1 listens to the Demo matrix's first player, whose collection is the folder of music.</summary>
+    Private Function Zone1Library() As MediaItem2
         _Svc.SetZonePower(1, True)
         _Svc.SetZoneSource(1, 0)
-        Dim library As MediaItem2 = Child(_Svc.GetMusicServicesForZone2(1), "Windows Music")
+        Return Child(_Svc.GetMusicServicesForZone2(1), "Windows Music")
+    End Function
+
+    <Fact>
+    Public Sub AnAlbumIsBrowsedFoundPlayedAndItsQueueControlled()
+        Dim library As MediaItem2 = Zone1Library()
         Dim blue As MediaItem2 = Child(Child(library, "Albums"), "Blue")
         Assert.Equal({"Morning", "Noon"}, blue.MediaItems.Select(Function(m) m.Name).OrderBy(Function(n) n))
         Dim found As MediaItem2 = _Svc.SearchMediaCollection2(library.ID, 0, 10, "evening")
@@ -370,6 +374,26 @@ Public Class SystemSvcTests
         _Svc.DeleteQueueItem(1, 0)
         Assert.Equal({second}, _Svc.GetCurrentQueue2(1, 0, 10).MediaItems.Select(Function(m) m.Name))
         _Svc.StopSong(1)
+    End Sub
+
+    ''' <summary>The album "Blue" queued on zone 1's player, which is then stopped.</summary>
+    Private Function BlueQueuedAndStopped() As MediaItem2
+        Dim blue As MediaItem2 = Child(Child(Zone1Library(), "Albums"), "Blue")
+        _Svc.PlayMediaCollectionOrItem2(1, blue.ID, Nothing, Remote.AddToQueueEnum.ReplaceAndPlayNow)
+        _Svc.StopSong(1)
+        Return blue
+    End Function
+
+    <Fact>
+    Public Sub AQueueSavedAsAPlaylistHoldsTheSongsOfTheQueue()
+        BlueQueuedAndStopped()
+        _Svc.SaveQueueAsPlaylist(1, New CTPlaylistInfo With {.Name = "Blue again"})
+        Try
+            Dim saved As MediaItem2 = Child(Child(_Svc.GetMusicServicesForZone2(1), "LanraLor Playlists"), "Blue again")
+            Assert.Equal({"Morning", "Noon"}, saved.MediaItems.Select(Function(m) m.Name).OrderBy(Function(n) n))
+        Finally
+            _Svc.DeleteLanraLorPlaylist(_Svc.GetLanraLorPlaylists().Single(Function(p) p.Name = "Blue again"))
+        End Try
     End Sub
 
     <Fact>

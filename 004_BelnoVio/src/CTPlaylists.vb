@@ -203,8 +203,8 @@ Public Class CTPlaylists
 
                         Else
                             Dim isItemType As Integer
-                            ' Songs and tracks are saved by item ID or index; every other
-                            ' selection type is saved by its descriptive fields.
+                            ' Songs and tracks are saved by item ID or index as well; every
+                            ' selection is saved with its descriptive fields.
                             Select Case selection.SelectionType
                                 Case MediaLibrarySelectionEnum.ByItem, MediaLibrarySelectionEnum.ByItemDetail
                                     ' Save ItemID if it's one of these types
@@ -212,12 +212,12 @@ Public Class CTPlaylists
                                 Case Else
                                     isItemType = 0
                             End Select
+                            writer.WriteStartElement("Selection")
+                            writer.WriteAttributeString("LibID", selection.MediaLibraryID)
+                            writer.WriteAttributeString("MediaType", selection.MediaType)
+                            writer.WriteAttributeString("SelectionType", selection.SelectionType)
                             ' Non-zero counts as True here.
                             If isItemType Then
-                                writer.WriteStartElement("Selection")
-                                writer.WriteAttributeString("LibID", selection.MediaLibraryID)
-                                writer.WriteAttributeString("MediaType", selection.MediaType)
-                                writer.WriteAttributeString("SelectionType", selection.SelectionType)
                                 If Not selection.ItemID Is Nothing Then
                                     writer.WriteElementString("MediaID", selection.ItemID)
                                 Else
@@ -225,29 +225,23 @@ Public Class CTPlaylists
                                     ' whichever one is present.
                                     writer.WriteElementString("Index", selection.ItemIndex)
                                 End If
-                                writer.WriteEndElement()
-                            Else
-                                writer.WriteStartElement("Selection")
-                                writer.WriteAttributeString("LibID", selection.MediaLibraryID)
-                                writer.WriteAttributeString("MediaType", selection.MediaType)
-                                writer.WriteAttributeString("SelectionType", selection.SelectionType)
-                                If Not selection.Artist Is Nothing Then
-                                    writer.WriteElementString("Artist", selection.Artist)
-                                End If
-                                If Not selection.Album Is Nothing Then
-                                    writer.WriteElementString("Album", selection.Album)
-                                End If
-                                If Not selection.Genre Is Nothing Then
-                                    writer.WriteElementString("Genre", selection.Genre)
-                                End If
-                                If Not selection.Playlist Is Nothing Then
-                                    writer.WriteElementString("Playlist", selection.Playlist)
-                                End If
-                                If Not selection.Filter Is Nothing Then
-                                    writer.WriteElementString("Filter", selection.Filter)
-                                End If
-                                writer.WriteEndElement()
                             End If
+                            If Not selection.Artist Is Nothing Then
+                                writer.WriteElementString("Artist", selection.Artist)
+                            End If
+                            If Not selection.Album Is Nothing Then
+                                writer.WriteElementString("Album", selection.Album)
+                            End If
+                            If Not selection.Genre Is Nothing Then
+                                writer.WriteElementString("Genre", selection.Genre)
+                            End If
+                            If Not selection.Playlist Is Nothing Then
+                                writer.WriteElementString("Playlist", selection.Playlist)
+                            End If
+                            If Not selection.Filter Is Nothing Then
+                                writer.WriteElementString("Filter", selection.Filter)
+                            End If
+                            writer.WriteEndElement()
                         End If
                     Next
                     writer.WriteEndElement()
