@@ -397,6 +397,19 @@ Public Class SystemSvcTests
     End Sub
 
     <Fact>
+    Public Sub AQueueReplacedAfterAQueueItemWasChosenOnAStoppedPlayerStartsAtItsFirstSong()
+        Dim blue As MediaItem2 = BlueQueuedAndStopped()
+        _Svc.PlayQueueItem(1, 1)
+        _Svc.PlayMediaCollectionOrItem2(1, blue.ID, Nothing, Remote.AddToQueueEnum.ReplaceAndPlayNow)
+        Dim deadline As Date = Now.AddSeconds(5)
+        While _Svc.GetCurrentSong2(1).QueueSongIndex <> 0 AndAlso Now < deadline
+            Threading.Thread.Sleep(100)
+        End While
+        Assert.Equal(0, _Svc.GetCurrentSong2(1).QueueSongIndex)
+        _Svc.StopSong(1)
+    End Sub
+
+    <Fact>
     Public Sub TheTunerChangesBandAndStepsThroughItsSerialLine()
         ' zone 3 listens to the tuner (source 5)
         _Svc.SetZonePower(3, True)

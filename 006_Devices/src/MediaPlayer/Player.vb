@@ -1123,6 +1123,7 @@ Public Class Player
                 SongPlaying = False
                 System.Threading.Thread.Sleep(500)
                 CurrentSongID = 0
+                skip = False
 
                 _LastDisplayTrackInfoState = Devices.AVMatrixSwitch.PlayerStateEnum.Normal
 
