@@ -251,6 +251,15 @@ Public Class RemoteObjectsTests
     End Sub
 
     <Fact>
+    Public Sub LibraryListsTheAlbumsOfAnArtist()
+        Dim library As iMediaLibrary = Server.Client(Of iMediaLibrary)("RemoteMediaLibraryObject.soap")
+        Dim wm As MediaLibraryType = library.GetMediaLibraryTypes().Single(Function(t) t.Type = MediaItemTypeEnum.WM)
+        Dim sel As New MediaLibrarySelection With {.MediaLibraryID = wm.ID, .MediaType = MediaItemTypeEnum.WM, .SelectionType = MediaLibrarySelectionEnum.AlbumsByArtist, .Artist = "Motor Club"}
+        Assert.Equal({"Late Hours"}, library.GetMediaLibraryItems(sel, 0, 10, Nothing).Cast(Of AlbumItem).Select(Function(a) a.Name).ToArray())
+        Assert.Equal(1, library.GetMediaLibraryItemCount(sel))
+    End Sub
+
+    <Fact>
     Public Sub QueuePlaysPausesMovesOnAndGivesCoverArt()
         Dim library As iMediaLibrary = Server.Client(Of iMediaLibrary)("RemoteMediaLibraryObject.soap")
         Dim queue As iMusicQueue = Server.Client(Of iMusicQueue)("RemoteMusicQueueObject.soap")

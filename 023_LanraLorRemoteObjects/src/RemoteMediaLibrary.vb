@@ -103,7 +103,7 @@ Public Class RemoteMediaLibrary
            MediaLibrarySelectionEnum.AlbumsByArtist, _
            MediaLibrarySelectionEnum.AlbumsByGenre
         'Display Album Listings
-        Dim albums As System.Collections.ArrayList = Devices.WMPInterface.MediaLibrary.GetMediaLibraryByID(Selection.MediaLibraryID).GetMediaLibraryObjects2(Selection.SelectionType, Selection.Album, Selection.Artist, Selection.Genre, filter, StartIndex, NumItems, StartWithChar)
+        Dim albums As System.Collections.ArrayList = Devices.WMPInterface.MediaLibrary.GetMediaLibraryByID(Selection.MediaLibraryID).GetMediaLibraryObjects2(MediaViews.ByAlbum, Selection.Album, Selection.Artist, Selection.Genre, filter, StartIndex, NumItems, StartWithChar)
         For Each aInfo As AlbumInfo In albums
           Dim album As AlbumItem = BuildAlbumItemFromAlbumInfo(aInfo)
           If album Is Nothing = False Then
@@ -292,7 +292,7 @@ Public Class RemoteMediaLibrary
            MediaLibrarySelectionEnum.AlbumsByArtist, _
            MediaLibrarySelectionEnum.AlbumsByGenre
         'Display Album Listings
-        Dim albums As System.Collections.ArrayList = Devices.WMPInterface.MediaLibrary.GetMediaLibraryByID(Selection.MediaLibraryID).GetMediaLibraryObjects(Selection.SelectionType, Selection.Album, Selection.Artist, Selection.Genre, filter)
+        Dim albums As System.Collections.ArrayList = Devices.WMPInterface.MediaLibrary.GetMediaLibraryByID(Selection.MediaLibraryID).GetMediaLibraryObjects(MediaViews.ByAlbum, Selection.Album, Selection.Artist, Selection.Genre, filter)
         Return albums.Count
       Case MediaLibrarySelectionEnum.ByArtist, _
            MediaLibrarySelectionEnum.ByGenre
