@@ -170,14 +170,10 @@ Public Class MusicServicesFixture
                  <MusicService Type="RadioTime"><Enabled>true</Enabled></MusicService>
                  <MusicService Type="iNetCustom"><Enabled>true</Enabled></MusicService>
              </MusicServices>.Save(Path.Combine(_Folder, "ServicesConfig.xml"))
-        ' the master station list: an internet station's setting is a number (RadioStation.Setting)
-        Dim data As XElement = XElement.Load(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "MusicWebServices.xml"))
-        data.<RadioStations>.<Radio_InternetTuner>.<Station>.Single().@Setting = "20003"
-        data.Save(Path.Combine(_Folder, "MusicWebServices.xml"))
         Dim port As Integer = FreePort()
         _Domain = Create(Of ServicesInDomain)(_Folder, port)
         Services = Make(Of ServicesInDomain)(_Domain)
-        Services.Start(Path.Combine(_Folder, "MusicWebServices.xml"), port, Path.Combine(_Folder, "ServicesConfig.xml"))
+        Services.Start(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "MusicWebServices.xml"), port, Path.Combine(_Folder, "ServicesConfig.xml"))
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose

@@ -123,11 +123,7 @@ Public Class StandInServer
             Case "/browse.ashx", "/search.ashx", "/describe.ashx", "/preset.ashx", "/account.ashx", "/tune.ashx", "/report.ashx"
                 Return RadioTime(pth, p)
             Case "/other/radio/radiostations.xml"
-                Dim list As New XElement(_Data.Element("RadioStations"))
-                For Each s As XElement In list.Descendants("Station")
-                    s.@Setting = Abs(s.@Setting)
-                Next
-                Return New Reply With {.Body = New XDocument(list).ToString}
+                Return New Reply With {.Body = New XDocument(_Data.Element("RadioStations")).ToString}
             Case "/api/v1/login", "/api/v1/lockerdata", "/api/v1/lockersearch", "/api/v1/lastupdate"
                 Return MP3tunes(pth.Substring(8), p)
         End Select
