@@ -141,6 +141,12 @@ Public Class MusicServicesTests
         Assert.False(_Services.Verify(MusicServiceTypeEnum.LastFm, "listener", "wrong"))
         Assert.True(_Services.Verify(MusicServiceTypeEnum.LastFm, "listener", "listen"))
     End Sub
+
+    <Fact>
+    Public Sub ALastFmSubscriberHasThePaidLevelAndOthersTheFreeOne()
+        Assert.Equal(2, _Services.SubscriptionLevel(MusicServiceTypeEnum.LastFm, "listener", "listen"))
+        Assert.Equal(1, _Services.SubscriptionLevel(MusicServiceTypeEnum.LastFm, "guest", "guest"))
+    End Sub
 End Class
 
 Public Class MusicServicesFixture
@@ -260,6 +266,10 @@ Public Class ServicesInDomain
     Public Function SyncFolderShared() As Boolean
         Dim sync As String = CType(MSManager.GetMusicServiceByType(MusicServiceTypeEnum.iTunes).Config, iTunesConfig).SyncFolder
         Return Global.Devices.NetShare.ShareExist(Nothing, "CynenixMusic") = sync
+    End Function
+
+    Public Function SubscriptionLevel(ByVal Type As MusicServiceTypeEnum, ByVal User As String, ByVal Password As String) As Integer
+        Return MSManager.GetMusicServiceSubscriptionLevel(Type, User, Password)
     End Function
 
     Public Function Verify(ByVal Type As MusicServiceTypeEnum, ByVal User As String, ByVal Password As String) As Boolean

@@ -273,17 +273,18 @@ Public Class MSLastFm
     ''' <param name="Password"></param>
     ''' <returns></returns>
     ''' <remarks>Return Values are:
-    ''' 0 - indicates that they are on the free tier
-    ''' -1 - indicates some sort of paid account.
+    ''' 0 - the level could not be read
+    ''' 1 - indicates that they are on the free tier
+    ''' 2 - indicates some sort of paid account.
     ''' </remarks>
     Public Overrides Function GetMusicServiceSubscriptionLevel(ByVal UserName As String, ByVal Password As String) As Integer
         Try
-            ' Any missing input, missing session or failed lookup ends in 0, the free tier.
+            ' Any missing input, missing session or failed lookup ends in 0.
             If (_LastFmSession IsNot Nothing) And (UserName IsNot Nothing) And (Password IsNot Nothing) Then
                 Dim User As New User(UserName, _LastFmSession)
                 Dim UsersInfo As UserInfo = User.GetInfo()
                 If UsersInfo IsNot Nothing Then
-                    Return CType(UsersInfo.Subscriber, Integer)
+                    Return If(UsersInfo.Subscriber, 2, 1)
                 End If
             End If
         Catch ex As Exception
