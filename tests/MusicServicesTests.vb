@@ -37,6 +37,7 @@ Friend Module MusicServicesDomain
                  <add key="RadioTimeSecureBaseURL" value=<%= base %>/>
                  <add key="RadioStationsURL" value=<%= base & "other/radio/radiostations.xml" %>/>
                  <add key="WMPMediaFolder" value=<%= Path.Combine(folder, "WMPMedia") %>/>
+                 <add key="ApplicationDataPath" value=<%= folder %>/>
                  <add key="MusicServicesTimeoutInSecs" value="5"/>
              </appSettings></configuration>.Save(config)
         Dim setup As New AppDomainSetup With {.ApplicationBase = AppDomain.CurrentDomain.BaseDirectory, .ConfigurationFile = config}
@@ -143,6 +144,14 @@ Public Class MusicServicesTests
     End Sub
 
     <Fact>
+    Public Sub AZonesPlayerListsSearchesAndPlaysTheInternetMusicServices()
+        Assert.Equal({"iTunes Music", "Windows Music", "last.fm", "MP3tunes", "My Stations", "RadioTime", "SHOUTcast", "LanraLor Playlists"}, _Services.ZoneBrowse(Nothing))
+        Assert.Contains("Late Night Jazz", _Services.ZoneSearch("jazz"))
+        Dim jazz As String = _Services.ZoneChildID(_Services.ZoneChildID(Nothing, "SHOUTcast"), "Jazz")
+        Assert.Equal("Playing|Solo - Midnight", _Services.ZonePlay(_Services.ZoneChildID(jazz, "Late Night Jazz")))
+    End Sub
+
+    <Fact>
     Public Sub ALastFmSubscriberHasThePaidLevelAndOthersTheFreeOne()
         Assert.Equal(2, _Services.SubscriptionLevel(MusicServiceTypeEnum.LastFm, "listener", "listen"))
         Assert.Equal(1, _Services.SubscriptionLevel(MusicServiceTypeEnum.LastFm, "guest", "guest"))
@@ -189,12 +198,13 @@ Public Class MusicServicesFixture
     End Sub
 End Class
 
-''' <summary>Runs the music services inside the test's own AppDomain.</summary>
+''' <summary>Runs the music services, with the Demo matrix and the system service, inside the test's own AppDomain.</summary>
 Public Class ServicesInDomain
     Inherits MarshalByRefObject
 
     Private _Server As MusicWebServices.StandInServer
     Private _Manager As MSManager
+    Private _Svc As BelnoVio.SystemSvc
     Private _ConfigFile As String
 
     Public Sub Start(ByVal DataFile As String, ByVal Port As Integer, ByVal ConfigFile As String)
@@ -204,11 +214,21 @@ Public Class ServicesInDomain
         ' the manager reads and writes ServicesConfig.xml in the all-users data folder
         _ConfigFile = FileIO.SpecialDirectories.AllUsersApplicationData & "\ServicesConfig.xml"
         File.Copy(ConfigFile, _ConfigFile, True)
+        ' as the service program starts: the matrix (the Demo), the system service, the music services
+        Dim demo As New Global.Devices.AVMatrixSwitch.LanraLorDemo(Global.Devices.BaseObjects.BaseGlobals.RootObj)
+        demo.Init()
+        Global.Devices.AVMatrixSwitch.CurrentMatrix.Matrix = demo
+        _Svc = New BelnoVio.SystemSvc
         _Manager = New MSManager
         _Manager.LoadMusicServicesConfig()
+        LanraLor.AppStatusNotification.NotifyAppStatus.AppInitialized = True
+        ' zone 1 listens to the Demo matrix's first player
+        _Svc.SetZonePower(1, True)
+        _Svc.SetZoneSource(1, 0)
     End Sub
 
     Public Sub Close()
+        _Svc.Close()
         MSManager.Close()
         MediaLibrary.Close()
         _Server.Stop()
@@ -266,6 +286,35 @@ Public Class ServicesInDomain
     Public Function SyncFolderShared() As Boolean
         Dim sync As String = CType(MSManager.GetMusicServiceByType(MusicServiceTypeEnum.iTunes).Config, iTunesConfig).SyncFolder
         Return Global.Devices.NetShare.ShareExist(Nothing, "CynenixMusic") = sync
+    End Function
+
+    ''' <summary>Zone 1's music list (ID Nothing) or a collection of it.</summary>
+    Private Function Zone(ByVal ID As String) As BelnoVio.MediaItem2
+        Return If(ID Is Nothing, _Svc.GetMusicServicesForZone2(1), _Svc.GetMediaCollection2(ID, 0, 50, Nothing))
+    End Function
+
+    Public Function ZoneBrowse(ByVal ID As String) As String()
+        Return Zone(ID).MediaItems.Select(Function(i) i.Name).ToArray()
+    End Function
+
+    Public Function ZoneChildID(ByVal ID As String, ByVal Child As String) As String
+        Return Zone(ID).MediaItems.First(Function(i) i.Name = Child).ID
+    End Function
+
+    Public Function ZoneSearch(ByVal Text As String) As String()
+        Return _Svc.SearchMediaCollectionByZone(1, False, 0, 50, Text).MediaItems.Select(Function(i) i.Name).ToArray()
+    End Function
+
+    ''' <summary>Plays ID in zone 1 in place of its queue: the player's status|the queue's items.</summary>
+    Public Function ZonePlay(ByVal ID As String) As String
+        _Svc.PlayMediaCollectionOrItem2(1, ID, Nothing, AddToQueueEnum.ReplaceAndPlayNow)
+        Dim deadline As Date = Now.AddSeconds(10)
+        While _Svc.GetCurrentSong2(1).Status <> BelnoVio.NowPlayingStatusEnum.Playing AndAlso Now < deadline
+            Threading.Thread.Sleep(100)
+        End While
+        Dim status As String = CType(_Svc.GetCurrentSong2(1).Status, BelnoVio.NowPlayingStatusEnum).ToString()
+        _Svc.StopSong(1)
+        Return status & "|" & String.Join(",", _Svc.GetCurrentQueue2(1, 0, 10).MediaItems.Select(Function(i) i.Name))
     End Function
 
     Public Function SubscriptionLevel(ByVal Type As MusicServiceTypeEnum, ByVal User As String, ByVal Password As String) As Integer

@@ -12,9 +12,10 @@ Public Enum MediaItemTypeEnum
     iTunes = 16384
     Other = 32768
     ''' <summary>
-    ''' An item of a music service (Last.fm, SHOUTcast, RadioTime and the like).
+    ''' An item of a music service (Last.fm, SHOUTcast, RadioTime and the like): internet radio's
+    ''' value, which the source masks, the player and the web UI know.
     ''' </summary>
-    MusicService = 131072
+    MusicService = iNetRadio
     ''' <summary>
     ''' Local video and picture libraries (022 MSManager).
     ''' </summary>
