@@ -368,6 +368,15 @@ Public Class MatrixDriverTests
                 WaitFor(Function() matrix.Zones(2).Volume.Value = 50)
                 Assert.True(matrix.Zones(2).Power.Value)
                 Assert.Equal(1, matrix.Zones(2).Source.Value)
+
+                ' A key pressed on zone 2's keypad (source 1) raises one keypad event: FFWD is Next.
+                Dim keys As New List(Of Remote.AVKeypadButtons)
+                Dim handler As AVMatrixSwitchBase.NotifyKeypadEventEventHandler = Sub(sender, e) If sender Is matrix Then keys.Add(e.Key)
+                AddHandler AVMatrixSwitchBase.NotifyKeypadEvent, handler
+                device.Send("#S1Z02FFWD" & vbCr & "#S1Z02PLAY" & vbCr)
+                WaitFor(Function() keys.Count >= 2)
+                RemoveHandler AVMatrixSwitchBase.NotifyKeypadEvent, handler
+                Assert.Equal(New Remote.AVKeypadButtons() {Remote.AVKeypadButtons.KP_Next, Remote.AVKeypadButtons.KP_Play}, keys.ToArray())
             Finally
                 matrix.Close()
                 matrix.Dispose()

@@ -474,6 +474,7 @@ Namespace AVMatrixSwitch
 				For i As Integer = 0 To _Keypad_Commands.Length - 1
 					If s.StartsWith(_Keypad_Commands(i)) Then
 						ProcessKeypadEvent(CInt(message.Substring(4, 2)) - 1, CInt(message.Substring(2, 1)) - 1, CType(i, Remote.AVKeypadButtons))
+						Exit For
 					End If
 				Next
 			End If
