@@ -128,7 +128,7 @@ Public Class RussoundKeypadTests
     End Sub
 End Class
 
-''' <summary>The service's side: the Russound matrix with a player as source 1, the system service and the keypad handler, as MainApp joins them.</summary>
+''' <summary>The service's side: the Russound matrix with a player as source 1, the system service, the Russound keypad handler and the generic keypad menus, as MainApp joins them.</summary>
 Public Class RussoundKeypadHost
     Inherits MarshalByRefObject
 
@@ -152,6 +152,11 @@ Public Class RussoundKeypadHost
         services.LoadMusicServicesConfig()
         LanraLor.AppStatusNotification.NotifyAppStatus.AppInitialized = True
         Keypad = New LanraLor.Keypads.Russound.RussoundKeypad
+        ' the generic keypad menus run beside it, on the same matrix
+        ApplicationGlobals.Globals.glbRefreshKeypadTimer = New System.Timers.Timer(ApplicationGlobals.Globals.glbRefreshKeypadInterval)
+        AddHandler ApplicationGlobals.Globals.glbRefreshKeypadTimer.Elapsed, AddressOf LanraLor.Keypads.Base.Keypad.RefreshKeypadTimerElapsed
+        LanraLor.Keypads.Base.Keypad.BuildKeypadList(Matrix)
+        AddHandler AVMatrixSwitchBase.NotifyKeypadEvent, AddressOf LanraLor.Keypads.Base.Keypad.KeypadEventHandler
     End Sub
 
     Private Function Child(ByVal collection As BelnoVio.MediaItem2, ByVal name As String) As BelnoVio.MediaItem2
@@ -196,6 +201,7 @@ Public Class RussoundKeypadHost
     End Function
 
     Public Sub Close()
+        ApplicationGlobals.Globals.glbRefreshKeypadTimer.Stop()
         Keypad.Close()
         Svc.StopSong(0)
         ' the playlists folder is the machine's

@@ -53,7 +53,8 @@ Namespace AVMatrixSwitch
         RNET_MATRIX_SWITCH                  = &H80000
         RS_232                              = &H100000
         PARTYMODE_SUPPORTED                 = &H200000
-        KEYPAD_SUPPORT                      = &H400000
+        ' The Russound RNET matrices' keypads show messages: the same bit as Display_Keypad_Message.
+        KEYPAD_SUPPORT                      = Display_Keypad_Message
         HIGHEND_MODEL                       = &H800000
         NUVO_GC                             = &H1000000
         IndependentSources                  = &H2000000
