@@ -187,9 +187,7 @@ Public Class USBxKeypadHub
                                                     Parity.None, 8, StopBits.One)
             If Not SerialPort Is Nothing Then
                 StartThreads()
-                ' The handlers are attached only after the thread starts because RxByteHandler
-                ' also signals WaitReceiveMessage.
-                AddHandler SerialPort.DataReceived, AddressOf RxByteHandler
+                ' The received bytes are read on the receive thread (ProcessReceiveMessageQueue).
                 AddHandler SerialPort.ErrorReceived, AddressOf RxExceptionHandler
                 If SerialPort.IsOpen Then
                     ' Serial port opened
@@ -263,7 +261,6 @@ Public Class USBxKeypadHub
                 ' Sleep for 3 seconds to let keypadthreads close gracefully
                 Thread.Sleep(3000)
                 StopThreads()
-                RemoveHandler SerialPort.DataReceived, AddressOf RxByteHandler
                 RemoveHandler SerialPort.ErrorReceived, AddressOf RxExceptionHandler
                 SerialPort.Close()
             End If
@@ -293,8 +290,7 @@ Public Class USBxKeypadHub
             Try
                 Dim i As Integer
                 ' Checks up to 11 times, 20 ms apart, for the loop to notice Closing before
-                ' aborting it. The loop can sit in WaitOne for up to 1000 ms, longer than this
-                ' wait.
+                ' aborting it.
                 For i = 0 To 10
                     If ReceiveMessageThread.IsAlive = False Then Exit For
                     Thread.Sleep(20)
@@ -464,7 +460,8 @@ Public Class USBxKeypadHub
             Try
                 ' One loop both receives and sends. Queued commands are written only when no
                 ' received message is waiting, so replies are handled first. Each pass handles
-                ' at most one received message, then waits up to 1000 ms unless signalled.
+                ' at most one received message, then waits up to 20 ms unless signalled and
+                ' reads what came in on the port.
                 If ReceiveMessageQueue.Count > 0 Then
                     SyncLock ReceiveMessageQueue.SyncRoot
                         msg = CType(ReceiveMessageQueue.Dequeue, KeypadMessage)
@@ -610,7 +607,10 @@ Public Class USBxKeypadHub
                         End If
                     Loop While m IsNot Nothing
                 End If
-                WaitReceiveMessage.WaitOne(1000, False)
+                WaitReceiveMessage.WaitOne(20, False)
+                ' Mono's SerialPort raises no DataReceived event, so the bytes that came in are
+                ' read here, on this thread.
+                RxByteHandler(SerialPort, Nothing)
             Catch ex As Exception
                 ' The loop keeps running after an error; only Status records that a reopen is
                 ' needed.
@@ -639,8 +639,8 @@ Public Class USBxKeypadHub
 
     Private Sub RxByteHandler(ByVal sender As Object, ByVal e As System.IO.Ports.SerialDataReceivedEventArgs)
         Dim tempRxBuffer() As Byte
-        ' These buffers and counters are Static, so a frame split across several DataReceived
-        ' events is still reassembled. The parse state survives between calls and also across
+        ' These buffers and counters are Static, so a frame split across several reads is
+        ' still reassembled. The parse state survives between calls and also across
         ' Close and Open.
         Static RxBuff(64) As Byte
         Static RxState As MessageFormatEnum = MessageFormatEnum.SOF_Byte1

@@ -1,0 +1,28 @@
+Imports Devices.AVMatrixSwitch
+Imports LanraLor.Keypads.LanraLor
+
+''' <summary>
+''' The USB keypad hub driver (020) in a process of its own, for the test that plays the hub on a
+''' pty: Mono's SerialPort opens a pty only in a process started with the pty stand-in
+''' (stubs/PtyModemLines) in LD_PRELOAD. The hub on the port numbered by the argument is created
+''' and opened as ConfigureCTKeypads does for a hub it finds, over the keypad zone interface of the
+''' system service, with a LanraLor Demo as the current matrix. Each change of a zone's power goes to
+''' standard output; a line on standard input (or its end) closes the hub.
+''' </summary>
+Module Program
+    Sub Main(ByVal args() As String)
+        Dim matrix As New LanraLorDemo(Devices.BaseObjects.BaseGlobals.RootObj)
+        matrix.Init()
+        CurrentMatrix.Matrix = matrix
+        LanraLor.AppStatusNotification.NotifyAppStatus.AppInitialized = True
+        AddHandler AVZone.NotifyZonePropertyChanged, Sub(zone, e) If e.PropertyName = "Power" Then Console.WriteLine("zone " & zone.ZoneID.Value & " power " & zone.Power.Value)
+        Dim CTi As New CTKeypadInterface
+        CTi.Open(New BelnoVio.SystemSvc)
+        Dim hub As New USBxKeypadHub(CTi, CInt(args(0)))
+        hub.Open()
+        Console.WriteLine(hub.Status.ToString())
+        Console.In.ReadLine()
+        hub.Close()
+        matrix.Close()
+    End Sub
+End Module
