@@ -882,6 +882,7 @@ Public Class RemoteServer : Inherits MarshalByRefObject : Implements iSysInfo
                     ' written. Any exception is caught and ends the call silently, without
                     ' notifying and without reporting the error to the client.
                     _matrix.NotifyConfigChanged(ConfigurationChangeEnum.ZoneSettings)
+                    RaiseEvent ConfigurationChanged(Me, New ConfigurationEventArgs(ConfigurationChangeEnum.ZoneSettings))
                 End If
             Catch ex As Exception
 

@@ -392,9 +392,13 @@ Namespace AVMatrixSwitch
         End Sub
 
         Public Function IsWakeupScheduled() As Boolean
-            ' True when any of the group's wakeup items (WakeupSchedule2) is enabled.
+            ' The system service writes the group's wakeup items to WakeupSchedule2.
             For Each si As SchedulerItem2 In WakeupSchedule2
                 If si.Enabled.Value Then Return True
+            Next
+            ' This needs Init to have filled all seven slots; otherwise an element is Nothing.
+            For iCnt As Integer = 0 To WakeupSchedule.Length - 1
+                If WakeupSchedule(iCnt).Enabled.Value Then Return True
             Next
             Return False
         End Function

@@ -405,11 +405,16 @@ Namespace AVMatrixSwitch
         End Sub
 
         ''' <summary>
-        ''' True when any of the zone's wakeup items (WakeupSchedule2) is enabled.
+        ''' True when any of the zone's wakeup items (WakeupSchedule2, where the system service
+        ''' writes them) or of its seven older schedules is enabled. The older ones expect all seven
+        ''' slots to be filled, which Init does. Calling it before Init throws on the empty slot.
         ''' </summary>
         Function IsWakeupScheduled() As Boolean
             For Each si As SchedulerItem2 In WakeupSchedule2
-                If si.Enabled.Value = True Then
+                If si.Enabled.Value = True Then Return True
+            Next
+            For i As Integer = 0 To WakeupSchedule.Length - 1
+                If WakeupSchedule(i).Enabled.Value = True Then
                     Return True
                 End If
             Next
