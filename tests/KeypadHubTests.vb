@@ -16,11 +16,7 @@ Friend NotInheritable Class HubEnd
     Private ReadOnly Received As New BlockingCollection(Of Integer)
 
     Public Sub New(ByVal portPath As String, ByVal devicePath As String)
-        Socat = Process.Start(New ProcessStartInfo("socat", "pty,raw,echo=0,link=" & portPath & " pty,raw,echo=0,link=" & devicePath) With {.UseShellExecute = False})
-        Dim until As Date = Now.AddSeconds(5)
-        Do Until File.Exists(devicePath) OrElse Now > until
-            Threading.Thread.Sleep(20)
-        Loop
+        Socat = PtyPair.Start(portPath, devicePath)
         ' one stream each way: a read blocked on one thread must not meet a write from another
         Reader = New FileStream(devicePath, FileMode.Open, FileAccess.Read, FileShare.ReadWrite, 1)
         Writer = New FileStream(devicePath, FileMode.Open, FileAccess.Write, FileShare.ReadWrite, 1)

@@ -91,6 +91,19 @@ Friend NotInheritable Class GatewayEnd
     End Sub
 End Class
 
+''' <summary>The device end of a serial line: a socat pty pair linked at two paths.</summary>
+Friend Module PtyPair
+    ''' <summary>Starts socat and waits (5 s at most) for both links to be there.</summary>
+    Public Function Start(ByVal onePath As String, ByVal otherPath As String) As Process
+        Dim socat As Process = Process.Start(New ProcessStartInfo("socat", "pty,raw,echo=0,link=" & onePath & " pty,raw,echo=0,link=" & otherPath) With {.UseShellExecute = False})
+        For i As Integer = 1 To 100
+            If IO.File.Exists(onePath) AndAlso IO.File.Exists(otherPath) Then Exit For
+            Threading.Thread.Sleep(50)
+        Next
+        Return socat
+    End Function
+End Module
+
 <Collection("Devices object tree")>
 Public Class MatrixDriverTests
 
@@ -290,10 +303,9 @@ Public Class MatrixDriverTests
         IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(portPath))
         IO.File.Delete(portPath)
         IO.File.Delete(devicePath)
-        Dim socat = Process.Start(New ProcessStartInfo("socat", "pty,raw,echo=0,link=" & portPath & " pty,raw,echo=0,link=" & devicePath) With {.UseShellExecute = False})
+        Dim socat As Process = PtyPair.Start(portPath, devicePath)
         Dim matrix As New Russound_CAV_6_6(BaseGlobals.RootObj)
         Try
-            WaitFor(Function() IO.File.Exists(portPath) AndAlso IO.File.Exists(devicePath))
             Using device As New IO.FileStream(devicePath, IO.FileMode.Open, IO.FileAccess.ReadWrite, IO.FileShare.ReadWrite, 1)
                 matrix.Port.Value = 7
                 matrix.Init()

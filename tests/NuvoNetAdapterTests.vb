@@ -26,11 +26,7 @@ Public Class NuvoNetAdapterTests
         Dim media As String = Path.Combine(Folder, "Media")
         MediaTestFiles.MakeWav(Path.Combine(media, "a1.wav"), "Blue Sky", "Open Air", "The Clouds", "Pop", 1)
         MediaTestFiles.MakeWav(Path.Combine(media, "a2.wav"), "Grey Rain", "Open Air", "The Clouds", "Pop", 2)
-        Socat = Process.Start(New ProcessStartInfo("socat", "pty,raw,echo=0,link=" & Path.Combine(Folder, "pads") & " pty,raw,echo=0,link=" & Path.Combine(Folder, "ttyNV1")) With {.UseShellExecute = False})
-        For i As Integer = 1 To 100
-            If File.Exists(Path.Combine(Folder, "pads")) AndAlso File.Exists(Path.Combine(Folder, "ttyNV1")) Then Exit For
-            Threading.Thread.Sleep(50)
-        Next
+        Socat = PtyPair.Start(Path.Combine(Folder, "pads"), Path.Combine(Folder, "ttyNV1"))
         Line = New FileStream(Path.Combine(Folder, "pads"), FileMode.Open, FileAccess.ReadWrite, FileShare.ReadWrite, 1)
         Reader = New Threading.Thread(AddressOf ReadLines) With {.IsBackground = True}
         Reader.Start()

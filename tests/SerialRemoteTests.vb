@@ -135,13 +135,9 @@ Public Class SerialRemotePortTests
     <Fact>
     Public Sub CommandsOverTheSerialLineAreAcknowledged()
         Dim folder As String = MediaTestFiles.NewFolder("serialport")
-        Dim socat As Process = Process.Start(New ProcessStartInfo("socat", "pty,raw,echo=0,link=" & Path.Combine(folder, "controller") & " pty,raw,echo=0,link=" & Path.Combine(folder, "ttyS3")) With {.UseShellExecute = False})
+        Dim socat As Process = PtyPair.Start(Path.Combine(folder, "controller"), Path.Combine(folder, "ttyS3"))
         Dim domain As AppDomain = Nothing
         Try
-            For i As Integer = 1 To 100
-                If File.Exists(Path.Combine(folder, "controller")) AndAlso File.Exists(Path.Combine(folder, "ttyS3")) Then Exit For
-                Threading.Thread.Sleep(50)
-            Next
             Dim config As String = Path.Combine(folder, "remote.config")
             Call <configuration><appSettings>
                      <add key="ApplicationDataPath" value=<%= folder %>/>
