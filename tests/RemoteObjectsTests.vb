@@ -62,12 +62,6 @@ Public Class RemoteObjectsServer
         Host = CType(_Domain.CreateInstanceAndUnwrap(GetType(RemoteObjectsHost).Assembly.FullName, GetType(RemoteObjectsHost).FullName), RemoteObjectsHost)
         Host.Start(stations)
 
-        SyncLock GetType(RemoteObjectsServer)
-            If ChannelServices.GetChannel("RemoteObjectsTests client") Is Nothing Then
-                ChannelServices.RegisterChannel(New HttpClientChannel(New Hashtable From {{"name", "RemoteObjectsTests client"}}, Nothing), False)
-            End If
-        End SyncLock
-
         ' SetupHW's first step: the controller settings create the matrix
         Client(Of iSettings)("RemoteSettingsObject.soap").Controller = New ControllerSettings With {.Type = ControllerTypeEnum.LanraLorDemo}
     End Sub
@@ -98,7 +92,17 @@ Public Class RemoteObjectsServer
 
     ''' <summary>A client of one published object, as SetupHW and the web UI get it.</summary>
     Public Function Client(Of T)(ByVal uri As String) As T
-        Return CType(Activator.GetObject(GetType(T), "http://127.0.0.1:" & Port & "/" & uri), T)
+        Return ClientAt(Of T)("http://127.0.0.1:" & Port & "/" & uri)
+    End Function
+
+    ''' <summary>A Remoting client of the object at the URL, over the tests' one HTTP client channel.</summary>
+    Public Shared Function ClientAt(Of T)(ByVal url As String) As T
+        SyncLock GetType(RemoteObjectsServer)
+            If ChannelServices.GetChannel("RemoteObjectsTests client") Is Nothing Then
+                ChannelServices.RegisterChannel(New HttpClientChannel(New Hashtable From {{"name", "RemoteObjectsTests client"}}, Nothing), False)
+            End If
+        End SyncLock
+        Return CType(Activator.GetObject(GetType(T), url), T)
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose

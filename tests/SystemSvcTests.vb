@@ -536,14 +536,9 @@ Friend Module SavedConfig
         Return Wcf.CreateChannel()
     End Function
 
-    ''' <summary>A Remoting client of the service, as in RemoteObjectsTests.</summary>
+    ''' <summary>A Remoting client of the service.</summary>
     Public Function Client(Of T)(ByVal uri As String) As T
-        SyncLock GetType(RemoteObjectsServer)
-            If Runtime.Remoting.Channels.ChannelServices.GetChannel("RemoteObjectsTests client") Is Nothing Then
-                Runtime.Remoting.Channels.ChannelServices.RegisterChannel(New Runtime.Remoting.Channels.Http.HttpClientChannel(New Hashtable From {{"name", "RemoteObjectsTests client"}}, Nothing), False)
-            End If
-        End SyncLock
-        Return CType(Activator.GetObject(GetType(T), "http://127.0.0.1:7007/" & uri), T)
+        Return RemoteObjectsServer.ClientAt(Of T)("http://127.0.0.1:7007/" & uri)
     End Function
 
     ''' <summary>Starts the service in the folder, makes the change once it is up, stops it with Enter and returns config.xml.</summary>

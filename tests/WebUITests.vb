@@ -1,7 +1,5 @@
 Imports System.IO
 Imports System.Net
-Imports System.Runtime.Remoting.Channels
-Imports System.Runtime.Remoting.Channels.Http
 Imports System.Text.RegularExpressions
 Imports Remote
 Imports Xunit
@@ -45,12 +43,7 @@ Public Class WebUIServer
         Try
             WaitFor("ApplicationStatus", """Initialized"":true")
             PageBeforeSetup = New WebUIBrowser(Url, 0).Get("Default.aspx").Url
-            SyncLock GetType(RemoteObjectsServer)
-                If ChannelServices.GetChannel("RemoteObjectsTests client") Is Nothing Then
-                    ChannelServices.RegisterChannel(New HttpClientChannel(New Hashtable From {{"name", "RemoteObjectsTests client"}}, Nothing), False)
-                End If
-            End SyncLock
-            CType(Activator.GetObject(GetType(iSettings), "http://127.0.0.1:7007/RemoteSettingsObject.soap"), iSettings).Controller = New ControllerSettings With {.Type = ControllerTypeEnum.LanraLorDemo}
+            RemoteObjectsServer.ClientAt(Of iSettings)("http://127.0.0.1:7007/RemoteSettingsObject.soap").Controller = New ControllerSettings With {.Type = ControllerTypeEnum.LanraLorDemo}
             WaitFor("IsAppSetupRequired", """d"":false")
         Catch
             Dispose()
