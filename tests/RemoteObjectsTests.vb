@@ -255,6 +255,20 @@ Public Class RemoteObjectsTests
     End Sub
 
     <Fact>
+    Public Sub AGroupsWakeupIsReadAndWrittenByTheGroupsID()
+        Dim sys As iSysInfo = Server.Client(Of iSysInfo)("RemoteMatrixObject.soap")
+        Dim removed As ZoneGroupInfo = sys.AddZoneGroup("Attic")
+        Dim group As ZoneGroupInfo = sys.AddZoneGroup("Cellar")
+        ' with a group removed before it, the group's ID is past its position in the list
+        sys.RemoveZoneGroup(removed.ID)
+        Dim scheds As Schedule() = sys.Wakeup(group.ID, True)
+        scheds(0).Enabled = True
+        scheds(0).Hour = 6
+        sys.Wakeup(group.ID, True) = scheds
+        Assert.Equal(6, sys.Wakeup(group.ID, True)(0).Hour)
+    End Sub
+
+    <Fact>
     Public Sub LibraryListsTheAlbumsOfAnArtist()
         Dim library As iMediaLibrary = Server.Client(Of iMediaLibrary)("RemoteMediaLibraryObject.soap")
         Dim wm As MediaLibraryType = library.GetMediaLibraryTypes().Single(Function(t) t.Type = MediaItemTypeEnum.WM)
@@ -320,8 +334,8 @@ Public Class RemoteObjectsTests
     End Sub
 End Class
 
-''' <summary>Zone group changes through the service program's Remoting objects (see SavedConfig).</summary>
-Public Class RemoteGroupsSavedTests
+''' <summary>Zone group and repeat changes through the service program's Remoting objects (see SavedConfig).</summary>
+Public Class RemoteChangesSavedTests
     <Fact>
     Public Sub AGroupMadeThroughTheMatrixAndRenamedThroughTheSettingsIsInConfig()
         Dim folder As String = SavedConfig.DemoFolder()
@@ -333,6 +347,16 @@ Public Class RemoteGroupsSavedTests
                                                              settings.ZoneGroups = groups
                                                          End Sub)
         Assert.Contains("<Name>Landing</Name>", config)
+        Directory.Delete(folder, True)
+    End Sub
+
+    <Fact>
+    Public Sub ARepeatChangeIsThereAfterARestart()
+        Dim folder As String = SavedConfig.DemoFolder()
+        SavedConfig.After(folder, Sub() SavedConfig.Client(Of iSysInfo)("RemoteMatrixObject.soap").RepeatMode(0) = True)
+        Dim repeat As Boolean
+        SavedConfig.After(folder, Sub() repeat = SavedConfig.Client(Of iSysInfo)("RemoteMatrixObject.soap").RepeatMode(0))
+        Assert.True(repeat)
         Directory.Delete(folder, True)
     End Sub
 End Class

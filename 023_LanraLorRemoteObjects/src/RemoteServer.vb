@@ -780,15 +780,15 @@ Public Class RemoteServer : Inherits MarshalByRefObject : Implements iSysInfo
                     If value Then
                         ' True always maps to RepeatModeEnum.RepeatOn, and the getter reads any mode
                         ' other than None back as True.
-                        CType(_matrix.Sources(SourceID), Devices.AVMatrixSwitch.AVSource_AudioPlayer).RepeatEx.Value = RepeatModeEnum.RepeatOn
                         If Not CType(_matrix.Sources(SourceID), Devices.AVMatrixSwitch.AVSource_AudioPlayer).RepeatEx.Value = RepeatModeEnum.RepeatOn Then
                             RaiseEvent ConfigurationChanged(Me, New ConfigurationEventArgs(ConfigurationChangeEnum.RepeatStatus))
                         End If
+                        CType(_matrix.Sources(SourceID), Devices.AVMatrixSwitch.AVSource_AudioPlayer).RepeatEx.Value = RepeatModeEnum.RepeatOn
                     Else
-                        CType(_matrix.Sources(SourceID), Devices.AVMatrixSwitch.AVSource_AudioPlayer).RepeatEx.Value = RepeatModeEnum.RepeatOff
                         If Not CType(_matrix.Sources(SourceID), Devices.AVMatrixSwitch.AVSource_AudioPlayer).RepeatEx.Value = RepeatModeEnum.RepeatOff Then
                             RaiseEvent ConfigurationChanged(Me, New ConfigurationEventArgs(ConfigurationChangeEnum.RepeatStatus))
                         End If
+                        CType(_matrix.Sources(SourceID), Devices.AVMatrixSwitch.AVSource_AudioPlayer).RepeatEx.Value = RepeatModeEnum.RepeatOff
                     End If
                 End If
             End If
@@ -833,9 +833,8 @@ Public Class RemoteServer : Inherits MarshalByRefObject : Implements iSysInfo
                 Dim Scheds(6) As Remote.Schedule
                 Dim avsched() As Devices.AVMatrixSwitch.SchedulerItem
                 If ZoneGroup Then
-                    ' Here the ID is used as a position in MultiZoneGroups, not looked up by
-                    ' ZoneGroupID as elsewhere.
-                    avsched = _matrix.MultiZoneGroups(ZoneOrZoneGroupID).WakeupSchedule
+                    ' The group is looked up by its ZoneGroupID, as elsewhere.
+                    avsched = _matrix.GetZoneGroupByID(ZoneOrZoneGroupID).WakeupSchedule
                 Else
                     avsched = _matrix.Zones(ZoneOrZoneGroupID).WakeupSchedule
                 End If
@@ -861,9 +860,8 @@ Public Class RemoteServer : Inherits MarshalByRefObject : Implements iSysInfo
                 If Not _matrix Is Nothing Then
                     Dim avsched() As Devices.AVMatrixSwitch.SchedulerItem
                     If ZoneGroup Then
-                        ' As in the getter, the group is picked by position in
-                        ' MultiZoneGroups.
-                        avsched = _matrix.MultiZoneGroups(ZoneOrZoneGroupID).WakeupSchedule
+                        ' As in the getter, the group is looked up by its ZoneGroupID.
+                        avsched = _matrix.GetZoneGroupByID(ZoneOrZoneGroupID).WakeupSchedule
                     Else
                         avsched = _matrix.Zones(ZoneOrZoneGroupID).WakeupSchedule
                     End If
