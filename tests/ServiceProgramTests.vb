@@ -61,4 +61,32 @@ Public Class ServiceProgramTests
             End Try
         End Using
     End Sub
+
+    <Fact>
+    Public Sub TheServiceStartsWhileAClientPollsTheMusicLibrary()
+        Dim folder As String = SavedConfig.DemoFolder()
+        Dim library As Remote.iMediaLibrary = SavedConfig.Client(Of Remote.iMediaLibrary)("RemoteMediaLibraryObject.soap")
+        Dim polling As Boolean = True
+        Dim poller As New Threading.Thread(Sub()
+                                               Do While polling
+                                                   Try
+                                                       library.GetMediaLibraryTypes()
+                                                   Catch ex As Exception
+                                                   End Try
+                                                   Threading.Thread.Sleep(50)
+                                               Loop
+                                           End Sub)
+        poller.Start()
+        Dim initialized As Boolean
+        Dim services As BelnoVio.MediaItem2 = Nothing
+        SavedConfig.After(folder, Sub()
+                                      polling = False
+                                      poller.Join()
+                                      initialized = SavedConfig.Svc().GetApplicationInfo().AppInitialized
+                                      services = SavedConfig.Svc().GetMusicServicesForZone2(0)
+                                  End Sub)
+        Assert.True(initialized)
+        Assert.NotNull(services)
+        Directory.Delete(folder, True)
+    End Sub
 End Class

@@ -18,25 +18,29 @@ Public Class MSManager
     Private Shared _MusicServices As List(Of MSBase) = Nothing
     ''' <summary>
     ''' Only the first construction builds the list, so later instances share the same services and
-    ''' settings.
+    ''' settings. The list is built whole before it is published, and one construction at a time
+    ''' builds it, so a caller on another thread never sees a part of it.
     ''' </summary>
     Public Sub New()
-        If _MusicServices Is Nothing Then
-            _MusicServices = New List(Of MSBase)
-            ' The radio database is set up before any service is constructed, so it is already in
-            ' place when they are created.
-            Me.InitRadioLibrary()
-            ' List order matters: item ID lookups return the first service that claims an ID, and
-            ' Close, Init, save and library listing all follow this order.
-            _MusicServices.Add(New MSWindowsMedia)
-            _MusicServices.Add(New MSiTunes)
-            _MusicServices.Add(New MSiPod)
-            _MusicServices.Add(New MSLastFm)
-            _MusicServices.Add(New MSMP3Tunes)
-            _MusicServices.Add(New MSShoutcast)
-            _MusicServices.Add(New MSRadioTime)
-            _MusicServices.Add(New MSiNetCustom)
-        End If
+        SyncLock GetType(MSManager)
+            If _MusicServices Is Nothing Then
+                Dim services As New List(Of MSBase)
+                ' The radio database is set up before any service is constructed, so it is already in
+                ' place when they are created.
+                Me.InitRadioLibrary()
+                ' List order matters: item ID lookups return the first service that claims an ID, and
+                ' Close, Init, save and library listing all follow this order.
+                services.Add(New MSWindowsMedia)
+                services.Add(New MSiTunes)
+                services.Add(New MSiPod)
+                services.Add(New MSLastFm)
+                services.Add(New MSMP3Tunes)
+                services.Add(New MSShoutcast)
+                services.Add(New MSRadioTime)
+                services.Add(New MSiNetCustom)
+                _MusicServices = services
+            End If
+        End SyncLock
 
     End Sub
 
