@@ -300,6 +300,37 @@ Public Class WebUITests
     End Sub
 
     <Fact>
+    Public Sub TheAllZonesScriptSwitchesAndLocksEachZoneAndSwitchesAGroup()
+        Server.Json("PowerAllZones", "{""power"":false}")
+        Dim sys As iSysInfo = RemoteObjectsServer.ClientAt(Of iSysInfo)("http://127.0.0.1:7007/RemoteMatrixObject.soap")
+        Dim group As ZoneGroupInfo = sys.AddZoneGroup("Downstairs")
+        sys.AddZoneToZoneGroup(group.ID, 3, 0, True)
+        Try
+            Using page As New Chromium(Server.Url & "AllZones.aspx")
+                Dim list As String = "document.getElementById('AllZones').innerText"
+                Dim row As String = "[...document.querySelectorAll('#AllZones tr')].find(r => r.cells[0].innerText == '{0}')"
+                ' the service lists the group first (AppendZoneGroups is false), a page up from the first zone
+                page.WaitFor(list, "Kitchen")
+                page.Run("document.getElementById('pageUpButton').click()")
+                page.WaitFor(list, "Downstairs\tOff")
+                Assert.Contains("""value"":1", page.Run(String.Format(row, "Downstairs") & ".querySelectorAll('input').length"))
+                page.Run(String.Format(row, "Kitchen") & ".querySelector('[value=Power]').click()")
+                page.Run(String.Format(row, "Dining Rm") & ".querySelector('[value=Lock]').click()")
+                page.Run(String.Format(row, "Downstairs") & ".querySelector('[value=Power]').click()")
+                page.WaitFor(String.Format(row, "Dining Rm") & ".querySelector('[value=Lock]').className", "menuItem_Active")
+                page.WaitFor(list, "Downstairs\tOn")
+            End Using
+        Finally
+            sys.RemoveZoneGroup(group.ID)
+        End Try
+        Assert.Contains("<Power>true</Power>", Server.ZoneInfo(0))
+        Dim locked As String = Server.ZoneInfo(1)
+        Assert.Contains("<KeypadLock>true</KeypadLock>", locked)
+        Assert.Contains("<Power>false</Power>", locked)
+        Assert.Contains("<Power>true</Power>", Server.ZoneInfo(3))
+    End Sub
+
+    <Fact>
     Public Sub TheMusicBrowserScriptSearchesBrowsesPlaysAndQueues()
         Using page As New Chromium(Server.Url & "SelectMusic2.aspx?search=Rain")
             Dim items As String = "document.getElementById('musicItems').innerText"
