@@ -283,6 +283,21 @@ Public Class WebUITests
     End Sub
 
     <Fact>
+    Public Sub AZoneChosenWithTheMainPageSpinnerStaysChosenOnTheNextPages()
+        Using page As New Chromium(Server.Url & "Default.aspx")
+            Dim state As String = "document.getElementById('pageSubTitleLbl').innerText"
+            page.WaitFor(state, "Kitchen")
+            page.Run("document.querySelectorAll('#miZone a')[1].click()")
+            page.WaitFor("Sys.WebForms.PageRequestManager.getInstance().get_isInAsyncPostBack()", """value"":false")
+            page.Run("location.href = 'AllZones.aspx'")
+            Assert.Contains("""value"":""1""", page.WaitFor("document.getElementById('HFFirstZoneToDisplay').value", """value"":""1"""))
+            page.Run("location.href = 'Default.aspx'")
+            Assert.Contains("Dining Rm", page.WaitFor(state, "Dining Rm"))
+            Assert.Contains("LanraLorZone=1", page.Run("document.cookie"))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub TheAllZonesScriptListsAPageOfZonesAndSwitchesThemAllOnAndOff()
         Server.Json("PowerAllZones", "{""power"":false}")
         Using page As New Chromium(Server.Url & "AllZones.aspx")

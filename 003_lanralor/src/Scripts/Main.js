@@ -63,6 +63,8 @@ window.addEventListener("load", function () {
         zone = zones[((i < zones.length ? i : 0) + step + zones.length) % zones.length].ID;
         $("currentZoneHF").value = zone;
         document.cookie = "LanraLorZone=" + zone + "; path=/; max-age=86400000";
+        // the page variables' postback keeps the zone in the session for the next page
+        __doPostBack("pageVars", "");
         wakeup.style.display = "none";
         refresh();
     });
