@@ -94,8 +94,12 @@ Public Class KeypadHubTests
         Return line.Result
     End Function
 
-    <Fact>
-    Public Sub TheHubGetsAnIDAddsAKeypadActsOnItsButtonAndResendsWhatIsNotAcknowledged()
+    Private Shared Function ScrollText(ByVal frame As Byte()) As String
+        Return Text.Encoding.ASCII.GetString(frame, 6, frame(5) - 1)
+    End Function
+
+    ''' <summary>Starts the hub process with the test as the hub's end, runs the steps once it is open, then closes it.</summary>
+    Private Shared Sub WithHub(ByVal steps As Action(Of HubEnd, Process))
         Dim library As String = Path.Combine(Root, "stubs", "PtyModemLines", "libptymodemlines.so")
         Assert.True(File.Exists(library), "the pty stand-in is not built (.ci/run builds it)")
         Dim folder As String = MediaTestFiles.NewFolder("keypadhub")
@@ -108,6 +112,20 @@ Public Class KeypadHubTests
             Using hub As New HubEnd(Path.Combine(folder, "ttyHub3"), Path.Combine(folder, "hub")), run As Process = Process.Start(info)
                 Try
                     Assert.Equal("Open", NextLine(run))
+                    steps(hub, run)
+                Finally
+                    run.StandardInput.WriteLine()
+                    If Not run.WaitForExit(15000) Then run.Kill()
+                End Try
+            End Using
+        Finally
+            Directory.Delete(folder, True)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub TheHubGetsAnIDAddsAKeypadActsOnItsButtonAndResendsWhatIsNotAcknowledged()
+        WithHub(Sub(hub, run)
                     ' after the resets, the hub-info request: the reply has no serial number (0), so the hub is given ID 1
                     Dim frame As Byte() = hub.Expect(9)
                     Assert.Equal(&H80, frame(2))
@@ -126,17 +144,23 @@ Public Class KeypadHubTests
                     hub.Send(1, 1, 2, 1, 0, 0)
                     Assert.Equal("zone 0 power True", NextLine(run))
                     frame = hub.Expect(22)
-                    Assert.Equal("Kitchen - Player 1", Text.Encoding.ASCII.GetString(frame, 6, frame(5) - 1))
+                    Assert.Equal("Kitchen - Player 1", ScrollText(frame))
                     ' with no acknowledgement it goes again, with the same sequence number
                     Assert.Equal(frame, hub.Expect(22))
                     hub.Acknowledge(frame)
-                Finally
-                    run.StandardInput.WriteLine()
-                    If Not run.WaitForExit(15000) Then run.Kill()
-                End Try
-            End Using
-        Finally
-            Directory.Delete(folder, True)
-        End Try
+                End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub OnAHubNotConfiguredYetKeypadTwoWorksZoneTwo()
+        WithHub(Sub(hub, run)
+                    ' keypad 2 comes to a hub that no configuration holds yet: its power button switches zone 2
+                    hub.Send(2, 3, 1)
+                    hub.Send(2, 1, 2, 1, 0, 0)
+                    Assert.Equal("zone 1 power True", NextLine(run))
+                    Dim frame As Byte() = hub.Expect(22)
+                    Assert.Equal("Dining Rm - Player 1", ScrollText(frame))
+                    hub.Acknowledge(frame)
+                End Sub)
     End Sub
 End Class

@@ -17,10 +17,10 @@ Public Class USBxKeypadHub
     ''' </summary>
     Private _Keypads(6) As KeypadDevice ' Array that holds the keypad objects
     ''' <summary>
-    ''' Every entry starts at 0, so until set otherwise each keypad counts as assigned to zone
-    ''' 0; -1 is the unassigned marker.
+    ''' Every entry starts at -1, the unassigned marker, until the saved hub or AddKeypad's
+    ''' default assigns a zone.
     ''' </summary>
-    Private _Zones() As Integer = {0, 0, 0, 0, 0, 0}
+    Private _Zones() As Integer = {-1, -1, -1, -1, -1, -1}
     Private KpMessageQueue As New KeypadMessageQueue ' memory pool of keypad messages
     Private CT As CTKeypadInterface
     Private CTKpHub As LanraLorKeypadHub ' Lanralor keypad hub container
