@@ -98,7 +98,8 @@ Public Class USBxSendMessageQueues
 
     ''' <summary>
     ''' Installs a fresh queue that keeps the in-flight command and its send time, so a later
-    ''' acknowledgement still matches it. Every waiting command goes back to the pool.
+    ''' acknowledgement still matches it. Every waiting drawing command (LCD_START_DATA and
+    ''' above) goes back to the pool; the others, such as ZONE_POWER, wait on in the new queue.
     ''' </summary>
     Public Sub RemoveAllDrawingCommandsFromQueue(ByVal keypadID As Integer)
         Dim msg As KeypadMessage
@@ -116,7 +117,11 @@ Public Class USBxSendMessageQueues
 
             Do While q.m.Count > 0
                 msg = q.m.Dequeue()
-                kpMessageQueue.FreeKeypadMessage(msg)
+                If msg.Data(3) < KeypadCommandEnum.DORDALIX_COMMAND_LCD_START_DATA Then
+                    newQueue.m.Enqueue(msg)
+                Else
+                    kpMessageQueue.FreeKeypadMessage(msg)
+                End If
             Loop
         End If
     End Sub
