@@ -140,9 +140,12 @@ Public Class KeypadHubTests
                     Assert.Equal(New Byte() {1, 0}, {frame(2), frame(6)})
                     hub.Acknowledge(frame)
 
-                    ' its power button switches zone 1 on, and the keypad gets the zone's and the source's names
+                    ' its power button switches zone 1 on: the keypad is powered and gets the zone's and the source's names
                     hub.Send(1, 1, 2, 1, 0, 0)
                     Assert.Equal("zone 0 power True", NextLine(run))
+                    frame = hub.Expect(13)
+                    Assert.Equal(New Byte() {1, 1}, {frame(2), frame(6)})
+                    hub.Acknowledge(frame)
                     frame = hub.Expect(22)
                     Assert.Equal("Kitchen - Player 1", ScrollText(frame))
                     ' with no acknowledgement it goes again, with the same sequence number
@@ -161,6 +164,26 @@ Public Class KeypadHubTests
                     Dim frame As Byte() = hub.Expect(22)
                     Assert.Equal("Dining Rm - Player 1", ScrollText(frame))
                     hub.Acknowledge(frame)
+                End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub AKeypadFollowsItsZoneSwitchedFromTheSystemService()
+        WithHub(Sub(hub, run)
+                    ' keypad 1 comes, its zone off; then zone 1 is switched on through the system service, as a
+                    ' WCF client switches it: the keypad is powered
+                    hub.Send(1, 3, 1)
+                    hub.Acknowledge(hub.Expect(13))
+                    run.StandardInput.WriteLine("SetZonePower 0 True")
+                    Dim frame As Byte() = hub.Expect(13)
+                    Assert.Equal(New Byte() {1, 1}, {frame(2), frame(6)})
+                    hub.Acknowledge(frame)
+                    ' its source changed there: the keypad is redrawn with the new source's name
+                    run.StandardInput.WriteLine("SetZoneSource 0 2")
+                    Do
+                        frame = hub.Expect(22)
+                        hub.Acknowledge(frame)
+                    Loop Until ScrollText(frame) = "Kitchen - Player 3"
                 End Sub)
     End Sub
 End Class

@@ -87,7 +87,7 @@ End Class
 ''' <summary>
 ''' One LCD keypad on a hub, bound to a zone. Its button presses act on the zone through the
 ''' keypad interface, and its display shows the zone state strip and a scrolled line with the
-''' zone and source names.
+''' zone and source names; it follows its zone's power and redraws on the zone's other changes.
 ''' </summary>
 Public Class KeypadDevice
     Public ReadOnly KeypadHub As USBxKeypadHub
@@ -96,6 +96,7 @@ Public Class KeypadDevice
     Public XSmallSizeFont As Single = 10
     Private _ZoneID As Integer = -1
     Private CT As CTKeypadInterface
+    Private WithEvents ZoneEvents As CTKeypadInterface ' CT while the keypad is open
     Private ZoneState As KeypadZoneState
     Private Const LCD_WIDTH As Integer = 128
     Private Const SCROLL_INTERVAL As Integer = 5
@@ -119,12 +120,26 @@ Public Class KeypadDevice
         ZoneID = Zone
         RemoveHandler KeypadHub.KeypadEvent, AddressOf KeypadEventHandler
         AddHandler KeypadHub.KeypadEvent, AddressOf KeypadEventHandler
+        ZoneEvents = CT
         PowerKeypad(CT(ZoneID))
     End Sub
 
     Public Sub Close()
         RemoveHandler KeypadHub.KeypadEvent, AddressOf KeypadEventHandler
+        ZoneEvents = Nothing
         KeypadHub.RemoveAllDrawingCommandsFromQueue(ID)
+    End Sub
+
+    Private Sub ZonePowerChanged(ByVal Zone As Integer, ByVal Power As Boolean) Handles ZoneEvents.PowerStateChangedEvent
+        If Zone = ZoneID Then PowerKeypad(Power)
+    End Sub
+
+    Private Sub ZoneChanged(ByVal Zone As Integer, ByVal Value As Object) Handles ZoneEvents.MuteStateChangedEvent, ZoneEvents.VolumeChangedEvent, ZoneEvents.SourceChangedEvent
+        ZoneStateChanged(Zone)
+    End Sub
+
+    Private Sub ZoneStateChanged(ByVal Zone As Integer) Handles ZoneEvents.ZoneStateChangedEvent
+        If Zone = ZoneID Then Refresh()
     End Sub
 
     ''' <summary>

@@ -7,7 +7,8 @@ Imports LanraLor.Keypads.LanraLor
 ''' (stubs/PtyModemLines) in LD_PRELOAD. The hub on the port numbered by the argument is created
 ''' and opened as ConfigureCTKeypads does for a hub it finds, over the keypad zone interface of the
 ''' system service, with a LanraLor Demo as the current matrix. Each change of a zone's power goes to
-''' standard output; a line on standard input (or its end) closes the hub.
+''' standard output. A line on standard input names a system service call and its arguments
+''' ("SetZonePower 1 True"), made as the WCF service makes it; an empty line (or the end) closes the hub.
 ''' </summary>
 Module Program
     Sub Main(ByVal args() As String)
@@ -21,7 +22,11 @@ Module Program
         Dim hub As New USBxKeypadHub(CTi, CInt(args(0)))
         hub.Open()
         Console.WriteLine(hub.Status.ToString())
-        Console.In.ReadLine()
+        Dim line As String = Console.In.ReadLine()
+        Do While Not String.IsNullOrEmpty(line)
+            CallByName(New BelnoVio.SystemSvc, line.Split(" "c)(0), CallType.Method, line.Split(" "c).Skip(1).ToArray())
+            line = Console.In.ReadLine()
+        Loop
         hub.Close()
         matrix.Close()
     End Sub
