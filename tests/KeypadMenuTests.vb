@@ -15,7 +15,7 @@ Imports Xunit
 Public Class KeypadMenuTests
     Implements IDisposable
 
-    Private Const Rewind As Byte = 48, [Next] As Byte = 104, Enter As Byte = 17
+    Private Const Rewind As Byte = 48, FastForward As Byte = 47, [Next] As Byte = 104, Enter As Byte = 17
 
     Private ReadOnly Folder As String = MediaTestFiles.NewFolder("keypadmenus")
     Private ReadOnly _Domain As AppDomain
@@ -121,6 +121,13 @@ Public Class KeypadMenuTests
         Press(Enter)
         Assert.Equal("Repeat Once", Host.Message)
         Assert.Equal(CInt(RepeatModeEnum.RepeatOnceOnly), Host.RepeatMode)
+    End Sub
+
+    <Fact>
+    Public Sub FastForwardSelectsInAnOpenMenu()
+        Press(Rewind)
+        Assert.True(MoveTo("Shuffle Mode"))
+        Assert.Equal("On", Press(FastForward))
     End Sub
 End Class
 

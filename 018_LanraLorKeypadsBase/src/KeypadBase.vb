@@ -254,7 +254,7 @@ Public Module Keypad
                 ' unchanged.
                 If DirectCast(matrix, Devices.AVMatrixSwitch.Russound_CAV_6_6).KeypadType.Value = 1 Or DirectCast(matrix, Devices.AVMatrixSwitch.Russound_CAV_6_6).KeypadType.Value = 2 Then
                     Select Case key
-                        Case AVKeypadButtons.KP_Forward
+                        Case AVKeypadButtons.KP_FastForward
                             Return AVKeypadButtons.KP_Menu
                         Case AVKeypadButtons.KP_Rewind
                             Return AVKeypadButtons.KP_MenuExit
@@ -288,7 +288,7 @@ Public Module Keypad
 
                     keypadActivated = True
                     Select Case e.Key
-                        Case AVKeypadButtons.KP_Forward
+                        Case AVKeypadButtons.KP_FastForward
                             MediaServer.Forward()
                         Case AVKeypadButtons.KP_Rewind
                             MediaServer.Back()
