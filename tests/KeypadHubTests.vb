@@ -151,6 +151,18 @@ Public Class KeypadHubTests
                     ' with no acknowledgement it goes again, with the same sequence number
                     Assert.Equal(frame, hub.Expect(22))
                     hub.Acknowledge(frame)
+
+                    ' its power button again switches zone 1 off: the keypad is switched off and left blank, its display
+                    ' cleared and its scroll line off, with no redraw after the key
+                    hub.Send(1, 1, 3, 1, 0, 0)
+                    Assert.Equal("zone 0 power False", NextLine(run))
+                    frame = hub.Expect(13)
+                    Assert.Equal(0, frame(6))
+                    hub.Acknowledge(frame)
+                    hub.Acknowledge(hub.Expect(23))
+                    frame = hub.Expect(21)
+                    Assert.Equal(0, frame(8))
+                    hub.Acknowledge(frame)
                 End Sub)
     End Sub
 

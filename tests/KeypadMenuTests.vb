@@ -124,7 +124,10 @@ Public Class KeypadMenuTests
     End Sub
 
     <Fact>
-    Public Sub FastForwardSelectsInAnOpenMenu()
+    Public Sub ForwardGoesToTheNextSongAndFastForwardSelectsInAnOpenMenu()
+        ' Forward, the key a NUVO keypad's FWD gives, outside the menus
+        Host.Key(AVKeypadButtons.KP_Forward)
+        Assert.Equal("Next Song...", Host.Message)
         Press(Rewind)
         Assert.True(MoveTo("Shuffle Mode"))
         Assert.Equal("On", Press(FastForward))
@@ -161,6 +164,11 @@ Public Class KeypadMenuHost
         Keypad.BuildKeypadList(Matrix)
         AddHandler AVMatrixSwitchBase.NotifyKeypadEvent, AddressOf Keypad.KeypadEventHandler
         AddHandler AVMatrixSwitchBase.NotifyKeypadEvent, Sub(sender, e) Threading.Interlocked.Increment(Handled)
+    End Sub
+
+    ''' <summary>A key as a matrix's keypad parser hands it on.</summary>
+    Public Sub Key(ByVal key As AVKeypadButtons)
+        Matrix.ProcessKeypadEvent(0, 0, key)
     End Sub
 
     Public Function KeysHandled() As Integer

@@ -288,7 +288,7 @@ Public Module Keypad
 
                     keypadActivated = True
                     Select Case e.Key
-                        Case AVKeypadButtons.KP_FastForward
+                        Case AVKeypadButtons.KP_Forward, AVKeypadButtons.KP_FastForward
                             MediaServer.Forward()
                         Case AVKeypadButtons.KP_Rewind
                             MediaServer.Back()

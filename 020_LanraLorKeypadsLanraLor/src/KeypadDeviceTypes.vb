@@ -151,13 +151,16 @@ Public Class KeypadDevice
             Refresh()
         Else
             KeypadHub.SendLCDClear(ID, 0, 0, LCD_WIDTH, 64)
+            KeypadHub.SendLCDScroll(ID, SCROLL_INTERVAL, LCD_WIDTH, False)
         End If
     End Sub
 
     ''' <summary>
-    ''' Draws the state strip and sends the zone and source names as the scrolled line.
+    ''' Draws the state strip and sends the zone and source names as the scrolled line; a keypad
+    ''' whose zone is off stays blank.
     ''' </summary>
     Public Sub Refresh()
+        If Not CT(ZoneID) Then Exit Sub
         KeypadHub.RemoveAllDrawingCommandsFromQueue(ID)
         Try
             If ZoneState Is Nothing Then ZoneState = New KeypadZoneState(Me, CT)
