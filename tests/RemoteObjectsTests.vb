@@ -269,6 +269,18 @@ Public Class RemoteObjectsTests
     End Sub
 
     <Fact>
+    Public Sub AGroupedZonesMasterIsReadBackInItsZoneInfoAndSwitchedOff()
+        Dim sys As iSysInfo = Server.Client(Of iSysInfo)("RemoteMatrixObject.soap")
+        Dim group As ZoneGroupInfo = sys.AddZoneGroup("Porch")
+        sys.AddZoneToZoneGroup(group.ID, 5, 0, False)
+        sys.Power(group.ID, True, 0) = True
+        sys.Master(5) = True
+        Assert.True(CType(sys.GetZoneInfo()(5), ZoneInfo).Master)
+        sys.Master(5) = False
+        Assert.False(CType(sys.GetZoneInfo()(5), ZoneInfo).Master)
+    End Sub
+
+    <Fact>
     Public Sub LibraryListsTheAlbumsOfAnArtist()
         Dim library As iMediaLibrary = Server.Client(Of iMediaLibrary)("RemoteMediaLibraryObject.soap")
         Dim wm As MediaLibraryType = library.GetMediaLibraryTypes().Single(Function(t) t.Type = MediaItemTypeEnum.WM)

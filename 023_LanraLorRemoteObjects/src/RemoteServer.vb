@@ -133,7 +133,7 @@ Public Class RemoteServer : Inherits MarshalByRefObject : Implements iSysInfo
                     .MaxVolume = zone.MaxVolume.Value
                     .DND = zone.DND.Value
                     .Loudness = zone.Loudness.Value
-                    .Master = zone.Master.Value
+                    .Master = Me.Master(ix)
                     .Lock = zone.Lock.Value
                     ' Fixed volume overrides whatever volume control type is configured.
                     If (zone.EnableFixedVolume.Value) Then
