@@ -579,4 +579,19 @@ Public Class SystemSvcSavesTests
         Assert.Contains("<Name>Den</Name>", SavedConfig.After(folder, Sub() SavedConfig.Svc().SetZoneName(3, "Den")))
         Directory.Delete(folder, True)
     End Sub
+
+    <Fact>
+    Public Sub WakeupItemsAddedOverRestartsReadBackAndAStartAddsNoWakeupList()
+        Dim folder As String = SavedConfig.DemoFolder()
+        Dim item As New WakeupScheduleItem With {.Name = "Weekdays", .Enabled = True, .DaysOfTheWeek = 31, .StartTime = New TimeSetting With {.Hour = 6}}
+        Dim first As String = SavedConfig.After(folder, Sub() SavedConfig.Svc().AddZoneWakeupScheduleItem(6, item))
+        item.Name = "Weekend"
+        Dim second As String = SavedConfig.After(folder, Sub() SavedConfig.Svc().AddZoneWakeupScheduleItem(6, item))
+        Dim names As String() = Nothing
+        SavedConfig.After(folder, Sub() names = SavedConfig.Svc().GetZoneWakeupSchedule(6).Select(Function(i) i.Name).ToArray())
+        Assert.Equal({"Weekdays", "Weekend"}, names)
+        ' each zone and group keeps the one wake-up list it was saved with
+        Assert.Equal(System.Text.RegularExpressions.Regex.Matches(first, "<Schedule2\b").Count, System.Text.RegularExpressions.Regex.Matches(second, "<Schedule2\b").Count)
+        Directory.Delete(folder, True)
+    End Sub
 End Class

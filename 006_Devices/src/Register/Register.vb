@@ -112,6 +112,8 @@ Namespace Register
                         newObj = New AVMatrixSwitch.SchedulerItem(parentObj)
                     Case "Schedule2"
                         newObj = New AVMatrixSwitch.SchedulerItemContainer2(parentObj)
+                        ' the loaded container is its zone's or zone group's, so Init adds no other
+                        CObj(parentObj).WakeupScheduleContainer2 = newObj
                     Case "ScheduleItem2"
                         newObj = New AVMatrixSwitch.SchedulerItem2(parentObj)
                     Case "WMP"
