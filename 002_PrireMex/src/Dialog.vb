@@ -235,7 +235,7 @@ Public Class Dialog
         ' Clear controls
         Controls.Clear()
         ' Add Template
-        Dim pnl As New WebControl()
+        Dim pnl As New WebControl(HtmlTextWriterTag.Span)
         ' The template renders inside a plain WebControl, which writes a span.
         Me.DialogContent.InstantiateIn(pnl)
         ' The template is added first and the footer last, so the buttons render below the
@@ -298,7 +298,7 @@ Public Class Dialog
     Protected Overrides Sub Render(ByVal writer As System.Web.UI.HtmlTextWriter)
 
         ' Output ID attributes
-        writer.AddAttribute("id", Me.ClientID)
+        If Me.ID Is Nothing Then writer.AddAttribute("id", Me.ClientID)
 
         ' Add other standard attributes
         Me.AddAttributesToRender(writer)
