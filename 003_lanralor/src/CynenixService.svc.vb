@@ -418,7 +418,7 @@ Public Class CynenixService : Implements IDisposable
     Public Function GetWakeupScheduleForZoneAndIndex(ByVal ZoneID As Integer, ByVal Index As Integer) As lanralor.com.WebService._2009._07.WakeupScheduleItem
         Dim a As lanralor.com.WebService._2009._07.WakeupScheduleItem() = svc.GetZoneWakeupSchedule(ZoneID)
         ' An out-of-range index returns Nothing instead of throwing.
-        If Index >= 0 And Index < a.Length Then
+        If Not a Is Nothing AndAlso Index >= 0 AndAlso Index < a.Length Then
             Return a(Index)
         End If
         Return Nothing
@@ -631,8 +631,8 @@ Public Class CynenixService : Implements IDisposable
             ' Index -1 means a new event, which keeps "None Specified" preselected. Otherwise the
             ' stored source decides whether the blank option is selected.
             If Index <> -1 Then
-                If schedules.Length > Index Then WakeupSched = schedules(Index)
-                If WakeupSched.SourceID = -1 Then
+                If Not schedules Is Nothing AndAlso schedules.Length > Index Then WakeupSched = schedules(Index)
+                If WakeupSched Is Nothing OrElse WakeupSched.SourceID = -1 Then
                     sourcehtml = New StringBuilder("<option value='-1' selected='selected'>None Specified</option>")
                 Else
                     sourcehtml = New StringBuilder("<option value='-1'>None Specified</option>")
@@ -670,7 +670,7 @@ Public Class CynenixService : Implements IDisposable
                 If Index <> -1 Then
                     ' A null PlaylistID preselects the blank option, whose value '' is what the
                     ' save path treats as no playlist.
-                    If WakeupSched.PlaylistID Is Nothing Then
+                    If WakeupSched Is Nothing OrElse WakeupSched.PlaylistID Is Nothing Then
                         playlisthtml = New StringBuilder("<option value='' selected='selected'>" & html & "</option>")
                     Else
                         playlisthtml = New StringBuilder("<option value=''>" & html & "</option>")
