@@ -342,6 +342,8 @@ Partial Public Class _Default
 
             End If
 
+        Catch ex As System.Threading.ThreadAbortException
+            Throw
         Catch ex As Exception
             ' Any failure during the first load is stored for the error page, and the request is
             ' transferred there.
