@@ -91,14 +91,18 @@ Partial Public Class GetAlbumCoverArt
                 Using memStream As New MemoryStream 'create stream for drawing image
                     memStream.Write(bytes, 0, bytes.Length)
                     memStream.Seek(0, SeekOrigin.Begin)
-                    image = System.Drawing.Image.FromStream(memStream) 'create image from bytes
+                    Using srcImage As System.Drawing.Image = System.Drawing.Image.FromStream(memStream) 'create image from bytes
+                        image = New System.Drawing.Bitmap(srcImage)
+                    End Using
                 End Using
 
             End If
 
             If Height <> 0 And Width <> 0 Then
                 Dim thumb As New ImageSvc
+                Dim srcImage As System.Drawing.Image = image
                 image = thumb.TransformImage(image, ImageModeEnum.AspectFill, Width, Height, 0, 255, System.Drawing.Color.Black)
+                srcImage.Dispose()
             End If
 
 
@@ -115,7 +119,9 @@ Partial Public Class GetAlbumCoverArt
             Response.Flush()
 
         Catch ex As Exception
-
+            Response.Clear()
+            Response.ContentType = "text/plain"
+            Response.StatusCode = 500
         End Try
 
     End Sub
