@@ -86,7 +86,8 @@ Partial Public Class GetImage2
                     bytes = iMediaLibrary.GetImage2(sourceID, transform, width, height, reflection, backColor, minWidth, minHeight)
 
                 Catch ex As Exception
-
+                    System.Diagnostics.Trace.TraceError(ex.ToString())
+                    Response.StatusCode = 502
                 End Try
 
 
@@ -101,7 +102,8 @@ Partial Public Class GetImage2
 
 
         Catch ex As Exception
-
+            System.Diagnostics.Trace.TraceError(ex.ToString())
+            Response.StatusCode = 500
         End Try
 
 
