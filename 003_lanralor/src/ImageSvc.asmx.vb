@@ -49,10 +49,12 @@ Public Class ImageSvc
                 Height = Img.Height * MaxScale / 100
                 Width = Img.Width * MaxScale / 100
             End If
+            Dim SrcImg As Image = Img
             Img = Me.TransformImage(Img, ImageTransform, Width, Height, ReflectionPercent, Alpha, Color.FromArgb(BackgroundColor))
+            SrcImg.Dispose()
             Using ImgMemStream As New MemoryStream()
                 If ImageType = ImageTypeEnum.JPG Then
-                    If Compression <> 100 Then
+                    If Compression < 0 Or Compression > 100 Then
                         Img.Save(ImgMemStream, Imaging.ImageFormat.Jpeg)
                     Else
                         Dim jpgEncoder = GetEncoder(Imaging.ImageFormat.Jpeg)
@@ -67,11 +69,12 @@ Public Class ImageSvc
                     Img.Save(ImgMemStream, Imaging.ImageFormat.Png)
                 End If
                 ImgMemStream.Seek(0, SeekOrigin.Begin)
-                Return ImgMemStream.GetBuffer
+                Return ImgMemStream.ToArray()
             End Using
         Catch ex As Exception
         Finally
             Try
+                If Not Img Is Nothing Then Img.Dispose()
                 If Not ms Is Nothing Then ms.Dispose()
                 If Not SysSvcClient Is Nothing Then
                     SysSvcClient.Close()
@@ -199,7 +202,9 @@ Public Class ImageSvc
                         resizeX = SourceImg.Width / heightration
 
                         Dim newWidth As Integer = resizeX
-                        Bm = New Bitmap(newWidth, Height, Imaging.PixelFormat.Format32bppArgb)
+                        DestGraphics.Dispose()
+                        Bm.Dispose()
+                        Bm = New Bitmap(newWidth, Height + reflectHeight, Imaging.PixelFormat.Format32bppArgb)
                         DestGraphics = Graphics.FromImage(Bm)
                         DestGraphics.DrawImage(SourceImg, 0, 0, resizeX, Height)
                     Else
@@ -214,6 +219,8 @@ Public Class ImageSvc
                             reflectHeight = resizeY * Reflection / 100
                             reflectEndHeight = resizeY
                         End If
+                        DestGraphics.Dispose()
+                        Bm.Dispose()
                         Bm = New Bitmap(Width, resizeY + reflectHeight, Imaging.PixelFormat.Format32bppArgb)
                         DestGraphics = Graphics.FromImage(Bm)
                         DestGraphics.DrawImage(SourceImg, 0, 0, Width, resizeY)
@@ -255,7 +262,7 @@ Public Class ImageSvc
                 ' This sets up the gradient effect on the reflection
                 Dim source As Bitmap = Bm
                 Dim rect As New Rectangle(0, reflectEndHeight, Width, reflectHeight)
-                Dim data As BitmapData = source.LockBits(rect, ImageLockMode.ReadOnly, Imaging.PixelFormat.Format32bppArgb)
+                Dim data As BitmapData = source.LockBits(rect, ImageLockMode.ReadWrite, Imaging.PixelFormat.Format32bppArgb)
 
                 Dim y As Integer
                 ' This renders the reflection with transparency
@@ -278,6 +285,10 @@ Public Class ImageSvc
             End If
             Return Bm
         Catch ex As Exception
+            If Not DestGraphics Is Nothing Then DestGraphics.Dispose()
+            DestGraphics = Nothing
+            If Not Bm Is Nothing Then Bm.Dispose()
+            Bm = Nothing
         Finally
             If Not DestGraphics Is Nothing Then DestGraphics.Dispose()
         End Try
