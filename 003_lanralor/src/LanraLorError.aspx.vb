@@ -91,25 +91,28 @@ Partial Public Class LanraLorError
                 smtpPort = CType(ConfigurationManager.AppSettings("smtpPort"), Integer)
             End If
 
-            Dim smtp As New System.Net.Mail.SmtpClient(smtpServerIP, smtpPort)
-            smtp.Credentials = New System.Net.NetworkCredential("TroubleTicket@support-desk.example", "SMTP_PASSWORD_PLACEHOLDER")
+            Using smtp As New System.Net.Mail.SmtpClient(smtpServerIP, smtpPort)
+                smtp.Credentials = New System.Net.NetworkCredential("TroubleTicket@support-desk.example", "SMTP_PASSWORD_PLACEHOLDER")
 
 
-            Dim cynenixMsg As New System.Net.Mail.MailMessage("TroubleTicket@support-desk.example", "TroubleTicket@support-desk.example", subject, message)
-            cynenixMsg.IsBodyHtml = True
-
-            smtp.Send(cynenixMsg)
-
-            If EmailAddr.Length > 0 Then
-                message = "The following trouble ticket was sent to the DordaLix Support Team.  Thank you for reporting the problem, and we apologize for any inconvenience.<br/><br/>The DordaLix Tech Support Team<br/><br/>" + message
-                cynenixMsg = New System.Net.Mail.MailMessage("TroubleTicket@support-desk.example", EmailAddr, subject, message)
+                Dim cynenixMsg As New System.Net.Mail.MailMessage("TroubleTicket@support-desk.example", "TroubleTicket@support-desk.example", subject, message)
                 cynenixMsg.IsBodyHtml = True
 
                 smtp.Send(cynenixMsg)
-            End If
+                cynenixMsg.Dispose()
+
+                If EmailAddr.Length > 0 Then
+                    message = "The following trouble ticket was sent to the DordaLix Support Team.  Thank you for reporting the problem, and we apologize for any inconvenience.<br/><br/>The DordaLix Tech Support Team<br/><br/>" + message
+                    cynenixMsg = New System.Net.Mail.MailMessage("TroubleTicket@support-desk.example", EmailAddr, subject, message)
+                    cynenixMsg.IsBodyHtml = True
+
+                    smtp.Send(cynenixMsg)
+                    cynenixMsg.Dispose()
+                End If
+            End Using
 
         Catch ex As Exception
-
+            ErrorText.Text &= "<BR /><BR />The trouble ticket could not be sent. Please try again later."
         End Try
 
     End Sub
