@@ -135,7 +135,7 @@ Public Class LanraLorSvc1
 
             ' Configure Zones
             ret.NumZones = zones.Count
-            ReDim ret.Zones(zones.Count)
+            ReDim ret.Zones(zones.Count - 1)
 
             Dim i As Integer
             For i = 0 To ret.NumZones - 1
@@ -143,7 +143,7 @@ Public Class LanraLorSvc1
             Next
 
             ' Configure Sources
-            ReDim ret.Sources(remObject.GetSystemInfo.NumberSources)
+            ReDim ret.Sources(remObject.GetSystemInfo.NumberSources - 1)
             ret.NumSources = remObject.GetSystemInfo.NumberSources
 
             zones = remObject.GetSourceInfo()
@@ -217,12 +217,15 @@ Public Class LanraLorSvc1
                         uriString = uriString & "&mode=off"
                     End If
 
-                    uri = New Uri(uriString)
+                    Try
+                        uri = New Uri(uriString)
 
-                    req = WebRequest.Create(uri)
-                    resp = req.GetResponse
+                        req = WebRequest.Create(uri)
+                        resp = req.GetResponse
 
-                    resp.Close()
+                        resp.Close()
+                    Catch
+                    End Try
 
                 End If
 
@@ -476,12 +479,15 @@ Public Class LanraLorSvc1
                         uriString = uriString & "&mode=off"
                     End If
 
-                    uri = New Uri(uriString)
+                    Try
+                        uri = New Uri(uriString)
 
-                    req = WebRequest.Create(uri)
-                    resp = req.GetResponse
+                        req = WebRequest.Create(uri)
+                        resp = req.GetResponse
 
-                    resp.Close()
+                        resp.Close()
+                    Catch
+                    End Try
 
                 End If
 
@@ -642,12 +648,15 @@ Public Class LanraLorSvc1
 
                     uriString = uriString & "&level=" & volume
 
-                    uri = New Uri(uriString)
+                    Try
+                        uri = New Uri(uriString)
 
-                    req = WebRequest.Create(uri)
-                    resp = req.GetResponse
+                        req = WebRequest.Create(uri)
+                        resp = req.GetResponse
 
-                    resp.Close()
+                        resp.Close()
+                    Catch
+                    End Try
 
                 End If
 
@@ -689,12 +698,15 @@ Public Class LanraLorSvc1
 
                     uriString = uriString & "&source=" & sourceID
 
-                    uri = New Uri(uriString)
+                    Try
+                        uri = New Uri(uriString)
 
-                    req = WebRequest.Create(uri)
-                    resp = req.GetResponse
+                        req = WebRequest.Create(uri)
+                        resp = req.GetResponse
 
-                    resp.Close()
+                        resp.Close()
+                    Catch
+                    End Try
 
                 End If
 
@@ -1553,7 +1565,7 @@ Public Function GetWakeupHTMLForSourceAndPlaylistPage(ByVal ZoneID As Integer, B
 
                 SchedItem = GetWakeupScheduleForZoneAndIndex(ZoneID, Index)
 
-                If SchedItem.SourceID = -1 Then
+                If SchedItem Is Nothing OrElse SchedItem.SourceID = -1 Then
                     sb = New Text.StringBuilder("<option value='-1' selected='selected'>None Specified</option>")
                 Else
                     sb = New Text.StringBuilder("<option value='-1'>None Specified</option>")
@@ -1597,7 +1609,7 @@ Public Function GetWakeupHTMLForSourceAndPlaylistPage(ByVal ZoneID As Integer, B
 
                 ' the default value for a particular zone / index is the selected one
                 If Index <> -1 Then
-                    If SchedItem.PlaylistID Is Nothing Then
+                    If SchedItem Is Nothing OrElse SchedItem.PlaylistID Is Nothing Then
                         PlaylistsB = New Text.StringBuilder("<option value='' selected='selected'>" & selectPlaylistString & "</option>")
                     Else
                         PlaylistsB = New Text.StringBuilder("<option value=''>" & selectPlaylistString & "</option>")
