@@ -47,7 +47,11 @@ Public Module OEMSetup
             AppTitle = AppTitlePrefix + "LanraLor" + AppTitleSuffix
 
             If Not System.Configuration.ConfigurationManager.AppSettings.Item("enableVendorURL") Is Nothing Then
-                enableVendorURL = CBool(System.Configuration.ConfigurationManager.AppSettings.Item("enableVendorURL"))
+                Try
+                    enableVendorURL = CBool(System.Configuration.ConfigurationManager.AppSettings.Item("enableVendorURL"))
+                Catch convEx As InvalidCastException
+                    'Keep the default when the setting is not a Boolean
+                End Try
             End If
 
             If Not System.Configuration.ConfigurationManager.AppSettings.Item("vendorMCEBackgroundColor") Is Nothing Then
