@@ -35,10 +35,11 @@ Partial Public Class ViewMusicQueue
             End If
             'Set the SourceID to the current source.  This can change and can not be kept in session.
             Me.MusicQueueCtl.SourceID = Me.SelectedSource
-            Me.pageSubTitle.InnerText = Me.Source(Me.SelectedSource).Name
+            If Me.Source(Me.SelectedSource) IsNot Nothing Then Me.pageSubTitle.InnerText = Me.Source(Me.SelectedSource).Name
             ' Called on every load so the title and menus always match the current selection type.
             Me.SetSelectViewDetails()
         Catch ex As Exception
+            System.Diagnostics.Trace.TraceError(ex.ToString())
         End Try
     End Sub
     Public Sub SetSelectViewDetails()
@@ -92,6 +93,7 @@ Partial Public Class ViewMusicQueue
             ' If ReShuffle throws, focus is left unchanged.
             Me.cursorFocusHF.Value = "miReShuffle"
         Catch ex As Exception
+            Throw
         End Try
     End Sub
     Protected Sub miDelete_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles miDelete.Click
