@@ -11,13 +11,13 @@ Partial Public Class CheckSetup
                 returnpage = Request.QueryString("NextPage")
 
                 For Each qsKey As String In Request.QueryString.AllKeys
-                    ' NextPage is skipped whatever its case. Other values are appended as read, so
+                    ' NextPage is skipped whatever its case. Other values are appended URL-encoded, so
                     ' "?NextPage=a.aspx&src=2" yields "a.aspx?src=2".
                     If String.Compare("NextPage", qsKey, True) <> 0 Then
                         If returnpageGET.Length = 0 Then
-                            returnpageGET = "?" + qsKey + "=" + Request.QueryString(qsKey)
+                            returnpageGET = "?" + Server.UrlEncode(qsKey) + "=" + Server.UrlEncode(Request.QueryString(qsKey))
                         Else
-                            returnpageGET += "&" + qsKey + "=" + Request.QueryString(qsKey)
+                            returnpageGET += "&" + Server.UrlEncode(qsKey) + "=" + Server.UrlEncode(Request.QueryString(qsKey))
                         End If
                     End If
                 Next
