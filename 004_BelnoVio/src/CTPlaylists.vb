@@ -151,6 +151,7 @@ Public Class CTPlaylists
         ' or delete.
         Dim folderPath As String = My.Computer.FileSystem.SpecialDirectories.AllUsersApplicationData & "\Playlists"
         Dim fpath As String = Nothing
+        Dim fs As IO.StreamWriter = Nothing
 
         Try
             Dim src As AVSource = GetSourceByZoneID(ZoneID)
@@ -171,7 +172,7 @@ Public Class CTPlaylists
                 fpath = folderPath & "\" & Info.PlaylistID & ".ctp"
                 ' CreateText truncates any existing file for this ID, which is how an existing
                 ' playlist gets overwritten.
-                Dim fs As IO.StreamWriter = IO.File.CreateText(fpath)
+                fs = IO.File.CreateText(fpath)
 
                 If Not fs Is Nothing Then
                     Dim writer As New Xml.XmlTextWriter(fs)
@@ -249,6 +250,7 @@ Public Class CTPlaylists
                     ' Closing the XmlTextWriter also closes the underlying StreamWriter and
                     ' flushes the file.
                     writer.Close()
+                    fs = Nothing
 
                     ' The list is updated only after the file is fully written. Added is raised
                     ' even when an existing playlist was replaced.
@@ -264,7 +266,13 @@ Public Class CTPlaylists
                 End If
             End If
         Catch ex As Exception
-
+            If Not fs Is Nothing Then
+                fs.Dispose()
+                Try
+                    IO.File.Delete(fpath)
+                Catch
+                End Try
+            End If
         End Try
         Return False
 
@@ -309,7 +317,14 @@ Public Class CTPlaylists
                                             ' If the stored value can't convert to RepeatModeEnum,
                                             ' RepeatOff is used instead of dropping the playlist.
                                             Try
-                                                Info.RepeatMode = attr.Value
+                                                Select Case attr.Value.ToLower
+                                                    Case "false"
+                                                        Info.RepeatMode = RepeatModeEnum.RepeatOff
+                                                    Case "true"
+                                                        Info.RepeatMode = RepeatModeEnum.RepeatOn
+                                                    Case Else
+                                                        Info.RepeatMode = attr.Value
+                                                End Select
                                             Catch ex As Exception
                                                 Info.RepeatMode = RepeatModeEnum.RepeatOff
                                             End Try
