@@ -17,6 +17,7 @@ Imports RadioLibrary
 Public Class MediaServicesNavigation
     Private Items As New Dictionary(Of Guid, NavigateListItem)
     Private DefaultCoverArt As New Dictionary(Of Integer, Artwork)       ' key = media item type
+    Private SourceFavorites As New Dictionary(Of String, NavigateListItem)   ' key = source GUID
 
     Private globalPlaylists As New CTPlaylists
     ''' <summary>
@@ -234,7 +235,11 @@ Public Class MediaServicesNavigation
 
             If Source.IsTunerDevice Then
                 ' create radio favorites item for the source, some extra code to create the 1st radio favorites in the list
-                Dim rfav As NavigateListItem = AddCollectionItemToNavigationList(Nothing, WellKnownGUIDs(2), "Favorites", MediaItemTypeEnum.AM, MediaViewTypeEnum.ViewByFavorites, False, False, True)
+                Dim rfav As NavigateListItem = Nothing
+                If Not SourceFavorites.TryGetValue(Source.GUID.ToString, rfav) Then
+                    rfav = AddCollectionItemToNavigationList(Nothing, WellKnownGUIDs(2), "Favorites", MediaItemTypeEnum.AM, MediaViewTypeEnum.ViewByFavorites, False, False, True)
+                    SourceFavorites.Add(Source.GUID.ToString, rfav)
+                End If
                 rfav.Tag = mType
                 mc.MediaCollections.Add(rfav.CollectionItem)
             End If
@@ -517,9 +522,9 @@ Public Class MediaServicesNavigation
     Private Function DecodeMediaItemID(ByVal EncodedLibraryAndMediaItemID As String) As String
         Dim pos As Integer = EncodedLibraryAndMediaItemID.IndexOf("-")
         If pos <> -1 Then
-            ' Needs at least two characters after the first hyphen. "3-AB" gives "AB", while "3-A"
-            ' and "3-" give Nothing, so one-character media IDs cannot be decoded.
-            If EncodedLibraryAndMediaItemID.Length > pos + 2 Then
+            ' Needs at least one character after the first hyphen. "3-AB" gives "AB" and "3-A"
+            ' gives "A", while "3-" gives Nothing.
+            If EncodedLibraryAndMediaItemID.Length > pos + 1 Then
                 Return EncodedLibraryAndMediaItemID.Substring(pos + 1)
             End If
         End If
@@ -835,8 +840,8 @@ Public Class MediaServicesNavigation
 
             ' TotalItemsAvailable counts every match; no paging is applied. The stored entry is a
             ' MediaCollection, so its ID is played through PlaySelection, which casts search
-            ' results to MediaCollection. PlaySelection2 and PlaySelectionList2 cast them to
-            ' MediaItem2.
+            ' results to MediaCollection. PlaySelection2 hands such results to PlaySelection, and
+            ' PlaySelectionList2 casts them to MediaItem2.
             SearchResultsCollection.TotalItemsAvailable = SearchResultsCollection.MediaCollections.Count
 
             ' save the results for later lookup use
@@ -991,7 +996,7 @@ Public Class MediaServicesNavigation
                                 End If
                                 If searchResults.TrackList IsNot Nothing AndAlso searchResults.TrackList.Count > 0 Then
                                     Dim matchedTracksCollection As New MediaCollection
-                                    matchedTracksCollection.MediaItems = BuildListFromMediaItemBaseObjectList(matchedTracksCollection, LibID, searchResults.TrackList, 0, iMaxItems, Nothing, Nothing)
+                                    matchedTracksCollection.MediaItems = BuildListFromMediaItemBaseObjectList(matchedTracksCollection, LibID, searchResults.TrackList, StartIndex, iMaxItems, Nothing, Nothing)
                                     If matchedTracksCollection.MediaItems IsNot Nothing Then
                                         coll.MediaItems.AddRange(ConvertMediaCollectionToMediaItem2(matchedTracksCollection, "Tracks").MediaItems)
                                         coll.Flags = coll.Flags Or MediaItem2FlagsEnum.AllowAddToQueue Or MediaItem2FlagsEnum.AllowSelect
@@ -1004,7 +1009,7 @@ Public Class MediaServicesNavigation
                             If MatchedStations IsNot Nothing Then
                                 If MatchedStations.Count > 0 Then
                                     Dim matchedStationsCollection As New MediaCollection
-                                    matchedStationsCollection.MediaItems = BuildListFromRadioStationList(matchedStationsCollection, LibID, MatchedStations, 0, iMaxItems, Nothing, Nothing)
+                                    matchedStationsCollection.MediaItems = BuildListFromRadioStationList(matchedStationsCollection, LibID, MatchedStations, StartIndex, iMaxItems, Nothing, Nothing)
                                     If matchedStationsCollection.MediaItems IsNot Nothing Then
                                         coll.MediaItems.AddRange(ConvertMediaCollectionToMediaItem2(matchedStationsCollection, "Stations").MediaItems)
                                     End If
@@ -1339,8 +1344,11 @@ Public Class MediaServicesNavigation
         If item Is Nothing Then
             ' did not find the selection in the Navigation table, look in the search results table
             If NavigateGlobals.SearchResults.Contains(ItemID) Then
-                ' Same rule as PlaySelectionList2: only MediaItem2 search results can be played
-                ' through this method.
+                ' MediaCollection search results are played through PlaySelection; the rest are
+                ' MediaItem2 results.
+                If TypeOf NavigateGlobals.SearchResults(ItemID) Is MediaCollection Then
+                    Return PlaySelection(Source, ItemID, Filter, AddToQueue)
+                End If
                 Dim m As MediaItem2 = CType(NavigateGlobals.SearchResults(ItemID), MediaItem2)
                 If m IsNot Nothing Then
                     If Source.IsMediaPlayerDevice Then
@@ -2395,7 +2403,7 @@ Public Class MediaServicesNavigation
                     Case RepeatModeEnum.RepeatOn
                         .CollectionItem.Attributes.Add(CreateKeyValueElem("RepeatMode", "On"))
                     Case RepeatModeEnum.RepeatOnceOnly
-                        .CollectionItem.Attributes.Add(CreateKeyValueElem("RepeateMode", "OnceOnly"))
+                        .CollectionItem.Attributes.Add(CreateKeyValueElem("RepeatMode", "OnceOnly"))
                 End Select
                 If ctp.ShuffleMode Then
                     .CollectionItem.Attributes.Add(CreateKeyValueElem("ShuffleMode", "On"))
