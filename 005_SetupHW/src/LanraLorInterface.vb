@@ -131,7 +131,7 @@ Public Class LanraLorInterface
                 iset.KeypadDisplayTitle = value
 
             Catch e As Exception
-
+                Throw
             End Try
         End Set
     End Property
@@ -162,6 +162,7 @@ Public Class LanraLorInterface
             iset = Activator.GetObject(GetType(iSettings), "http://" + ConvertMachineName(My.Settings.MachineName) & ":" & My.Settings.HttpChannel & "/RemoteSettingsObject.soap")
             iset.ZoneGroups = ZoneGroups
         Catch e As Exception
+            Throw
         End Try
 
     End Sub
@@ -182,6 +183,7 @@ Public Class LanraLorInterface
             iset = Activator.GetObject(GetType(iSettings), "http://" + ConvertMachineName(My.Settings.MachineName) & ":" & My.Settings.HttpChannel & "/RemoteSettingsObject.soap")
             iset.MusicServices = MusicServices
         Catch e As Exception
+            Throw
         End Try
     End Sub
 
@@ -213,6 +215,7 @@ Public Class LanraLorInterface
             iset = Activator.GetObject(GetType(iSettings), "http://" + ConvertMachineName(My.Settings.MachineName) & ":" & My.Settings.HttpChannel & "/RemoteSettingsObject.soap")
             iset.PageSettings = pageSettings
         Catch e As Exception
+            Throw
         End Try
 
     End Sub
@@ -223,6 +226,7 @@ Public Class LanraLorInterface
             iset = Activator.GetObject(GetType(iSettings), "http://" + ConvertMachineName(My.Settings.MachineName) & ":" & My.Settings.HttpChannel & "/RemoteSettingsObject.soap")
             iset.SyncSettings = syncSettings
         Catch e As Exception
+            Throw
         End Try
 
     End Sub
@@ -317,7 +321,7 @@ Public Class LanraLorInterface
             iset = Activator.GetObject(GetType(iSettings), "http://" + ConvertMachineName(My.Settings.MachineName) & ":" & My.Settings.HttpChannel & "/RemoteSettingsObject.soap")
             iset.AddOrUpdateBitwiseEvent(be)
         Catch e As Exception
-
+            Throw
         End Try
     End Sub
 
@@ -357,6 +361,7 @@ Public Class LanraLorInterface
             graph = Activator.GetObject(GetType(iSettings), "http://" + ConvertMachineName(My.Settings.MachineName) & ":" & My.Settings.HttpChannel & "/RemoteSettingsObject.soap")
             graph.Controller = ControllerStg
         Catch e As Exception
+            Throw
         End Try
     End Sub
     Public Sub SetSourceSettings(ByVal Sources As ArrayList)
@@ -369,6 +374,7 @@ Public Class LanraLorInterface
             graph = Activator.GetObject(GetType(iSettings), "http://" + ConvertMachineName(My.Settings.MachineName) & ":" & My.Settings.HttpChannel & "/RemoteSettingsObject.soap")
             graph.Source = Sources
         Catch e As Exception
+            Throw
         End Try
     End Sub
 
@@ -382,6 +388,7 @@ Public Class LanraLorInterface
             graph = Activator.GetObject(GetType(iSettings), "http://" + ConvertMachineName(My.Settings.MachineName) & ":" & My.Settings.HttpChannel & "/RemoteSettingsObject.soap")
             graph.Zone = Zones
         Catch e As Exception
+            Throw
         End Try
     End Sub
     Public Sub SetLicenseSettings(ByVal License As LicenseSettings)
