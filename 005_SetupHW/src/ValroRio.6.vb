@@ -42,9 +42,11 @@ Partial Public Class ValroRio
 
                             service_wait_form = New Wait()
                             service_wait_form.ShowDialog()
+                            Dim waitResult As Windows.Forms.DialogResult = service_wait_form.DialogResult
+                            service_wait_form.Dispose()
 
                             ' Any result except Cancel counts as the service being ready.
-                            If (service_wait_form.DialogResult <> Windows.Forms.DialogResult.Cancel) Then
+                            If (waitResult <> Windows.Forms.DialogResult.Cancel) Then
                                 Return True
                             End If
                         Else
@@ -246,11 +248,14 @@ Partial Public Class ValroRio
 
     Private Function GetLanraLorXLSoundDevice() As String
         For Each sounddevice As String In Me.SourcesAudioCB.Items
-            ' Both branches return the first item containing "LanraLor", so the result is the
-            ' first such item in list order, whatever its prefix. The match is case-sensitive.
+            ' An item starting with "Speakers" and containing "LanraLor" is preferred; otherwise
+            ' the first item containing "LanraLor" is used. The match is case-sensitive.
             If sounddevice.StartsWith("Speakers") And sounddevice.Contains("LanraLor") Then
                 Return sounddevice
-            ElseIf sounddevice.Contains("LanraLor") Then
+            End If
+        Next
+        For Each sounddevice As String In Me.SourcesAudioCB.Items
+            If sounddevice.Contains("LanraLor") Then
                 Return sounddevice
             End If
         Next
@@ -263,11 +268,14 @@ Partial Public Class ValroRio
 
     Private Function GetLanraLorXLHPSoundDevice() As String
         For Each sounddevice As String In Me.SourcesAudioCB.Items
-            ' This makes the same choice as GetLanraLorXLSoundDevice: the first item containing
-            ' "LanraLor", with the same fallback to the first item.
+            ' This works like GetLanraLorXLSoundDevice but prefers an item starting with
+            ' "Headphones", with the same fallback to the first item.
             If sounddevice.StartsWith("Headphones") And sounddevice.Contains("LanraLor") Then
                 Return sounddevice
-            ElseIf sounddevice.Contains("LanraLor") Then
+            End If
+        Next
+        For Each sounddevice As String In Me.SourcesAudioCB.Items
+            If sounddevice.Contains("LanraLor") Then
                 Return sounddevice
             End If
         Next
