@@ -188,8 +188,8 @@ Partial Public Class ValroRio
     ''' type.
     ''' </summary>
     Private Sub UpdateSourcePage()
-        ' Any exception ends the update where it is and is discarded. Panels already shown or
-        ' hidden keep that state.
+        ' Any exception ends the update where it is and is reported to the user. Panels already
+        ' shown or hidden keep that state.
         Try
             Dim cinfo As ControllerInfo = CT.GetControllerInfo(ControllerSettings.Type)
             If SourcesLB.SelectedIndex >= 0 And SourcesLB.SelectedIndex < SourceSettings.Count Then
@@ -379,6 +379,7 @@ Partial Public Class ValroRio
                 End Select
             End If
         Catch ex As Exception
+            System.Windows.Forms.MessageBox.Show("The selected source could not be fully loaded: " & ex.Message, Me.Text, System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Warning)
         End Try
     End Sub
 
