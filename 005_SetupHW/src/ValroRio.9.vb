@@ -265,32 +265,34 @@ Partial Public Class ValroRio
     Private Sub WindowsExcludePlaylistsCLB_ItemCheck(ByVal sender As Object, ByVal e As System.Windows.Forms.ItemCheckEventArgs) Handles WindowsExcludePlaylistsCLB.ItemCheck
         If Not MusicServicesSettings Is Nothing Then
             Dim MSconfigBase As Remote.MusicServices.MSConfig = GetMusicServiceConfig(MusicServicesTabEnum.Windows)
-            With CType(MSconfigBase, Remote.MusicServices.WindowsMediaConfig)
-                ' The index must fall inside Playlists, because the checked list's items are
-                ' expected to match Playlists one to one.
-                If e.Index >= 0 And (e.Index < .Playlists.Count) Then
-                    ' NewValue is a CheckState. In a Boolean test, Unchecked is False, and both
-                    ' Checked and Indeterminate are True.
-                    If e.NewValue Then
-                        ' ExcludePlaylists is created on first use in both branches, so later code
-                        ' can count on it not being Nothing after any check change.
-                        If .ExcludePlaylists Is Nothing Then
-                            .ExcludePlaylists = New ArrayList
-                        End If
-                        ' The Contains check keeps each playlist in the exclude list at most once.
-                        If Not .ExcludePlaylists.Contains(.Playlists.Item(e.Index)) Then
-                            .ExcludePlaylists.Add(.Playlists.Item(e.Index))
-                        End If
-                    Else
-                        If .ExcludePlaylists Is Nothing Then
-                            .ExcludePlaylists = New ArrayList
-                        End If
-                        If .ExcludePlaylists.Contains(.Playlists.Item(e.Index)) Then
-                            .ExcludePlaylists.Remove(.Playlists.Item(e.Index))
+            If Not MSconfigBase Is Nothing Then
+                With CType(MSconfigBase, Remote.MusicServices.WindowsMediaConfig)
+                    ' The index must fall inside Playlists, because the checked list's items are
+                    ' expected to match Playlists one to one.
+                    If e.Index >= 0 And (e.Index < .Playlists.Count) Then
+                        ' NewValue is a CheckState. In a Boolean test, Unchecked is False, and both
+                        ' Checked and Indeterminate are True.
+                        If e.NewValue Then
+                            ' ExcludePlaylists is created on first use in both branches, so later code
+                            ' can count on it not being Nothing after any check change.
+                            If .ExcludePlaylists Is Nothing Then
+                                .ExcludePlaylists = New ArrayList
+                            End If
+                            ' The Contains check keeps each playlist in the exclude list at most once.
+                            If Not .ExcludePlaylists.Contains(.Playlists.Item(e.Index)) Then
+                                .ExcludePlaylists.Add(.Playlists.Item(e.Index))
+                            End If
+                        Else
+                            If .ExcludePlaylists Is Nothing Then
+                                .ExcludePlaylists = New ArrayList
+                            End If
+                            If .ExcludePlaylists.Contains(.Playlists.Item(e.Index)) Then
+                                .ExcludePlaylists.Remove(.Playlists.Item(e.Index))
+                            End If
                         End If
                     End If
-                End If
-            End With
+                End With
+            End If
         End If
     End Sub
 
