@@ -24,7 +24,7 @@ Public Class Wait
             ' A Nothing status skips reporting and keeps polling.
             If Not status Is Nothing Then
                 'Check the status until LanraLor is initialized
-                BackgroundWait.ReportProgress(status.InitProgress)
+                BackgroundWait.ReportProgress(status.InitProgress, status)
                 If status.Initialized Then
                     ' CancelAsync only raises CancellationPending, so the loop exits after this
                     ' pass.
@@ -46,9 +46,10 @@ Public Class Wait
 
     Private Sub BackgroundWait_ProgressChanged(ByVal sender As Object, ByVal e As System.ComponentModel.ProgressChangedEventArgs) Handles BackgroundWait.ProgressChanged
 
-        StatusLbl.Text = status.InitPhase
+        Dim reported As Remote.AppStatus = CType(e.UserState, Remote.AppStatus)
+        StatusLbl.Text = reported.InitPhase
         ' The bar keeps its default 0 to 100 range, so an InitProgress outside it throws.
-        StatusPB.Value = status.InitProgress
+        StatusPB.Value = reported.InitProgress
 
     End Sub
 
