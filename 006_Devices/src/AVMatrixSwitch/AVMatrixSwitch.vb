@@ -277,7 +277,7 @@ Namespace AVMatrixSwitch
                     prvZone.Power.Value = powerOn
                     If powerOn Then
                         prvZone.Source.Value = Source.Value
-                        If prvZone.Mute.Value Then
+                        If Me.Mute.Value Then
                             prvZone.Mute.Value = True
                         Else
                             prvZone.Mute.Value = False
@@ -415,7 +415,7 @@ Namespace AVMatrixSwitch
             Dim prvTimeSpan As Integer = -1
             Try
                 If SleepEnabled Then
-                    prvTimeSpan = Math.Max(0, SleepDelayStarted.Subtract(Now).Seconds)
+                    prvTimeSpan = Math.Max(0, CInt(SleepDelayStarted.AddMilliseconds(SleepDelayTimer.Interval).Subtract(Now).TotalSeconds))
                 End If
             Catch ex As Exception
                 'Go with the -1
