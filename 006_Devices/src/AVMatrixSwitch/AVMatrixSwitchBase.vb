@@ -151,8 +151,8 @@ Public MustInherit Class AVMatrixSwitchBase
                 If System.Configuration.ConfigurationManager.AppSettings("AutoPausePlaylist") IsNot Nothing Then AutoPause = CType(System.Configuration.ConfigurationManager.AppSettings("AutoPausePlaylist"), Boolean)
                 If AutoPause = True Then
                     ' PreNotifyZonePropertyChanged is a shared AVZone event. Every initialized
-                    ' matrix therefore receives changes from every zone and looks the values up in
-                    ' its own Sources and Zones arrays.
+                    ' matrix therefore receives changes from every zone; its handlers skip the
+                    ' zones of other matrices.
                     AddHandler AVZone.PreNotifyZonePropertyChanged, AddressOf AutoPauseResumePlayerHandler
                 End If
             End If
@@ -205,6 +205,7 @@ Public MustInherit Class AVMatrixSwitchBase
     ''' the one holding it, so a lock taken by another zone stays.
     ''' </summary>
     Public Sub UnlockSourceForZoneHandler(ByVal z As Devices.AVMatrixSwitch.AVZone, ByVal e As BaseObjects.PropertyChangedEvent, ByRef Handled As Boolean)
+        If Not OwnsZone(z) Then Return
         If e.PropertyName.CompareTo("Input Source") = 0 Then
             Dim Source As Devices.AVMatrixSwitch.AVSource = Sources(CInt(e.OldValue))
             ' Release the source/zone lock on the old source if the specified zone did it
@@ -215,6 +216,7 @@ Public MustInherit Class AVMatrixSwitchBase
     End Sub
 
     Public Sub AutoPauseResumePlayerHandler(ByVal z As Devices.AVMatrixSwitch.AVZone, ByVal e As BaseObjects.PropertyChangedEvent, ByRef Handled As Boolean)
+        If Not OwnsZone(z) Then Return
         Select Case e.PropertyName
             Case "Input Source"
                 ' A source change counts the switching zone as a user, so the newly selected
@@ -279,6 +281,19 @@ Public MustInherit Class AVMatrixSwitchBase
         For iSource As Integer = 0 To Me.NumberOfSources.Value - 1
             CheckPlayerAutoPauseResume(iSource, ZoneID, Power)
         Next
+    End Sub
+
+    Private Function OwnsZone(ByVal z As AVZone) As Boolean
+        Dim id As Integer = z.ZoneID.Value
+        Return id >= 0 AndAlso id < Me.NumberOfZones.Value AndAlso Zones(id) Is z
+    End Function
+
+    Private Sub DetachSharedHandlers()
+        RemoveHandler AVZone.PreNotifyZonePropertyChanged, AddressOf AutoPauseResumePlayerHandler
+        RemoveHandler AVZone.PreNotifyZonePropertyChanged, AddressOf UnlockSourceForZoneHandler
+        RemoveHandler AVZone.PreNotifyZonePropertyChanged, AddressOf SourceChangedHandler
+        WakeUpTimer.Stop()
+        WakeUpTimer.Dispose()
     End Sub
 
 #End Region
@@ -854,6 +869,7 @@ Public MustInherit Class AVMatrixSwitchBase
     End Function
 
     Public Sub SourceChangedHandler(ByVal sender As Devices.AVMatrixSwitch.AVZone, ByVal e As BaseObjects.PropertyChangedEvent, ByRef handled As Boolean)
+        If Not OwnsZone(sender) Then Return
         If (e.PropertyName.CompareTo("Input Source") = 0) Then
 
             ' Runs before the change is applied, so an invalid selection can be overridden here.
@@ -887,8 +903,8 @@ Public MustInherit Class AVMatrixSwitchBase
 #End Region
 
     Public Sub Connect(ByVal SourceID As Integer, ByVal ZoneID As Integer, ByVal flags As AVFlags)
-        If (SourceID >= 0 And SourceID <= NumberOfSources.GetValue) And _
-           (ZoneID >= 0 And ZoneID <= NumberOfZones.GetValue) Then
+        If (SourceID >= 0 And SourceID < NumberOfSources.GetValue) And _
+           (ZoneID >= 0 And ZoneID < NumberOfZones.GetValue) Then
 
             MakeConnection(SourceID, ZoneID, flags)
 
@@ -904,6 +920,7 @@ Public MustInherit Class AVMatrixSwitchBase
     End Sub
 
     Public Overrides Sub Dispose()
+        DetachSharedHandlers()
         Me.CloseSerialPort()
         MyBase.Dispose()
     End Sub
@@ -1041,6 +1058,7 @@ Public MustInherit Class AVMatrixSwitchBase
         ' Set first so both queue threads leave their loops on their own. StopThreads, called from
         ' CloseSerialPort, can then end them without Abort.
         AppTerminating = True
+        DetachSharedHandlers()
 
         ' First Close the serial port
         Log("Closing Matrix Serial Ports")
