@@ -32,7 +32,9 @@ Public Class AVSource_Exstreamer : Inherits AVSource_AudioPlayer
     Public Overrides Sub Init()
         MyBase.Init()
         'Configure the exstreamer object
-        _PlayerDevice.TargetIPAddress = System.Net.IPAddress.Parse(IPAddress.Value)
+        Dim TargetAddress As System.Net.IPAddress = Nothing
+        If Not System.Net.IPAddress.TryParse(IPAddress.Value, TargetAddress) Then Exit Sub
+        _PlayerDevice.TargetIPAddress = TargetAddress
         _PlayerDevice.TargetCommandPort = TCPCommandPort.Value
         _PlayerDevice.TargetStreamerPort = TCPStreamingPort.Value
 
