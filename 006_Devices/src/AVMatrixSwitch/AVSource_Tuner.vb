@@ -413,9 +413,12 @@ Namespace AVMatrixSwitch
 
                 Catch ex As Exception
                     ' IPAddress.Parse throws on a malformed address. The handler lands here,
-                    ' resets the address, and returns False with PortStatus left "Closed" and no
-                    ' threads started.
-                    BarixIPAddress.Value = "0.0.0.0"
+                    ' logs the failure, resets the address when the Barix link is in use, and
+                    ' returns False with PortStatus left "Closed" and no threads started.
+                    ApplicationGlobals.Globals.Log("Exception in OpenSerialPort(): " & ex.ToString)
+                    If BarixPort.Value Then
+                        BarixIPAddress.Value = "0.0.0.0"
+                    End If
                 End Try
             End If
 
