@@ -440,6 +440,7 @@ Namespace AVMatrixSwitch
         ''' </summary>
         Public Sub New(ByVal parent As BaseObjects.BaseObject)
             MyBase.New(parent, "ZoneGroupItem", "ZoneGroupItem" & InstanceCount)
+            InstanceCount = InstanceCount + 1
             _ZoneGroup = CType(parent, MultiZoneGroup)
             _ZoneGroup.Zones.Add(Me)
         End Sub
