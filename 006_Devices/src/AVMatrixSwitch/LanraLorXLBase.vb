@@ -295,7 +295,7 @@ Namespace AVMatrixSwitch
 					' loop catches it.
 					Dim maxZones As Integer = 1000 \ PerCommandDelay - ProcessCommandQueue.Count
 					For i = 0 To maxZones - 1
-						SetupZone(i Mod NumberOfZones.Value - 1)
+						SetupZone(i Mod NumberOfZones.Value)
 					Next
 				End If
 				If EnableCheckStatus Then
