@@ -95,7 +95,8 @@ Public Class MultiSourceMediaPlayer : Inherits AVMatrixSwitchBase
     ''' source's state does not loop back here.
     ''' </summary>
     Sub ZonePropertyChangedHandler(ByVal zone As AVZone, ByVal e As PropertyChangedEvent)
-        If e.ChangeBy = ChangedByEnum.Program Then
+        ' The event is Shared, so only this device's single zone is handled here.
+        If e.ChangeBy = ChangedByEnum.Program AndAlso zone Is Zones(0) Then
             ' Property name match ignores case.
             If String.Compare(e.PropertyName, "Muted", True) = 0 Then
                 ' zone.Source.Value must be a valid index into this device's Sources.
