@@ -14,7 +14,7 @@ Namespace AVMatrixSwitch
             Me.NumberOfSources(ChangedByEnum.Device) = Me.DefaultNumberOfSources
             Me.ZonesPerController = NUVO_Essentia_E6G.DefaultNumberOfZonesPerController
 
-            Me.NumberOfZones(ChangedByEnum.Device) = NUVO_Essentia_E6G.DefaultNumberOfControllers
+            Me.NumberOfZones(ChangedByEnum.Device) = NUVO_Essentia_E6G.DefaultNumberOfZonesPerController
 
             Me.NumberOfControllers(ChangedByEnum.Device) = 1
 
