@@ -92,9 +92,14 @@ Namespace AVMatrixSwitch
             If Initialized = False Then
                 MyBase.Init()
                 If System.Configuration.ConfigurationManager.AppSettings("CodePage") IsNot Nothing Then
-                    ' AppSettings returns a String, so the setting is looked up as an encoding
-                    ' name.
-                    TextEncoder = System.Text.Encoding.GetEncoding(System.Configuration.ConfigurationManager.AppSettings("CodePage"))
+                    ' A numeric setting is used as a code page number; anything else is looked up
+                    ' as an encoding name.
+                    Dim codePageNumber As Integer
+                    If Integer.TryParse(System.Configuration.ConfigurationManager.AppSettings("CodePage"), codePageNumber) Then
+                        TextEncoder = System.Text.Encoding.GetEncoding(codePageNumber)
+                    Else
+                        TextEncoder = System.Text.Encoding.GetEncoding(System.Configuration.ConfigurationManager.AppSettings("CodePage"))
+                    End If
                 End If
 
                 SysGetVersion()
@@ -179,7 +184,7 @@ Namespace AVMatrixSwitch
                     Case "Display Time" : ZoneDisplayTime(Zone, Value)
                     Case "DND" : ZoneDND(Zone, Value)
                     Case "Enable Zone" : ZoneEnable(Zone, Value)
-                    Case "Exclusive Source Access" : ZoneExclusiveSourceAccess(Zone, Value)
+                    Case "Exclusive Source Access" : ZoneExclusiveSourceAccess(Zone, CBool(Value))
                     Case "Favorite" : ZoneFavorite(Zone, Value)
                     Case "Group" : ZoneAddToGroup(Zone, Value)
                     Case "Group Off" : GroupOff(Value)
@@ -403,7 +408,7 @@ Namespace AVMatrixSwitch
             ' Only a code of exactly four characters is sent. Anything else is dropped without a
             ' message.
             If code IsNot Nothing AndAlso code.Length = 4 Then
-                QueueNuvoCommand("*CFGSCODE" & """" & code & vbCr)
+                QueueNuvoCommand("*CFGSCODE" & """" & code & """" & vbCr)
             End If
         End Sub
 
@@ -659,8 +664,12 @@ Namespace AVMatrixSwitch
         End Sub
 
         Public Sub ZoneExclusiveSourceAccess(ByVal zoneID As Integer, ByVal ExclusiveSourceID As Integer)
-            ' The exclusive source is shifted by one like the zone: source 0 goes out as 1.
-            QueueNuvoCommand("*ZCFG" & zoneID + 1 & "XSRC" & ExclusiveSourceID + 1 & vbCr)
+            ' The setting is on/off: any nonzero value goes out as 1, zero as 0.
+            If ExclusiveSourceID <> 0 Then
+                QueueNuvoCommand("*ZCFG" & zoneID + 1 & "XSRC1" & vbCr)
+            Else
+                QueueNuvoCommand("*ZCFG" & zoneID + 1 & "XSRC0" & vbCr)
+            End If
         End Sub
 
         Public Sub ZoneGetName(ByVal zoneID As Integer)
