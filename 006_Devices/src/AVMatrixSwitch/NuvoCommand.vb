@@ -527,8 +527,9 @@ Namespace AVMatrixSwitch
             Try
                 ' This is a linear search where the first entry with a matching type wins, so a
                 ' duplicate type added later in the list is never used.
-                For Each cmd In _commands
-                    If cmd.CommandType = type Then
+                For Each candidate As NuvoCommand In _commands
+                    If candidate.CommandType = type Then
+                        cmd = candidate
                         Exit For
                     End If
                 Next
