@@ -22,6 +22,7 @@ Namespace AVMatrixSwitch
     ''' Shared across all elements; IDs start at 1 and increase by one for each element created.
     ''' </summary>
     Shared _UniqueID As Integer = 0
+    Private Shared ReadOnly _UniqueIDLock As New Object()
 
 
 #End Region
@@ -46,7 +47,7 @@ Namespace AVMatrixSwitch
       ' Size is stored as given and is not checked against the array length.
       _SizeOfMessage = Size
       _WaitTime = WaitTime
-      SyncLock Me
+      SyncLock _UniqueIDLock
         _UniqueID += 1
         _ID = _UniqueID
       End SyncLock
