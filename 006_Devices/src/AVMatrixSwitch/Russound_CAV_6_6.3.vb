@@ -423,7 +423,7 @@ Partial Public Class Russound_CAV_6_6
                         'LCDText
                         'Tuner 5 : MasterString Table : ### - ###
                         tempZone.Source(ChangedByEnum.Device) = Message(9)
-                        If Message(8) < SourceNamesTable.GetUpperBound(0) Then
+                        If Message(8) <= SourceNamesTable.GetUpperBound(0) Then
                             text = SourceNamesTable(Message(8))
                         Else
                             text = "???"
@@ -455,7 +455,7 @@ Partial Public Class Russound_CAV_6_6
                     Case 24
                         'LCDText
                         'Tuner 24 : MasterString Table : ### - ###
-                        If Message(8) < MasterStringTable.GetUpperBound(0) Then
+                        If Message(8) <= MasterStringTable.GetUpperBound(0) Then
                             text = MasterStringTable(Message(8))
                         End If
                     Case Else
