@@ -37,7 +37,8 @@ Public Class AVSource_Bitwise
 
         If bSvc IsNot Nothing Then
             ' The handler is attached before Discover so controllers found by this discovery are
-            ' matched. Each Init call adds another handler.
+            ' matched. Any handler from an earlier Init call is removed first.
+            RemoveHandler bSvc.BCXDeviceAddedEvent, AddressOf BCXDeviceAddedEventHandler
             AddHandler bSvc.BCXDeviceAddedEvent, AddressOf BCXDeviceAddedEventHandler
             bSvc.Discover()
         End If
@@ -47,6 +48,7 @@ Public Class AVSource_Bitwise
     Public Overrides Sub Close()
         ' Bitwise config is saved before the base class closes.
         If bwm IsNot Nothing Then bwm.SaveConfig()
+        If bSvc IsNot Nothing Then RemoveHandler bSvc.BCXDeviceAddedEvent, AddressOf BCXDeviceAddedEventHandler
         MyBase.Close()
     End Sub
 
