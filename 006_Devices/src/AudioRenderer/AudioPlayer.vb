@@ -99,6 +99,7 @@ Namespace AudioRenderer
             ' Only acts while playing or paused; in any other state no event is raised.
             If _Status = PlayerStatus.PLAYING Or _Status = PlayerStatus.PAUSED Then
                 PlayStop()
+                _Status = PlayerStatus.STOPPED
                 Notify("STOPPED")
             End If
         End Sub
@@ -109,6 +110,7 @@ Namespace AudioRenderer
             If _Status = PlayerStatus.PAUSED Or _Status = PlayerStatus.STOPPED Then
                 PlayResume()
                 _Status = PlayerStatus.PLAYING
+                Notify("PLAYING")
             ElseIf _Status = PlayerStatus.PLAYING Then
                 PlayPause()
                 _Status = PlayerStatus.PAUSED
@@ -223,7 +225,9 @@ Namespace AudioRenderer
                 rk = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE", False)
                 splitPath = path.Split("\")
                 For i As Integer = 2 To splitPath.Length - 1
-                    rk = rk.OpenSubKey(splitPath(i), False)
+                    Dim subKey As Microsoft.Win32.RegistryKey = rk.OpenSubKey(splitPath(i), False)
+                    rk.Close()
+                    rk = subKey
                     If rk Is Nothing Then
                         Return Nothing
                     End If
