@@ -107,13 +107,15 @@ Namespace AudioRenderer
         Private Sub RestartDriverTimerElapsedHandler(ByVal Sender As Object, ByVal e As System.Timers.ElapsedEventArgs)
             ' The keys are copied first because writing a value through the SortedList indexer
             ' invalidates any running enumeration of Keys.
-            Dim KeyList As List(Of Integer) = RestartDeviceList.Keys.ToList
-            For Each ID As Integer In KeyList
-                ' Every registered device is flagged here. Each player clears the flag for its own
-                ' DeviceID in ReInitializeDevice, so a device is freed once per timer tick,
-                ' whichever player gets there first.
-                RestartDeviceList(ID) = True
-            Next
+            SyncLock LockObj
+                Dim KeyList As List(Of Integer) = RestartDeviceList.Keys.ToList
+                For Each ID As Integer In KeyList
+                    ' Every registered device is flagged here. Each player clears the flag for its own
+                    ' DeviceID in ReInitializeDevice, so a device is freed once per timer tick,
+                    ' whichever player gets there first.
+                    RestartDeviceList(ID) = True
+                Next
+            End SyncLock
             'Raise an event to notify the renderer to ReInit device
             RaiseEvent ReInitializeDriverEvent(Me, EventArgs.Empty)
         End Sub
@@ -179,12 +181,19 @@ Namespace AudioRenderer
                             Return DeviceID
                         End If
                     Next
+                    ' No name matched, so the system default output device is used.
+                    For i = 0 To Bass.BASS_GetDeviceCount - 1
+                        If BassDevices(i).IsDefault Then
+                            DeviceID = i
+                            Return DeviceID
+                        End If
+                    Next
                 End If
             Catch ex As Exception
                 glbAppTracer.TraceEvent(TraceEventType.Error, 202, "Error in Bass:GetDeviceID(): " & ex.Message)
             End Try
-            ' Returns 0 when the name is empty, not found or lookup fails. This is the same value
-            ' as a match at index 0.
+            ' Returns 0 when the name is empty, neither it nor a default device is found, or lookup
+            ' fails. This is the same value as a match at index 0.
             Return 0
         End Function
 
@@ -201,10 +210,14 @@ Namespace AudioRenderer
                     winHandle = dummyForm.Handle
                     BassNet.Registration("user@example.com", "REGISTRATION_KEY")
                     If ConfigurationManager.AppSettings("MonoAudio") IsNot Nothing Then
-                        Dim MonoAudio As Boolean = CBool(ConfigurationManager.AppSettings("MonoAudio"))
-                        If MonoAudio = True Then
-                            MonoOrStereo = BASSInit.BASS_DEVICE_MONO
-                        End If
+                        Try
+                            Dim MonoAudio As Boolean = CBool(ConfigurationManager.AppSettings("MonoAudio"))
+                            If MonoAudio = True Then
+                                MonoOrStereo = BASSInit.BASS_DEVICE_MONO
+                            End If
+                        Catch ex As Exception
+                            Globals.Log("Invalid parameter specified for MonoAudio")
+                        End Try
                     End If
                     ' The add-on folder is chosen in this order: BassAddOnFolder if configured,
                     ' then the folder under Program Files if it exists, otherwise "Bass" under the
@@ -287,10 +300,14 @@ Namespace AudioRenderer
                     ' DirectNetConnect is False. A zero proxy pointer tells BASS to connect
                     ' directly.
                     If ConfigurationManager.AppSettings("DirectNetConnect") IsNot Nothing Then
-                        Dim DirectConnect As Boolean = CBool(ConfigurationManager.AppSettings("DirectNetConnect"))
-                        If DirectConnect = True Then
-                            Bass.BASS_SetConfigPtr(BASSConfig.BASS_CONFIG_NET_PROXY, proxy)
-                        End If
+                        Try
+                            Dim DirectConnect As Boolean = CBool(ConfigurationManager.AppSettings("DirectNetConnect"))
+                            If DirectConnect = True Then
+                                Bass.BASS_SetConfigPtr(BASSConfig.BASS_CONFIG_NET_PROXY, proxy)
+                            End If
+                        Catch ex As Exception
+                            Globals.Log("Invalid parameter specified for DirectNetConnect")
+                        End Try
                     ElseIf ConfigurationManager.AppSettings("NetProxy") IsNot Nothing Then
                         Dim ProxyString As String = CStr(ConfigurationManager.AppSettings("NetProxy"))
                         If ProxyString IsNot Nothing AndAlso ProxyString.Length > 0 Then
@@ -307,7 +324,11 @@ Namespace AudioRenderer
                         End Try
                     End If
                     If ConfigurationManager.AppSettings("OverrideSpeakerCount") IsNot Nothing Then
-                        OverrideSpeakerCount = CBool(ConfigurationManager.AppSettings("OverrideSpeakerCount"))
+                        Try
+                            OverrideSpeakerCount = CBool(ConfigurationManager.AppSettings("OverrideSpeakerCount"))
+                        Catch ex As Exception
+                            Globals.Log("Invalid parameter specified for OverrideSpeakerCount")
+                        End Try
                     End If
                     If ConfigurationManager.AppSettings("BassFlags") IsNot Nothing Then
                         BassFlags = CInt(ConfigurationManager.AppSettings("BassFlags"))
@@ -325,7 +346,7 @@ Namespace AudioRenderer
         Public Sub ReInitializeDevice()
             If DeviceOpened = True Then
                 Dim Restart As Boolean = False
-                SyncLock Me
+                SyncLock LockObj
                     ' Clearing the flag here makes only the first check after a timer tick free
                     ' the device.
                     If RestartDeviceList.ContainsKey(DeviceID) AndAlso RestartDeviceList(DeviceID) = True Then
@@ -438,12 +459,14 @@ Namespace AudioRenderer
         End Sub
 
         Public Function IsNetStream(ByVal URLorFile As String) As Boolean
-            ' The prefix checks are case-sensitive. Anything else is opened as a local file.
-            If URLorFile.StartsWith("http:") Then
+            ' The prefix checks ignore case. Anything else is opened as a local file.
+            If URLorFile.StartsWith("http:", StringComparison.OrdinalIgnoreCase) Then
                 Return True
-            ElseIf URLorFile.StartsWith("ftp:") Then
+            ElseIf URLorFile.StartsWith("https:", StringComparison.OrdinalIgnoreCase) Then
                 Return True
-            ElseIf URLorFile.StartsWith("mms:") Then
+            ElseIf URLorFile.StartsWith("ftp:", StringComparison.OrdinalIgnoreCase) Then
+                Return True
+            ElseIf URLorFile.StartsWith("mms:", StringComparison.OrdinalIgnoreCase) Then
                 Return True
             End If
             Return False
@@ -454,18 +477,21 @@ Namespace AudioRenderer
         End Sub
 
         Private Sub MetaTagChangedHandlerMETA(ByVal handle As Integer, ByVal channel As Integer, ByVal data As Integer, ByVal user As IntPtr)
-            Me.InitializeTagInfo("icy")
-            If BassTags.BASS_TAG_GetFromURL(channel, Me.MetaDataInfo) = True Then
-                MetaDataInfoChanged = True
-            End If
+            SyncLock (MetaDataInfo)
+                Me.InitializeTagInfo("icy")
+                If BassTags.BASS_TAG_GetFromURL(channel, Me.MetaDataInfo) = True Then
+                    MetaDataInfoChanged = True
+                End If
+            End SyncLock
         End Sub
 
         Private Sub MetaTagChangedHandlerWMA(ByVal handle As Integer, ByVal channel As Integer, ByVal data As Integer, ByVal user As IntPtr)
-            Me.InitializeTagInfo("wma")
-            If BassTags.BASS_TAG_GetFromFile(channel, Me.MetaDataInfo) = True Then
-                MetaDataInfoChanged = True
-            End If
-            MetaDataInfoChanged = True
+            SyncLock (MetaDataInfo)
+                Me.InitializeTagInfo("wma")
+                If BassTags.BASS_TAG_GetFromFile(channel, Me.MetaDataInfo) = True Then
+                    MetaDataInfoChanged = True
+                End If
+            End SyncLock
         End Sub
 
         Private Sub InitializeTagInfo(ByVal EncodedBy As String)
@@ -519,6 +545,7 @@ Namespace AudioRenderer
                         ' A handle of 0 means the stream could not be created. The message says
                         ' StreamCreateURL for local files too.
                         If Me.StreamHandle <> Nothing Then
+                            StreamCompleted = False
                             If Bass.BASS_ChannelPlay(Me.StreamHandle, False) Then
                                 If internetStream And EnableMetaDataSync Then
                                     ' Metadata syncs are only set for network streams when the
@@ -532,9 +559,8 @@ Namespace AudioRenderer
                                 ' Sync callbacks only set StreamCompleted or MetaDataInfoChanged.
                                 ' The 100 ms timer turns those flags into PlayCompleted or
                                 ' NotifyMetaDataChangedEvent on a timer thread, so both are
-                                ' reported up to about 100 ms late. The flag is reset only after
-                                ' the end sync is set and the base PlaySong has run.
-                                StreamCompleted = False
+                                ' reported up to about 100 ms late. The flag is reset before
+                                ' playback starts.
                                 _Timer.Start()
                                 Globals.Log(String.Format("Playing song: {0}", AudioFile))
                                 Return
@@ -687,8 +713,11 @@ Namespace AudioRenderer
                         Me.CloseStream()
                     End If
                 End If
-                ' This is not reached when the device is closed or cannot be selected, because
-                ' those paths throw first.
+            Catch ex As Exception
+                glbAppTracer.TraceEvent(TraceEventType.Error, 202, "WMP Error PlayError(): " & ex.Message)
+            End Try
+            ' The base error handling also runs when the device is closed or cannot be selected.
+            Try
                 MyBase.PlayError(ErrorCode, ErrorMessage)
             Catch ex As Exception
                 glbAppTracer.TraceEvent(TraceEventType.Error, 202, "WMP Error PlayError(): " & ex.Message)
