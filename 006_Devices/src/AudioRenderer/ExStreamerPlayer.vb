@@ -132,13 +132,16 @@ Namespace AudioRenderer
                 AddHandler _BackgroundTimer.Elapsed, AddressOf Me.BackgroundTimer
                 For i = 0 To ipList.Length - 1
                     If (Connect(_StreamerSocket, ipList(i), _TargetStreamerPort)) Then
-                        If Not (Connect(_CommandSocket, TargetIPAddress, _TargetCommandPort)) Then
+                        _TargetIP = ipList(i)
+                        If Not (Connect(_CommandSocket, _TargetIP, _TargetCommandPort)) Then
                             glbAppTracer.TraceEvent(TraceEventType.Error, 201, "Error: Unable to connect to the Command Socket on the Barix Exstreamer at IP Address: " & TargetIPAddress.ToString & " Port: " & _TargetCommandPort)
-                            Exit For
                         End If
+                        Exit For
                     End If
                 Next
-                glbAppTracer.TraceEvent(TraceEventType.Error, 201, "Error: Unable to connect to the Streamer Socket on the Barix Exstreamer at IP Address: " & TargetIPAddress.ToString & " Port: " & _TargetStreamerPort)
+                If _StreamerSocket Is Nothing OrElse Not _StreamerSocket.Connected Then
+                    glbAppTracer.TraceEvent(TraceEventType.Error, 201, "Error: Unable to connect to the Streamer Socket on the Barix Exstreamer at " & TargetHost & " Port: " & _TargetStreamerPort)
+                End If
 
             Catch ex As Exception
                 glbAppTracer.TraceEvent(TraceEventType.Error, 202, "Error: Connecting to Barix Exstreamer at " & TargetHost)
@@ -147,15 +150,18 @@ Namespace AudioRenderer
         End Sub
 
         Public Function Connect(ByRef Sock As Socket, ByVal TargetIPAddress As System.Net.IPAddress, ByVal Port As Integer) As Boolean
+            Dim NewSock As Socket = Nothing
             Try
 
                 If TargetIPAddress.ToString.CompareTo("0.0.0.0") <> 0 Then
                     _TargetEndPoint = New IPEndPoint(TargetIPAddress, Port)
-                    Sock = New Socket(AddressFamily.InterNetwork, SocketType.Stream, ProtocolType.Tcp)
+                    NewSock = New Socket(AddressFamily.InterNetwork, SocketType.Stream, ProtocolType.Tcp)
+                    Sock = NewSock
                     Sock.Connect(_TargetEndPoint)
                     Return (Sock.Connected)
                 End If
             Catch ex As Exception
+                If NewSock IsNot Nothing Then NewSock.Close()
                 glbAppTracer.TraceEvent(TraceEventType.Error, 202, "Error: Socket Connect: " & ex.ToString)
             End Try
             Return (False)
@@ -234,6 +240,7 @@ Namespace AudioRenderer
         End Sub
 
         Sub Reconnect()
+            Dim TimerWasRunning As Boolean = _BackgroundTimer.Enabled
             ' This also stops the timer, so no seconds are counted while reconnecting.
             CloseSockets()  'Make sure the current socket is closed.
             If Not (Connect(_StreamerSocket, _TargetIP, _TargetStreamerPort)) Then
@@ -249,8 +256,8 @@ Namespace AudioRenderer
                     glbAppTracer.TraceEvent(TraceEventType.Error, 201, "Error: Unable to connect to the Command Socket on the Barix Exstreamer at IP Address: " & TargetIPAddress.ToString & " Port: " & _TargetCommandPort)
                 End If
             End If
-            ' Restarted even when a connection failed.
-            _BackgroundTimer.Start()
+            ' Restarted if it was running, even when a connection failed.
+            If TimerWasRunning Then _BackgroundTimer.Start()
         End Sub
 
 
@@ -269,21 +276,20 @@ Namespace AudioRenderer
             _BackgroundTimer.Stop()
             'Close Driver Command Socket connection
             If Not (_StreamerSocket Is Nothing) Then
-                ' A socket that exists but has dropped is left in place. SendExstreamerCommand
-                ' will replace it on the next command.
+                ' A socket that exists but has dropped is closed as well, without a shutdown.
                 If (_StreamerSocket.Connected) Then
                     _StreamerSocket.Shutdown(SocketShutdown.Both)
-                    _StreamerSocket.Close()
-                    _StreamerSocket = Nothing
                 End If
+                _StreamerSocket.Close()
+                _StreamerSocket = Nothing
             End If
 
             If Not (_CommandSocket Is Nothing) Then
                 If (_CommandSocket.Connected) Then
                     _CommandSocket.Shutdown(SocketShutdown.Both)
-                    _CommandSocket.Close()
-                    _CommandSocket = Nothing
                 End If
+                _CommandSocket.Close()
+                _CommandSocket = Nothing
             End If
 
         End Sub
@@ -305,18 +311,19 @@ Namespace AudioRenderer
         ''' </summary>
         ''' <param name="AudioFile">File on the server to be played</param>
         Overrides Sub PlaySong(ByVal AudioFile As String, ByVal Duration As Integer, ByVal EnableMetaDataSync As Boolean)
+            Dim fs As System.IO.FileStream = Nothing
             Try
                 ' The device is stopped and its buffer flushed before new audio is sent.
                 PlayStop()
-                Dim fs As System.IO.FileStream = System.IO.File.OpenRead(AudioFile)
+                fs = System.IO.File.OpenRead(AudioFile)
                 Dim r As BinaryReader = New BinaryReader(fs)   ' Read the file as a stream of bytes into an array
                 If Not (fs Is Nothing) Then
                     ' CInt fails for files over Integer.MaxValue bytes. The Catch then reports the
                     ' song as completed.
                     Dim b(CType(fs.Length, Integer)) As Byte
                     b = r.ReadBytes(CInt(fs.Length))
-                    ' If no streamer socket exists this raises, and the Catch path ends the song.
-                    If _StreamerSocket.Connected Then
+                    ' A missing streamer socket is skipped, and a fresh one is made below.
+                    If _StreamerSocket IsNot Nothing AndAlso _StreamerSocket.Connected Then
                         _StreamerSocket.Shutdown(SocketShutdown.Both)
                         _StreamerSocket.Close()
                     End If
@@ -329,6 +336,8 @@ Namespace AudioRenderer
                         ' Duration is in seconds, the same unit as the one-second ticks.
                         _TotalPlaySongTime = Duration
                         _BackgroundTimer.Start()
+                    Else
+                        Throw New IOException("Unable to connect to the Streamer Socket on the Barix Exstreamer")
                     End If
                     fs.Close()
                 End If
@@ -337,6 +346,7 @@ Namespace AudioRenderer
                 Exit Sub
             Catch ex As Exception
                 glbAppTracer.TraceEvent(TraceEventType.Error, 202, "Exception in Exstreamer Play Song: " & ex.ToString)
+                If fs IsNot Nothing Then fs.Close()
             End Try
             ' Only reached after an exception, so the playlist can move on instead of stalling.
             Me.PlayCompleted()
@@ -351,6 +361,7 @@ Namespace AudioRenderer
                     Connected = True
                 Else
                     If Not (_CommandSocket.Connected) Then
+                        _CommandSocket.Close()
                         Connected = True
                     End If
                 End If
