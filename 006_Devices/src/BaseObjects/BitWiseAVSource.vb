@@ -237,6 +237,7 @@ Namespace BaseObjects
                     Case PropertyTypesEnum.TypeInteger
                         Return CType(Me, PropertyInteger).GetValue.ToString
                     Case PropertyTypesEnum.TypeString
+                        If TypeOf Me Is PropertyLinkLabel Then Return CType(Me, PropertyLinkLabel).GetValue
                         Return CType(Me, PropertyString).GetValue
                     Case Else
                         Throw New Exception("Unexpected Property Type in ValueAsString()")
@@ -594,9 +595,9 @@ Namespace BaseObjects
             Set(ByVal Value As String)
                 Dim Prev As String = _Str
                 _Str = Value
-                ' Nothing is stored as is, unlike in PropertyString. The stored value must be
-                ' non-Nothing before the next set, because CompareTo is called on it.
-                If Prev.CompareTo(Value) <> 0 Then
+                ' Nothing is stored as is, unlike in PropertyString. String.Compare accepts a
+                ' stored Nothing on the next set.
+                If String.Compare(Prev, Value) <> 0 Then
                     PropertyChangedBy = By
                     Notify(Name, Prev, Value, By)
                 End If
