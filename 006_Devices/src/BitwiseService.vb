@@ -74,7 +74,8 @@ Public Class BitwiseService
         If Not duc Is Nothing Then duc.Close()
 
         For i As Integer = 0 To 10
-            If DiscoveryThread Is Nothing OrElse DiscoveryThread.IsAlive Then Exit For
+            If DiscoveryThread Is Nothing OrElse Not DiscoveryThread.IsAlive Then Exit For
+            Thread.Sleep(10)
         Next
 
         ' The thread is aborted only if it is still running, and Join waits at most 100 ms.
@@ -94,14 +95,15 @@ Public Class BitwiseService
 
                 DiscoveryInProcess = True
 
-                Dim d As New UdpClient()
-                ' The appSetting BitwiseDiscoveryAddress replaces the broadcast address.
-                Dim ep1 As New IPEndPoint(If(System.Configuration.ConfigurationManager.AppSettings("BitwiseDiscoveryAddress") Is Nothing, IPAddress.Broadcast, IPAddress.Parse(System.Configuration.ConfigurationManager.AppSettings("BitwiseDiscoveryAddress"))), BcxUdpDiscoveryPort)
-                d.EnableBroadcast = True
-                ' The byte count uses the string length, which matches because the command is
-                ' ASCII.
-                d.Send(Encoding.ASCII.GetBytes(BcxDiscoveryCommand), BcxDiscoveryCommand.Length, ep1)
-                d.Close()
+                Using d As New UdpClient()
+                    ' The appSetting BitwiseDiscoveryAddress replaces the broadcast address.
+                    Dim ep1 As New IPEndPoint(If(System.Configuration.ConfigurationManager.AppSettings("BitwiseDiscoveryAddress") Is Nothing, IPAddress.Broadcast, IPAddress.Parse(System.Configuration.ConfigurationManager.AppSettings("BitwiseDiscoveryAddress"))), BcxUdpDiscoveryPort)
+                    d.EnableBroadcast = True
+                    ' The byte count uses the string length, which matches because the command is
+                    ' ASCII.
+                    d.Send(Encoding.ASCII.GetBytes(BcxDiscoveryCommand), BcxDiscoveryCommand.Length, ep1)
+                    d.Close()
+                End Using
 
             End If
 
@@ -116,14 +118,18 @@ Public Class BitwiseService
     End Sub
 
     Public Function GetBCXListByID(ByVal BcxID As String) As Bitwise.BCX
-        If Me.BCXList.ContainsKey(BcxID) Then
-            Return Me.BCXList(BcxID)
-        End If
+        SyncLock Me.BCXList
+            If Me.BCXList.ContainsKey(BcxID) Then
+                Return Me.BCXList(BcxID)
+            End If
+        End SyncLock
         Return Nothing
     End Function
 
     Public Function GetAvailableBCX() As List(Of Bitwise.BCX)
-        Return Me.BCXList.Values.ToList
+        SyncLock Me.BCXList
+            Return Me.BCXList.Values.ToList
+        End SyncLock
     End Function
 
     Private Sub ListenForBCXNotifications()
@@ -174,10 +180,12 @@ Public Class BitwiseService
                             ' waiting up to about 3 s.
                             bcx.Macros = GetBCXMacroList(bcx)
                             ' Rediscovering the same MAC replaces the earlier entry.
-                            If BCXList.ContainsKey(bcx.MACAddress) Then
-                                BCXList.Remove(bcx.MACAddress)
-                            End If
-                            BCXList.Add(bcx.MACAddress, bcx)
+                            SyncLock BCXList
+                                If BCXList.ContainsKey(bcx.MACAddress) Then
+                                    BCXList.Remove(bcx.MACAddress)
+                                End If
+                                BCXList.Add(bcx.MACAddress, bcx)
+                            End SyncLock
                             ' The event is raised on the discovery thread, so handlers that touch
                             ' forms must marshal to the UI thread.
                             RaiseEvent BCXDeviceAddedEvent(bcx)
@@ -256,8 +264,9 @@ Public Class BitwiseService
 
 
     Public Sub SetUserVariable(ByVal BCXID As String, ByVal Index As Integer, ByVal value As Integer)
-        If Me.BCXList.ContainsKey(BCXID) Then
-            Me.SetUserVariable(Me.BCXList(BCXID), Index, value)
+        Dim b As Bitwise.BCX = Me.GetBCXListByID(BCXID)
+        If b IsNot Nothing Then
+            Me.SetUserVariable(b, Index, value)
         End If
     End Sub
 
@@ -285,8 +294,9 @@ Public Class BitwiseService
     End Function
 
     Public Sub ExecuteMacro(ByVal BcxID As String, ByVal Index As Integer)
-        If Me.BCXList.ContainsKey(BcxID) Then
-            Me.ExecuteMacro(Me.BCXList(BcxID), Index)
+        Dim b As Bitwise.BCX = Me.GetBCXListByID(BcxID)
+        If b IsNot Nothing Then
+            Me.ExecuteMacro(b, Index)
         End If
     End Sub
 
@@ -333,23 +343,29 @@ Public Class BitwiseService
                                     Dim res As String = Encoding.ASCII.GetString(responseData)
                                     Dim resArray() = res.Split(":")
                                     ' A NAK reply ends the scan early. A timeout with no data
-                                    ' moves on to the next index.
+                                    ' also ends the scan.
                                     If Not resArray(0) = "NAK" AndAlso resArray.Length >= 4 Then
-                                        Dim mm As New Bitwise.BCXMacro
-                                        With mm
-                                            .Name = resArray(4)
-                                            ' The index comes from the reply, not from the loop
-                                            ' counter c.
-                                            .Index = resArray(2)
-                                        End With
-                                        macros.Add(mm)
-                                        Log("BitwiseService: Discovered Macro: " & mm.Name & " at location: " & mm.Index)
+                                        ' A reply without the name field adds no macro.
+                                        If resArray.Length >= 5 Then
+                                            Dim mm As New Bitwise.BCXMacro
+                                            With mm
+                                                .Name = resArray(4)
+                                                ' The index comes from the reply, not from the loop
+                                                ' counter c.
+                                                .Index = resArray(2)
+                                            End With
+                                            macros.Add(mm)
+                                            Log("BitwiseService: Discovered Macro: " & mm.Name & " at location: " & mm.Index)
+                                        End If
                                     Else
                                         'hit end of list
                                         Exit For
                                     End If
 
                                 End If
+                            Else
+                                'no reply within the wait, stop asking
+                                Exit For
                             End If
                         Catch ex As SocketException
                             ' Errors for one index are logged and the scan continues with the next
