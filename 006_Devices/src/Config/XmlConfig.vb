@@ -24,9 +24,6 @@ Public Module XmlConfig
         ' Any failure here is logged and not rethrown, so callers get no sign that the save
         ' failed.
         Try
-            ' reset Setup Changed Flag
-            glbSetupChanged = False
-
             ' Save the document to a file
             Dim FileName As String
 
@@ -55,6 +52,9 @@ Public Module XmlConfig
 
             ' This overwrites any existing file at the same path.
             doc.Save(FileName)
+
+            ' reset Setup Changed Flag
+            glbSetupChanged = False
 
         Catch ex As Exception
             glbAppTracer.TraceEvent(Diagnostics.TraceEventType.Error, 200, "Failed to save 'config.xml': " & ex.Message & vbCrLf & "Stack Trace: " & ex.StackTrace)
@@ -131,6 +131,8 @@ Public Module XmlConfig
                                 End If
 
                                 CurrentMatrix.Matrix = MatrixInfo.GetMatrix
+
+                                glbAppSetupRequired = False
 
                                 ' Loading stops at the first object tree, so children after it are
                                 ' never read, including a Settings node placed after it.
@@ -304,8 +306,8 @@ Public Module XmlConfig
 
     ''' <summary>
     ''' The queue holds pairs of an object and its parent XML element. They must be enqueued and
-    ''' dequeued together, two at a time. If an exception occurs, the save stops there and only the
-    ''' elements added so far stay in the document.
+    ''' dequeued together, two at a time. If an exception occurs, the save stops there, only the
+    ''' elements added so far stay in the document, and the exception is passed on to the caller.
     ''' </summary>
     Public Sub SaveObjectsAsXML(doc As XmlDocument, node As XmlNode, ParentObj As BaseObject, IncludeParent As Boolean)
         Dim ObjectQueue As New Queue
@@ -338,6 +340,7 @@ Public Module XmlConfig
             Loop
         Catch ex As Exception
             glbAppTracer.TraceEvent(Diagnostics.TraceEventType.Error, 200, "Exception: " & ex.Message & vbCrLf & "Stack Trace: " & ex.StackTrace)
+            Throw
         End Try
     End Sub
 
