@@ -202,7 +202,7 @@ Public Class LanraLorKeypadHub
 
                 If KeypadID > 0 And KeypadID <= hub.Keypads.Length Then
                     Dim keypad As LanraLorKeypad = hub.Keypads(KeypadID - 1)
-                    Return keypad.ZoneID.Value
+                    If keypad IsNot Nothing Then Return keypad.ZoneID.Value
                 End If
             End If
             Return -1
@@ -217,7 +217,7 @@ Public Class LanraLorKeypadHub
 
                     ' The value is written and listeners are notified only on a real change, which
                     ' avoids needless zone reconfiguration.
-                    If keypad.ZoneID.Value <> value Then
+                    If keypad IsNot Nothing AndAlso keypad.ZoneID.Value <> value Then
                         keypad.ZoneID.Value = value
                         If Not CurrentMatrix.Matrix Is Nothing Then
                             CurrentMatrix.Matrix.NotifyConfigChanged(ConfigurationChangeEnum.KeypadSettings)
@@ -262,6 +262,7 @@ Public Class LanraLorKeypadHub
             keypadhub.Close()
             keypadhub.Dispose()
             For i As Integer = 0 To NumKeypadsPerHub() - 1
+                If keypadhub.Keypads(i) Is Nothing Then Continue For
                 keypadhub.Keypads(i).Close()
                 keypadhub.Keypads(i).Dispose()
             Next
@@ -308,9 +309,10 @@ Public Class USBDeviceManager
             ' one 100 ms sleep.
             AppTerminating = True
 
-            If USBDeviceDetectObj Is Nothing = False Then
-                RemoveHandler USBDeviceDetectObj.USBDeviceChangedEvent, AddressOf USBDeviceAddRemoveEventHandler
-                USBDeviceDetectObj.Close()
+            Dim detectObj As USBDeviceDetection = Threading.Interlocked.Exchange(USBDeviceDetectObj, Nothing)
+            If detectObj Is Nothing = False Then
+                RemoveHandler detectObj.USBDeviceChangedEvent, AddressOf USBDeviceAddRemoveEventHandler
+                detectObj.Close()
             End If
 
             If USBDeviceAddRemoveThread Is Nothing = False Then
@@ -358,6 +360,12 @@ Public Class USBDeviceManager
             Application.DoEvents()
             Threading.Thread.Sleep(100)
         Loop While AppTerminating = False
+
+        Dim detectObj As USBDeviceDetection = Threading.Interlocked.Exchange(USBDeviceDetectObj, Nothing)
+        If detectObj Is Nothing = False Then
+            RemoveHandler detectObj.USBDeviceChangedEvent, AddressOf USBDeviceAddRemoveEventHandler
+            detectObj.Close()
+        End If
 
     End Sub
 
