@@ -25,6 +25,7 @@ Public Class Player
     Dim SongPlaying As Boolean
     Dim skip As Boolean
     Dim SkipSongID As Integer
+    Dim SongSelectCount As Integer
     Dim _TotalItems As Integer
     Dim _TotalTime As Integer
 
@@ -61,7 +62,7 @@ Public Class Player
     Dim WithEvents UpdateMetaDataTimer As New System.Timers.Timer
     Dim NetworkStreamRetryCount As Integer = 0
     Dim CurrentNetworkStreamRetryCount As Integer = 0
-    Dim NetworkStreamRetryDelay As Integer = 10000
+    Dim NetworkStreamRetryDelay As Integer = 10
     Dim WithEvents RetryTimeout As New System.Timers.Timer
 
     Public Sub New(ByVal source As AVMatrixSwitch.AVSource, ByVal BassPlayer As AudioRenderer.AudioPlayer, ByVal BarixPlayer As AudioRenderer.AudioPlayer)
@@ -267,6 +268,7 @@ Public Class Player
                     i -= 1
                 End While
             Catch ex As Exception
+                glbAppTracer.TraceEvent(TraceEventType.Error, 200, "Exception in iPodDockedStatusChangedHandler: " + ex.Message + vbCrLf + "Stack: " + ex.StackTrace)
 
             End Try
         End If
@@ -284,6 +286,10 @@ Public Class Player
             If IsSongPlaying Then
                 StopMusic(True)
             End If
+
+            RemoveHandler _Source.NotifyPropertyChanged, AddressOf SrcVolumeBalanceChangedHandler
+            RemoveHandler Devices.iPod.iPodDevice.iPodDockedStatusChanged, AddressOf iPodDockedStatusChangedHandler
+            RemoveHandler Devices.AudioRenderer.BassPlayer.ReInitializeDriverEvent, AddressOf ReinitializeDriverEventHandler
 
 
             If Not BassWMP Is Nothing Then
@@ -684,11 +690,11 @@ Public Class Player
                 NP.ClearNowPlayingList()
             Else
                 If (CurrentSongIndex = index) Then
-                    Dim SongID As Integer = CurrentSongID
+                    Dim SongPass As Integer = SongSelectCount
                     NextMusic()
                     Do
                         Threading.Thread.Sleep(100)
-                    Loop While SongID = CurrentSongID
+                    Loop While SongPass = SongSelectCount AndAlso (CurrentPlayerMode = PlayerMode.Playing Or CurrentPlayerMode = PlayerMode.Buffering)
                 End If
                 NP.DeleteNowPlayingItem(index)
                 If CurrentSongIndex > index Then
@@ -770,6 +776,7 @@ Public Class Player
     Private Function IsNetStream(ByVal streamName As String) As Boolean
         If Not streamName Is Nothing Then
             If (streamName.StartsWith("http:", StringComparison.CurrentCultureIgnoreCase) Or
+        streamName.StartsWith("https:", StringComparison.CurrentCultureIgnoreCase) Or
         streamName.StartsWith("ftp:", StringComparison.CurrentCultureIgnoreCase) Or
         streamName.StartsWith("mms:", StringComparison.CurrentCultureIgnoreCase) Or
         streamName.StartsWith("rtsp:", StringComparison.CurrentCultureIgnoreCase)) Then
@@ -833,6 +840,7 @@ Public Class Player
                     Else
                         CurrentSongID = FindNextSongToPlay(CurrentSongID)
                     End If
+                    SongSelectCount += 1
 
                     If (CurrentSongID <> 0) Then
                         Try
@@ -1322,7 +1330,7 @@ Public Class Player
                                 ms2 = Selection
                                 MyTrack = MediaLibrary.GetMediaLibraryByID(ms2.MediaLibraryID).GetMediaLibraryObjects2(MediaViews.All, ms2.Album, ms2.Artist, ms2.Genre, ms2.Filter, 0, 1000000, Nothing)
                                 If ms2.SelectionType = Remote.MediaLibrarySelectionEnum.ByItemDetail Then
-                                    If (MyTrack.Count >= ms2.ItemIndex) Then
+                                    If (MyTrack.Count > ms2.ItemIndex) Then
                                         RetVal.Add(MyTrack(ms2.ItemIndex))
                                     End If
 
@@ -1489,6 +1497,7 @@ Public Class Player
             VolatileFile += ("\" + _Source.GUID.ToString + ".xml")
             If (System.IO.File.Exists(VolatileFile)) Then
                 Dim sfile As New System.IO.FileStream(VolatileFile, System.IO.FileMode.Open, System.IO.FileAccess.Read, System.IO.FileShare.Read)
+                Try
 
                 Dim bf As New BinaryFormatter
                 Dim newUserName As ArrayList = DirectCast(bf.Deserialize(sfile), ArrayList)
@@ -1496,7 +1505,9 @@ Public Class Player
 
                     RetVal.Add(MediaSelection)
                 Next
-                sfile.Close()
+                Finally
+                    sfile.Close()
+                End Try
                 Return RetVal
             End If
         Catch ex As Exception
