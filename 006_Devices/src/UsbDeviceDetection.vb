@@ -64,77 +64,78 @@ Public Class USBKeypadHub
         Dim ProductID As String = Nothing
         Dim VendorID As String = Nothing
         Try
-            Dim queryCollection As ManagementObjectCollection
 
             Dim selectQuery As New SelectQuery("Win32_PNPEntity", "Manufacturer = 'DordaLix'", _
                                             New String() {"Name", "DeviceID", "ConfigManagerErrorCode"})
-            Dim search As ManagementObjectSearcher = New ManagementObjectSearcher(selectQuery)
+            Using search As ManagementObjectSearcher = New ManagementObjectSearcher(selectQuery)
 
 
-            'Query system for Plug and Play device information
-            queryCollection = search.Get()
-            Dim m As ManagementBaseObject
-            For Each m In queryCollection
+                'Query system for Plug and Play device information
+                Using queryCollection As ManagementObjectCollection = search.Get()
+                    Dim m As ManagementBaseObject
+                    For Each m In queryCollection
 
 
-                Dim USBHubInfoObject As New USBxHubInfo
-                Dim m_Prop As PropertyData
-                Dim propName As String
-                ' Reset for each device so IDs from the previous device cannot carry over.
-                VendorID = Nothing
-                ProductID = Nothing
+                        Dim USBHubInfoObject As New USBxHubInfo
+                        Dim m_Prop As PropertyData
+                        Dim propName As String
+                        ' Reset for each device so IDs from the previous device cannot carry over.
+                        VendorID = Nothing
+                        ProductID = Nothing
 
-                For Each m_Prop In m.Properties
-                    ' A failure on one property skips only that property; the device is still
-                    ' checked.
-                    Try
-                        propName = m_Prop.Name
-                        If propName = "Name" Then
-                            ' The first run of digits in the name becomes the port, e.g. "(COM12)"
-                            ' gives 12. With no digits the conversion throws and SerialPort stays
-                            ' 0.
-                            Dim regexMatch As Match = Regex.Match(m_Prop.Value, "\d+")
-                            If Not regexMatch Is Nothing Then USBHubInfoObject.SerialPort = CType(regexMatch.Value, Integer)
-                        ElseIf propName = "DeviceID" Then
-                            Dim regexMatch As Match
-                            'USB\VID_1F9F&PID_0101&MI_02
-                            regexMatch = Regex.Match(m_Prop.Value, "VID_.{4}")
-                            ' Substring(4) drops the "VID_" prefix and keeps the four ID
-                            ' characters.
-                            If Not regexMatch Is Nothing Then VendorID = regexMatch.Value.Substring(4)
-                            regexMatch = Regex.Match(m_Prop.Value, "PID_.{4}")
-                            If Not regexMatch Is Nothing Then ProductID = regexMatch.Value.Substring(4)
-                        ElseIf propName = "ConfigManagerErrorCode" Then
-                            ' Disabled covers both disabled codes; any other non-OK code means
-                            ' NotWorking.
-                            Dim state As USBConfigStatusEnum = CType(m_Prop.Value, USBConfigStatusEnum)
-                            If state = USBConfigStatusEnum.OK Then
-                                USBHubInfoObject.Status = KeypadHubStatusEnum.OK
-                            Else
-                                Select Case state
-                                    Case USBConfigStatusEnum.DeviceIsDisabled, USBConfigStatusEnum.DeviceIsDisabled2
-                                        USBHubInfoObject.Status = KeypadHubStatusEnum.Disabled
-                                    Case Else
-                                        USBHubInfoObject.Status = KeypadHubStatusEnum.NotWorking
-                                End Select
+                        For Each m_Prop In m.Properties
+                            ' A failure on one property skips only that property; the device is still
+                            ' checked.
+                            Try
+                                propName = m_Prop.Name
+                                If propName = "Name" Then
+                                    ' The first run of digits in the name becomes the port, e.g. "(COM12)"
+                                    ' gives 12. With no digits the conversion throws and SerialPort stays
+                                    ' 0.
+                                    Dim regexMatch As Match = Regex.Match(m_Prop.Value, "\d+")
+                                    If Not regexMatch Is Nothing Then USBHubInfoObject.SerialPort = CType(regexMatch.Value, Integer)
+                                ElseIf propName = "DeviceID" Then
+                                    Dim regexMatch As Match
+                                    'USB\VID_1F9F&PID_0101&MI_02
+                                    regexMatch = Regex.Match(m_Prop.Value, "VID_.{4}")
+                                    ' Substring(4) drops the "VID_" prefix and keeps the four ID
+                                    ' characters.
+                                    If Not regexMatch Is Nothing Then VendorID = regexMatch.Value.Substring(4)
+                                    regexMatch = Regex.Match(m_Prop.Value, "PID_.{4}")
+                                    If Not regexMatch Is Nothing Then ProductID = regexMatch.Value.Substring(4)
+                                ElseIf propName = "ConfigManagerErrorCode" Then
+                                    ' Disabled covers both disabled codes; any other non-OK code means
+                                    ' NotWorking.
+                                    Dim state As USBConfigStatusEnum = CType(m_Prop.Value, USBConfigStatusEnum)
+                                    If state = USBConfigStatusEnum.OK Then
+                                        USBHubInfoObject.Status = KeypadHubStatusEnum.OK
+                                    Else
+                                        Select Case state
+                                            Case USBConfigStatusEnum.DeviceIsDisabled, USBConfigStatusEnum.DeviceIsDisabled2
+                                                USBHubInfoObject.Status = KeypadHubStatusEnum.Disabled
+                                            Case Else
+                                                USBHubInfoObject.Status = KeypadHubStatusEnum.NotWorking
+                                        End Select
 
+                                    End If
+
+                                End If
+                                Debug.WriteLine("Name: " + m_Prop.Name + " ,Value: " & m_Prop.Value)
+                            Catch ex As Exception
+
+                            End Try
+                        Next
+                        'Add it to the list if it is a USB HID device
+                        If Not String.IsNullOrEmpty(VendorID) And Not String.IsNullOrEmpty(ProductID) Then
+                            ' Only devices matching both IDs are returned, including disabled or failing
+                            ' ones, with their status set.
+                            If VendorID.CompareTo("1F9F") = 0 And ProductID.CompareTo("0101") = 0 Then
+                                UsbHubList.Add(USBHubInfoObject)
                             End If
-
                         End If
-                        Debug.WriteLine("Name: " + m_Prop.Name + " ,Value: " & m_Prop.Value)
-                    Catch ex As Exception
-
-                    End Try
-                Next
-                'Add it to the list if it is a USB HID device
-                If Not String.IsNullOrEmpty(VendorID) And Not String.IsNullOrEmpty(ProductID) Then
-                    ' Only devices matching both IDs are returned, including disabled or failing
-                    ' ones, with their status set.
-                    If VendorID.CompareTo("1F9F") = 0 And ProductID.CompareTo("0101") = 0 Then
-                        UsbHubList.Add(USBHubInfoObject)
-                    End If
-                End If
-            Next 'm
+                    Next 'm
+                End Using
+            End Using
 
         Catch ex As Exception
             Debug.WriteLine(ex.Message)
