@@ -311,7 +311,7 @@ End Class
         EnableSpeakerSelection = False
         OnkyoReceiver = False
         BrowseControlledDeviceName = ""
-        BrowseControlledDeviceName = ""
+        BrowseControlledStartPage = ""
     End Sub
 End Class
 
