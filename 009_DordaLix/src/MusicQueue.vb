@@ -451,7 +451,7 @@ Public Class MusicQueue
 
 					RenderDivElement(output, "albumTitle", qItem.Album, "qItemAlbum")
 					RenderDivElement(output, "albumArtist", qItem.Artist, "qItemArtist")
-					RenderDivElement(output, "albumInfo", qItem.Artist, "qItemInfo")
+					RenderDivElement(output, "albumInfo", GetQItemInfoAsString(qItem), "qItemInfo")
 
 					output.RenderEndTag()
 					output.RenderEndTag()
@@ -469,6 +469,8 @@ Public Class MusicQueue
 				Dim Track As String
 				Dim ImageTemplate As String = String.Format("{0}/GetImage2.aspx?Height={1}&Width={2}", Page.TemplateSourceDirectory, AlbumHeaderImageSize, AlbumHeaderImageSize)
 
+				If qItem Is Nothing Then Exit Select
+
 				Track = qItem.Track
 				If Track.Length = 0 Then
 					Track = ""
@@ -476,7 +478,7 @@ Public Class MusicQueue
 
 				ReleaseDate = qItem.YearReleased
 				' Contains is case-sensitive, so only the exact text "Unknown" is replaced.
-				If ReleaseDate.Contains("Unknown") Then
+				If ReleaseDate Is Nothing OrElse ReleaseDate.Contains("Unknown") Then
 					ReleaseDate = "Release date not available"
 				End If
 
@@ -668,6 +670,7 @@ Public Class MusicQueue
 						output.WriteLine()
 
 					Next
+					output.RenderEndTag() 'table
 			End Select
 		End If
 
@@ -853,6 +856,7 @@ Public Class MusicQueue
 			Dim iMQ As Remote.iMusicQueue = Activator.GetObject(GetType(Remote.iMediaLibrary), "http://" & machineName & ":" & httpChannel & "/RemoteMusicQueueObject.soap")
 			iMQ.MQDeleteItem(SourceID, index)
 		Catch ex As System.Exception
+			Throw
 		End Try
 
 	End Sub
