@@ -25,11 +25,11 @@ Namespace MusicServices
 
                 'Can query by zip code or by city and country, otherwise browse the local stations
                 If Zip IsNot Nothing Then
-                    queryDetails = "query=" & Zip
+                    queryDetails = "query=" & Uri.EscapeDataString(Zip)
                 ElseIf City IsNot Nothing Then
-                    queryDetails = "city=" & City
+                    queryDetails = "city=" & Uri.EscapeDataString(City)
                     If Country IsNot Nothing Then
-                        queryDetails &= "&country=" & Country
+                        queryDetails &= "&country=" & Uri.EscapeDataString(Country)
                     End If
                 End If
 
@@ -73,7 +73,7 @@ Namespace MusicServices
                 Next
 
                 ' Only AM or FM bands are kept. A station with no band element throws, and the
-                ' whole call returns Nothing. Setting is text, so the ordering compares strings.
+                ' whole call returns Nothing. Setting is text, so the ordering compares its numeric value.
                 Return (From ts In bgGenres.Descendants("station")
                         Where ts.<band>.Value.StartsWith("AM", StringComparison.CurrentCultureIgnoreCase) Or ts.<band>.Value.StartsWith("FM", StringComparison.CurrentCultureIgnoreCase)
                         Select New RadioStation With {
@@ -83,7 +83,7 @@ Namespace MusicServices
                             .Setting = ts.<frequency>.Value,
                             .Category = LookupGenre(genres, ts.<genre_id>.Value),
                             .LogoURL = GetLargestStationLogo(ts.<logo>.Value)
-                        }).OrderBy(Function(stn) stn.Setting).ToList()
+                        }).OrderBy(Function(stn) Val(stn.Setting)).ToList()
             Catch ex As Exception
                 Debug.WriteLine("Exception in GetLocalStations(): " & ex.Message)
             End Try
