@@ -3,13 +3,13 @@ Imports Remote
 
 Namespace Radio
     Public Class DefaultRadioImages
-        Private Shared AM_GUID As New Guid
-        Private Shared FM_GUID As New Guid
+        Private Shared AM_GUID As Guid = Guid.NewGuid()
+        Private Shared FM_GUID As Guid = Guid.NewGuid()
         Private Shared DAB_GUID As New Guid
-        Private Shared iNET_GUID As New Guid
-        Private Shared SIRIUS_GUID As New Guid
-        Private Shared XM_GUID As New Guid
-        Private Shared WX_GUID As New Guid
+        Private Shared iNET_GUID As Guid = Guid.NewGuid()
+        Private Shared SIRIUS_GUID As Guid = Guid.NewGuid()
+        Private Shared XM_GUID As Guid = Guid.NewGuid()
+        Private Shared WX_GUID As Guid = Guid.NewGuid()
 
         Private Shared ImagesPath As String
         ''' <summary>
