@@ -448,7 +448,7 @@ Public Class RadioDataBase
                 ' found is passed back through the ByRef StartIndex. When there are fewer
                 ' categories than NumItems the loop does not run, and the caller's StartIndex is
                 ' kept.
-                For i = 0 To Categories.Count - NumItems + 1
+                For i = 0 To Categories.Count - NumItems
                     StartIndex = i
                     If String.Compare(StartWithChar, CType(Categories.Item(i), String), True) <= 0 Then
                         Exit For
@@ -560,6 +560,11 @@ Public Class RadioDataBase
 
         If DBStation IsNot Nothing Then
             If DBStation.PresetBankID <> Station.PresetBankID Or DBStation.PresetID <> Station.PresetID Then
+                NewPresets = From rs As RadioStation In _StationEntries Where rs.PresetBankID = Station.PresetBankID And rs.PresetID = Station.PresetID
+                For Each rs As RadioStation In NewPresets
+                    rs.PresetBankID = 0
+                    rs.PresetID = 0
+                Next
                 DBStation.PresetBankID = Station.PresetBankID
                 DBStation.PresetID = Station.PresetID
                 If IsNullOrEmptyOrZeroLength(DBStation.Description) Then
@@ -613,10 +618,10 @@ Public Class RadioDataBase
 
             If doc IsNot Nothing Then
                 doc.Save(NewPath)
-            End If
 
-            ' True here means no exception was raised while building or writing the file.
-            status = True
+                ' True here means no exception was raised while building or writing the file.
+                status = True
+            End If
 
         Catch ex As Exception
 
@@ -966,6 +971,7 @@ Public Class RadioDataBase
 
         Catch ex As Exception
             Debug.WriteLine("Exception in BuildXMLDoc(): " & ex.Message)
+            Return Nothing
         End Try
 
         Return SystemConfig
