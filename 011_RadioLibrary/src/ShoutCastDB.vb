@@ -156,10 +156,13 @@ Public Class ShoutCastDB
 
             Dim doc As New XmlDocument()
             doc.XmlResolver = Nothing
-            doc.Load(httpResponse.GetResponseStream())
-            ' The document is fully in memory by now, so the response can be closed before
-            ' parsing.
-            httpResponse.Close()
+            Try
+                doc.Load(httpResponse.GetResponseStream())
+            Finally
+                ' Closed whether or not the load succeeded. After a load the document is fully
+                ' in memory, so the response can be closed before parsing.
+                httpResponse.Close()
+            End Try
 
             For Each node As XmlNode In doc.ChildNodes()
                 If String.Compare(node.LocalName, "stationlist") = 0 Then
