@@ -105,7 +105,7 @@ Partial Public Class MainApp
             AppStatusNotification.NotifyAppStatus.Update("Refreshing Media Library", 100)
         End If
 
-        ApplicationGlobals.Globals.Log(TraceEventType.Start, AppEventEnum.Remote, "Refreshing LanraLor Library Completed")
+        ApplicationGlobals.Globals.Log(TraceEventType.Stop, AppEventEnum.Remote, "Refreshing LanraLor Library Completed")
     End Sub
 
     Private Sub RefreshLibraryEventHandler(ByVal MediaLibraryID As String)
@@ -146,10 +146,10 @@ Partial Public Class MainApp
 
         Catch ce As ServiceModel.CommunicationException
             ApplicationGlobals.Globals.Log(TraceEventType.Error, AppEventEnum.WCFRemote, "Error opening WCF Host: " & ce.ToString)
-            WCFHost.Abort()
+            If WCFHost IsNot Nothing Then WCFHost.Abort()
         Catch ex As Exception
             ApplicationGlobals.Globals.Log(TraceEventType.Error, AppEventEnum.WCFRemote, "Error opening WCF Host: " & ex.ToString)
-            WCFHost.Abort()
+            If WCFHost IsNot Nothing Then WCFHost.Abort()
         End Try
     End Sub
 
@@ -307,14 +307,15 @@ Partial Public Class MainApp
     End Sub
 
     Private Function GetLanraLorXLSoundDevice() As String
+        Dim firstLanraLorDevice As String = Nothing
         'Determine Primary Audio Device
         For Each snd As String In RemoteSettingsObj.GetSoundDevices
             If ApplicationGlobals.Globals.IsVista Then
                 If snd.StartsWith("Speakers") And snd.Contains("LanraLor") Then
                     Return snd
                 End If
-                If snd.Contains("LanraLor") Then
-                    Return snd
+                If snd.Contains("LanraLor") AndAlso firstLanraLorDevice Is Nothing Then
+                    firstLanraLorDevice = snd
                 End If
             Else
                 If snd.StartsWith("DirectSound") And snd.Contains("LanraLor") Then
@@ -323,6 +324,10 @@ Partial Public Class MainApp
                 End If
             End If
         Next
+
+        If firstLanraLorDevice IsNot Nothing Then
+            Return firstLanraLorDevice
+        End If
 
         If RemoteSettingsObj.GetSoundDevices.Count > 0 Then
             Return CStr(RemoteSettingsObj.GetSoundDevices(0))
