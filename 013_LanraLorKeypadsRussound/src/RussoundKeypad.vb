@@ -202,5 +202,6 @@ Public Class RussoundKeypad
         If message IsNot Nothing Then
             CType(Devices.AVMatrixSwitch.CurrentMatrix.Matrix, Devices.AVMatrixSwitch.Russound_CAV_6_6).SendRNETBroadcastMessage(DisplayedSourceID, ASCIIEncoding.ASCII.GetBytes(message), Devices.AVMatrixSwitch.BroadcastMultiFieldEnum.Line2)
         End If
+        DisplayedPlaylistID = Nothing
     End Sub
 End Class
