@@ -66,6 +66,15 @@ Public Class SerialAPI
     Public Sub Close()
         If Me.SerDevice IsNot Nothing Then
             RemoveHandler Me.SerDevice.MessageReceivedEvent, AddressOf ReceivedCommandHandler
+            RemoveHandler AVMatrixSwitch.AVZone.NotifyZonePropertyChanged, AddressOf ZonePropertyChangedHandler
+            RemoveHandler AVMatrixSwitch.MultiZoneGroup.NotifyZoneGroupPropertyChanged, AddressOf ZoneGroupPropertyChangedHandler
+            RemoveHandler MediaPlayer.Player.MediaPlayerStatusChange, AddressOf MediaPlayerStatusChangedHandler
+        End If
+
+        If HeartBeatTimer IsNot Nothing Then
+            HeartBeatTimer.Stop()
+            RemoveHandler HeartBeatTimer.Elapsed, AddressOf HeartBeatTimerElapsedTimer
+            HeartBeatTimer = Nothing
         End If
 
     End Sub
