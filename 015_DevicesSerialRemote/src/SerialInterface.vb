@@ -288,7 +288,9 @@ Public Class SerialInterface
             SyncLock SendMessageQueue.SyncRoot
                 SendMessageQueue.Enqueue(Message)
             End SyncLock
+            Return True
         End If
+        Return False
     End Function
 
     Public Overrides Function [Type]() As CommInterfaceType
