@@ -86,7 +86,7 @@ Public Class SerialOverEtherInterface
         Catch ex As Exception
             Globals.Log("Exception in SerialOverEthernetInterface.Close().ListenerThread: " + ex.ToString())
         Finally
-            SendMessageThread = Nothing
+            ListenerThread = Nothing
         End Try
 
         CloseLog()
@@ -153,7 +153,10 @@ Public Class SerialOverEtherInterface
                         End Try
 
                     Loop While Not (ClosedConnection Or Closing)
-                    If Closing Then Exit While
+                    If Closing Then
+                        ClientSocket.Close()
+                        Exit While
+                    End If
                 End While
 
             Catch ex As SocketException
@@ -254,6 +257,7 @@ Public Class SerialOverEtherInterface
                 SyncLock SendMessageQueue.SyncRoot
                     SendMessageQueue.Enqueue(Message)
                 End SyncLock
+                Return True
             End If
         End If
     End Function
