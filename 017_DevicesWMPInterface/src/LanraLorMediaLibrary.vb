@@ -108,10 +108,9 @@ Public Class LanraLorMediaLibrary
             libfile.XmlResolver = Nothing
             Dim libinfo As New LanraLorMediaLibraryInfo
             libfile.Load(XmlFile)
-            ' The first node of the file must be the library element. A file starting with
-            ' anything else fails the cast, and the catch returns Nothing, so the file is
-            ' skipped.
-            Dim rootnode As XmlElement = libfile.FirstChild
+            ' The root element of the file must be the library element. A file that fails to
+            ' load makes the catch return Nothing, so the file is skipped.
+            Dim rootnode As XmlElement = libfile.DocumentElement
             If rootnode IsNot Nothing Then
                 For Each att As XmlAttribute In rootnode.Attributes
                     Select Case att.Name.ToLower
@@ -318,7 +317,7 @@ Public Class LanraLorMediaLibrary
             libfile.XmlResolver = Nothing
             Dim libname As String = ""
             libfile.Load(xmlfile)
-            Dim rootnode As XmlElement = libfile.FirstChild
+            Dim rootnode As XmlElement = libfile.DocumentElement
             If rootnode IsNot Nothing Then
                 ' Files with no Type attribute, or a Type that does not match
                 ' case-insensitively, contribute nothing.
@@ -416,13 +415,13 @@ Public Class LanraLorMediaLibrary
                                                     If String.IsNullOrEmpty(tr.Released) Then tr.Released = ""
                                                     If String.IsNullOrEmpty(tr.Title) Then tr.Title = "Song name not available"
                                                     If String.IsNullOrEmpty(tr.Track) Then tr.Track = ""
-                                                    _Tracks.Add(tr)
-                                                    _TracksByLocation.Add(.Location, tr)
                                                     ' IDs must be present and unique across every file
                                                     ' loaded into this library. SortedList.Add throws on
                                                     ' a duplicate or Nothing key, and the outer catch
                                                     ' then stops this file.
                                                     _TracksByID.Add(.ID, tr)
+                                                    _Tracks.Add(tr)
+                                                    _TracksByLocation.Add(.Location, tr)
                                                 End If
                                             End If
                                         End With
