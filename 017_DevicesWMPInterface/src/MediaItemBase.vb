@@ -960,7 +960,7 @@ Public Class iPodMediaItem : Inherits MediaItemTrack
     Overrides Property Artwork() As String
         Get
             'this needs to return something unique for the particular album
-            Return ApplicationGlobals.Globals.MapNameToUniqueID(_Item.Album.Replace("&"c, "_"c))
+            Return ApplicationGlobals.Globals.MapNameToUniqueID(If(_Item.Album, "").Replace("&"c, "_"c))
         End Get
         Set(ByVal value As String)
 
@@ -1014,7 +1014,7 @@ Public Class iPodMediaItem : Inherits MediaItemTrack
 
     Overrides Property Duration() As Double
         Get
-            Return _Item.Length.Seconds
+            Return _Item.Length.TotalSeconds
         End Get
         Set(ByVal value As Double)
 
