@@ -439,7 +439,7 @@ Public MustInherit Class MediaLibraryBase
                     If Not StartWithChar Is Nothing Then
                         For i = 0 To result.SongList.Count - 1
                             If StringComparer.OrdinalIgnoreCase.Compare(StartWithChar, _
-                                                                        Title(GetMediaObject(result.SongList(i)))) >= 0 Then
+                                                                        Title(GetMediaObject(result.SongList(i)))) <= 0 Then
                                 result.firstIndex = i
                                 startIndex = i
                                 Exit For
