@@ -85,6 +85,7 @@ Public Class WMPlaylist
     Public Overrides Function Add(ByVal value As Object) As Integer
         ' The value must be a WMMediaItem, and the WMP media it wraps is what gets appended.
         _PlayList.appendItem(CType(value, WMMediaItem).GetItem)
+        Return _PlayList.count - 1
     End Function
 
     Public Sub AddItemsToPlaylist(ByVal items As ArrayList)
