@@ -118,6 +118,7 @@ Public Class iPodMediaLibrary
     Public Overrides ReadOnly Property AlbumID(ByVal MediaObj As Object) As String
         Get
             Dim t As SharePodLib.Parsers.iTunesDB.Track = DirectCast(MediaObj, SharePodLib.Parsers.iTunesDB.Track)
+            If t.Album Is Nothing Then Return String.Empty
             Return t.Album.Replace("&", "_")
         End Get
     End Property
@@ -231,7 +232,7 @@ Public Class iPodMediaLibrary
     Public Overrides ReadOnly Property Duration(ByVal MediaObj As Object) As Double
         Get
             Dim t As SharePodLib.Parsers.iTunesDB.Track = DirectCast(MediaObj, SharePodLib.Parsers.iTunesDB.Track)
-            Return t.Length.Seconds
+            Return t.Length.TotalSeconds
         End Get
     End Property
 
@@ -284,6 +285,7 @@ Public Class iPodMediaLibrary
 
     Public Overrides ReadOnly Property MediaItemCount() As Integer
         Get
+            If iPod Is Nothing Then Return 0
             Return iPod.Tracks.Count
         End Get
     End Property
