@@ -29,14 +29,16 @@ Public Class iPodPlaylist
     End Function
 
     Public Sub AddItemsToPlaylist(ByVal items As ArrayList)
+        Dim pl As iTunesDB.Playlist = GetPlaylist()
         For Each track As iTunesDB.Track In items
-            Me.Add(track)
+            If Not pl Is Nothing Then pl.AddTrack(track)
         Next
     End Sub
 
     Public Sub RemoveItemsFromPlaylist(ByVal items As ArrayList)
+        Dim pl As iTunesDB.Playlist = GetPlaylist()
         For Each track As iTunesDB.Track In items
-            Me.Remove(track)
+            If Not pl Is Nothing AndAlso pl.ContainsTrack(track) Then pl.RemoveTrack(track)
         Next
     End Sub
 
@@ -46,7 +48,9 @@ Public Class iPodPlaylist
         Dim pl As iTunesDB.Playlist = GetPlaylist()
         If Not pl Is Nothing Then
             pl.AddTrack(CType(value, iPodMediaItem).GetItem)
+            Return pl.TrackCount - 1
         End If
+        Return -1
     End Function
 
     Public Overrides ReadOnly Property AttributeCount() As Integer
@@ -174,7 +178,7 @@ Public Class iPodPlaylist
         If Not pl Is Nothing Then
             Dim track As iTunesDB.Track = CType(Me.Item(index), iTunesDB.Track)
             If Not track Is Nothing Then
-                Me.Remove(track)
+                pl.RemoveTrack(track)
             End If
         End If
     End Sub
