@@ -136,7 +136,10 @@ Public Class iTunesMediaLibrary
                         Next
                     Else
                         If SearchFilter Is Nothing Then
-                            Return Me._iTunesMediaLibrary.Tracks
+                            For i = 1 To Me.MediaItemCount
+                                Dim t As IITTrack = Me._iTunesMediaLibrary.Tracks.Item(i)
+                                sl.Add(t.TrackDatabaseID, t)
+                            Next
                         Else
                             ' Runs from 1 to MediaItemCount to match the 1-based Tracks
                             ' collection.
@@ -154,7 +157,7 @@ Public Class iTunesMediaLibrary
                     If SearchFilter Is Nothing And ArtistFilter Is Nothing And GenreFilter Is Nothing Then Return Me.AlbumList
                     Dim ae As IDictionaryEnumerator = Me.AlbumList.GetEnumerator
                     While ae.MoveNext
-                        Dim ai As AlbumInfo = DirectCast(ae.Current, AlbumInfo)
+                        Dim ai As AlbumInfo = DirectCast(ae.Value, AlbumInfo)
 
                         Dim match As Boolean = True
                         ' An artist filter wins over a genre filter. If the album has no
@@ -229,7 +232,7 @@ Public Class iTunesMediaLibrary
     ''' </summary>
     Public Overrides Function GetMediaObject(ByVal Index As Int32) As Object
         If Index >= 0 And Index < MediaItemCount Then
-            Return Me._iTunesMediaLibrary.Tracks.Item(Index)
+            Return Me._iTunesMediaLibrary.Tracks.Item(Index + 1)
         End If
         Return Nothing
     End Function
