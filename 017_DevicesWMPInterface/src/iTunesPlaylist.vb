@@ -34,6 +34,7 @@ Public Class iTunesPlaylist
 
     Public Overrides Function Add(ByVal value As Object) As Integer
         _iPlayList.AddTrack(CType(value, IITTrack))
+        Return _iPlayList.Tracks.Count
     End Function
 
     Public Sub AddItemsToPlaylist(ByVal items As ArrayList)
@@ -49,9 +50,9 @@ Public Class iTunesPlaylist
         For Each mediaID As iTunesMediaID In items
             Dim track As IITTrack = _
                 CType(_iTunesApp.GetITObjectByID(mediaID.SourceID, mediaID.PlaylistID, mediaID.TrackID, mediaID.TrackDatabaseID), IITTrack)
-            ' Delete acts on the track object resolved from all four IDs in the entry, not on
-            ' _iPlayList directly.
-            If Not track Is Nothing Then track.Delete()
+            ' The track resolved from all four IDs in the entry is matched by TrackDatabaseID
+            ' and deleted from _iPlayList only.
+            If Not track Is Nothing Then Me.Remove(track)
         Next
     End Sub
 
