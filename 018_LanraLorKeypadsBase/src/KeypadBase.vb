@@ -21,36 +21,38 @@ Public Module Keypad
 
         ' The refresh timer is stopped while the list is cleared and refilled, because its handler
         ' enumerates KeypadDisplayDevices; this way no new pass starts while the list is changing.
-        ApplicationGlobals.Globals.glbRefreshKeypadTimer.Stop()
-        KeypadDisplayDevices.Clear()
+        SyncLock KeypadDisplayDevices
+            ApplicationGlobals.Globals.glbRefreshKeypadTimer.Stop()
+            KeypadDisplayDevices.Clear()
 
-        ' Handlers are removed before being added again at the end, so rebuilding the list never
-        ' attaches them twice.
-        RemoveHandler ScrollDisplayMessage.ScrollComplete, AddressOf MessageDisplayCompletedHandler
-        RemoveHandler Devices.AVMatrixSwitch.AVZone.NotifyZonePropertyChanged, AddressOf RefreshKeypadMetaDataHandler
-        If Not matrix Is Nothing Then
+            ' Handlers are removed before being added again at the end, so rebuilding the list never
+            ' attaches them twice.
+            RemoveHandler ScrollDisplayMessage.ScrollComplete, AddressOf MessageDisplayCompletedHandler
+            RemoveHandler Devices.AVMatrixSwitch.AVZone.NotifyZonePropertyChanged, AddressOf RefreshKeypadMetaDataHandler
+            If Not matrix Is Nothing Then
 
-            For k As Integer = 0 To matrix.NumberOfSources.Value - 1
-                If (matrix.Capabilities And MatrixCapabilityFlags.Display_Keypad_Message) = MatrixCapabilityFlags.Display_Keypad_Message Then
-                    If matrix.Sources(k).IsWMPDevice Or matrix.Sources(k).IsExstreamerDevice Or matrix.Sources(k).IsCatalogedSource Then
-                        Dim keypad As New KeypadDisplayDevice(matrix, k)
-                        Dim scrollingDisplay As Boolean = False
-                        If (keypad.Matrix.Capabilities And MatrixCapabilityFlags.Multi_Line_Display) = MatrixCapabilityFlags.Multi_Line_Display Or (keypad.Matrix.Capabilities And MatrixCapabilityFlags.Keypad_DisplayTrackStatus) = MatrixCapabilityFlags.Keypad_DisplayTrackStatus Then scrollingDisplay = True
-                        ' Both timing values are converted from milliseconds to refresh-timer
-                        ' ticks. With a 250 ms interval they are 4 and 12 ticks.
-                        keypad.ScrollMessage = New ScrollDisplayMessage(scrollingDisplay, "", matrix.KeypadWidth.Value, 2, 2, 1000 / ApplicationGlobals.Globals.glbRefreshKeypadInterval, 3000 / ApplicationGlobals.Globals.glbRefreshKeypadInterval)
-                        ' Tag links the scroller back to its keypad, so
-                        ' MessageDisplayCompletedHandler can find the keypad from the sender.
-                        keypad.ScrollMessage.Tag = keypad
-                        KeypadDisplayDevices.Add(keypad)
+                For k As Integer = 0 To matrix.NumberOfSources.Value - 1
+                    If (matrix.Capabilities And MatrixCapabilityFlags.Display_Keypad_Message) = MatrixCapabilityFlags.Display_Keypad_Message Then
+                        If matrix.Sources(k).IsWMPDevice Or matrix.Sources(k).IsExstreamerDevice Or matrix.Sources(k).IsCatalogedSource Then
+                            Dim keypad As New KeypadDisplayDevice(matrix, k)
+                            Dim scrollingDisplay As Boolean = False
+                            If (keypad.Matrix.Capabilities And MatrixCapabilityFlags.Multi_Line_Display) = MatrixCapabilityFlags.Multi_Line_Display Or (keypad.Matrix.Capabilities And MatrixCapabilityFlags.Keypad_DisplayTrackStatus) = MatrixCapabilityFlags.Keypad_DisplayTrackStatus Then scrollingDisplay = True
+                            ' Both timing values are converted from milliseconds to refresh-timer
+                            ' ticks. With a 250 ms interval they are 4 and 12 ticks.
+                            keypad.ScrollMessage = New ScrollDisplayMessage(scrollingDisplay, "", matrix.KeypadWidth.Value, 2, 2, 1000 / ApplicationGlobals.Globals.glbRefreshKeypadInterval, 3000 / ApplicationGlobals.Globals.glbRefreshKeypadInterval)
+                            ' Tag links the scroller back to its keypad, so
+                            ' MessageDisplayCompletedHandler can find the keypad from the sender.
+                            keypad.ScrollMessage.Tag = keypad
+                            KeypadDisplayDevices.Add(keypad)
+                        End If
                     End If
-                End If
 
-            Next
-        End If
-        AddHandler ScrollDisplayMessage.ScrollComplete, AddressOf MessageDisplayCompletedHandler
-        AddHandler Devices.AVMatrixSwitch.AVZone.NotifyZonePropertyChanged, AddressOf RefreshKeypadMetaDataHandler
-        ApplicationGlobals.Globals.glbRefreshKeypadTimer.Start()
+                Next
+            End If
+            AddHandler ScrollDisplayMessage.ScrollComplete, AddressOf MessageDisplayCompletedHandler
+            AddHandler Devices.AVMatrixSwitch.AVZone.NotifyZonePropertyChanged, AddressOf RefreshKeypadMetaDataHandler
+            ApplicationGlobals.Globals.glbRefreshKeypadTimer.Start()
+        End SyncLock
 
     End Sub
     Public Sub RefreshKeypadMetaDataHandler(ByVal z As Devices.AVMatrixSwitch.AVZone, ByVal e As Devices.BaseObjects.PropertyChangedEvent)
@@ -68,7 +70,7 @@ Public Module Keypad
         End Select
         If RecalcMetaDataRequired Then
             For Each keypad As KeypadDisplayDevice In KeypadDisplayDevices
-                If keypad.SourceID = sourceID Then
+                If keypad.SourceID = sourceID AndAlso Not keypad.MediaServer Is Nothing Then
                     ' RefreshMetaData is cleared when read, so this forces exactly one redisplay
                     ' on a later timer pass.
                     keypad.MediaServer.RefreshMetaData = True
@@ -88,95 +90,98 @@ Public Module Keypad
             ' longer than the interval.
             ApplicationGlobals.Globals.glbRefreshKeypadTimer.Stop()
 
-            For Each keypad As KeypadDisplayDevice In KeypadDisplayDevices
-                Select Case keypad.Source.SourceType.Value
-                    Case SourceTypeDef.WMPDevice, SourceTypeDef.BarixExstreamer
-                        '   Check to see if active (music is playing)
-                        If Not keypad.MediaServer Is Nothing Then
-                            ' Keypads whose source is not currently in use are left untouched.
-                            If keypad.Matrix.IsActiveSource(keypad.SourceID) Then
-                                If keypad.MediaServer.IsDisplayMessageActive() Then
-                                    If DisplayMessageChanged(keypad) Then
-                                        UpdateKeypadDisplay(keypad)
-                                    End If
-                                Else
-                                    If keypad.MediaServer.MenusActivated Then
-                                        If DisplayMenuChanged(keypad) Then
+            SyncLock KeypadDisplayDevices
+                For Each keypad As KeypadDisplayDevice In KeypadDisplayDevices
+                    Select Case keypad.Source.SourceType.Value
+                        Case SourceTypeDef.WMPDevice, SourceTypeDef.BarixExstreamer
+                            '   Check to see if active (music is playing)
+                            If Not keypad.MediaServer Is Nothing Then
+                                ' Keypads whose source is not currently in use are left untouched.
+                                If keypad.Matrix.IsActiveSource(keypad.SourceID) Then
+                                    If keypad.MediaServer.IsDisplayMessageActive() Then
+                                        If DisplayMessageChanged(keypad) Then
                                             UpdateKeypadDisplay(keypad)
                                         End If
                                     Else
-                                        ' Or, unlike OrElse, evaluates both operands, so the
-                                        ' read-and-clear RefreshMetaData getter runs on every
-                                        ' pass. A pending refresh request is consumed even when
-                                        ' new metadata was also found.
-                                        If keypad.MediaServer.GetMetaDataForSource(keypad.Message, keypad.Source) Or keypad.MediaServer.RefreshMetaData Then
-                                            '   display only the first line
-                                            '    but scroll any message that is too long
-                                            ApplicationGlobals.Globals.Log("Refreshing meta data start.  Keypad Message Count = " & keypad.Message.Count)
-
-                                            ' Message(0) goes to slot 2, Message(1) to slot 3,
-                                            ' Message(2) to slot 1 and Message(3) to slot 0.
-                                            ' Entries past the fourth are dropped, and an empty
-                                            ' list shows the source's display name in slot 2.
-                                            Select Case keypad.Message.Count
-                                                Case 0
-                                                    keypad.DisplayMessages(0) = ""
-                                                    keypad.DisplayMessages(1) = ""
-                                                    keypad.DisplayMessages(2) = keypad.Source.DisplayName.Value
-                                                    keypad.DisplayMessages(3) = ""
-                                                Case 1
-                                                    keypad.DisplayMessages(0) = ""
-                                                    keypad.DisplayMessages(1) = ""
-                                                    keypad.DisplayMessages(2) = keypad.Message(0)
-                                                    keypad.DisplayMessages(3) = ""
-                                                Case 2
-                                                    keypad.DisplayMessages(0) = ""
-                                                    keypad.DisplayMessages(1) = ""
-                                                    keypad.DisplayMessages(2) = keypad.Message(0)
-                                                    keypad.DisplayMessages(3) = keypad.Message(1)
-                                                Case 3
-                                                    keypad.DisplayMessages(0) = ""
-                                                    keypad.DisplayMessages(1) = keypad.Message(2)
-                                                    keypad.DisplayMessages(2) = keypad.Message(0)
-                                                    keypad.DisplayMessages(3) = keypad.Message(1)
-                                                Case Else
-                                                    keypad.DisplayMessages(0) = keypad.Message(3)
-                                                    keypad.DisplayMessages(1) = keypad.Message(2)
-                                                    keypad.DisplayMessages(2) = keypad.Message(0)
-                                                    keypad.DisplayMessages(3) = keypad.Message(1)
-                                            End Select
-
-                                            UpdateKeypadDisplay(keypad)
-
+                                        If keypad.MediaServer.MenusActivated Then
+                                            If DisplayMenuChanged(keypad) Then
+                                                UpdateKeypadDisplay(keypad)
+                                            End If
                                         Else
-                                            ' Only matrices without Display_Auto_Scroll (whose
-                                            ' keypads scroll themselves) scroll here. Text is sent only when the
-                                            ' scroller reports a change, so unchanged frames are
-                                            ' not resent.
-                                            If (keypad.Matrix.Capabilities And MatrixCapabilityFlags.Display_Auto_Scroll) = 0 Then
-                                                If Not keypad.ScrollMessage Is Nothing Then
-                                                    Dim s As String = keypad.ScrollMessage.Next()
-                                                    If keypad.ScrollMessage.TextChanged Then
-                                                        keypad.Matrix.DisplayKeypadMessage(keypad.SourceID, s, 1)
+                                            ' Or, unlike OrElse, evaluates both operands, so the
+                                            ' read-and-clear RefreshMetaData getter runs on every
+                                            ' pass. A pending refresh request is consumed even when
+                                            ' new metadata was also found.
+                                            If keypad.MediaServer.GetMetaDataForSource(keypad.Message, keypad.Source) Or keypad.MediaServer.RefreshMetaData Then
+                                                '   display only the first line
+                                                '    but scroll any message that is too long
+                                                ApplicationGlobals.Globals.Log("Refreshing meta data start.  Keypad Message Count = " & keypad.Message.Count)
+
+                                                ' Message(0) goes to slot 2, Message(1) to slot 3,
+                                                ' Message(2) to slot 1 and Message(3) to slot 0.
+                                                ' Entries past the fourth are dropped, and an empty
+                                                ' list shows the source's display name in slot 2.
+                                                Select Case keypad.Message.Count
+                                                    Case 0
+                                                        keypad.DisplayMessages(0) = ""
+                                                        keypad.DisplayMessages(1) = ""
+                                                        keypad.DisplayMessages(2) = keypad.Source.DisplayName.Value
+                                                        keypad.DisplayMessages(3) = ""
+                                                    Case 1
+                                                        keypad.DisplayMessages(0) = ""
+                                                        keypad.DisplayMessages(1) = ""
+                                                        keypad.DisplayMessages(2) = keypad.Message(0)
+                                                        keypad.DisplayMessages(3) = ""
+                                                    Case 2
+                                                        keypad.DisplayMessages(0) = ""
+                                                        keypad.DisplayMessages(1) = ""
+                                                        keypad.DisplayMessages(2) = keypad.Message(0)
+                                                        keypad.DisplayMessages(3) = keypad.Message(1)
+                                                    Case 3
+                                                        keypad.DisplayMessages(0) = ""
+                                                        keypad.DisplayMessages(1) = keypad.Message(2)
+                                                        keypad.DisplayMessages(2) = keypad.Message(0)
+                                                        keypad.DisplayMessages(3) = keypad.Message(1)
+                                                    Case Else
+                                                        keypad.DisplayMessages(0) = keypad.Message(3)
+                                                        keypad.DisplayMessages(1) = keypad.Message(2)
+                                                        keypad.DisplayMessages(2) = keypad.Message(0)
+                                                        keypad.DisplayMessages(3) = keypad.Message(1)
+                                                End Select
+
+                                                UpdateKeypadDisplay(keypad)
+
+                                            Else
+                                                ' Only matrices without Display_Auto_Scroll (whose
+                                                ' keypads scroll themselves) scroll here. Text is sent only when the
+                                                ' scroller reports a change, so unchanged frames are
+                                                ' not resent.
+                                                If (keypad.Matrix.Capabilities And MatrixCapabilityFlags.Display_Auto_Scroll) = 0 Then
+                                                    If Not keypad.ScrollMessage Is Nothing Then
+                                                        Dim s As String = keypad.ScrollMessage.Next()
+                                                        If keypad.ScrollMessage.TextChanged Then
+                                                            keypad.Matrix.DisplayKeypadMessage(keypad.SourceID, s, 1)
+                                                        End If
                                                     End If
                                                 End If
-                                            End If
 
+                                            End If
                                         End If
                                     End If
                                 End If
                             End If
-                        End If
-                    Case Else
-                        'no music player assigned to this device
-                End Select
+                        Case Else
+                            'no music player assigned to this device
+                    End Select
 
-            Next
-            ApplicationGlobals.Globals.glbRefreshKeypadTimer.Start()
+                Next
+                ApplicationGlobals.Globals.glbRefreshKeypadTimer.Start()
+            End SyncLock
             ' keypadActivated is set by each key press and cleared after each complete pass.
             keypadActivated = False
         Catch ex As Exception
             Diagnostics.Debug.WriteLine(ex.Message)
+            ApplicationGlobals.Globals.glbRefreshKeypadTimer.Start()
         End Try
     End Sub
     ''' <summary>
@@ -406,7 +411,8 @@ Partial Public Class KeypadMenuController
                         Case Remote.NowPlayingStatusEnum.Playing
                             If Not nps.MediaItem Is Nothing Then
                                 If GetMetaDataForSource(newMetaData, _src) Then
-                                    MetaData = newMetaData
+                                    MetaData.Clear()
+                                    MetaData.AddRange(newMetaData)
                                     Return True
                                 End If
                             End If
@@ -424,7 +430,8 @@ Partial Public Class KeypadMenuController
                 newMetaData.Add(_CurrentMenuItem.Text)
             End If
             If Not ListsMatch(newMetaData, MetaData) Then
-                MetaData = newMetaData
+                MetaData.Clear()
+                MetaData.AddRange(newMetaData)
                 Return True
             End If
 
