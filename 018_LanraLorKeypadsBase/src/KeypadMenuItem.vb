@@ -27,17 +27,22 @@ Public Class KeypadMenuItem
     Private _ItemIndex As Integer = 0
     ''' <summary>
     ''' Shared by every menu tree. Each item's MenuID is its position in this list, and items
-    ''' stay referenced here until DeleteAllMenuItems runs.
+    ''' stay referenced here until DeleteAllMenuItems runs on a root.
     ''' </summary>
     Private Shared _keypadMenuList As New System.Collections.ArrayList
     Private Shared _svc As New BelnoVio.SystemSvc
 
     ''' <summary>
-    ''' Empties the shared list for all trees, not just this one, so MenuIDs handed out
-    ''' afterwards start again from 0.
+    ''' Unlinks this item's children. On a root it also empties the shared list for all trees,
+    ''' not just this one, so MenuIDs handed out afterwards start again from 0.
     ''' </summary>
     Public Sub DeleteAllMenuItems()
-        _keypadMenuList.Clear()
+        _FirstChild = Nothing
+        _LastChild = Nothing
+        _Count = 0
+        If _Parent Is Nothing Then
+            _keypadMenuList.Clear()
+        End If
     End Sub
 
     Public Sub New(ByVal Parent As KeypadMenuItem, ByVal MenuText As String, ByVal mi As BelnoVio.MediaItem2)
