@@ -107,6 +107,7 @@ Public Module Globals
 
     Private FlushTraceFile As System.Timers.Timer = Nothing
     Private TraceFile As StreamWriter = Nothing
+    Private TraceFileLock As New Object
 
     Public Sub OpenTraceLogFile()
         ' The file is written only when the EnableTraceLog setting is present and converts to
@@ -156,9 +157,11 @@ Public Module Globals
 
     Public Sub FlushFile(Sender As Object, e As ElapsedEventArgs)
         Try
-            If TraceFile IsNot Nothing Then
-                TraceFile.Flush()
-            End If
+            SyncLock TraceFileLock
+                If TraceFile IsNot Nothing Then
+                    TraceFile.Flush()
+                End If
+            End SyncLock
         Catch ex As Exception
 
         End Try
@@ -170,7 +173,9 @@ Public Module Globals
         If TraceFile IsNot Nothing Then
             Try
                 ' The "o" format gives a sortable round-trip timestamp with the local offset.
-                TraceFile.WriteLine(String.Format("{0} : {1}", Now.ToString("o"), Message))
+                SyncLock TraceFileLock
+                    TraceFile.WriteLine(String.Format("{0} : {1}", Now.ToString("o"), Message))
+                End SyncLock
             Catch ex As Exception
 
             End Try
@@ -182,7 +187,9 @@ Public Module Globals
         Debug.WriteLine(System.Enum.GetName(EventType.GetType, EventType) + ": " + EventMessage)
         If TraceFile IsNot Nothing Then
             Try
-                TraceFile.WriteLine(System.Enum.GetName(EventType.GetType, EventType) + ": " + EventMessage)
+                SyncLock TraceFileLock
+                    TraceFile.WriteLine(System.Enum.GetName(EventType.GetType, EventType) + ": " + EventMessage)
+                End SyncLock
             Catch ex As Exception
 
             End Try
