@@ -69,6 +69,7 @@ Public Class KeypadZoneState
 
     Public Sub RenderZoneState()
         ResAvailable.WaitOne()
+        Try
 
         ' Despite its name, this turns True once any icon is drawn.
         Dim NoIcons As Boolean = False
@@ -104,6 +105,8 @@ Public Class KeypadZoneState
         End If
 
         KeypadRender.Render(Kp.KeypadHub, Kp.ID, ZoneStateBMap, 0, 0, 128, ZoneStateHeight)
-        ResAvailable.Set()
+        Finally
+            ResAvailable.Set()
+        End Try
     End Sub
 End Class
