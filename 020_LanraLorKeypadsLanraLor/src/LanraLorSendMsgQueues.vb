@@ -112,7 +112,7 @@ Public Class USBxSendMessageQueues
             SyncLock q.m
                 newQueue.LastCommandSent = q.LastCommandSent
                 newQueue.TimeLastCommandSent = q.TimeLastCommandSent
-                _List(keypadID) = newQueue
+                _List(If(keypadID = USBX_KEYPAD_ID, 0, keypadID)) = newQueue
             End SyncLock
 
             Do While q.m.Count > 0
@@ -181,7 +181,7 @@ Public Class USBxSendMessageQueues
             ' Mod 7 wraps slot 6 back to slot 0.
             nextQueueServe = (nextQueueServe + 1) Mod (MAX_KEYPAD_ID + 1)
             If _List(nextQueueServe).LastCommandSent Is Nothing Then
-                SyncLock _List(nextQueueServe)
+                SyncLock _List(nextQueueServe).m
                     If _List(nextQueueServe).m.Count > 0 Then
                         _List(nextQueueServe).LastCommandSent = _List(nextQueueServe).m.Dequeue
                     End If
