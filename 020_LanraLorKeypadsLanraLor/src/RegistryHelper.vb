@@ -21,6 +21,7 @@ Module RegistryHelper
         Try
             If value Is Nothing Then
                 Debug.WriteLine("Cannot set registry key " + key + " Value cannot be null")
+                Return False
 
             Else
                 regKey = Registry.LocalMachine.CreateSubKey(subKey, RegistryKeyPermissionCheck.ReadWriteSubTree)
@@ -28,7 +29,9 @@ Module RegistryHelper
                 ' The first two path parts are skipped. For example,
                 ' "HKEY_LOCAL_MACHINE\SOFTWARE\A\B" resolves to subKey\A\B.
                 For i = 2 To keyNames.Length - 1
-                    regKey = regKey.CreateSubKey(keyNames(i), RegistryKeyPermissionCheck.ReadWriteSubTree)
+                    Dim childKey As RegistryKey = regKey.CreateSubKey(keyNames(i), RegistryKeyPermissionCheck.ReadWriteSubTree)
+                    regKey.Close()
+                    regKey = childKey
                     If regKey Is Nothing Then
                         Return False
                     End If
@@ -63,13 +66,15 @@ Module RegistryHelper
         Static RootKeyNameLen As Integer = RootKeyName.Length
         Dim regKey As RegistryKey = Nothing
         Dim keyNames As String()
-        Dim regKeyValue As String = Nothing
+        Dim regKeyValue As Object = Nothing
 
         Try
             regKey = Registry.LocalMachine.OpenSubKey(subKey, False)
             keyNames = path.Split("\"c)
             For i = 2 To keyNames.Length - 1
-                regKey = regKey.OpenSubKey(keyNames(i), False)
+                Dim childKey As RegistryKey = regKey.OpenSubKey(keyNames(i), False)
+                regKey.Close()
+                regKey = childKey
                 If regKey Is Nothing Then
                     Return Nothing
                 End If
