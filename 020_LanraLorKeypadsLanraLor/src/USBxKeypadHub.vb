@@ -274,6 +274,7 @@ Public Class USBxKeypadHub
     End Sub
 
     Public Sub StartThreads()
+        Closing = False
         ReceiveMessageThread = New Thread(AddressOf ProcessReceiveMessageQueue)
         ReceiveMessageThread.Name = "USBx Receive Message Thread"
         ReceiveMessageThread.Start()
