@@ -342,17 +342,17 @@ Public Class NUVO_NetAdapter
     ''' Nothing, and later ItemByID calls fail inside the callers' catch blocks.
     ''' </summary>
     Public Sub UpdateTopMenuAndFavorites()
-        _NuvoKeypadMenus = Nothing
+        Dim Menus As Base.KeypadMenuItem = Nothing
 
         For SourceID As Integer = 0 To _Matrix.NumberOfSources.Value - 1
             If _Matrix.Sources(SourceID).IsMediaPlayerDevice Then
-                If _NuvoKeypadMenus Is Nothing Then _NuvoKeypadMenus = GetMusicMenuForSource(_Matrix.Sources(SourceID))
+                If Menus Is Nothing Then Menus = GetMusicMenuForSource(_Matrix.Sources(SourceID))
 
                 Dim CmdList As ArrayList = NewGroupCommand()
-                AddGroupCommand("*S" & SourceID + 1 & "MENU" & ConvertToHex(_NuvoKeypadMenus.ChildCount) & vbCr, CmdList)
+                AddGroupCommand("*S" & SourceID + 1 & "MENU" & ConvertToHex(Menus.ChildCount) & vbCr, CmdList)
 
-                Dim MenuItem As Base.KeypadMenuItem = _NuvoKeypadMenus.FirstChild
-                For MenuIndex As Integer = 0 To _NuvoKeypadMenus.ChildCount - 1
+                Dim MenuItem As Base.KeypadMenuItem = Menus.FirstChild
+                For MenuIndex As Integer = 0 To Menus.ChildCount - 1
                     Dim ChildCount As Integer = 0
                     ' This is a 0/1 "has submenu" flag, not a count of children.
                     If Not MenuItem.IsLeafNode Then ChildCount += 1
@@ -364,6 +364,8 @@ Public Class NUVO_NetAdapter
 
             End If
         Next
+
+        _NuvoKeypadMenus = Menus
 
         RefreshNuvoFavorites()
     End Sub
@@ -571,7 +573,7 @@ Public Class NUVO_NetAdapter
                 End Select
             End If
         Catch ex As Exception
-
+            System.Diagnostics.Trace.TraceError("NUVO_NetAdapter: could not process message """ & msg & """: " & ex.ToString())
         End Try
 
     End Sub
@@ -944,6 +946,7 @@ Public Class NUVO_NetAdapter
 
             SendGroupCommand(cmdlist)
         Catch ex As Exception
+            System.Diagnostics.Trace.TraceError("NUVO_NetAdapter: could not send menu items: " & ex.ToString())
         End Try
     End Sub
 
