@@ -39,7 +39,7 @@ Public MustInherit Class MSBase
                     ' The setting is in seconds, may be fractional and is stored in
                     ' milliseconds. For example, "2.5" gives 2500. A value that does not parse
                     ' leaves the 10000 ms default.
-                    _MusicServicesTimeout = CInt(CDbl(System.Configuration.ConfigurationManager.AppSettings("MusicServicesTimeoutInSecs")) * 1000)
+                    _MusicServicesTimeout = CInt(Double.Parse(System.Configuration.ConfigurationManager.AppSettings("MusicServicesTimeoutInSecs"), System.Globalization.CultureInfo.InvariantCulture) * 1000)
                 End If
             Catch ex As Exception
 
@@ -554,15 +554,17 @@ Public MustInherit Class MSBase
         ''' </summary>
         Public Shared Sub ClearCache()
             Dim ToDeleteList As New ArrayList
-            For Each ci As CacheItem In _Cache.Values
-                Dim d As TimeSpan = Now - ci.CreationDate
-                If d.TotalSeconds > TTLinSeconds Then
-                    ToDeleteList.Add(ci.mItem.ID)
-                End If
-            Next
-            For Each ID As String In ToDeleteList
-                _Cache.Remove(ID)
-            Next
+            SyncLock _Cache
+                For Each kv As KeyValuePair(Of String, CacheItem) In _Cache
+                    Dim d As TimeSpan = Now - kv.Value.CreationDate
+                    If d.TotalSeconds > TTLinSeconds Then
+                        ToDeleteList.Add(kv.Key)
+                    End If
+                Next
+                For Each ID As String In ToDeleteList
+                    _Cache.Remove(ID)
+                Next
+            End SyncLock
         End Sub
 
     End Class
