@@ -435,6 +435,7 @@ Public Class MSLastFm
                 MediaItemCache.AddToCache(mi.ID, mi, 60 * 60) ' Want to store this stream for 1 hour...
             End If
         Catch ex As Exception
+            Globals.Log("Failed to fetch last.fm tracks: " & ex.ToString)
         End Try
         If mi Is Nothing Then
             Globals.Log("Mitem is nothing")
@@ -643,8 +644,7 @@ Public Class MSLastFm
             ' 25. Artist and tag searches each return up to this many, so the total can be twice
             ' the value.
             Dim MaxSearchResults As Integer = Math.Max(CType(Me.Config, LastFmConfig).MaxSearchResults, 10)
-            ' If either search throws, no items are returned at all, because paging happens inside
-            ' this Try.
+            ' If either search throws, the items gathered before it are still returned.
             Try
                 Dim SearchResults As Artist()
                 Dim Artists As New ArtistSearch(SearchText, _LastFmSession)
@@ -674,16 +674,16 @@ Public Class MSLastFm
                     Items.Add(siRadio)
                 Next
 
-                mc.TotalItemsAvailable = Items.Count
-                For ItemIdx As Integer = 0 To Items.Count - 1
-                    If ItemIdx >= StartIndex And mc.MediaItems.Count < MaxItems Then
-                        mc.MediaItems.Add(Items(ItemIdx))
-                    End If
-                Next
             Catch ex As Exception
-
+                Globals.Log("Failed to search last.fm: " & ex.ToString)
             End Try
 
+            mc.TotalItemsAvailable = Items.Count
+            For ItemIdx As Integer = 0 To Items.Count - 1
+                If ItemIdx >= StartIndex And mc.MediaItems.Count < MaxItems Then
+                    mc.MediaItems.Add(Items(ItemIdx))
+                End If
+            Next
         End If
         Return mc
     End Function
