@@ -376,12 +376,14 @@ Public Class MSMP3Tunes
             fparams.Add(fparts(0), fparts(1))
 
             Dim itemMediaItems As List(Of MediaItemBase) = GetTracks(0, 0, fparams)
-            For Each mitm As MediaItemBase In itemMediaItems
-                If mitm.ID = ID Then
-                    trk = CType(mitm, MusicServiceStreamItem)
-                End If
-                MediaItemCache.AddToCache(CStr(mitm.ID), mitm, 900)
-            Next
+            If Not itemMediaItems Is Nothing Then
+                For Each mitm As MediaItemBase In itemMediaItems
+                    If mitm.ID = ID Then
+                        trk = CType(mitm, MusicServiceStreamItem)
+                    End If
+                    MediaItemCache.AddToCache(CStr(mitm.ID), mitm, 900)
+                Next
+            End If
         End If
         Return trk
     End Function
@@ -496,7 +498,7 @@ Public Class MSMP3Tunes
 
                         ' VerifyLoginStatus needs a login object. When it reports False, the
                         ' category is returned with no children.
-                        If _MP3Login.VerifyLoginStatus Then
+                        If Not _MP3Login Is Nothing AndAlso _MP3Login.VerifyLoginStatus Then
                             Dim albumList As List(Of MP3Album) = MP3Album.GetAlbums(_MP3Login, iResultSet, CType(Config, MP3TunesConfig).MaxItemsPerQuery, fparams)
                             'stream list of albums
                             For Each album In albumList
@@ -534,7 +536,7 @@ Public Class MSMP3Tunes
                         itmc.Title = "Artists"
                         itmc.Description = "MP3tunes - Your Music Everywhere"
 
-                        If _MP3Login.VerifyLoginStatus Then
+                        If Not _MP3Login Is Nothing AndAlso _MP3Login.VerifyLoginStatus Then
                             Dim artistList As List(Of MP3Artist) = MP3Artist.GetArtists(_MP3Login, iResultSet, CType(Config, MP3TunesConfig).MaxItemsPerQuery, fparams)
                             'stream list of artists
                             For Each artist In artistList
@@ -547,7 +549,7 @@ Public Class MSMP3Tunes
                                 itmCollection.Add(newItm)
                             Next
                             'do we have another set that we need to retrieve
-                            If artistList.Count = _MaxItemsPerQuery Then
+                            If artistList.Count = CType(Config, MP3TunesConfig).MaxItemsPerQuery Then
                                 Dim nextMPSet As New MusicServiceCollectionItem(MP3TunesLibraryID)
                                 With nextMPSet
                                     If fparams Is Nothing Then
@@ -569,7 +571,7 @@ Public Class MSMP3Tunes
                         itmc.Title = "Playlists"
                         itmc.Description = "MP3tunes - Your Music Everywhere"
 
-                        If _MP3Login.VerifyLoginStatus Then
+                        If Not _MP3Login Is Nothing AndAlso _MP3Login.VerifyLoginStatus Then
                             Dim lPlaylist As List(Of MP3Playlist) = MP3Playlist.GetPlaylists(_MP3Login, iResultSet, CType(Config, MP3TunesConfig).MaxItemsPerQuery, fparams)
                             'stream list of playlists
                             For Each playlist In lPlaylist
@@ -586,7 +588,7 @@ Public Class MSMP3Tunes
                                 End If
                             Next
 
-                            If lPlaylist.Count = _MaxItemsPerQuery Then
+                            If lPlaylist.Count = CType(Config, MP3TunesConfig).MaxItemsPerQuery Then
                                 Dim nextMPSet As New MusicServiceCollectionItem(MP3TunesLibraryID)
                                 With nextMPSet
                                     If fparams Is Nothing Then
@@ -826,7 +828,9 @@ Public Class MSMP3Tunes
                     Dim albumList As List(Of MP3Album) = MP3Album.GetAlbums(_MP3Login, 0, 0, fparams)
                     'stream list of albums
                     For Each album In albumList
-                        Dim lTracks As List(Of MediaItemBase) = GetTracks(0, 0, fparams)
+                        Dim albumParams As New Dictionary(Of String, String)
+                        albumParams.Add("album_id", album.ID)
+                        Dim lTracks As List(Of MediaItemBase) = GetTracks(0, 0, albumParams)
                         For Each mI As Devices.WMPInterface.MediaItemBase In lTracks
                             mls = AddTrackSelection(mls, CStr(mI.ID))
                             MediaItemCache.AddToCache(CStr(mI.ID), mI, 900)
@@ -959,10 +963,10 @@ Public Class MSMP3Tunes
             ' Passes when there is no filter or the album's artist matches the artist_id
             ' filter. Once a filter is given, artist_id is required.
             If Not (IsFilter AndAlso Not (IsFilter And (cachedAlbum.ArtistID = FilterArtistID))) Then
-                If (iIndex >= StartIndex) Then
-                    iIndex += 1
+                iIndex += 1
+                If (iIndex > StartIndex) Then
                     ' A MaxItems of 0 means no limit.
-                    If MaxItems <> 0 AndAlso iIndex > MaxItems Then
+                    If MaxItems <> 0 AndAlso iIndex - StartIndex > MaxItems Then
                         Exit For
                     Else
                         Dim album As New MP3Album
@@ -1033,9 +1037,9 @@ Public Class MSMP3Tunes
         Dim iIndex As Integer = 0
         For Each cachedTrack In Tracks.Values
             If Not (IsFilter AndAlso Not (IsFilter And (cachedTrack.AlbumID = filterAlbumID))) Then
-                If (iIndex >= StartIndex) Then
-                    iIndex += 1
-                    If MaxItems <> 0 AndAlso iIndex > MaxItems Then
+                iIndex += 1
+                If (iIndex > StartIndex) Then
+                    If MaxItems <> 0 AndAlso iIndex - StartIndex > MaxItems Then
                         Exit For
                     Else
                         Dim track As New MP3Track
@@ -1224,6 +1228,7 @@ Public Class MSMP3Tunes
                         album.ArtistID = track.ArtistID
                         album.Name = song.@Album
                         album.ArtistName = song.@Artists
+                        album.Release = song.@Released
                         Albums.Add(track.AlbumID, album)
                     End If
                     If Not Artists.ContainsKey(track.ArtistID) Then
@@ -1255,12 +1260,16 @@ Public Class MSMP3Tunes
                     End If
                 Next
 
-                ' SortedList values come out in key order, so these lists follow ID order.
+                ' These lists are ordered by name, then by ID.
+                Dim nameSorter As New SortByNameAndID
                 AlbumsByName = Albums.Values.ToList
+                AlbumsByName.Sort(AddressOf nameSorter.Compare)
 
                 ArtistByName = Artists.Values.ToList
+                ArtistByName.Sort(AddressOf nameSorter.Compare)
 
                 PlaylistsByName = Playlists.Values.ToList
+                PlaylistsByName.Sort(AddressOf nameSorter.Compare)
 
                 Return True
             End If
