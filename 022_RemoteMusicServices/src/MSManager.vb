@@ -390,9 +390,8 @@ Public Class MSManager
                 If MusicService.IsMusicServiceItemID(ID) Then Return MusicService.GetMediaLibraryIDforMediaItem(ID)
             End If
         Next
-        ' This is a String function, so returning False gives the string "False" rather than
-        ' Nothing.
-        Return False
+        ' No enabled service claims the ID, so there is no library ID to return.
+        Return Nothing
     End Function
 
     Public Shared Function ImplementsQueue(ByVal ID As String) As Boolean
