@@ -186,7 +186,7 @@ Public Class MSRadioTime
                     ' Enum.Parse throws on a name that is not in the enum, and the remaining
                     ' elements are then not loaded.
                     Case "LocationInfo" : .LocationInfo = [Enum].Parse(.LocationInfo.GetType(), e.Value)
-                    Case "longitude" : .Longitude = e.Value
+                    Case "Longitude" : .Longitude = e.Value
                     Case "Password" : .Password = e.Value
                     Case "Username" : .Username = e.Value
                     Case "ZipCode" : .ZipCode = e.Value
@@ -219,8 +219,8 @@ Public Class MSRadioTime
                 Dim s As MusicServiceStreamItem = e.MediaItem
                 If s.FileOrStreamURL IsNot Nothing Then
                     ' tell RadioTime that the stream failed.
-                    Dim URL As String = ReportURL & "&streamUrl=" & s.FileOrStreamURL & "&error=" & CStr(e.errCode)
-                    If e.errMessage IsNot Nothing Then URL &= "&message=" & e.errMessage
+                    Dim URL As String = ReportURL & "&streamUrl=" & Uri.EscapeDataString(s.FileOrStreamURL) & "&error=" & CStr(e.errCode)
+                    If e.errMessage IsNot Nothing Then URL &= "&message=" & Uri.EscapeDataString(e.errMessage)
                     Dim response As HttpWebResponse = Nothing
                     Try
                         Dim httpWebRequest As HttpWebRequest = HttpWebRequest.Create(URL)
@@ -250,7 +250,7 @@ Public Class MSRadioTime
         If UserName IsNot Nothing And Password IsNot Nothing Then
             Dim response As HttpWebResponse = Nothing
             Try
-                Dim httpWebRequest As HttpWebRequest = HttpWebRequest.Create(AccountURL & "&username=" & UserName & "&password=" & Password)
+                Dim httpWebRequest As HttpWebRequest = HttpWebRequest.Create(AccountURL & "&username=" & Uri.EscapeDataString(UserName) & "&password=" & Uri.EscapeDataString(Password))
                 httpWebRequest.Timeout = _MusicServicesTimeout
                 response = CType(httpWebRequest.GetResponse(), HttpWebResponse)
                 If response.StatusCode = HttpStatusCode.OK Then
@@ -301,7 +301,7 @@ Public Class MSRadioTime
             UserName = CType(Config, RadioTimeConfig).Username
             Password = CType(Config, RadioTimeConfig).Password
             If UserName IsNot Nothing And Password IsNot Nothing Then
-                URL &= "&username=" & UserName & "&password=" & Password
+                URL &= "&username=" & Uri.EscapeDataString(UserName) & "&password=" & Uri.EscapeDataString(Password)
                 ' A value of 1 adds the station as a preset; any other value removes it.
                 If value = 1 Then
                     URL &= "&c=add"
@@ -313,6 +313,8 @@ Public Class MSRadioTime
                 Else
                     URL &= "&id=" & ID
                 End If
+            Else
+                Exit Property
             End If
 
             ' The local rating is changed before the request and is kept even if the request
@@ -544,7 +546,7 @@ Public Class MSRadioTime
             End If
             If MusicService.StationCallSign IsNot Nothing And MusicService.StationName IsNot Nothing Then
                 If Not MusicService.StationName.Contains(MusicService.StationCallSign) Then
-                    Station.Append(" ")
+                    If Station.Length > 0 Then Station.Append(" ")
                     Station.Append(MusicService.StationCallSign)
                 End If
             End If
