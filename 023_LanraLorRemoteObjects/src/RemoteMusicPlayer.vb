@@ -19,9 +19,17 @@ Public Class RemoteMusicPlayer
 	''' </summary>
 	Private Shared matrix As AVMatrixSwitchBase
 
+	Private Shared matrixHandlerAttached As Boolean
+	Private Shared ReadOnly matrixHandlerLock As New Object
+
 	Public Sub New()
-		RemoveHandler CurrentMatrix.NotifyMatrixChanged, AddressOf NotifyMatrixChangedHandler
-		AddHandler CurrentMatrix.NotifyMatrixChanged, AddressOf NotifyMatrixChangedHandler
+		SyncLock matrixHandlerLock
+			If Not matrixHandlerAttached Then
+				RemoveHandler CurrentMatrix.NotifyMatrixChanged, AddressOf NotifyMatrixChangedHandler
+				AddHandler CurrentMatrix.NotifyMatrixChanged, AddressOf NotifyMatrixChangedHandler
+				matrixHandlerAttached = True
+			End If
+		End SyncLock
 
 	End Sub
 
@@ -142,7 +150,7 @@ Public Class RemoteMusicPlayer
 									'CT deprecated the Internet Radio library, so all internet radio will be found in the Music Services library
 									If DirectCast(mi, MusicServiceStreamItem).Rating > 0 Then mp.IsFavorite = True
 								Case Remote.MediaItemTypeEnum.iNetRadio, Remote.MediaItemTypeEnum.Unknown
-									mp.Controls = CType((PlayerControlsEnum.Play Or PlayerControlsEnum.Pause Or PlayerControlsEnum.StartOver Or PlayerControlsEnum.NextSong Or PlayerControlsEnum.PreviousSong Or PlayerControlsEnum.Shuffle Or PlayerControlsEnum.Repeat), PlayerControlsEnum)
+									mp.Controls = CType((PlayerControlsEnum.Play Or PlayerControlsEnum.Pause Or PlayerControlsEnum.StartOver Or PlayerControlsEnum.Shuffle Or PlayerControlsEnum.Repeat), PlayerControlsEnum)
 									' Seek is offered only when the player reports a positive
 									' duration, so a zero-duration item gets no seek control.
 									If CType(source.Player, Devices.MediaPlayer.Player).Duration > 0 Then mp.Controls = mp.Controls Or PlayerControlsEnum.Seek
