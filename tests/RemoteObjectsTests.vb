@@ -299,7 +299,7 @@ Public Class RemoteObjectsTests
         queue.MQClearItems(1)
         queue.MQAddItems(1, New MediaLibrarySelection With {.MediaLibraryID = wm.ID, .MediaType = MediaItemTypeEnum.WM, .SelectionType = MediaLibrarySelectionEnum.ByItem}, False)
         Assert.Equal(3, queue.MQTotalItems(1))
-        Assert.Equal({"Blue Sky", "Grey Rain", "Night Drive"}, queue.MQGetItems(1, 0, 2).Cast(Of MediaItem).Select(Function(m) m.SongOrTitle).ToArray())
+        Assert.Equal({"Blue Sky", "Grey Rain"}, queue.MQGetItems(1, 0, 2).Cast(Of MediaItem).Select(Function(m) m.SongOrTitle).ToArray())
 
         player.MPPlay(1)
         Assert.True(Eventually(Function() player.MPGetStatus(1) = NowPlayingStatusEnum.Playing AndAlso queue.MQGetCurrentItemID(1) = 0))

@@ -24,14 +24,18 @@ Public Class RemoteMusicQueue
 	Private Shared matrix As AVMatrixSwitchBase
 
        Public Sub New()
-		RemoveHandler CurrentMatrix.NotifyMatrixChanged, AddressOf NotifyMatrixChangedHandler
-		' Each instance attaches its own handler, and any of them writing the shared field
+		RemoveHandler CurrentMatrix.NotifyMatrixChanged, AddressOf OnSharedMatrixChanged
+		' A single shared handler is attached for all instances, and writing the shared field
 		' updates every instance.
-		AddHandler CurrentMatrix.NotifyMatrixChanged, AddressOf NotifyMatrixChangedHandler
+		AddHandler CurrentMatrix.NotifyMatrixChanged, AddressOf OnSharedMatrixChanged
 
        End Sub
 
 	Public Sub NotifyMatrixChangedHandler(ByVal sender As Devices.AVMatrixSwitch.AVMatrixSwitchBase, ByVal e As EventArgs)
+		matrix = sender
+	End Sub
+
+	Private Shared Sub OnSharedMatrixChanged(ByVal sender As Devices.AVMatrixSwitch.AVMatrixSwitchBase, ByVal e As EventArgs)
 		matrix = sender
 	End Sub
 
@@ -270,10 +274,10 @@ Public Class RemoteMusicQueue
 		Try
 			Dim source As AVSource_AudioPlayer = GetSource(SourceID)
 
-			' The upper bound is inclusive, so up to NumberItems + 1 items come back. For
-			' example, StartIndex 5 with NumberItems 10 asks for indices 5 through 15, and
-			' NumberItems 0 asks for one item. A negative NumberItems gives an empty list.
-			For i As Integer = StartIndex To StartIndex + NumberItems
+			' Up to NumberItems items come back. For
+			' example, StartIndex 5 with NumberItems 10 asks for indices 5 through 14, and
+			' NumberItems 0 asks for none. A negative NumberItems gives an empty list.
+			For i As Integer = StartIndex To StartIndex + NumberItems - 1
 				' The count is read again on every pass. Indices at or beyond it are skipped
 				' rather than failing.
 				If i < source.Player.GetNowPlayingList().Count Then
