@@ -19,7 +19,7 @@ Public Class RemoteTuner
         RemoveHandler AVMatrixSwitch.CurrentMatrix.NotifyMatrixChanged, AddressOf NotifyMatrixChangedHandler
         AddHandler AVMatrixSwitch.CurrentMatrix.NotifyMatrixChanged, AddressOf NotifyMatrixChangedHandler
     End Sub
-    Public Sub NotifyMatrixChangedHandler(ByVal sender As AVMatrixSwitch.AVMatrixSwitchBase, ByVal e As System.EventArgs)
+    Public Shared Sub NotifyMatrixChangedHandler(ByVal sender As AVMatrixSwitch.AVMatrixSwitchBase, ByVal e As System.EventArgs)
         matrix = sender
     End Sub
 
@@ -221,7 +221,7 @@ Public Class RemoteRadioPlayer
     ''' Like RemoteTuner, this sets a Shared matrix that all instances use. It remains Nothing
     ''' until the first NotifyMatrixChanged after construction.
     ''' </summary>
-    Public Sub NotifyMatrixChangedHandler(ByVal sender As AVMatrixSwitch.AVMatrixSwitchBase, ByVal e As System.EventArgs)
+    Public Shared Sub NotifyMatrixChangedHandler(ByVal sender As AVMatrixSwitch.AVMatrixSwitchBase, ByVal e As System.EventArgs)
         matrix = sender
     End Sub
 
@@ -470,7 +470,7 @@ Public Class RemoteRadioPlayer
 
             Station = RadioLibrary.Radio.RadioDataBase.StationEntries.FindByID(StationID)
 
-            If Not Station Is Nothing Then
+            If Not Station Is Nothing AndAlso Not matrix Is Nothing Then
 
                 ' Tuner sources only tune am, fm, xm, sirius and itunes stations, and WMP
                 ' sources only queue iNetRadio stations. Any other pairing, or any other source
