@@ -1224,17 +1224,17 @@ Public Property ControlLeft() As Integer
                                             End If
 
                                         Case MediaLibrarySelectionEnum.ByAlbum, MediaLibrarySelectionEnum.AlbumsByArtist, MediaLibrarySelectionEnum.AlbumsByGenre
-                                            output.AddAttribute("onclick", "this.className='albumViewTD_Active';" + cs.GetPostBackEventReference(Me, (CType(DisplayList(rowIndex), AlbumItem).Name)))
+                                            output.AddAttribute("onclick", "this.className='albumViewTD_Active';" + cs.GetPostBackEventReference(Me, (CType(DisplayList(rowIndex), AlbumItem).AlbumKey)))
 
                                             If isMCERunning Then
                                                 output.AddAttribute("onmouseover", "this.className='albumViewTD_Hover';" + sMCERunningjavascript)
                                                 output.AddAttribute("onfocus", "this.className='albumViewTD_Hover';" + _
-                                                    "UpdateFieldOnFocus('albumTitle','" + MakeJavaScriptString(CType(DisplayList(rowIndex), AlbumItem).AlbumKey) + "');" + _
+                                                    "UpdateFieldOnFocus('albumTitle','" + MakeJavaScriptString(CType(DisplayList(rowIndex), AlbumItem).Name) + "');" + _
                                                     "UpdateFieldOnFocus('albumArtist','" + MakeJavaScriptString(ConvertMultiValueToString(CType(DisplayList(rowIndex), AlbumItem).Artists, 60)) + "')" _
                                                     )
                                             Else
                                                 output.AddAttribute("onmouseover", "this.className='albumViewTD_Hover';" + _
-                                                "UpdateFieldOnFocus('albumTitle','" + MakeJavaScriptString(CType(DisplayList(rowIndex), AlbumItem).AlbumKey) + "');" + _
+                                                "UpdateFieldOnFocus('albumTitle','" + MakeJavaScriptString(CType(DisplayList(rowIndex), AlbumItem).Name) + "');" + _
                                                 "UpdateFieldOnFocus('albumArtist','" + MakeJavaScriptString(ConvertMultiValueToString(CType(DisplayList(rowIndex), AlbumItem).Artists, 60)) + "')" _
                                                 )
                                             End If
