@@ -366,6 +366,8 @@ Public Class SystemSvcTests
         Assert.Equal({"Morning", "Noon"}, blue.MediaItems.Select(Function(m) m.Name).OrderBy(Function(n) n))
         Dim found As MediaItem2 = _Svc.SearchMediaCollection2(library.ID, 0, 10, "evening")
         Assert.Equal("Evening", Assert.Single(found.MediaItems).Name)
+        Dim byAlbum As MediaItem2 = _Svc.SearchMediaCollectionByAttribute2(library.ID, 0, 10, "blue", Devices.WMPInterface.SearchByAttributeEnum.SearchAlbums)
+        Assert.Equal(2, _Svc.PlayMediaCollectionOrItem2(1, byAlbum.ID, Nothing, Remote.AddToQueueEnum.ReplaceAndPlayNow))
 
         Assert.Equal(2, _Svc.PlayMediaCollectionOrItem2(1, blue.ID, Nothing, Remote.AddToQueueEnum.ReplaceAndPlayNow))
         Dim queue As NowPlayingQueue2 = _Svc.GetCurrentQueue2(1, 0, 10)
