@@ -100,6 +100,21 @@ Public Class LanraLorMediaLibraryTests
 
         Assert.Equal(ArtworkCacheStatus.Available, MediaLibrary.Artwork.Cache.isArtworkInCache(library.ArtworkID(songs(0))))
     End Sub
+
+    <Fact>
+    Public Sub ALibraryFileThatStartsWithAnXmlDeclarationIsLoaded()
+        Dim folder As String = NewFolder("syncfolder")
+        Directory.CreateDirectory(Path.Combine(folder, "Library"))
+        File.WriteAllText(Path.Combine(folder, "Library", "Home.xml"), "<?xml version=""1.0"" encoding=""utf-8""?>" & LibraryXml)
+
+        MediaLibrary.RemoveMediaLibrary(MediaItemTypeEnum.iTunes)
+        MediaLibrary.LanraLorSyncFolder = folder
+        MediaLibrary.EnableMediaLibrary(MediaItemTypeEnum.iTunes) = True
+        Dim library As MediaLibraryBase = MediaLibrary.GetMediaLibraryByID(MediaLibrary.iTunesLibraryID)
+
+        Assert.Equal(3, library.MediaItemCount)
+        Assert.Equal({"First", "Second"}, Names(library.GetMediaLibraryObjects(MediaViews.ByAlbum, Nothing, Nothing, Nothing, Nothing)))
+    End Sub
 End Class
 
 <Collection("MediaLibrary")>
