@@ -118,4 +118,23 @@ Public Class PlayerTests
         Assert.Equal(NowPlayingStatusEnum.Stopped, player.PlayerStatus)
         Assert.False(player.IsSongPlaying)
     End Sub
+
+    <Fact>
+    Public Sub DeletingThePausedSongReturnsAndLeavesTheRestOfTheQueue()
+        Dim folder As String = Path.Combine(Path.GetTempPath(), "songs-" & Guid.NewGuid.ToString("N"))
+        Directory.CreateDirectory(folder)
+        Dim files As String() = {"One", "Two"}.Select(Function(t) Path.Combine(folder, t & ".wav")).ToArray()
+        For Each f As String In files
+            MakeSilentWav(f, 5)
+        Next
+        Dim player As Devices.MediaPlayer.Player = DirectCast(demo.Sources(0), AVSource_WMP).Player
+        Assert.Equal(2, player.AddToNowPlayingList(SyncFolderAlbum(files), False, True))
+        WaitFor(Function() player.Title = "One" AndAlso player.IsSongPlaying)
+        player.PauseMusic()
+        Assert.True(player.IsPaused())
+
+        Assert.True(Task.Run(Sub() player.DeleteSong(0)).Wait(5000), "DeleteSong did not return")
+        Assert.Equal(1, player.GetNowPlayingListCount())
+        player.StopMusic(False)
+    End Sub
 End Class
