@@ -81,6 +81,14 @@ Public Class RadioDataBaseTests
     End Sub
 
     <Fact>
+    Public Sub APageOfOneCategoryFromATextAfterEveryCategoryGivesTheLast()
+        Db.Load(Write("RadioStations.xml", StationsXml), True)
+        Dim start As Integer = 0
+        Assert.Equal({"Rock"}, Db.GetCategories(MediaItemTypeEnum.FM, start, 1, "Z").Cast(Of String).ToArray())
+        Assert.Equal(1, start)
+    End Sub
+
+    <Fact>
     Public Sub NextAndPreviousStationWrapAround()
         Db.Load(Write("RadioStations.xml", StationsXml), True)
         Assert.Equal("fm-2", Db.GetNextPrevStation(MediaItemTypeEnum.FM, "fm-1", True).StationID)
