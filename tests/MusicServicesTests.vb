@@ -87,6 +87,7 @@ Public Class MusicServicesTests
         Dim shout As XElement = saved.Elements("MusicService").Single(Function(e) e.@Type = "SHOUTcast")
         Assert.Equal({"Shout", "40"}, {shout.<Name>.Value, shout.<MinListenerCount>.Value})
         Assert.Equal("false", saved.Elements("MusicService").Single(Function(e) e.@Type = "iPod").<Enabled>.Value)
+        Assert.Equal("-0.12", saved.Elements("MusicService").Single(Function(e) e.@Type = "RadioTime").<Longitude>.Value)
     End Sub
 
     <Fact>
@@ -139,6 +140,8 @@ Public Class MusicServicesTests
         Assert.Equal({"Solo", "The Band"}, _Services.Browse("[MPID]artist/0"))
         Assert.Equal({"Morning", "Noon"}, _Services.Browse(_Services.ChildID("[MPID]album/0", "Blue Sky")))
         Assert.Equal({"Night", "Midnight"}, _Services.Search(root, "night"))
+        ' playing the album list queues each album's own tracks once
+        Assert.Equal(3, _Services.Queued("[MPID]album/0"))
 
         Assert.True(_Services.Verify(MusicServiceTypeEnum.MP3tunes, "locker", "secret"))
         Assert.False(_Services.Verify(MusicServiceTypeEnum.MP3tunes, "locker", "wrong"))
@@ -187,7 +190,7 @@ Public Class MusicServicesFixture
                      <APIKey>standinkey</APIKey><APISecret>standinsecret</APISecret></MusicService>
                  <MusicService Type="MP3tunes"><Enabled>true</Enabled><Username>locker</Username><Password>secret</Password></MusicService>
                  <MusicService Type="SHOUTcast"><Enabled>true</Enabled><Name>Shout</Name><MinListenerCount>40</MinListenerCount></MusicService>
-                 <MusicService Type="RadioTime"><Enabled>true</Enabled></MusicService>
+                 <MusicService Type="RadioTime"><Enabled>true</Enabled><Longitude>-0.12</Longitude></MusicService>
                  <MusicService Type="iNetCustom"><Enabled>true</Enabled></MusicService>
              </MusicServices>.Save(Path.Combine(_Folder, "ServicesConfig.xml"))
         Dim port As Integer = FreePort()
@@ -281,6 +284,10 @@ Public Class ServicesInDomain
         Dim selection As MediaLibrarySelection = MSManager.PlayMediaCollectionOrItem(ID, Nothing).Single()
         Dim item As MusicServiceStreamItem = CType(MSManager.GetMusicServiceMediaItem(selection.StationID, False), MusicServiceStreamItem)
         Return item.StationName & "|" & item.FileOrStreamURL & "|" & item.Title
+    End Function
+
+    Public Function Queued(ByVal ID As String) As Integer
+        Return MSManager.PlayMediaCollectionOrItem(ID, Nothing).Count
     End Function
 
     Public Function Albums(ByVal LibraryID As String) As String()
