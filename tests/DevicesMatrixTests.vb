@@ -82,4 +82,36 @@ Public Class DevicesDemoZoneTests
         zone.Volume.Value = 75
         Assert.Equal(60, zone.Volume.Value)
     End Sub
+
+    <Fact>
+    Public Sub AZoneOfAnotherMatrixLeavesThisMatrixsPlayerPlaying()
+        Dim other As New LanraLorDemo(BaseGlobals.RootObj)
+        other.Init()
+        Try
+            Dim player As AVSource_AudioPlayer = CType(demo.Sources(1), AVSource_AudioPlayer)
+            demo.Zones(3).Source.Value = 1
+            demo.Zones(3).Power.Value = True
+            Assert.False(player.IsPoweredDown)
+
+            other.Zones(3).Power.Value = True
+            other.Zones(3).Power.Value = False
+            Assert.False(player.IsPoweredDown)
+        Finally
+            other.Dispose()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AZoneGroupTurnedOnGivesItsMuteToItsZonesAndTellsTheSleepTimeLeft()
+        Dim group As MultiZoneGroup = demo.AddZoneGroup("Downstairs")
+        group.AddZoneToZoneGroup(4, 0, False, False)
+        demo.Zones(4).Mute.Value = True
+
+        group.Power.Value = True
+        Assert.Equal(group.ZoneGroupID.Value, demo.Zones(4).ZoneGroupID.Value)
+        Assert.False(demo.Zones(4).Mute.Value)
+
+        group.SleepDelay.Value = 90
+        Assert.InRange(group.SleepEventSchedule(), 85, 90)
+    End Sub
 End Class
