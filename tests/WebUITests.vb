@@ -231,7 +231,9 @@ Public Class WebUITests
 
         Assert.Contains("name=""HFTotalNumberOfZones"" value=""12""", browser.Get("AllZones.aspx").Page)
         Server.Json("PowerAllZones", "{""power"":true}")
-        Assert.DoesNotContain("""Power"":false", Server.Json("GetAllZonesInfo", "{}"))
+        Dim all As String = Server.Json("GetAllZonesInfo", "{}")
+        Assert.DoesNotContain("""Power"":false", all)
+        Assert.DoesNotContain("null]", all)
     End Sub
 
     <Fact>
@@ -252,6 +254,8 @@ Public Class WebUITests
         Dim queue As String = browser.Get("ViewMusicQueue.aspx").Page
         Assert.Contains("__doPostBack(&#39;MusicQueueCtl&#39;,&#39;1&#39;)", queue)
         Assert.DoesNotContain("__doPostBack(&#39;MusicQueueCtl&#39;,&#39;2&#39;)", queue)
+        ' the summary's info line is the track, not the artist again
+        Assert.Matches("id=""qItemInfo"">\s*Track \d", queue)
         Using image As Drawing.Image = ImageAt(Regex.Match(queue, "src=""/LanraLor/(GetImage2\.aspx[^""]+)""").Groups(1).Value)
             Assert.Equal(200, image.Height)
         End Using
@@ -378,6 +382,24 @@ Public Class WebUITests
         Dim page As String = browser.PostBack("ActivateCMD", "").Page
         Assert.Matches("Evaluation Copy \(\d+ day\(s\) remaining\)", page)
         Assert.DoesNotContain("has been activated", page)
+    End Sub
+
+    <Fact>
+    Public Sub AWakeupIndexPastTheZonesScheduleGivesTheSourceAndPlaylistChoices()
+        Assert.Contains("None Specified", Server.Json("GetWakeupHTMLForSourceAndPlaylistPage", "{""ZoneID"":2,""Index"":5}"))
+        Using client As New WebClient()
+            client.Headers.Add("Content-Type", "application/json; charset=utf-8")
+            Assert.Contains("None Specified", client.UploadString(Server.Url & "CynenixService.svc/GetWakeupHTMLForSourceAndPlaylistPage?ZoneID=2&Index=5", "{}"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TheErrorPageSaysWhenItsTroubleTicketCannotBeSent()
+        Dim browser As New WebUIBrowser(Server.Url, 0)
+        Assert.Contains("Session Timed Out", browser.Get("CTError.Aspx").Page)
+        Dim page As String = browser.PostBack("SubmitCMD", "").Page
+        Assert.Contains("Session Timed Out", page)
+        Assert.Contains("The trouble ticket could not be sent.", page)
     End Sub
 
     <Fact>
