@@ -1,4 +1,4 @@
-<%@ Page Language="C#" AutoEventWireup="false" Inherits="SelectMusic" %>
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="AllZonesPage" %>
 <!DOCTYPE html>
 <html>
 <head runat="server">

@@ -2,7 +2,7 @@ Option Strict On
 Option Explicit On
 
 
-Partial Public Class SelectMusic
+Partial Public Class AllZonesPage
     
     '''<summary>
     '''HFPollDelay control.

@@ -1,4 +1,4 @@
-Partial Class SelectMusic
+Partial Class AllZonesPage
     Inherits LanraLorPage
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
