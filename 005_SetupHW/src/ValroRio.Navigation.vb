@@ -9,7 +9,7 @@ Partial Public Class ValroRio
 
     ' Data for each page
 
-    Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub ValroRio_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ControllerItems.Add(New ListItem("LanraLor Demo (Simulates XLe)", ControllerTypeEnum.LanraLorDemo))
         ControllerItems.Add(New ListItem("LanraLor XLe", ControllerTypeEnum.LanraLorXLe))
         ControllerItems.Add(New ListItem("LanraLor XLi", ControllerTypeEnum.LanraLorXLi))

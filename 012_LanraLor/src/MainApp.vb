@@ -47,11 +47,11 @@ Partial Public Class MainApp
         PublishObjects()
         If System.Configuration.ConfigurationManager.AppSettings("EnableWCFService") IsNot Nothing Then
             If CBool(System.Configuration.ConfigurationManager.AppSettings("EnableWCFService")) Then
-                PublishWCFService2()
+                PublishWCFService()
             End If
         Else
             'Default behavior if not defined
-            PublishWCFService2()
+            PublishWCFService()
         End If
 
         backgroundThread = New System.Threading.Thread(AddressOf Me.OpenInBackground)
@@ -115,14 +115,14 @@ Partial Public Class MainApp
     End Sub
 
 
-    Sub PublishWCFService2()
-        WCFHostThread = New System.Threading.Thread(AddressOf Me.PublishWCFServiceInBackGroundThread2)
+    Sub PublishWCFService()
+        WCFHostThread = New System.Threading.Thread(AddressOf Me.PublishWCFServiceInBackGroundThread)
         WCFHostThread.Name = "WCFHostThread2"
         WCFHostThread.Start()
         Threading.Thread.Sleep(10)
     End Sub
 
-    Public Sub PublishWCFServiceInBackGroundThread2()
+    Public Sub PublishWCFServiceInBackGroundThread()
         Try
             WCFSvc = New BelnoVio.SystemSvc
             glbWCFSvc = WCFSvc
