@@ -275,14 +275,12 @@ Public Class CynenixService : Implements IDisposable
 
     <OperationContract()> _
     Public Function PlayMediaCollectionOrItem2(ByVal ZoneID As Integer, ByVal ItemID As String, ByVal Filter As String, ByVal AddToQueue As Integer) As Integer
-        Dim i As Integer = svc.PlayMediaCollectionOrItem2(ZoneID, ItemID, Filter, AddToQueue)
-        Return i
+        Return svc.PlayMediaCollectionOrItem2(ZoneID, ItemID, Filter, AddToQueue)
     End Function
 
     <OperationContract()> _
     Public Function PlayMediaCollectionList2(ByVal ZoneID As Integer, ByVal CollectionID As String, ByVal Items() As String, ByVal IncludeItems As Boolean, ByVal AddToQueue As Integer) As Integer
-        Dim i As Integer = svc.PlayMediaCollectionList2(ZoneID, CollectionID, Items, IncludeItems, AddToQueue)
-        Return i
+        Return svc.PlayMediaCollectionList2(ZoneID, CollectionID, Items, IncludeItems, AddToQueue)
     End Function
     <OperationContract()> _
     Public Function SearchMediaCollection2(ByVal CollectionID As String, ByVal StartIndex As Integer, ByVal MaxItems As Integer, ByVal SearchText As String) As lanralor.com.WebService._2009._07.MediaItem2

@@ -124,7 +124,7 @@ Partial Class SelectMusicPage
                         End Select
                         Exit For
                     End If
-                    index += CInt(1)
+                    index += 1
                 Next
                 ' This must run after MediaType is set, because it picks the view list by
                 ' MediaType. It also clears and refills miSelectMusicBy, so the saved view index

@@ -223,16 +223,14 @@ Public Class AlbumArtworkCache
     End Sub
     Public Function GetArtworkFromCache(ByVal AlbumID As String) As Byte()
         If AlbumCache.Contains(AlbumID) = True Then
-            Dim image As Byte() = GetAlbumImage(AlbumID)
-            Return image
+            Return GetAlbumImage(AlbumID)
         End If
         ' default value can be empty byte array, or null
         Return Nothing
     End Function
     Public Function GetArtworkAsBytes(ByVal ArtworkID As String) As Byte()
         If AlbumCache.Contains(ArtworkID) = True Then
-            Dim image As Byte() = GetAlbumImage(ArtworkID)
-            Return image
+            Return GetAlbumImage(ArtworkID)
         End If
         ' default value can be empty byte array, or null
         Return Nothing

@@ -203,8 +203,7 @@ Public Class WMMediaItem
             Try
                 ' The TrackingID value is returned as is. Any failure reading it gives
                 ' Nothing.
-                Dim x As Object = _Item.getItemInfo("TrackingID")
-                Return x
+                Return _Item.getItemInfo("TrackingID")
             Catch ex As Exception
                 Return Nothing
             End Try

@@ -380,8 +380,7 @@ Partial Public Class WMMediaLibrary
     Public Overrides Function GetMediaObject(ByVal Index As Integer) As Object
         ' An out-of-range index returns Nothing instead of throwing.
         If Index >= 0 And Index < _PlayList.count Then
-            Dim obj As Object = _PlayList.Item(Index)
-            Return obj
+            Return _PlayList.Item(Index)
         Else
             Return Nothing
         End If

@@ -230,7 +230,7 @@ Public Class NUVO_Essentia
         Else
             ' The device scale is inverted, with 0 the loudest. Volume 30 becomes level 48, sent
             ' as "VOL48", and the result is clamped to 0..78.
-            newVolume = CInt(78 - volume)
+            newVolume = 78 - volume
             If newVolume < 0 Then
                 newVolume = 0
             ElseIf newVolume > 78 Then

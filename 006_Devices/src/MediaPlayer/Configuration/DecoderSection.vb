@@ -47,8 +47,7 @@ Public Class Decoder
     End Property
 
     Protected Overrides Function IsModified() As Boolean
-        Dim ret As Boolean = MyBase.IsModified()
-        Return ret
+        Return MyBase.IsModified()
     End Function
 End Class
 
@@ -191,8 +190,7 @@ Public Class DecoderSection
     <ConfigurationProperty("decoders", IsDefaultCollection:=True)> _
     Public ReadOnly Property Decoders() As DecoderCollection
         Get
-            Dim decoderList As DecoderCollection = CType(Me("decoders"), DecoderCollection)
-            Return decoderList
+            Return CType(Me("decoders"), DecoderCollection)
         End Get
     End Property
 End Class
