@@ -291,6 +291,8 @@ Public Class WebUITests
         Using page As New Chromium(Server.Url & "Default.aspx")
             Dim state As String = "document.getElementById('pageSubTitleLbl').innerText"
             page.WaitFor(state, "Kitchen")
+            ' the server writes the zone and source lines; the script's state line comes after it has the zones
+            page.WaitFor(state & ".split('\n').length", """value"":3")
             page.Run("document.querySelectorAll('#miZone a')[1].click()")
             page.WaitFor("Sys.WebForms.PageRequestManager.getInstance().get_isInAsyncPostBack()", """value"":false")
             page.Run("location.href = 'AllZones.aspx'")
