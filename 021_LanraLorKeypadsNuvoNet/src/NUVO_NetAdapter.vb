@@ -573,7 +573,7 @@ Public Class NUVO_NetAdapter
                 End Select
             End If
         Catch ex As Exception
-            System.Diagnostics.Trace.TraceError("NUVO_NetAdapter: could not process message """ & msg & """: " & ex.ToString())
+            ApplicationGlobals.Globals.Log("NUVO_NetAdapter: could not process message """ & msg & """: " & ex.ToString())
         End Try
 
     End Sub
@@ -946,7 +946,7 @@ Public Class NUVO_NetAdapter
 
             SendGroupCommand(cmdlist)
         Catch ex As Exception
-            System.Diagnostics.Trace.TraceError("NUVO_NetAdapter: could not send menu items: " & ex.ToString())
+            ApplicationGlobals.Globals.Log("NUVO_NetAdapter: could not send menu items: " & ex.ToString())
         End Try
     End Sub
 
