@@ -19,21 +19,14 @@ Public Class RemoteMusicPlayer
 	''' </summary>
 	Private Shared matrix As AVMatrixSwitchBase
 
-	Private Shared matrixHandlerAttached As Boolean
-	Private Shared ReadOnly matrixHandlerLock As New Object
-
 	Public Sub New()
-		SyncLock matrixHandlerLock
-			If Not matrixHandlerAttached Then
-				RemoveHandler CurrentMatrix.NotifyMatrixChanged, AddressOf NotifyMatrixChangedHandler
-				AddHandler CurrentMatrix.NotifyMatrixChanged, AddressOf NotifyMatrixChangedHandler
-				matrixHandlerAttached = True
-			End If
-		End SyncLock
+		' The handler is Shared, so removing it first leaves one subscription for all instances.
+		RemoveHandler CurrentMatrix.NotifyMatrixChanged, AddressOf NotifyMatrixChangedHandler
+		AddHandler CurrentMatrix.NotifyMatrixChanged, AddressOf NotifyMatrixChangedHandler
 
 	End Sub
 
-	Public Sub NotifyMatrixChangedHandler(ByVal sender As Devices.AVMatrixSwitch.AVMatrixSwitchBase, ByVal e As EventArgs)
+	Public Shared Sub NotifyMatrixChangedHandler(ByVal sender As Devices.AVMatrixSwitch.AVMatrixSwitchBase, ByVal e As EventArgs)
 		matrix = sender
 	End Sub
 

@@ -24,18 +24,14 @@ Public Class RemoteMusicQueue
 	Private Shared matrix As AVMatrixSwitchBase
 
        Public Sub New()
-		RemoveHandler CurrentMatrix.NotifyMatrixChanged, AddressOf OnSharedMatrixChanged
+		RemoveHandler CurrentMatrix.NotifyMatrixChanged, AddressOf NotifyMatrixChangedHandler
 		' A single shared handler is attached for all instances, and writing the shared field
 		' updates every instance.
-		AddHandler CurrentMatrix.NotifyMatrixChanged, AddressOf OnSharedMatrixChanged
+		AddHandler CurrentMatrix.NotifyMatrixChanged, AddressOf NotifyMatrixChangedHandler
 
        End Sub
 
-	Public Sub NotifyMatrixChangedHandler(ByVal sender As Devices.AVMatrixSwitch.AVMatrixSwitchBase, ByVal e As EventArgs)
-		matrix = sender
-	End Sub
-
-	Private Shared Sub OnSharedMatrixChanged(ByVal sender As Devices.AVMatrixSwitch.AVMatrixSwitchBase, ByVal e As EventArgs)
+	Public Shared Sub NotifyMatrixChangedHandler(ByVal sender As Devices.AVMatrixSwitch.AVMatrixSwitchBase, ByVal e As EventArgs)
 		matrix = sender
 	End Sub
 
