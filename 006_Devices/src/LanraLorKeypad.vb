@@ -309,11 +309,7 @@ Public Class USBDeviceManager
             ' one 100 ms sleep.
             AppTerminating = True
 
-            Dim detectObj As USBDeviceDetection = Threading.Interlocked.Exchange(USBDeviceDetectObj, Nothing)
-            If detectObj Is Nothing = False Then
-                RemoveHandler detectObj.USBDeviceChangedEvent, AddressOf USBDeviceAddRemoveEventHandler
-                detectObj.Close()
-            End If
+            CloseDeviceDetection()
 
             If USBDeviceAddRemoveThread Is Nothing = False Then
                 ' Waits up to 11 × 20 ms = 220 ms for the thread to exit before falling back to
@@ -361,12 +357,20 @@ Public Class USBDeviceManager
             Threading.Thread.Sleep(100)
         Loop While AppTerminating = False
 
+        CloseDeviceDetection()
+
+    End Sub
+
+    ''' <summary>
+    ''' Called from Close and from the background thread as it ends; whichever comes first takes
+    ''' the detection object and closes it, the other finds Nothing.
+    ''' </summary>
+    Private Sub CloseDeviceDetection()
         Dim detectObj As USBDeviceDetection = Threading.Interlocked.Exchange(USBDeviceDetectObj, Nothing)
         If detectObj Is Nothing = False Then
             RemoveHandler detectObj.USBDeviceChangedEvent, AddressOf USBDeviceAddRemoveEventHandler
             detectObj.Close()
         End If
-
     End Sub
 
     Private Sub USBDeviceAddRemoveEventHandler()
