@@ -665,11 +665,7 @@ Namespace AVMatrixSwitch
 
         Public Sub ZoneExclusiveSourceAccess(ByVal zoneID As Integer, ByVal ExclusiveSourceID As Integer)
             ' The setting is on/off: any nonzero value goes out as 1, zero as 0.
-            If ExclusiveSourceID <> 0 Then
-                QueueNuvoCommand("*ZCFG" & zoneID + 1 & "XSRC1" & vbCr)
-            Else
-                QueueNuvoCommand("*ZCFG" & zoneID + 1 & "XSRC0" & vbCr)
-            End If
+            QueueNuvoCommand("*ZCFG" & zoneID + 1 & "XSRC" & If(ExclusiveSourceID <> 0, "1", "0") & vbCr)
         End Sub
 
         Public Sub ZoneGetName(ByVal zoneID As Integer)
