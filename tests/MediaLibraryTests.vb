@@ -160,6 +160,13 @@ Public Class AlbumArtworkCacheTests
         Dim cache As AlbumArtworkCache = MediaLibrary.Artwork.Cache
 
         cache.AddArtworkToCache(id, IO.File.ReadAllBytes(file), ArtworkSourceEnum.FolderJpg, ArtworkTypeEnum.PNG, 3, 5, False)
+        ' an image fetched by its web address is kept as well
+        Dim url As String = New Uri(file).AbsoluteUri
+        cache.AddArtworkFromURLToCache(url)
+        Dim until As Date = Now.AddSeconds(10)
+        While cache.isArtworkInCache(url) = ArtworkCacheStatus.InProcess AndAlso Now < until
+            Threading.Thread.Sleep(50)
+        End While
         AlbumArtworkCache.Close()
 
         Dim reopened As New AlbumArtworkCache
@@ -168,6 +175,7 @@ Public Class AlbumArtworkCacheTests
         Assert.Equal(ArtworkCacheStatus.Available, info.Status)
         Assert.Equal(ArtworkSourceEnum.FolderJpg, info.Source)
         Assert.Equal(5, info.Width)
+        Assert.Equal(IO.File.ReadAllBytes(file), reopened.GetArtworkFromCache(url))
     End Sub
 
     <Fact>

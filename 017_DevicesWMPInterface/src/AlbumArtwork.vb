@@ -137,7 +137,9 @@ Public Class AlbumArtworkCache
                 ' for the same URL then returns that status instead of starting a second download.
                 newCacheItem.Status = ArtworkCacheStatus.InProcess
                 ' since this could take a while, do this is a background thread
+                ' The item is counted here, as the download adds its image in place of it.
                 AlbumCache.Add(ImageURL, newCacheItem)
+                AlbumCacheHeader.NumberOfItems += 1
                 ' Returns at once. Callers poll isArtworkInCache for the outcome.
                 Dim myThread As New System.Threading.Thread(AddressOf Me.DownloadImageForURL)
                 myThread.Start(ImageURL)
