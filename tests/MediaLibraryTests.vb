@@ -118,6 +118,17 @@ Public Class LanraLorMediaLibraryTests
 End Class
 
 <Collection("MediaLibrary")>
+Public Class iPodMediaLibraryTests
+    <Fact>
+    Public Sub RefreshingAnIPodLibraryKeepsOneEntryForItsDevice()
+        MediaLibrary.RefreshMediaLibrary(MediaItemTypeEnum.iPod, "ipod-1", True)
+        MediaLibrary.RefreshMediaLibrary(MediaItemTypeEnum.iPod, "ipod-1", True)
+        Assert.Equal(1, MediaLibrary.GetMediaLibrarylistByType(MediaItemTypeEnum.iPod).Count)
+        MediaLibrary.RemoveMediaLibrary(MediaItemTypeEnum.iPod)
+    End Sub
+End Class
+
+<Collection("MediaLibrary")>
 Public Class WMMediaLibraryTests
     <Fact>
     Public Sub TheWindowsMediaLibraryReadsTheAudioFilesAndPlaylistsOfTheMediaFolder()

@@ -518,6 +518,9 @@ Public Class MediaLibrary
                 ' no status.
                 If Not LibID Is Nothing Then
                     LanraLor.AppStatusNotification.NotifyAppStatus.Update("Building iPod Media Library", 0)
+                    ' An entry already listed for this device is closed and replaced, not kept
+                    ' beside the new one.
+                    RemoveMediaLibrary(Type, LibID)
                     Dim L As MediaLibraryDefinition = New MediaLibraryDefinition(LibID, Remote.MusicServices.PlayerSettingsEnum.DiscBasedSettings)
                     With L
                         .Library = New iPodMediaLibrary(LibID)
