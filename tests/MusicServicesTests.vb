@@ -117,6 +117,10 @@ Public Class MusicServicesTests
         Dim all As String = _Services.ChildID(MSiNetCustom.MusicServiceID, "All Stations")
         Assert.Contains("Jazz Online", _Services.Browse(all))
         Assert.Equal("Jazz Online|20003|", _Services.Play(_Services.ChildID(all, "Jazz Online")))
+        ' rating a listed station makes it a favourite, and 0 takes that back
+        Assert.NotEqual(0, _Services.Rate(_Services.ChildID(all, "Jazz Online"), 1))
+        Assert.Contains("Jazz Online", _Services.Browse(_Services.ChildID(MSiNetCustom.MusicServiceID, "Favorites")))
+        Assert.Equal(0, _Services.Rate(_Services.ChildID(all, "Jazz Online"), 0))
     End Sub
 
     <Fact>
@@ -284,6 +288,12 @@ Public Class ServicesInDomain
         Dim selection As MediaLibrarySelection = MSManager.PlayMediaCollectionOrItem(ID, Nothing).Single()
         Dim item As MusicServiceStreamItem = CType(MSManager.GetMusicServiceMediaItem(selection.StationID, False), MusicServiceStreamItem)
         Return item.StationName & "|" & item.FileOrStreamURL & "|" & item.Title
+    End Function
+
+    ''' <summary>Rates the item ID of My Stations and reads its rating back.</summary>
+    Public Function Rate(ByVal ID As String, ByVal Rating As Integer) As Integer
+        MSManager.GetMusicServiceByType(MusicServiceTypeEnum.iNetCustom).RateTrackOrStreamOrStation(ID) = Rating
+        Return MSManager.GetMusicServiceByType(MusicServiceTypeEnum.iNetCustom).RateTrackOrStreamOrStation(ID)
     End Function
 
     Public Function Queued(ByVal ID As String) As Integer

@@ -12,8 +12,8 @@ Public Class MSiNetCustom
     Public Const ServiceType As String = "iNetCustom"
     ''' <summary>
     ''' Prefix that marks item IDs owned by this service. IsMusicServiceItemID claims any ID
-    ''' that starts with it, and GetMediaItem and GetMediaCollection strip it before looking up
-    ''' a station or menu.
+    ''' that starts with it, and GetMediaItem, GetMediaCollection and RateTrackOrStreamOrStation
+    ''' strip it before looking up a station or menu.
     ''' </summary>
     Private Const iNetCustomID As String = "[ICID]:"
     ''' <summary>
@@ -86,7 +86,7 @@ Public Class MSiNetCustom
     End Sub
     Default Public Overrides Property RateTrackOrStreamOrStation(ByVal ID As String) As Integer
         Get
-            Dim stn As RadioLibrary.Radio.RadioStation = glbRadioDB.GetStationByStationID(MediaItemTypeEnum.iNetRadio, ID)
+            Dim stn As RadioLibrary.Radio.RadioStation = glbRadioDB.GetStationByStationID(MediaItemTypeEnum.iNetRadio, If(ID.StartsWith(iNetCustomID), ID.Substring(iNetCustomID.Length), ID))
             If Not stn Is Nothing Then
                 ' CInt(True) is -1 in Visual Basic, so a favourite reads as -1 here, and a
                 ' non-favourite or unknown station reads as 0.
@@ -96,7 +96,7 @@ Public Class MSiNetCustom
             End If
         End Get
         Set(ByVal Value As Integer)
-            Dim stn As RadioLibrary.Radio.RadioStation = glbRadioDB.GetStationByStationID(MediaItemTypeEnum.iNetRadio, ID)
+            Dim stn As RadioLibrary.Radio.RadioStation = glbRadioDB.GetStationByStationID(MediaItemTypeEnum.iNetRadio, If(ID.StartsWith(iNetCustomID), ID.Substring(iNetCustomID.Length), ID))
             If Not stn Is Nothing Then
                 ' Any nonzero value marks the station as a favourite, and 0 clears it. Unknown
                 ' IDs are ignored.
