@@ -24,11 +24,9 @@ Partial Public Class ValroRio
                 If (Environment.OSVersion.Platform <> PlatformID.Unix AndAlso ctservice.Status <> ServiceProcess.ServiceControllerStatus.Running) Then
                     If (MessageBox.Show("The LanraLor Windows Service must be running in order to run Setup.  Do you want to start the LanraLor Windows Service now?", "LanraLor Service Stopped", MessageBoxButtons.OKCancel, MessageBoxIcon.Question) = Windows.Forms.DialogResult.OK) Then
                         ctservice.Start()
-                        ' New TimeSpan with a single integer argument counts 100-nanosecond ticks.
-                        ' Here 3 * 1000 * 100 = 300,000 ticks, which is 30 milliseconds. If the
-                        ' service is not running by then, WaitForStatus throws a TimeoutException
-                        ' and the Catch below shows it.
-                        ctservice.WaitForStatus(ServiceProcess.ServiceControllerStatus.Running, New TimeSpan(3 * 1000 * 100))
+                        ' The service is given 30 seconds to start. If it is not running by then,
+                        ' WaitForStatus throws a TimeoutException and the Catch below shows it.
+                        ctservice.WaitForStatus(ServiceProcess.ServiceControllerStatus.Running, New TimeSpan(0, 0, 30))
                         If (ctservice.Status <> ServiceProcess.ServiceControllerStatus.Running) Then
                             Return False
                         End If
