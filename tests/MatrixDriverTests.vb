@@ -423,4 +423,29 @@ Public Class MatrixDriverTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub ArcamTunerTakesAnFMPresetReportedByTheDevice()
+        If ApplicationGlobals.Globals.glbRadioDB Is Nothing Then ApplicationGlobals.Globals.glbRadioDB = New RadioLibrary.Radio.RadioDataBase
+        Dim db As RadioLibrary.Radio.RadioDataBase = ApplicationGlobals.Globals.glbRadioDB
+        Using device As New GatewayEnd()
+            Dim matrix As New LanraLorDemo(BaseGlobals.RootObj)
+            Try
+                matrix.Init()
+                matrix.Sources(2).SourceType.Value = SourceTypeDef.ArcamT32
+                Dim tuner = CType(matrix.Sources(2), AVSource_Arcam_T32)
+                tuner.BarixIPAddress.Value = "127.0.0.1"
+                tuner.BarixPort.Value = True
+                tuner.Port.Value = 2
+                device.Accept()
+                ' Preset info for preset 9: FM (type 1) at 107.35.
+                device.Send(New Byte() {&H21, 1, 27, 0, 4, 9, 1, 107, 35, &HD})
+                WaitFor(Function() db.GetStationByPreset(Remote.MediaItemTypeEnum.FM, 1, 9) IsNot Nothing)
+                Assert.Equal("107.35", db.GetStationByPreset(Remote.MediaItemTypeEnum.FM, 1, 9).Setting)
+            Finally
+                matrix.Close()
+                matrix.Dispose()
+            End Try
+        End Using
+    End Sub
+
 End Class

@@ -167,7 +167,7 @@ Public Class AVSource_Arcam_T32
 									Station.Description = Station.Setting & "AM"
 								Case 1
 									Station.RadioType = MediaItemTypeEnum.FM
-									Station.Setting = GetStationFrequency(MediaItemTypeEnum.AM, Message(7), Message(8))
+									Station.Setting = GetStationFrequency(MediaItemTypeEnum.FM, Message(7), Message(8))
 									Station.Description = Station.Setting & "FM"
 								Case 2
 									Station.RadioType = MediaItemTypeEnum.FM
