@@ -416,6 +416,9 @@ Public Class MatrixDriverTests
                 device.Send("#T'A'AM1010,ON" & vbCr)
                 WaitFor(Function() tuner.StationSetting.Value = "1010")
                 Assert.Equal(Remote.MediaItemTypeEnum.AM, CType(tuner.StationBand.Value, Remote.MediaItemTypeEnum))
+                ' An FM station tuned from AM goes out as an FM frequency.
+                tuner.TuneToStation("91.5")
+                Assert.Equal(New String() {"*T'A'SRCFM", "*T'A'FM91.5"}, Enumerable.Range(0, 2).Select(Function(n) device.ReadLine()).ToArray())
             Finally
                 matrix.Close()
                 matrix.Dispose()

@@ -774,7 +774,7 @@ Namespace AVMatrixSwitch
             Dim band As MediaItemTypeEnum
             Dim StationFreq As String = ParseFrequency(station, band)
             SetTunerBand(band)
-            Select Case StationBand.Value
+            Select Case band
 
                 Case MediaItemTypeEnum.AM
                     SendCommand(NuvoCommandTypes.TunerAMFreq, tunerid, StationFreq)
