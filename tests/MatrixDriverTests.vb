@@ -241,6 +241,8 @@ Public Class MatrixDriverTests
             matrix.Init()
             Dim zone As AVZone = matrix.Zones(1)
             SyncLock calls
+                ' LanraLorXLTxWaitTime is 7 in the test settings; the read wait keeps its default 1.
+                Assert.Contains("SetReadWriteDelays 1 7 1", calls)
                 calls.Clear()
             End SyncLock
             zone.Power.Value = True

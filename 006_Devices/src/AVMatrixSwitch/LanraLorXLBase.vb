@@ -174,10 +174,10 @@ Namespace AVMatrixSwitch
 							' AppSettings values are strings. A value that does not convert to
 							' Integer throws into the Exception handler below, after both worker
 							' threads have already started.
-							cmdRxWaitTime = System.Configuration.ConfigurationManager.AppSettings("LanraLorXLTxWaitTime")
+							cmdTxWaitTime = System.Configuration.ConfigurationManager.AppSettings("LanraLorXLTxWaitTime")
 						End If
 						If Not System.Configuration.ConfigurationManager.AppSettings("LanraLorXLRxWaitTime") Is Nothing Then
-							cmdTxWaitTime = System.Configuration.ConfigurationManager.AppSettings("LanraLorXLRxWaitTime")
+							cmdRxWaitTime = System.Configuration.ConfigurationManager.AppSettings("LanraLorXLRxWaitTime")
 						End If
 						CTController.SetReadWriteDelays(ControllerID.Value, cmdTxWaitTime, cmdRxWaitTime)
 
