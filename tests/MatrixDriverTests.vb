@@ -377,6 +377,12 @@ Public Class MatrixDriverTests
                 Assert.Equal("*Z02SRC4", device.ReadLine())
                 zone.MuteToggle.Invoke(ChangedByEnum.Program)
                 Assert.Equal("*Z02MUTE", device.ReadLine())
+                ' One step up from the top volume stays at the top (wire 00).
+                zone.Volume.Value = 78
+                Assert.Equal("*Z02VOL00", device.ReadLine())
+                matrix.AdjustVolume(1, 1)
+                zone.MuteToggle.Invoke(ChangedByEnum.Program)
+                Assert.Equal("*Z02MUTE", device.ReadLine())
 
                 device.Send("#Z03PWRON,SRC2,VOL-28" & vbCr)
                 WaitFor(Function() matrix.Zones(2).Volume.Value = 50)

@@ -300,11 +300,11 @@ Namespace AVMatrixSwitch
           ret.MinValue = 0
           ret.MaxValue = 100
           ret.StepValue = 2
-        Case MatrixTypes.NUVO_Concerto, MatrixTypes.NUVO_Essentia_E6G, MatrixTypes.NUVO_Simplese, MatrixTypes.NUVO_Grand_Concerto
+        Case MatrixTypes.NUVO_Essentia_E6G, MatrixTypes.NUVO_Simplese, MatrixTypes.NUVO_Grand_Concerto
           ret.MinValue = 0
           ret.MaxValue = 79
           ret.StepValue = 1
-        Case MatrixTypes.NUVO_Essentia
+        Case MatrixTypes.NUVO_Concerto, MatrixTypes.NUVO_Essentia
           ret.MinValue = 0
           ret.MaxValue = 78
           ret.StepValue = 1

@@ -51,10 +51,10 @@ Namespace AVMatrixSwitch
 				SendCommand(NuvoCommandTypes.SysVersion, Nothing, Nothing)
 				DiscoverSourceAndZoneNames()
 
-				' Ranges are in UI units. Volume 0-79 is turned into wire values by the 78 - x
+				' Ranges are in UI units. Volume 0-78 is turned into wire values by the 78 - x
 				' mapping, and EQ moves in steps of 2 from -18 to 18.
 				VolumeRangeMin = 0
-				VolumeRangeMax = 79
+				VolumeRangeMax = 78
 				VolumeRangeStep = 1
 				EQRangeMin = -18
 				EQRangeMax = 18
