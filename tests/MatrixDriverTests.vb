@@ -459,4 +459,20 @@ Public Class MatrixDriverTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub NuvoEssentiaTakesSingleFieldZoneReplies()
+        Using device As New GatewayEnd()
+            Dim matrix As New NUVO_Essentia(BaseGlobals.RootObj)
+            Try
+                device.Connect(matrix)
+                device.Send("#Z02PWRON" & vbCr & "#Z02SRC3" & vbCr)
+                WaitFor(Function() matrix.Zones(1).Source.Value = 2)
+                Assert.True(matrix.Zones(1).Power.Value)
+            Finally
+                matrix.Close()
+                matrix.Dispose()
+            End Try
+        End Using
+    End Sub
+
 End Class

@@ -451,7 +451,7 @@ Public Class NUVO_Essentia
             ' jumps to the catch, and the fields already applied stay applied.
             responses = message.Split(New Char() {","c})
 
-            If responses.Length > 1 Then
+            If responses.Length > 0 Then
                 ' The "#Znn" prefix is stripped so the first field starts with its two-letter code
                 ' like the rest.
                 responses(0) = responses(0).Substring(4)
