@@ -56,6 +56,10 @@ Public Class ServiceProgramTests
                 service.StandardInput.WriteLine()
                 Assert.True(service.WaitForExit(30000))
                 Assert.Equal(0, service.ExitCode)
+                ' the album art cache's index is written at stop, so the cached images are kept for the next start
+                Dim version As FileVersionInfo = FileVersionInfo.GetVersionInfo(ServiceProgram.Exe)
+                Dim appData As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), version.CompanyName, version.ProductName, version.ProductVersion)
+                Assert.NotEqual(0L, New FileInfo(Path.Combine(appData, "AlbumCacheIndex.bin")).Length)
             Finally
                 If Not service.HasExited Then service.Kill()
             End Try

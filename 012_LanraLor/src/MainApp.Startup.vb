@@ -114,6 +114,7 @@ Partial Public Class MainApp
             If glbRefreshKeypadTimer IsNot Nothing Then glbRefreshKeypadTimer.Stop()
             If ScrobbleMgr IsNot Nothing Then ScrobbleMgr.Close()
             MSManager.Close()
+            Devices.WMPInterface.MediaLibrary.Close()
             If glbBitwiseEventMgr IsNot Nothing Then glbBitwiseEventMgr.Close()
             If glbBitwiseSvc IsNot Nothing Then glbBitwiseSvc.Close()
             Dim matrix As Devices.AVMatrixSwitch.AVMatrixSwitchBase = Devices.AVMatrixSwitch.CurrentMatrix.Matrix
