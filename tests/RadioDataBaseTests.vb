@@ -94,4 +94,18 @@ Public Class RadioDataBaseTests
         Assert.Equal("fm-2", Db.GetNextPrevStation(MediaItemTypeEnum.FM, "fm-1", True).StationID)
         Assert.Equal("fm-1", Db.GetNextPrevStation(MediaItemTypeEnum.FM, "fm-2", False).StationID)
     End Sub
+
+    <Fact>
+    Public Sub ADabStationGetsTheDabImage()
+        Dim images As String = Directory.CreateDirectory(Path.Combine(Folder, "img")).FullName
+        ' Mono checks the file with the backslash mapped, but GDI+ opens the name as written
+        Using b As New Drawing.Bitmap(3, 1)
+            b.Save(Path.Combine(images, "DAB.png"), Drawing.Imaging.ImageFormat.Png)
+            b.Save(images & "\DAB.png", Drawing.Imaging.ImageFormat.Png)
+        End Using
+        DefaultRadioImages.Path = images
+        Using img As Drawing.Image = DefaultRadioImages.GetImageByRadioType(MediaItemTypeEnum.DAB)
+            Assert.Equal(3, img.Width)
+        End Using
+    End Sub
 End Class

@@ -39,7 +39,7 @@ Namespace Radio
                         Return Image.FromFile(ImagesPath & "\AM.png")
                     Case MediaItemTypeEnum.FM
                         Return Image.FromFile(ImagesPath & "\FM.png")
-                    Case MediaItemTypeEnum.FM
+                    Case MediaItemTypeEnum.DAB
                         Return Image.FromFile(ImagesPath & "\DAB.png")
                     Case MediaItemTypeEnum.iNetRadio
                         Return Image.FromFile(ImagesPath & "\iNET.png")
