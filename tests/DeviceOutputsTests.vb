@@ -59,7 +59,7 @@ Public Class BitwiseTriggerTests
     Implements IDisposable
 
     Private ReadOnly demo As New LanraLorDemo(BaseGlobals.RootObj)
-    Private ReadOnly device As New StandInDevices.BitwiseBcxDevice("BCX-0A1B", "00-04-A3-00-0A-1B", 30303, "Lights on", "Shades down")
+    Private device As StandInDevices.BitwiseBcxDevice
     Private ReadOnly service As New Devices.BitwiseService
     Private ReadOnly manager As New Devices.BitwiseEventManager
 
@@ -74,12 +74,15 @@ Public Class BitwiseTriggerTests
         ApplicationGlobals.Globals.glbBitwiseEventMgr = Nothing
         manager.ConfigChanged = False
         service.Close()
-        device.Dispose()
+        If device IsNot Nothing Then device.Dispose()
         demo.Dispose()
     End Sub
 
     <Fact>
     Public Sub ADiscoveredControllerRunsTheMacrosSetForAZonesEvents()
+        ' a discovery that no controller answers does not stop the next one
+        service.Discover()
+        device = New StandInDevices.BitwiseBcxDevice("BCX-0A1B", "00-04-A3-00-0A-1B", 30303, "Lights on", "Shades down")
         service.Discover()
         WaitFor(Function() service.GetAvailableBCX().Count = 1)
         Dim bcx As Bitwise.BCX = service.GetBCXListByID(device.MACAddress)

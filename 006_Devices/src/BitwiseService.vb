@@ -89,23 +89,19 @@ Public Class BitwiseService
 
         Try
 
-            ' Only one broadcast is outstanding at a time. The flag is cleared by the listener
-            ' after the first valid reply, or here if sending throws.
-            If Not DiscoveryInProcess Then
+            ' Each call broadcasts again, even when an earlier broadcast got no reply. The flag
+            ' is cleared by the listener after the first valid reply, or here if sending throws.
+            DiscoveryInProcess = True
 
-                DiscoveryInProcess = True
-
-                Using d As New UdpClient()
-                    ' The appSetting BitwiseDiscoveryAddress replaces the broadcast address.
-                    Dim ep1 As New IPEndPoint(If(System.Configuration.ConfigurationManager.AppSettings("BitwiseDiscoveryAddress") Is Nothing, IPAddress.Broadcast, IPAddress.Parse(System.Configuration.ConfigurationManager.AppSettings("BitwiseDiscoveryAddress"))), BcxUdpDiscoveryPort)
-                    d.EnableBroadcast = True
-                    ' The byte count uses the string length, which matches because the command is
-                    ' ASCII.
-                    d.Send(Encoding.ASCII.GetBytes(BcxDiscoveryCommand), BcxDiscoveryCommand.Length, ep1)
-                    d.Close()
-                End Using
-
-            End If
+            Using d As New UdpClient()
+                ' The appSetting BitwiseDiscoveryAddress replaces the broadcast address.
+                Dim ep1 As New IPEndPoint(If(System.Configuration.ConfigurationManager.AppSettings("BitwiseDiscoveryAddress") Is Nothing, IPAddress.Broadcast, IPAddress.Parse(System.Configuration.ConfigurationManager.AppSettings("BitwiseDiscoveryAddress"))), BcxUdpDiscoveryPort)
+                d.EnableBroadcast = True
+                ' The byte count uses the string length, which matches because the command is
+                ' ASCII.
+                d.Send(Encoding.ASCII.GetBytes(BcxDiscoveryCommand), BcxDiscoveryCommand.Length, ep1)
+                d.Close()
+            End Using
 
         Catch ex As Exception
 
