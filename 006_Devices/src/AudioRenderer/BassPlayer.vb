@@ -245,8 +245,9 @@ Namespace AudioRenderer
                         Try
                             Dim UserAgent As String = CStr(ConfigurationManager.AppSettings("PlayerNetAgent"))
                             If UserAgent IsNot Nothing AndAlso UserAgent.Length > 0 Then
-                                ' The ANSI copy is unmanaged memory that BASS keeps pointing at.
-                                ' It is freed in Close.
+                                ' The ANSI copy is unmanaged memory that BASS keeps pointing at
+                                ' for every player, so it is kept for the life of the process,
+                                ' as is the proxy copy below.
                                 UserAgentPtr = Marshal.StringToHGlobalAnsi(UserAgent)
                                 Bass.BASS_SetConfigPtr(BASSConfig.BASS_CONFIG_NET_AGENT, UserAgentPtr)
                             End If
@@ -755,17 +756,6 @@ Namespace AudioRenderer
                     Bass.BASS_Free()
                 End If
             Catch
-            Finally
-                ' The proxy and user-agent pointers are shared. Closing any player frees them and
-                ' zeroes them so they are not freed twice.
-                If Not ProxyPtr = IntPtr.Zero Then
-                    Marshal.FreeHGlobal(ProxyPtr)
-                    ProxyPtr = IntPtr.Zero
-                End If
-                If Not UserAgentPtr = IntPtr.Zero Then
-                    Marshal.FreeHGlobal(UserAgentPtr)
-                    UserAgentPtr = IntPtr.Zero
-                End If
             End Try
         End Sub
 
