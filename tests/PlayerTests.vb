@@ -87,6 +87,8 @@ Public Class PlayerTests
         Assert.Equal(5, player.Duration)
         Assert.Equal(NowPlayingStatusEnum.Playing, player.PlayerStatus)
 
+        ' another source on the same sound device closing leaves this one's song playing
+        DirectCast(demo.Sources(1), AVSource_WMP).Close()
         player.SetPosition(3)
         Assert.Equal(3, player.Progress)
         player.PauseMusic()

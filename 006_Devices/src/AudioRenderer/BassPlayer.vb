@@ -62,6 +62,7 @@ Namespace AudioRenderer
         Private Shared BassFlags As Integer = 0
         Private Shared RestartDriverTimer As Timers.Timer = Nothing
         Private Shared LockObj As New Object
+        Private Shared Players As New List(Of BassPlayer)
 
         Public Event NotifyMetaDataChangedEvent(ByVal sender As Object, ByVal e As System.EventArgs)
         ''' <summary>
@@ -391,6 +392,7 @@ Namespace AudioRenderer
                 If RestartDeviceList.ContainsKey(DeviceID) = False Then
                     RestartDeviceList.Add(DeviceID, False)
                 End If
+                If Not Players.Contains(Me) Then Players.Add(Me)
                 ' The error code is read straight after BASS_Init, before any other BASS call can
                 ' replace it.
                 If DeviceOpened = False AndAlso Bass.BASS_ErrorGetCode = BASSError.BASS_ERROR_ALREADY Then
@@ -751,10 +753,17 @@ Namespace AudioRenderer
                     _Timer.Stop()
                 End If
                 RemoveHandler _Timer.Elapsed, AddressOf TimerHandler
-                ' This frees the BASS device behind this player's DeviceID.
-                If Bass.BASS_SetDevice(DeviceID) Then
-                    Bass.BASS_Free()
-                End If
+                ' The BASS device behind this player's DeviceID is shared by every player on it,
+                ' so it is freed only when no other open player uses it. Otherwise only this
+                ' player's stream is freed.
+                SyncLock LockObj
+                    Players.Remove(Me)
+                    If Players.Exists(Function(p) p.DeviceOpened AndAlso p.DeviceID = DeviceID) Then
+                        Me.CloseStream()
+                    ElseIf Bass.BASS_SetDevice(DeviceID) Then
+                        Bass.BASS_Free()
+                    End If
+                End SyncLock
             Catch
             End Try
         End Sub
