@@ -371,6 +371,16 @@ Public Class WebUITests
         Assert.Contains("""MPTotalItems"":2,", Server.Json("GetZoneStatus", "{""zone"":0}"))
     End Sub
 
+    <Fact>
+    Public Sub ARatingFromThePageLeavesTheQueueRepeatModeAsItWas()
+        Dim sys As iSysInfo = RemoteObjectsServer.ClientAt(Of iSysInfo)("http://127.0.0.1:7007/RemoteMatrixObject.soap")
+        Server.Json("SetZonePower", "{""zone"":2,""value"":true,""delay"":0}")
+        Server.Json("SetZoneSource", "{""zone"":2,""sourceID"":0}")
+        sys.RepeatMode(0) = False
+        Server.Json("SetRating", "{""ZoneID"":2,""Rating"":1}")
+        Assert.False(sys.RepeatMode(0))
+    End Sub
+
     Private Function ImageAt(ByVal htmlPath As String) As Drawing.Image
         Using client As New WebClient()
             Return Drawing.Image.FromStream(New MemoryStream(client.DownloadData(Server.Url & WebUtility.HtmlDecode(htmlPath))))

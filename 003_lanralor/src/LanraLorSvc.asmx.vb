@@ -527,7 +527,7 @@ Public Class LanraLorSvc1
 
         Try
             Using svc As New CynenixService
-                svc.SetQueueRepeatMode(ZoneID, Rating)
+                svc.SetRating(ZoneID, Rating)
             End Using
         Catch ex As Exception
         End Try
