@@ -73,6 +73,7 @@ Public Class SystemSvcFixture
                          <add key="ApplicationDataPath" value=<%= Folder %>/>
                          <add key="MulticastGroupIPAddress" value="127.0.0.1"/>
                          <add key="MulticastGroupPortNumber" value=<%= CStr(eventPort) %>/>
+                         <add key="MaxEventPacketLength" value="80"/>
                          <add key="NoCoverArtPath" value=<%= Path.Combine(Folder, "NoCoverArt.png") %>/>
                          <add key="WMPMediaFolder" value=<%= music %>/>
                          <add key="UseDotNetSerialPort" value="false"/>
@@ -460,8 +461,12 @@ Public Class SystemSvcTests
         Assert.Equal("127.0.0.1", group.IPAddress)
         Assert.Equal(CType(_Fixture.Events.Client.LocalEndPoint, IPEndPoint).Port, group.PortNumber)
 
+        ' a name whose event is longer than a packet (80 characters here) goes out alone, ahead of the rest
+        Dim name As String = _Svc.GetZoneInfo(7).Name
+        _Svc.SetZoneName(7, "Master bedroom and dressing room")
         _Svc.SetZonePower(7, True)
         _Svc.SetZoneVolume(7, 22)
+        _Svc.SetZoneName(7, name)
         Dim sender As New IPEndPoint(IPAddress.Any, 0)
         Dim deadline As Date = Now.AddSeconds(15)
         Do

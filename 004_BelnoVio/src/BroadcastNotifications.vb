@@ -180,8 +180,9 @@ Public Class NotificationManager
                         Next
 
                         ' The limit is compared against string character counts, not encoded
-                        ' bytes, and includes the event being added.
-                        If (eventSet.ToString().Length + superSet.ToString().Length) < Me.MaxEventPacketLength Then
+                        ' bytes, and includes the event being added. An event too long even for
+                        ' an empty packet goes out in a packet of its own.
+                        If (eventSet.ToString().Length + superSet.ToString().Length) < Me.MaxEventPacketLength OrElse Not superSet.HasElements Then
                             tempQ.Dequeue()
                             'Add the the super packet of events
                             superSet.Add(eventSet)
