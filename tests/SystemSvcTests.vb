@@ -347,6 +347,15 @@ Public Class SystemSvcTests
         End Using
         ' a reflection adds its share below the image
         Assert.Equal(90, _Svc.GetArtwork2("no-such-album", ImageModeEnum.AspectFit, 60, 60, 50, Color.White.ToArgb(), 0, 0).Height)
+        ' and leaves the image it reflects upright: red above blue (24-bit: libgdiplus flips no ARGB image)
+        Using img As New Bitmap(4, 4, Imaging.PixelFormat.Format24bppRgb)
+            Using g As Graphics = Graphics.FromImage(img)
+                g.Clear(Color.Red)
+                g.FillRectangle(Brushes.Blue, 0, 2, 4, 2)
+            End Using
+            ImageServices.ReflectImage(img, 50, Color.White).Dispose()
+            Assert.Equal(Color.Red.ToArgb(), img.GetPixel(0, 0).ToArgb())
+        End Using
     End Sub
 
     Private Function Child(ByVal collection As MediaItem2, ByVal name As String) As MediaItem2

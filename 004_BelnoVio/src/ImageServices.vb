@@ -57,6 +57,8 @@ Public Class ImageServices
         ' original. Only those rows show, and they are the rows nearest the original's bottom
         ' edge, mirrored.
         g.DrawImageUnscaled(SourceImg, 0, SourceImg.Height)
+        ' Flipped back, so the caller's image is left upright.
+        SourceImg.RotateFlip(RotateFlipType.RotateNoneFlipY)
 
         Dim r = New Rectangle(0, SourceImg.Height, SourceImg.Width, ReflectionHeight)
         ' The overlay runs from black at alpha 75 to opaque black along the diagonal, so the
