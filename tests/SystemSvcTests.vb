@@ -74,6 +74,7 @@ Public Class SystemSvcFixture
                          <add key="MulticastGroupIPAddress" value="127.0.0.1"/>
                          <add key="MulticastGroupPortNumber" value=<%= CStr(eventPort) %>/>
                          <add key="MaxEventPacketLength" value="80"/>
+                         <add key="RampDownTime" value="3"/>
                          <add key="NoCoverArtPath" value=<%= Path.Combine(Folder, "NoCoverArt.png") %>/>
                          <add key="WMPMediaFolder" value=<%= music %>/>
                          <add key="UseDotNetSerialPort" value="false"/>
@@ -322,6 +323,28 @@ Public Class SystemSvcTests
         _Svc.DeleteZoneWakeupScheduleItem(6, 0)
         Assert.Null(_Svc.GetZoneWakeupSchedule(6))
         Assert.False(_Svc.GetZoneInfo(6).WakeupScheduled)
+    End Sub
+
+    <Fact>
+    Public Sub ASleepingZoneRampsItsVolumeDownThenGoesOffWithItsVolumeBack()
+        ' the fixture's RampDownTime is 3 seconds
+        _Svc.SetZonePower(10, True)
+        _Svc.SetZoneVolume(10, 30)
+        _Svc.SetZoneSleep(10, True, 1)
+        Dim zone As ZoneInfo
+        Dim deadline As Date = Now.AddSeconds(10)
+        Do
+            Threading.Thread.Sleep(100)
+            zone = _Svc.GetZoneInfo(10)
+        Loop While zone.Power AndAlso zone.Volume = 30 AndAlso Now < deadline
+        Assert.True(zone.Power)
+        Assert.InRange(zone.Volume, 1, 29)
+        Do
+            Threading.Thread.Sleep(100)
+            zone = _Svc.GetZoneInfo(10)
+        Loop While (zone.Power OrElse zone.Volume <> 30) AndAlso Now < deadline
+        Assert.False(zone.Power)
+        Assert.Equal(30, zone.Volume)
     End Sub
 
     <Fact>

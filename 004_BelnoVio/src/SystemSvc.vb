@@ -317,8 +317,8 @@ Partial Public Class SystemSvc
             If (CDbl(System.Configuration.ConfigurationManager.AppSettings("RampDownTime")) = 0) Then
                 'do not cancel the event to let default Matrix handling do the power off
                 e.Cancel = False
+                Exit Sub
             End If
-            Exit Sub
         End If
 
         System.Diagnostics.Debug.WriteLine("SleepEvent Handler: " & Now.ToLongTimeString)
