@@ -41,4 +41,23 @@ Public Class WebControlsTests
         Assert.Equal(2, changes)
     End Sub
 
+    <Fact>
+    Public Sub Dialog_GivesItsScriptTheButtonThatEnterClicks()
+        ' in a domain of its own: the script's serializer takes over the domain's configuration
+        Dim domain As AppDomain = AppDomain.CreateDomain("DialogScript", Nothing, AppDomain.CurrentDomain.SetupInformation)
+        Try
+            domain.DoCallBack(AddressOf WriteDialogScript)
+            Assert.Contains("""defaultButtonIndex"":1", CStr(domain.GetData("script")))
+        Finally
+            AppDomain.Unload(domain)
+        End Try
+    End Sub
+
+    Private Shared Sub WriteDialogScript()
+        Dim dlg As Object = New PrireMex.Dialog With {.ID = "dlg", .Buttons = "OK,Cancel", .DeafultButtonIndex = 1}
+        Dim sd As Object = Enumerable.Single(dlg.GetScriptDescriptors())
+        ' the $create call the page sends, as ScriptManager writes it
+        AppDomain.CurrentDomain.SetData("script", sd.GetType().GetMethod("GetScript", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(sd, Nothing))
+    End Sub
+
 End Class

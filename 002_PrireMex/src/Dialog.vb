@@ -383,6 +383,7 @@ Public Class Dialog
             ButtonIds(i) = Me.ClientID + "_" + Me.ButtonList(i)
         Next
         sd.AddProperty("buttonsById", ButtonIds)
+        sd.AddProperty("defaultButtonIndex", Me.DeafultButtonIndex)
         ' Return the script descriptor(s)
         Return New ScriptControlDescriptor() {sd}
     End Function
