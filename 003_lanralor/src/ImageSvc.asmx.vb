@@ -27,8 +27,10 @@ Public Class ImageSvc
                 If ID.StartsWith("http:") Then
                     ImgBytes = DownloadImageForURL(ID)
                 ElseIf ID.StartsWith("\\") Or ID.Substring(1).StartsWith(":\") Then
-                    If File.Exists(ID) Then
-                        ImgBytes = File.ReadAllBytes(ID)
+                    ' Only a file inside the web application's folder is read.
+                    Dim FullPath As String = Path.GetFullPath(ID)
+                    If FullPath.StartsWith(AppDomain.CurrentDomain.BaseDirectory, StringComparison.OrdinalIgnoreCase) AndAlso File.Exists(FullPath) Then
+                        ImgBytes = File.ReadAllBytes(FullPath)
                     End If
                 Else
                     SysSvcClient = New SystemSvcClient
