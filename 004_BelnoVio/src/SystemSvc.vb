@@ -3082,10 +3082,12 @@ Partial Public Class SystemSvc
     Private Shared Function GetIntraNetImage(ByVal Path As String) As Artwork
         Try
 
-            If IO.File.Exists(Path) Then
+            ' Only a file inside the program's folder is read.
+            Dim FullPath As String = IO.Path.GetFullPath(Path)
+            If FullPath.StartsWith(AppDomain.CurrentDomain.BaseDirectory, StringComparison.OrdinalIgnoreCase) AndAlso IO.File.Exists(FullPath) Then
                 Dim ai As New Artwork
                 With ai
-                    .Data = IO.File.ReadAllBytes(Path)
+                    .Data = IO.File.ReadAllBytes(FullPath)
                     .ArtworkID = Path
                 End With
                 Return ai
