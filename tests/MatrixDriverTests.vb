@@ -37,6 +37,14 @@ Friend NotInheritable Class GatewayEnd
         Accept()
     End Sub
 
+    ''' <summary>Points the tuner at this end over the Barix TCP path on port 2 and waits for it to connect (a port change reopens it).</summary>
+    Public Sub Connect(ByVal tuner As AVSource_Tuner_RS232)
+        tuner.BarixIPAddress.Value = "127.0.0.1"
+        tuner.BarixPort.Value = True
+        tuner.Port.Value = 2
+        Accept()
+    End Sub
+
     ''' <summary>Waits for the driver to connect.</summary>
     Public Sub Accept()
         Dim pending = Listener.AcceptTcpClientAsync()
@@ -269,13 +277,10 @@ Public Class MatrixDriverTests
             Dim matrix As New LanraLorDemo(BaseGlobals.RootObj)
             Try
                 matrix.Init()
-                ' Source 3 becomes the tuner, reached through the gateway; a port change reopens it.
+                ' Source 3 becomes the tuner, reached through the gateway.
                 matrix.Sources(2).SourceType.Value = SourceTypeDef.Onkyo_T4555
                 Dim tuner = CType(matrix.Sources(2), AVSource_ONKYO_T4555)
-                tuner.BarixIPAddress.Value = "127.0.0.1"
-                tuner.BarixPort.Value = True
-                tuner.Port.Value = 2
-                device.Accept()
+                device.Connect(tuner)
                 tuner.StationBand.Value = Remote.MediaItemTypeEnum.AM
                 Assert.Equal("!6SLI25", device.ReadLine())
                 tuner.TuneToStation("91.5")
@@ -444,10 +449,7 @@ Public Class MatrixDriverTests
                 matrix.Init()
                 matrix.Sources(2).SourceType.Value = SourceTypeDef.ArcamT32
                 Dim tuner = CType(matrix.Sources(2), AVSource_Arcam_T32)
-                tuner.BarixIPAddress.Value = "127.0.0.1"
-                tuner.BarixPort.Value = True
-                tuner.Port.Value = 2
-                device.Accept()
+                device.Connect(tuner)
                 ' Preset info for preset 9: FM (type 1) at 107.35.
                 device.Send(New Byte() {&H21, 1, 27, 0, 4, 9, 1, 107, 35, &HD})
                 WaitFor(Function() db.GetStationByPreset(Remote.MediaItemTypeEnum.FM, 1, 9) IsNot Nothing)
