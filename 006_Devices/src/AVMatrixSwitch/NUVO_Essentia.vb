@@ -451,11 +451,9 @@ Public Class NUVO_Essentia
             ' jumps to the catch, and the fields already applied stay applied.
             responses = message.Split(New Char() {","c})
 
-            If responses.Length > 0 Then
-                ' The "#Znn" prefix is stripped so the first field starts with its two-letter code
-                ' like the rest.
-                responses(0) = responses(0).Substring(4)
-            End If
+            ' The "#Znn" prefix is stripped so the first field starts with its two-letter code like
+            ' the rest; Split always gives at least one field.
+            responses(0) = responses(0).Substring(4)
 
             With DirectCast(Zones(ZoneID), NUVOZone)
                 For i = 0 To responses.Length - 1
