@@ -219,14 +219,14 @@ Namespace AVMatrixSwitch
         End Function
 
         ''' <summary>
-        ''' Callers check SerialPortOnline first, which also ensures the selected port object
-        ''' exists.
+        ''' Callers check SerialPortOnline first, but a close or reopen on another thread can clear
+        ''' the port object after that check, and the command is then dropped.
         ''' </summary>
         Private Sub SerialPortSendCommand(ByVal cmd() As Byte, ByVal bytes As Integer)
             If BarixPort.Value Then
-                BarixSerPort.SendCommand(cmd, bytes)
+                BarixSerPort?.SendCommand(cmd, bytes)
             Else
-                SerPort.SendCommand(cmd, bytes)
+                SerPort?.SendCommand(cmd, bytes)
             End If
         End Sub
 

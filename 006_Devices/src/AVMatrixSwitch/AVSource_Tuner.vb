@@ -501,9 +501,9 @@ Namespace AVMatrixSwitch
 
         Private Sub SerialPortSendCommand(ByVal cmd() As Byte, ByVal bytes As Integer)
             If BarixPort.Value Then
-                BarixSerPort.SendCommand(cmd, bytes)
+                BarixSerPort?.SendCommand(cmd, bytes)
             Else
-                SerPort.SendCommand(cmd, bytes)
+                SerPort?.SendCommand(cmd, bytes)
             End If
         End Sub
 
