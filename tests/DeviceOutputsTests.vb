@@ -111,6 +111,13 @@ Public Class BitwiseTriggerTests
         For Each e As Bitwise.BitwiseEvent In manager.GetBitwiseEventsByTypeAndZoneID(Bitwise.BitwiseEventTypeEnum.All, zone.ZoneID.Value)
             manager.RemoveBitwiseEvent(e)
         Next
+
+        ' A source's macros: the all-events query finds both, a one-type query only its own.
+        For Each t In {Bitwise.BitwiseEventTypeEnum.SourceActive, Bitwise.BitwiseEventTypeEnum.SourceChanged}
+            manager.AddOrUpdateBitwiseEvent(New Bitwise.BitwiseEvent With {.BcxID = bcx.MACAddress, .ZoneEventType = t, .ZoneOrSourceID = 7, .MacroNum = 1})
+        Next
+        Assert.Equal(2, manager.GetBitwiseEventsByTypeAndSourceID(Bitwise.BitwiseEventTypeEnum.All, 7).Count)
+        Assert.Equal(1, manager.GetBitwiseEventsByTypeAndSourceID(Bitwise.BitwiseEventTypeEnum.SourceActive, 7).Count)
     End Sub
 End Class
 

@@ -307,7 +307,7 @@ Public Class BitwiseEventManager
         For Each be As Bitwise.BitwiseEvent In _bwList
             If be.ZoneOrSourceID = SourceID Then
                 'EventType can be AllEventsForSource
-                If EventType = Bitwise.BitwiseEventTypeEnum.All And EventType = Bitwise.BitwiseEventTypeEnum.SourceChanged Or EventType = Bitwise.BitwiseEventTypeEnum.SourceActive Or be.ZoneEventType = EventType Then
+                If EventType = Bitwise.BitwiseEventTypeEnum.All And (be.ZoneEventType = Bitwise.BitwiseEventTypeEnum.SourceChanged Or be.ZoneEventType = Bitwise.BitwiseEventTypeEnum.SourceActive) Or be.ZoneEventType = EventType Then
                     tempBWList.Add(be)
                 End If
             End If
