@@ -118,6 +118,15 @@ Public Class BitwiseTriggerTests
         Next
         Assert.Equal(2, manager.GetBitwiseEventsByTypeAndSourceID(Bitwise.BitwiseEventTypeEnum.All, 7).Count)
         Assert.Equal(1, manager.GetBitwiseEventsByTypeAndSourceID(Bitwise.BitwiseEventTypeEnum.SourceActive, 7).Count)
+
+        ' An entry of the saved file that can't be read is skipped; the ones after it still load.
+        Dim config As String = FileIO.SpecialDirectories.AllUsersApplicationData & "\Bitwise Controls\BitwiseConfig.xml"
+        Dim entry As String = "<BitwiseEvent Enabled=""True"" BCXID=""" & bcx.MACAddress & """ ZoneEventType=""{0}"" ZoneID=""9"" MacroID=""1"" VarID=""0"" />"
+        File.WriteAllText(config, "<BitwiseEvents>" & String.Format(entry, "ZoneOn") & String.Format(entry, "Sleep") & String.Format(entry, "MuteOn") & "</BitwiseEvents>")
+        manager.LoadConfig()
+        Assert.Equal(2, manager.GetBitwiseEventsByTypeAndZoneID(Bitwise.BitwiseEventTypeEnum.All, 9).Count)
+        File.Delete(config)
+        manager.LoadConfig()
     End Sub
 End Class
 

@@ -190,31 +190,35 @@ Public Class BitwiseEventManager
             If File.Exists(bwmFileName) Then
                 Dim bwmDoc As XDocument = XDocument.Load(bwmFileName)
                 For Each be As XElement In bwmDoc...<BitwiseEvent>
-                    Dim _bwEvent As New Bitwise.BitwiseEvent()
-                    With _bwEvent
-                        .Enabled = CBool(be.@Enabled)
-                        .BcxID = be.@BCXID
-                        ' Enum.Parse throws on an unknown name. The Catch then abandons the
-                        ' remaining entries and keeps those already added.
-                        .ZoneEventType = [Enum].Parse(.ZoneEventType.GetType(), be.@ZoneEventType)
+                    Try
+                        Dim _bwEvent As New Bitwise.BitwiseEvent()
+                        With _bwEvent
+                            .Enabled = CBool(be.@Enabled)
+                            .BcxID = be.@BCXID
+                            ' Enum.Parse throws on an unknown name. The Catch below then skips this
+                            ' entry alone, and the entries after it still load.
+                            .ZoneEventType = [Enum].Parse(.ZoneEventType.GetType(), be.@ZoneEventType)
 
-                        'These two really map to ZoneID OR SourceID - just do a context check on the EventType 
-                        .ZoneOrSourceID = CInt(be.@ZoneID)
-                        .MacroNum = CInt(be.@MacroID)
+                            'These two really map to ZoneID OR SourceID - just do a context check on the EventType 
+                            .ZoneOrSourceID = CInt(be.@ZoneID)
+                            .MacroNum = CInt(be.@MacroID)
 
-                        'User Variable for input
-                        .VarID = CInt(be.@VarID)
-                    End With
+                            'User Variable for input
+                            .VarID = CInt(be.@VarID)
+                        End With
 
-                    ' Entries without a BCXID are dropped and never reach UpdateZoneVolumeType.
-                    If Not _bwEvent.BcxID Is Nothing AndAlso _bwEvent.BcxID.Length > 0 Then
-                        SyncLock _bwList
-                            _bwList.Add(_bwEvent)
-                        End SyncLock
+                        ' Entries without a BCXID are dropped and never reach UpdateZoneVolumeType.
+                        If Not _bwEvent.BcxID Is Nothing AndAlso _bwEvent.BcxID.Length > 0 Then
+                            SyncLock _bwList
+                                _bwList.Add(_bwEvent)
+                            End SyncLock
 
-                        'Make sure to set the zone type accurately if we've got ZoneVolumeUp/Down events configured
-                        UpdateZoneVolumeType(_bwEvent)
-                    End If
+                            'Make sure to set the zone type accurately if we've got ZoneVolumeUp/Down events configured
+                            UpdateZoneVolumeType(_bwEvent)
+                        End If
+                    Catch ex As Exception
+                        Log("BitwiseEventManager Exception: Skipped an unreadable entry in the bitwise config file: " & ex.ToString)
+                    End Try
 
                 Next
 
