@@ -415,6 +415,10 @@ Public Class MatrixDriverTests
             Dim matrix As New LanraLorDemo(BaseGlobals.RootObj)
             Try
                 matrix.Init()
+                ' The second tuner (B) is set up before the master.
+                matrix.Sources(2).SourceType.Value = SourceTypeDef.NuvoAMFMTuner
+                Dim tunerB = CType(matrix.Sources(2), AVSource_NUVO_AMFMTuner)
+                tunerB.TunerID.Value = 1
                 matrix.Sources(3).SourceType.Value = SourceTypeDef.NuvoAMFMTuner
                 Dim tuner = CType(matrix.Sources(3), AVSource_NUVO_AMFMTuner)
                 tuner.BarixIPAddress.Value = "127.0.0.1"
@@ -432,6 +436,10 @@ Public Class MatrixDriverTests
                 ' An FM station tuned from AM goes out as an FM frequency.
                 tuner.TuneToStation("91.5")
                 Assert.Equal(New String() {"*T'A'SRCFM", "*T'A'FM91.5"}, Enumerable.Range(0, 2).Select(Function(n) device.ReadLine()).ToArray())
+
+                ' Tuner B's replies reach it through the master.
+                device.Send("#T'B'FM101.1" & vbCr)
+                WaitFor(Function() tunerB.StationSetting.Value = "101.1")
             Finally
                 matrix.Close()
                 matrix.Dispose()

@@ -86,7 +86,8 @@ Namespace AVMatrixSwitch
         ''' <summary>
         ''' Called at Init and again whenever Tuner ID changes. Handlers are removed before being
         ''' added so repeated changes never attach ReOpenSerialPort twice. A former master releases
-        ''' its port before becoming a slave.
+        ''' its port before becoming a slave. Either role links to a tuner of the other role already
+        ''' there, so the link does not depend on which tuner is set up first.
         ''' </summary>
         Private Sub SetupTunerAsMasterOrSlave()
             _MasterRef = Nothing
@@ -107,6 +108,7 @@ Namespace AVMatrixSwitch
                 AddHandler Port.NotifyPropertyChanged, AddressOf ReOpenSerialPort  'If the serial port is changed then re-open the serial port
                 AddHandler BarixPort.NotifyPropertyChanged, AddressOf ReOpenSerialPort
                 AddHandler BarixIPAddress.NotifyPropertyChanged, AddressOf ReOpenSerialPort
+                SetupMasterRef()
             Else
                 SetupMasterRef()
                 BarixPort.Hidden = True
@@ -125,10 +127,11 @@ Namespace AVMatrixSwitch
                         ' AVSource_NUVO_Tuner.
                         Case SourceTypeEnum.NuvoAMFMTuner, SourceTypeEnum.NuvoXMTuner, _
                             SourceTypeEnum.NuvoAMFM_T2SR, SourceTypeEnum.NuvoSirius_T2SR, SourceTypeEnum.NuvoT2DAB
-                            ' The first matching source with Tuner ID 0 is taken as the master.
-                            ' The link is set both ways, so the master's MasterRef points at this
+                            ' A slave takes the first matching source with Tuner ID 0 as its
+                            ' master, and a master takes the first with another ID as its slave.
+                            ' The link is set both ways, so the master's MasterRef points at the
                             ' slave. Only one slave stays linked, whichever ran last.
-                            If DirectCast(item, AVSource_NUVO_Tuner).TunerID.Value = 0 Then
+                            If (DirectCast(item, AVSource_NUVO_Tuner).TunerID.Value = 0) <> (TunerID.Value = 0) Then
                                 DirectCast(item, AVSource_NUVO_Tuner)._MasterRef = Me
                                 _MasterRef = DirectCast(item, AVSource_NUVO_Tuner)
                                 result = True
