@@ -437,9 +437,11 @@ Public Class MatrixDriverTests
                 tuner.TuneToStation("91.5")
                 Assert.Equal(New String() {"*T'A'SRCFM", "*T'A'FM91.5"}, Enumerable.Range(0, 2).Select(Function(n) device.ReadLine()).ToArray())
 
-                ' Tuner B's replies reach it through the master.
+                ' Tuner B's replies reach it through the master, and it changes band by its own band.
                 device.Send("#T'B'FM101.1" & vbCr)
                 WaitFor(Function() tunerB.StationSetting.Value = "101.1")
+                tunerB.SetTunerBand(Remote.MediaItemTypeEnum.AM)
+                Assert.Equal("*T'B'SRCAM", device.ReadLine())
             Finally
                 matrix.Close()
                 matrix.Dispose()

@@ -805,7 +805,7 @@ Namespace AVMatrixSwitch
                 tuner = Me
             Else
                 tunerid = "B"
-                tuner = MasterRef
+                tuner = Me
             End If
 
             'Only change bands if we have to
