@@ -442,6 +442,9 @@ Public Class MatrixDriverTests
                 WaitFor(Function() tunerB.StationSetting.Value = "101.1")
                 tunerB.SetTunerBand(Remote.MediaItemTypeEnum.AM)
                 Assert.Equal("*T'B'SRCAM", device.ReadLine())
+                ' In DAB mode a preset reply is taken at once.
+                device.Send("#T'B'DAB" & vbCr & "#T'B'PRESET07" & vbCr)
+                WaitFor(Function() tunerB.StationPresetID.Value = 7)
             Finally
                 matrix.Close()
                 matrix.Dispose()

@@ -507,10 +507,10 @@ Namespace AVMatrixSwitch
                                     rxTuner.Power.SetValue(ChangedByEnum.Device) = False
                                 Case "ON"   ' Tuner Power On 
                                     rxTuner.Power.SetValue(ChangedByEnum.Device) = True
-                                ' A preset reply only records the preset and sets PresetFound. The
-                                ' status request below makes the tuner send its frequency, and
-                                ' that later AM/FM/XM/SR element turns the saved preset into a
-                                ' notification.
+                                ' Outside DAB mode a preset reply only records the preset and sets
+                                ' PresetFound. The status request below makes the tuner send its
+                                ' frequency, and that later AM/FM/XM/SR element turns the saved
+                                ' preset into a notification.
                                 Case "PR"   ' Preset response
                                     If isT2SR Then
                                         rxTuner.StationDescription.SetValue(ChangedByEnum.Device) = CStr(elements(1)).Trim(""""c)
@@ -527,10 +527,9 @@ Namespace AVMatrixSwitch
                                         rxTuner.SavedPresetBankID = 1
                                         rxTuner.SavedPresetID = CInt(temp.Substring(6, 2))
                                     End If
-                                    ' band is local to this call and is set only by a frequency
-                                    ' element parsed earlier in the same message. It is not
-                                    ' carried over from previous messages.
-                                    If band = MediaItemTypeEnum.DAB Then
+                                    ' A tuner in DAB mode (set by its last DAB element) reports no
+                                    ' frequency to wait for, so its preset is notified at once.
+                                    If rxTuner.StationBand.Value = MediaItemTypeEnum.DAB Then
                                         DelayedPresetNotification(rxTuner)
                                     Else
                                         rxTuner.PresetFound = True
