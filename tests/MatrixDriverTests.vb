@@ -442,9 +442,10 @@ Public Class MatrixDriverTests
                 WaitFor(Function() tunerB.StationSetting.Value = "101.1")
                 tunerB.SetTunerBand(Remote.MediaItemTypeEnum.AM)
                 Assert.Equal("*T'B'SRCAM", device.ReadLine())
-                ' In DAB mode a preset reply is taken at once.
+                ' In DAB mode a preset reply is taken at once, and the replying tuner's status is asked for.
                 device.Send("#T'B'DAB" & vbCr & "#T'B'PRESET07" & vbCr)
                 WaitFor(Function() tunerB.StationPresetID.Value = 7)
+                Assert.Equal("*T'B'STATUS", device.ReadLine())
             Finally
                 matrix.Close()
                 matrix.Dispose()

@@ -536,7 +536,7 @@ Namespace AVMatrixSwitch
                                     End If
 
                                     rxTuner.StationChannelInfo.SetValue(ChangedByEnum.Device) = ""
-                                    GetTunerStatus()
+                                    rxTuner.GetTunerStatus()
                                 Case "RD" ' Station RadioText (RT) or Program Service (PS)
 
                                     ' Both RDS keywords are five characters. PS text skips one
