@@ -159,14 +159,18 @@ Public Class Scrobble
                 Dim doc As New XDocument(New XDeclaration("1.0", "utf-8", "yes"))
                 With doc
                     Dim rootnode As New XElement("ScrobbleList")
-                    rootnode.Add(From si As ScrobbleItem In _ScrobbleList _
-                                 Where si.Type = ScrobbleItemTypeEnum.ScrobbleTrack _
-                                 Select <ScrobbleItem>
-                                                <track><%= si.Title %></track>
-                                                <artist><%= si.Artist %></artist>
-                                                <album><%= si.Album %></album>
-                                                <lastPlayed><%= si.LastPlayed %></lastPlayed>
-                                            </ScrobbleItem>)
+                    ' The query runs inside Add, so the worker and new plays are held off while
+                    ' it reads the queue.
+                    SyncLock _ScrobbleList
+                        rootnode.Add(From si As ScrobbleItem In _ScrobbleList _
+                                     Where si.Type = ScrobbleItemTypeEnum.ScrobbleTrack _
+                                     Select <ScrobbleItem>
+                                                    <track><%= si.Title %></track>
+                                                    <artist><%= si.Artist %></artist>
+                                                    <album><%= si.Album %></album>
+                                                    <lastPlayed><%= si.LastPlayed %></lastPlayed>
+                                                </ScrobbleItem>)
+                    End SyncLock
 
                     .Add(rootnode)
                     doc.Save(My.Computer.FileSystem.SpecialDirectories.AllUsersApplicationData & "\scrobble.xml")
