@@ -171,11 +171,16 @@ Public Class AlbumArtworkCacheTests
         Dim cache As AlbumArtworkCache = MediaLibrary.Artwork.Cache
 
         cache.AddArtworkToCache(id, IO.File.ReadAllBytes(file), ArtworkSourceEnum.FolderJpg, ArtworkTypeEnum.PNG, 3, 5, False)
-        ' an image fetched by its web address is kept as well
+        ' images fetched by their web addresses are kept as well, also when the downloads end together
         Dim url As String = New Uri(file).AbsoluteUri
-        cache.AddArtworkFromURLToCache(url)
+        Dim urls As New List(Of String) From {url}
+        For i As Integer = 1 To 20
+            IO.File.WriteAllBytes(Path.Combine(Path.GetDirectoryName(file), i & ".png"), PngBytes(i, 3))
+            urls.Add(New Uri(Path.Combine(Path.GetDirectoryName(file), i & ".png")).AbsoluteUri)
+        Next
+        urls.ForEach(Sub(u) cache.AddArtworkFromURLToCache(u))
         Dim until As Date = Now.AddSeconds(10)
-        While cache.isArtworkInCache(url) = ArtworkCacheStatus.InProcess AndAlso Now < until
+        While urls.Any(Function(u) cache.isArtworkInCache(u) = ArtworkCacheStatus.InProcess) AndAlso Now < until
             Threading.Thread.Sleep(50)
         End While
         AlbumArtworkCache.Close()
@@ -187,6 +192,7 @@ Public Class AlbumArtworkCacheTests
         Assert.Equal(ArtworkSourceEnum.FolderJpg, info.Source)
         Assert.Equal(5, info.Width)
         Assert.Equal(IO.File.ReadAllBytes(file), reopened.GetArtworkFromCache(url))
+        Assert.All(urls, Sub(u) Assert.Equal(IO.File.ReadAllBytes(New Uri(u).LocalPath), reopened.GetArtworkFromCache(u)))
     End Sub
 
     <Fact>

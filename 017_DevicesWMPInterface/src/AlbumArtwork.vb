@@ -26,6 +26,9 @@ Public Class AlbumArtworkCache
     Private Shared ImageFile As FileStream
     ' the only types the index file may contain
     Private Shared ReadOnly CacheKnownTypes As Type() = {GetType(CacheFileHeader), GetType(CacheItem), GetType(Collections.SortedList)}
+    ' Callers and download threads share one list and one position in the image file, so they
+    ' add and read images under this lock.
+    Private Shared ReadOnly CacheLock As New Object
 #End Region
 
 #Region "Constructor"
@@ -51,27 +54,29 @@ Public Class AlbumArtworkCache
 #Region "Unmanaged Support"
     Public Shared Sub Close()
         Try
-            ' The serializer only accepts the types in CacheKnownTypes, so any new type stored in
-            ' the list has to be added there as well.
-            Dim bi As DataContractSerializer = New DataContractSerializer(GetType(Object()), CacheKnownTypes)
-            'serialize both data structures to the file
-            If IndexFile IsNot Nothing Then
-                ' Truncate first, so that a shorter serialization does not leave trailing bytes
-                ' from an older, longer one.
-                IndexFile.SetLength(0)
-                ' The order, header then list, must match the indexes LoadCache reads back as
-                ' cacheData(0) and cacheData(1).
-                bi.WriteObject(IndexFile, New Object() {AlbumCacheHeader, AlbumCache})
-                IndexFile.Flush()
-                IndexFile.Close()
-                ' Setting the streams to Nothing makes a second Close skip the write.
-                IndexFile = Nothing
-            End If
-            If ImageFile IsNot Nothing Then
-                ImageFile.Flush()
-                ImageFile.Close()
-                ImageFile = Nothing
-            End If
+            SyncLock CacheLock
+                ' The serializer only accepts the types in CacheKnownTypes, so any new type stored in
+                ' the list has to be added there as well.
+                Dim bi As DataContractSerializer = New DataContractSerializer(GetType(Object()), CacheKnownTypes)
+                'serialize both data structures to the file
+                If IndexFile IsNot Nothing Then
+                    ' Truncate first, so that a shorter serialization does not leave trailing bytes
+                    ' from an older, longer one.
+                    IndexFile.SetLength(0)
+                    ' The order, header then list, must match the indexes LoadCache reads back as
+                    ' cacheData(0) and cacheData(1).
+                    bi.WriteObject(IndexFile, New Object() {AlbumCacheHeader, AlbumCache})
+                    IndexFile.Flush()
+                    IndexFile.Close()
+                    ' Setting the streams to Nothing makes a second Close skip the write.
+                    IndexFile = Nothing
+                End If
+                If ImageFile IsNot Nothing Then
+                    ImageFile.Flush()
+                    ImageFile.Close()
+                    ImageFile = Nothing
+                End If
+            End SyncLock
         Catch ex As Exception
             ApplicationGlobals.Globals.glbAppTracer.TraceEvent(TraceEventType.Error, 203, "Error in AlbumArtwork::Close(): " + ex.Message)
         End Try
@@ -129,32 +134,37 @@ Public Class AlbumArtworkCache
     End Function
     Public Function AddArtworkFromURLToCache(ByVal ImageURL As String) As ArtworkCacheStatus
         Try
-            If AlbumCache.Contains(ImageURL) = False Then
-                Dim newCacheItem As New CacheItem(ImageURL)
-                newCacheItem.ArtworkSource = ArtworkSourceEnum.FromURL
-                newCacheItem.ArtworkType = ArtworkTypeEnum.JPEG
-                ' The item goes into the list as InProcess before the thread starts. A repeat call
-                ' for the same URL then returns that status instead of starting a second download.
-                newCacheItem.Status = ArtworkCacheStatus.InProcess
-                ' since this could take a while, do this is a background thread
-                ' The item is counted here, as the download adds its image in place of it.
-                AlbumCache.Add(ImageURL, newCacheItem)
-                AlbumCacheHeader.NumberOfItems += 1
-                ' Returns at once. Callers poll isArtworkInCache for the outcome.
-                Dim myThread As New System.Threading.Thread(AddressOf Me.DownloadImageForURL)
-                myThread.Start(ImageURL)
-                Return ArtworkCacheStatus.InProcess
-            Else
-                Dim result As CacheItem = CType(AlbumCache.Item(ImageURL), CacheItem)
-                Return result.Status
-            End If
+            SyncLock CacheLock
+                If AlbumCache.Contains(ImageURL) = False Then
+                    Dim newCacheItem As New CacheItem(ImageURL)
+                    newCacheItem.ArtworkSource = ArtworkSourceEnum.FromURL
+                    newCacheItem.ArtworkType = ArtworkTypeEnum.JPEG
+                    ' The item goes into the list as InProcess before the thread starts. A repeat call
+                    ' for the same URL then returns that status instead of starting a second download.
+                    newCacheItem.Status = ArtworkCacheStatus.InProcess
+                    ' since this could take a while, do this is a background thread
+                    ' The item is counted here, as the download adds its image in place of it.
+                    AlbumCache.Add(ImageURL, newCacheItem)
+                    AlbumCacheHeader.NumberOfItems += 1
+                    ' Returns at once. Callers poll isArtworkInCache for the outcome.
+                    Dim myThread As New System.Threading.Thread(AddressOf Me.DownloadImageForURL)
+                    myThread.Start(ImageURL)
+                    Return ArtworkCacheStatus.InProcess
+                Else
+                    Dim result As CacheItem = CType(AlbumCache.Item(ImageURL), CacheItem)
+                    Return result.Status
+                End If
+            End SyncLock
         Catch ex As Exception
             ApplicationGlobals.Globals.glbAppTracer.TraceEvent(TraceEventType.Error, 203, "Error in AddAlbumToCache: " + ex.Message)
         End Try
         Return ArtworkCacheStatus.NotAvailable
     End Function
     Private Sub DownloadImageForURL(ByVal URL As String)
-        Dim item As CacheItem = CType(AlbumCache.Item(URL), CacheItem)
+        Dim item As CacheItem
+        SyncLock CacheLock
+            item = CType(AlbumCache.Item(URL), CacheItem)
+        End SyncLock
         Try
             If (Not item Is Nothing) Then
                 Using webClient As New System.Net.WebClient
@@ -183,45 +193,47 @@ Public Class AlbumArtworkCache
 
         ' With override False, an ID that is already cached is ignored. With override True, the ID
         ' must already be in the list, because the item is looked up and updated in place.
-        If ((AlbumCache.Contains(AlbumCoverArtID) = False) Or ([override] = True)) Then
-            Dim newCacheItem As CacheItem
-            If ([override]) Then
-                newCacheItem = CType(AlbumCache.Item(AlbumCoverArtID), CacheItem)
-            Else
-                newCacheItem = New CacheItem(AlbumCoverArtID)
-                ' add this item to the album cache
-                AlbumCache.Add(AlbumCoverArtID, newCacheItem)
+        SyncLock CacheLock
+            If ((AlbumCache.Contains(AlbumCoverArtID) = False) Or ([override] = True)) Then
+                Dim newCacheItem As CacheItem
+                If ([override]) Then
+                    newCacheItem = CType(AlbumCache.Item(AlbumCoverArtID), CacheItem)
+                Else
+                    newCacheItem = New CacheItem(AlbumCoverArtID)
+                    ' add this item to the album cache
+                    AlbumCache.Add(AlbumCoverArtID, newCacheItem)
+                End If
+
+                newCacheItem.Status = ArtworkCacheStatus.Available
+                newCacheItem.ArtworkSource = artworkSource
+                newCacheItem.ArtworkType = artworkType
+                newCacheItem.Height = Height
+                newCacheItem.Width = Width
+
+                ' now write the AlbumArt to the file
+                Try
+                    ' Images are always appended at the end of the file. For an overridden item, only
+                    ' the offset moves; the old bytes stay in the file. Example: length 1000 and a
+                    ' 250-byte image give offset 1000, size 250 and NextFileOffset 1250.
+                    Dim ImageOffset As Integer = CInt(ImageFile.Length)
+
+                    ImageFile.Position = ImageOffset
+                    If coverArt IsNot Nothing Then
+                        ImageFile.Write(coverArt, 0, coverArt.Length)
+                    End If
+                    newCacheItem.ImageFileOffset = ImageOffset
+                    newCacheItem.ImageSizeInBytes = coverArt.Length
+
+                    If Not [override] Then
+                        AlbumCacheHeader.NumberOfItems += 1
+                    End If
+                    ' LoadCache compares this value with the image file length.
+                    AlbumCacheHeader.NextFileOffset = CInt(ImageFile.Position)
+                Catch ex As Exception
+                    ApplicationGlobals.Globals.glbAppTracer.TraceEvent(TraceEventType.Error, 203, "Error in AddAlbumToCache: " + ex.Message)
+                End Try
             End If
-
-            newCacheItem.Status = ArtworkCacheStatus.Available
-            newCacheItem.ArtworkSource = artworkSource
-            newCacheItem.ArtworkType = artworkType
-            newCacheItem.Height = Height
-            newCacheItem.Width = Width
-
-            ' now write the AlbumArt to the file
-            Try
-                ' Images are always appended at the end of the file. For an overridden item, only
-                ' the offset moves; the old bytes stay in the file. Example: length 1000 and a
-                ' 250-byte image give offset 1000, size 250 and NextFileOffset 1250.
-                Dim ImageOffset As Integer = CInt(ImageFile.Length)
-
-                ImageFile.Position = ImageOffset
-                If coverArt IsNot Nothing Then
-                    ImageFile.Write(coverArt, 0, coverArt.Length)
-                End If
-                newCacheItem.ImageFileOffset = ImageOffset
-                newCacheItem.ImageSizeInBytes = coverArt.Length
-
-                If Not [override] Then
-                    AlbumCacheHeader.NumberOfItems += 1
-                End If
-                ' LoadCache compares this value with the image file length.
-                AlbumCacheHeader.NextFileOffset = CInt(ImageFile.Position)
-            Catch ex As Exception
-                ApplicationGlobals.Globals.glbAppTracer.TraceEvent(TraceEventType.Error, 203, "Error in AddAlbumToCache: " + ex.Message)
-            End Try
-        End If
+        End SyncLock
     End Sub
     Public Function GetArtworkFromCache(ByVal AlbumID As String) As Byte()
         If AlbumCache.Contains(AlbumID) = True Then
@@ -278,19 +290,21 @@ Public Class AlbumArtworkCache
     ''' <remarks>if this function returns a null value then the album was not found</remarks>
     Private Function GetAlbumImage(ByVal albumID As String) As Byte()
         Try
-            Dim item As CacheItem = CType(AlbumCache.Item(albumID), CacheItem)
-            ' Returns Nothing for a zero size, a short read or any exception.
-            If (item.ImageSizeInBytes > 0) Then
-                ' VB array bounds are upper bounds, so size - 1 gives exactly ImageSizeInBytes
-                ' bytes.
-                Dim coverArt() As Byte = New Byte(item.ImageSizeInBytes - 1) {}
-                ImageFile.Position = item.ImageFileOffset
-                Dim dataRead As Integer = ImageFile.Read(coverArt, 0, item.ImageSizeInBytes)
-                If dataRead = item.ImageSizeInBytes Then
-                    ' successful read
-                    Return coverArt
+            SyncLock CacheLock
+                Dim item As CacheItem = CType(AlbumCache.Item(albumID), CacheItem)
+                ' Returns Nothing for a zero size, a short read or any exception.
+                If (item.ImageSizeInBytes > 0) Then
+                    ' VB array bounds are upper bounds, so size - 1 gives exactly ImageSizeInBytes
+                    ' bytes.
+                    Dim coverArt() As Byte = New Byte(item.ImageSizeInBytes - 1) {}
+                    ImageFile.Position = item.ImageFileOffset
+                    Dim dataRead As Integer = ImageFile.Read(coverArt, 0, item.ImageSizeInBytes)
+                    If dataRead = item.ImageSizeInBytes Then
+                        ' successful read
+                        Return coverArt
+                    End If
                 End If
-            End If
+            End SyncLock
         Catch ex As Exception
             ApplicationGlobals.Globals.glbAppTracer.TraceEvent(TraceEventType.Error, 203, "Error in GetAlbumImage(): " + ex.Message)
         End Try
