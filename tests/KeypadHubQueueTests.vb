@@ -25,8 +25,8 @@ Public Class KeypadHubQueueTests
             Assert.Equal("", run.Acknowledge(2, 99))
             Assert.Equal("clear", run.Acknowledge(2, 10))
             ' no acknowledgement: each command goes again after the retry time, three times, then
-            ' it is dropped and its keypad's timeout is reported
-            Assert.Equal("clear 3 times, timeouts 2,128", run.RetryUntilDropped())
+            ' it is dropped and its keypad's timeout is reported; a firmware update is not resent
+            Assert.Equal("clear 3 times, firmware 0 times, timeouts 2,128", run.RetryUntilDropped())
         Finally
             AppDomain.Unload(domain)
             Directory.Delete(folder, True)
@@ -77,12 +77,19 @@ Public Class KeypadHubQueueRun
 
     Public Function RetryUntilDropped() As String
         Dim resent As Integer = 0
+        Dim firmware As Integer = 0
         Dim until As Date = Now.AddSeconds(10)
+        Dim update As KeypadMessage = Command(3, KeypadCommandEnum.DORDALIX_COMMAND_UPDATE_FIRMWARE, 13)
+        Names.Add(update, "firmware") : Queues.QueueCommand(update)
+        NextCommand()
         Do While TimedOut.Count < 2 AndAlso Now < until
             Threading.Thread.Sleep(50)
-            If NextCommand() = "clear" Then resent += 1
+            Select Case NextCommand()
+                Case "clear" : resent += 1
+                Case "firmware" : firmware += 1
+            End Select
         Loop
-        Return "clear " & resent & " times, timeouts " & String.Join(",", TimedOut.OrderBy(Function(i) i))
+        Return "clear " & resent & " times, firmware " & firmware & " times, timeouts " & String.Join(",", TimedOut.OrderBy(Function(i) i))
     End Function
 
     Public Overrides Function InitializeLifetimeService() As Object

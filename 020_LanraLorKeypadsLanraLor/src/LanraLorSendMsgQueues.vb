@@ -196,7 +196,7 @@ Public Class USBxSendMessageQueues
             Else
                 'found and outstanding command
                 If _List(nextQueueServe).LastCommandSent.Data(3) <> 7 _
-                    Or _List(nextQueueServe).LastCommandSent.Data(3) <> 8 Then
+                    And _List(nextQueueServe).LastCommandSent.Data(3) <> 8 Then
                     Dim delta As Long = Now.Ticks - _List(nextQueueServe).TimeLastCommandSent
                     If delta > USBxRetryTime Then
                         'Timed out send it again
