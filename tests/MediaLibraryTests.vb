@@ -207,5 +207,8 @@ Public Class AlbumArtworkCacheTests
         Dim reopened As New AlbumArtworkCache
         Assert.Equal(ArtworkCacheStatus.NotAvailable, reopened.isArtworkInCache(id))
         Assert.Equal(0, reopened.GetCachedItemCount())
+        ' reading the stale index again is refused and keeps none of its entries
+        Assert.False(reopened.LoadCache())
+        Assert.Equal(ArtworkCacheStatus.NotAvailable, reopened.isArtworkInCache(id))
     End Sub
 End Class

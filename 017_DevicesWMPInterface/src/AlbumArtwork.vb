@@ -94,15 +94,17 @@ Public Class AlbumArtworkCache
                 Dim bi As DataContractSerializer = New DataContractSerializer(GetType(Object()), CacheKnownTypes)
                 IndexFile.Position = 0
                 Dim cacheData As Object() = CType(bi.ReadObject(IndexFile), Object())
-                ' These fields are replaced before the size check. After a False return they
-                ' therefore hold the deserialized data, not fresh empty structures.
-                AlbumCacheHeader = CType(cacheData(0), CacheFileHeader)
-                AlbumCache = CType(cacheData(1), Collections.SortedList)
+                ' The fields are replaced only after the size check, so after a False return
+                ' they still hold what they held before.
+                Dim header As CacheFileHeader = CType(cacheData(0), CacheFileHeader)
+                Dim list As Collections.SortedList = CType(cacheData(1), Collections.SortedList)
                 ' validate the file for size
-                If AlbumCacheHeader.NumberOfItems <> AlbumCache.Count _
-                    Or AlbumCacheHeader.NextFileOffset <> ImageFile.Length Then
+                If header.NumberOfItems <> list.Count _
+                    Or header.NextFileOffset <> ImageFile.Length Then
                     Throw New Exception("Image File Size does not match calculated file size")
                 End If
+                AlbumCacheHeader = header
+                AlbumCache = list
                 Return True
             End If
         Catch ex As Exception
