@@ -170,6 +170,29 @@ Public Class MusicServicesTests
     End Sub
 End Class
 
+''' <summary>
+''' SHOUTcast on its own, in a domain whose base URLs name a closed port, so its directory is
+''' unreachable.
+''' </summary>
+<Collection("Music services")>
+Public Class MusicServicesOfflineTests
+    <Fact>
+    Public Sub ASHOUTcastServiceWhoseDirectoryIsUnreachable()
+        Dim folder As String = NewFolder("MusicServicesOfflineTests")
+        Call <MusicServices><MusicService Type="SHOUTcast"><Enabled>true</Enabled></MusicService></MusicServices>.Save(Path.Combine(folder, "ServicesConfig.xml"))
+        Dim domain As AppDomain = Create(Of ServicesInDomain)(folder, FreePort())
+        Dim services As ServicesInDomain = Make(Of ServicesInDomain)(domain)
+        services.Start(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "MusicWebServices.xml"), FreePort(), Path.Combine(folder, "ServicesConfig.xml"))
+        Try
+            Assert.Equal({"Favorites", "Top Stations", "Random Stations"}, services.Browse(MSShoutcast.MusicServiceID))
+        Finally
+            services.Close()
+            Unload(domain)
+            Directory.Delete(folder, True)
+        End Try
+    End Sub
+End Class
+
 Public Class MusicServicesFixture
     Implements IDisposable
 

@@ -450,8 +450,9 @@ Public Class MSShoutcast
                     End With
                     Items.Add(TopChild)
                 Next
-                ' Now query the primary genres:
-                Items.AddRange(QuerySHOUTcast(SHOUTcastQueryTypeEnum.PrimaryGenres, 0, Nothing, 0, Nothing))
+                ' Now query the primary genres; when the directory fails only the top entries are listed:
+                Dim Genres As List(Of WMPInterface.MediaItemBase) = QuerySHOUTcast(SHOUTcastQueryTypeEnum.PrimaryGenres, 0, Nothing, 0, Nothing)
+                If Genres IsNot Nothing Then Items.AddRange(Genres)
             Else
 
                 ' An unknown or purged ID leaves Items empty, so the result is an empty
