@@ -185,6 +185,7 @@ Public Class MusicServicesOfflineTests
         services.Start(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "MusicWebServices.xml"), FreePort(), Path.Combine(folder, "ServicesConfig.xml"))
         Try
             Assert.Equal({"Favorites", "Top Stations", "Random Stations"}, services.Browse(MSShoutcast.MusicServiceID))
+            Assert.Empty(services.Browse(services.ChildID(MSShoutcast.MusicServiceID, "Top Stations")))
         Finally
             services.Close()
             Unload(domain)

@@ -492,6 +492,8 @@ Public Class MSShoutcast
                                                        QueryDescriptor.GenreOrSearchText, QueryDescriptor.GenreID, GenreName & " stations")
                             End If
                         End If
+                        ' A failed directory query gives Nothing; the collection is then returned empty.
+                        If Items Is Nothing Then Items = New List(Of WMPInterface.MediaItemBase)
                     End If
                 End If
             End If
