@@ -99,6 +99,8 @@ Public Class MusicServicesTests
         Assert.Equal({"Classic Rock", "Punk", "Classic Rock Forever", "Rock And Pop Hits"}, _Services.Browse(rock))
         Assert.Equal({"Late Night Jazz"}, _Services.Search(MSShoutcast.MusicServiceID, "jazz"))
         Assert.Equal("Late Night Jazz|" & base & "sbin/tunein-station.pls?k=YOUR_SHOUTCAST_DEV_ID&id=5003|Solo - Midnight", _Services.Play("[SCID]:Late Night Jazz"))
+        ' a full page of 50 "Ambient Static NN" stations, and More Stations, hold no station "Static"
+        Assert.Null(_Services.Play("[SCID]:Static"))
 
         ' RadioTime: the guide's links, a category, a search and the described station
         Assert.Equal({"Music", "Talk"}, _Services.Browse(MSRadioTime.MusicServiceID).Take(2).ToArray())
@@ -307,10 +309,11 @@ Public Class ServicesInDomain
         Return MSManager.SearchMediaCollection(ID, 0, 100, Text).MediaItems.Select(AddressOf Name).ToArray()
     End Function
 
-    ''' <summary>The stream item the player gets for the selection of ID: name|URL|title.</summary>
+    ''' <summary>The stream item the player gets for the selection of ID: name|URL|title, or Nothing when there is none.</summary>
     Public Function Play(ByVal ID As String) As String
         Dim selection As MediaLibrarySelection = MSManager.PlayMediaCollectionOrItem(ID, Nothing).Single()
         Dim item As MusicServiceStreamItem = CType(MSManager.GetMusicServiceMediaItem(selection.StationID, False), MusicServiceStreamItem)
+        If item Is Nothing Then Return Nothing
         Return item.StationName & "|" & item.FileOrStreamURL & "|" & item.Title
     End Function
 

@@ -407,11 +407,12 @@ Public Class MSShoutcast
             Dim Items As List(Of WMPInterface.MediaItemBase) = QuerySHOUTcast(SHOUTcastQueryTypeEnum.SearchStations, 0, _
                                                                               Str, 0, Nothing)
             If Items IsNot Nothing Then
-                For Each I As WMPInterface.MusicServiceStreamItem In Items
+                For Each I As WMPInterface.MusicServiceStreamItem In Items.OfType(Of WMPInterface.MusicServiceStreamItem)()
                     ' The directory matches search text against parts of station names, so one
                     ' search can return several stations. The first result whose ID begins with
                     ' the requested ID is taken. For example, "[SCID]:Jazz FM" accepts
-                    ' "[SCID]:Jazz FM London" if that result comes first.
+                    ' "[SCID]:Jazz FM London" if that result comes first. The More Stations item
+                    ' that follows a full page is not a station and is skipped.
                     If CStr(I.ID).StartsWith(ID) Then
                         ' I could be imprecise as SHOUTcast matches on portions of the string.
                         If _Favorites.Contains(ID) Then I.Rating = 1
