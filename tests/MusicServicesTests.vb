@@ -188,6 +188,8 @@ Public Class MusicServicesOfflineTests
         Try
             Assert.Equal({"Favorites", "Top Stations", "Random Stations"}, services.Browse(MSShoutcast.MusicServiceID))
             Assert.Empty(services.Browse(services.ChildID(MSShoutcast.MusicServiceID, "Top Stations")))
+            ' settings migrated from an old configuration that did not sort by popularity sort by name
+            Assert.Equal(SHOUTcastSortByEnum.Name, services.MigratedSHOUTcastSortBy(False))
         Finally
             services.Close()
             Unload(domain)
@@ -315,6 +317,13 @@ Public Class ServicesInDomain
         Dim item As MusicServiceStreamItem = CType(MSManager.GetMusicServiceMediaItem(selection.StationID, False), MusicServiceStreamItem)
         If item Is Nothing Then Return Nothing
         Return item.StationName & "|" & item.FileOrStreamURL & "|" & item.Title
+    End Function
+
+    ''' <summary>The SHOUTcast sorting taken from settings migrated from an old configuration.</summary>
+    Public Function MigratedSHOUTcastSortBy(ByVal SortByPopularity As Boolean) As SHOUTcastSortByEnum
+        ApplicationGlobals.Globals.glbMigratedConfigSettings = New ApplicationGlobals.MigratedConfigSettings With {.SHOUTcastSortByPopularity = SortByPopularity}
+        _Manager.ProcessMigratedConfigSettings()
+        Return CType(MSManager.GetMusicServiceByType(MusicServiceTypeEnum.SHOUTcast).Config, SHOUTcastConfig).SortBy
     End Function
 
     ''' <summary>Rates the item ID of My Stations and reads its rating back.</summary>

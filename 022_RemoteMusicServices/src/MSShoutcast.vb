@@ -194,7 +194,7 @@ Public Class MSShoutcast
                 If Globals.glbMigratedConfigSettings.SHOUTcastSortByPopularity Then
                     .SortBy = SHOUTcastSortByEnum.ListenerCount
                 Else
-                    .SortBy = SHOUTcastSortByEnum.ListenerCount
+                    .SortBy = SHOUTcastSortByEnum.Name
                 End If
             End With
             ' All music service settings are saved so the migrated values persist.
