@@ -468,6 +468,7 @@ Public Class RemoteMediaLibrary
               ImageBytes = GetAlbumCoverArt(art)
               If ImageBytes Is Nothing = False Then
                 stream.Write(ImageBytes, 0, ImageBytes.Length)
+                stream.Position = 0
                 Dim aCover As Image = Image.FromStream(stream)
                 g.DrawImage(aCover, rect)
                 aCover.Dispose()
