@@ -269,6 +269,25 @@ Public Class RemoteObjectsTests
     End Sub
 
     <Fact>
+    Public Sub AGrandConcertoZonesExclusiveSourceAccessIsWrittenBack()
+        Dim matrix As New Devices.AVMatrixSwitch.NUVO_Grand_Concerto(Devices.BaseObjects.BaseGlobals.RootObj)
+        Dim before As Devices.AVMatrixSwitch.AVMatrixSwitchBase = Devices.AVMatrixSwitch.CurrentMatrix.Matrix
+        matrix.Init()
+        Devices.AVMatrixSwitch.CurrentMatrix.Matrix = matrix
+        Try
+            Dim settings As New RemoteSettings
+            Dim zones As ArrayList = settings.Zone
+            CType(zones(1), ZoneSettings).ExclusiveSource = False
+            settings.Zone = zones
+            Assert.False(CType(matrix.Zones(1), Devices.AVMatrixSwitch.NUVO_Grand_Concerto_Zone).ExclusiveSourceAccess.Value)
+        Finally
+            Devices.AVMatrixSwitch.CurrentMatrix.Matrix = before
+            matrix.Close()
+            matrix.Dispose()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub AGroupedZonesMasterIsReadBackInItsZoneInfoAndSwitchedOff()
         Dim sys As iSysInfo = Server.Client(Of iSysInfo)("RemoteMatrixObject.soap")
         Dim group As ZoneGroupInfo = sys.AddZoneGroup("Porch")

@@ -545,6 +545,7 @@ Public Class RemoteSettings
                                 CType(matrix.Zones(i), Devices.AVMatrixSwitch.NUVO_Grand_Concerto_Zone).AutoDimDelay.Value = CType(value.Item(i), ZoneSettings).AutoDimDelay
                                 CType(matrix.Zones(i), Devices.AVMatrixSwitch.NUVO_Grand_Concerto_Zone).DisplayTime.Value = CType(value.Item(i), ZoneSettings).DisplayTime
                                 CType(matrix.Zones(i), Devices.AVMatrixSwitch.NUVO_Grand_Concerto_Zone).IR.Value = CType(value.Item(i), ZoneSettings).IR
+                                CType(matrix.Zones(i), Devices.AVMatrixSwitch.NUVO_Grand_Concerto_Zone).ExclusiveSourceAccess.Value = CType(value.Item(i), ZoneSettings).ExclusiveSource
 
                             Case MatrixTypes.ChannelVision_Aria
                             Case Else
