@@ -266,6 +266,12 @@ Public Class RemoteObjectsTests
         scheds(0).Hour = 6
         sys.Wakeup(group.ID, True) = scheds
         Assert.Equal(6, sys.Wakeup(group.ID, True)(0).Hour)
+        ' a short array is refused, and nothing of it is written
+        scheds(0).Hour = 7
+        Assert.ThrowsAny(Of Exception)(Sub() sys.Wakeup(group.ID, True) = {scheds(0)})
+        Assert.Equal(6, sys.Wakeup(group.ID, True)(0).Hour)
+        ' and so is the removed group's ID
+        Assert.ThrowsAny(Of Exception)(Sub() sys.Wakeup(removed.ID, True) = scheds)
     End Sub
 
     <Fact>

@@ -867,7 +867,8 @@ Public Class RemoteServer : Inherits MarshalByRefObject : Implements iSysInfo
                     End If
 
                     ' The incoming array must hold at least seven schedules. A shorter array
-                    ' throws partway, and the entries already written stay changed.
+                    ' is refused before any entry is written.
+                    If value.Length < 7 Then Throw New ArgumentException("A wakeup schedule needs seven entries.")
                     For ix As Integer = 0 To 6
                         With avsched(ix)
                             .DaysOfTheWeek.Value = value(ix).DaysOfWeek
@@ -877,13 +878,13 @@ Public Class RemoteServer : Inherits MarshalByRefObject : Implements iSysInfo
                         End With
                     Next
                     ' The change notification goes out only after all seven entries are
-                    ' written. Any exception is caught and ends the call silently, without
-                    ' notifying and without reporting the error to the client.
+                    ' written. Any exception ends the call without notifying and is passed on
+                    ' to the client.
                     _matrix.NotifyConfigChanged(ConfigurationChangeEnum.ZoneSettings)
                     RaiseEvent ConfigurationChanged(Me, New ConfigurationEventArgs(ConfigurationChangeEnum.ZoneSettings))
                 End If
             Catch ex As Exception
-
+                Throw
             End Try
         End Set
 
