@@ -38,6 +38,8 @@ Public Class RemoteObjectsServer
         Wav(Path.Combine(media, "a1.wav"), "Blue Sky", "Open Air", "The Clouds", cover)
         Wav(Path.Combine(media, "a2.wav"), "Grey Rain", "Open Air", "The Clouds", cover)
         Wav(Path.Combine(media, "b1.wav"), "Night Drive", "Late Hours", "Motor Club", Nothing)
+        File.WriteAllLines(Path.Combine(media, "Alpha.m3u"), {"a1.wav"})
+        File.WriteAllLines(Path.Combine(media, "Mango.m3u"), {"a1.wav", "a2.wav", "b1.wav"})
         Dim stations As String = Path.Combine(Folder, "RadioStations.xml")
         File.WriteAllText(stations, StationsXml)
 
@@ -252,6 +254,11 @@ Public Class RemoteObjectsTests
         Dim found As MediaItem = CType(library.GetMediaLibraryItems(sel, 0, 10, Nothing).Cast(Of MediaItem).Single(), MediaItem)
         Assert.Equal("Grey Rain", found.SongOrTitle)
         Assert.Equal("Open Air", found.Album)
+
+        ' a filtered playlist is paged by its matching items: Blue Sky has no "i"
+        Dim pl As New MediaLibrarySelection With {.MediaLibraryID = wm.ID, .MediaType = MediaItemTypeEnum.WM, .SelectionType = MediaLibrarySelectionEnum.ByItem, .Playlist = "Mango", .Filter = "i"}
+        Assert.Equal({"Grey Rain"}, library.GetMediaLibraryItems(pl, 0, 1, Nothing).Cast(Of MediaItem).Select(Function(m) m.SongOrTitle).ToArray())
+        Assert.Equal({"Night Drive"}, library.GetMediaLibraryItems(pl, 1, 1, Nothing).Cast(Of MediaItem).Select(Function(m) m.SongOrTitle).ToArray())
     End Sub
 
     <Fact>

@@ -185,6 +185,7 @@ Public Class RemoteMediaLibrary
               Dim playlist As PlaylistBase = library.PlaylistCollection.GetByName(Selection.Playlist)
               If playlist Is Nothing = False Then
                 Dim index As Integer = 0
+                Dim matched As Integer = 0
                 For index = 0 To playlist.Count - 1
                   If filter Is Nothing Then
                     If index >= StartIndex And index < StartIndex + NumItems Then
@@ -192,9 +193,10 @@ Public Class RemoteMediaLibrary
                     End If
                   Else
                     If WMPInterface.HelperFunctions.ContainedInString(library.Title(playlist.Item(index)), filter) Then
-                      If index >= StartIndex And index < StartIndex + NumItems Then
+                      If matched >= StartIndex And matched < StartIndex + NumItems Then
                         result.Add(BuildMediaItemFromMediaObj(playlist.Item(index), Selection.MediaType, Selection.MediaLibraryID))
                       End If
+                      matched += 1
                     End If
                   End If
                   If result.Count >= NumItems Then
