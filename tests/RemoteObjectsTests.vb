@@ -255,6 +255,9 @@ Public Class RemoteObjectsTests
         Assert.Equal("Grey Rain", found.SongOrTitle)
         Assert.Equal("Open Air", found.Album)
 
+        ' a jump to a letter lands on the first playlist from that letter on
+        Dim lists As New MediaLibrarySelection With {.MediaLibraryID = wm.ID, .MediaType = MediaItemTypeEnum.WM, .SelectionType = MediaLibrarySelectionEnum.ByPlaylist}
+        Assert.Equal({"Mango"}, library.GetMediaLibraryItems(lists, 0, 1, "m").Cast(Of MediaLibraryContainer).Select(Function(c) c.Name).ToArray())
         ' a filtered playlist is paged by its matching items: Blue Sky has no "i"
         Dim pl As New MediaLibrarySelection With {.MediaLibraryID = wm.ID, .MediaType = MediaItemTypeEnum.WM, .SelectionType = MediaLibrarySelectionEnum.ByItem, .Playlist = "Mango", .Filter = "i"}
         Assert.Equal({"Grey Rain"}, library.GetMediaLibraryItems(pl, 0, 1, Nothing).Cast(Of MediaItem).Select(Function(m) m.SongOrTitle).ToArray())

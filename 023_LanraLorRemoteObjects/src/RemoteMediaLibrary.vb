@@ -219,7 +219,7 @@ Public Class RemoteMediaLibrary
     If StartsWithChar Is Nothing = False Then
       For index = 0 To GenList.Count - NumItems
         Dim pl As Devices.WMPInterface.PlaylistBase = GenList(index)
-        If String.Compare(StartsWithChar, pl.Name, True) >= 0 Then
+        If String.Compare(StartsWithChar, pl.Name, True) <= 0 Then
           Exit For
         End If
       Next
