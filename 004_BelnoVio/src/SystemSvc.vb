@@ -3027,9 +3027,8 @@ Partial Public Class SystemSvc
                 End If
 
                 If ((arti IsNot Nothing) AndAlso (arti.Data IsNot Nothing)) Then
-                    Using ms As New IO.MemoryStream(arti.Data)
-                        img = Image.FromStream(ms)
-                    End Using
+                    ' GDI+ reads from the stream for as long as the image lives, so it stays open.
+                    img = Image.FromStream(New IO.MemoryStream(arti.Data))
                 End If
 
                 If Not (img Is Nothing) Then
