@@ -192,6 +192,13 @@ Public Class SystemSvcInDomain
         Return Devices.AVMatrixSwitch.CurrentMatrix.Matrix.Zones(zoneID).WakeupSchedule2.Select(Function(si) si.DaysOfTheWeek.Value).ToArray()
     End Function
 
+    ''' <summary>Raises the matrix's wakeup event for a zone's first wakeup item, as its timer does at the start time.</summary>
+    Public Sub Wake(ByVal zoneID As Integer)
+        Dim matrix As Devices.AVMatrixSwitch.AVMatrixSwitchBase = Devices.AVMatrixSwitch.CurrentMatrix.Matrix
+        Dim handlers As [Delegate] = CType(GetType(Devices.AVMatrixSwitch.AVMatrixSwitchBase).GetField("NotifyWakeupEventEvent", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing), [Delegate])
+        handlers.DynamicInvoke(matrix, New Devices.AVMatrixSwitch.WakeupEventArgs With {.ZoneID = zoneID, .Schedule = matrix.Zones(zoneID).WakeupSchedule2(0)})
+    End Sub
+
     Public Overrides Function InitializeLifetimeService() As Object
         Return Nothing
     End Function
@@ -462,6 +469,27 @@ Public Class SystemSvcTests
         End While
         Assert.Equal(0, _Svc.GetCurrentSong2(1).QueueSongIndex)
         _Svc.StopSong(1)
+    End Sub
+
+    <Fact>
+    Public Sub AWakeupThatKeepsTheZonesSourcePlaysItsPlaylistThere()
+        ' a playlist of the album "Green", then "Blue" queued on the player that zone 9 listens to
+        _Svc.PlayMediaCollectionOrItem2(1, Child(Child(Zone1Library(), "Albums"), "Green").ID, Nothing, Remote.AddToQueueEnum.ReplaceAndPlayNow)
+        _Svc.SaveQueueAsPlaylist(1, New CTPlaylistInfo With {.Name = "Wake up"})
+        BlueQueuedAndStopped()
+        _Svc.SetZoneSource(9, 0)
+        Dim playlist As CTPlaylistInfo = _Svc.GetLanraLorPlaylists().Single(Function(p) p.Name = "Wake up")
+        ' source ID -1: the zone keeps its source
+        _Svc.AddZoneWakeupScheduleItem(9, New WakeupScheduleItem With {.Name = "Music", .Enabled = True, .DaysOfTheWeek = 127,
+            .StartTime = New TimeSetting, .StartVolume = 20, .EndVolume = 20, .SourceID = -1, .PlaylistID = playlist.PlaylistID})
+        Try
+            _Fixture.Host.Wake(9)
+            Assert.Equal({"Evening"}, _Svc.GetCurrentQueue2(9, 0, 10).MediaItems.Select(Function(m) m.Name))
+        Finally
+            _Svc.StopSong(9)
+            _Svc.DeleteZoneWakeupScheduleItem(9, 0)
+            _Svc.DeleteLanraLorPlaylist(playlist)
+        End Try
     End Sub
 
     <Fact>

@@ -399,13 +399,13 @@ Partial Public Class SystemSvc
             End If
         End If
         If (Helper.StringNotNullEmptyOrBlank(e.Schedule.PlayListID.Value)) Then
-            'play the playlist on the source if the source is a media player
-            If (Source(e.Schedule.SourceID.Value).IsMediaPlayerDevice()) Then
+            'play the playlist on the zone's source (set above, or kept for source ID -1) if the source is a media player
+            If (SourceByZoneID(e.ZoneID).IsMediaPlayerDevice()) Then
                 Dim ctPlaylists As New CTPlaylists()
                 Dim ldList As List(Of MediaLibrarySelection) = ctPlaylists.PlayLanraLorPlaylist(e.Schedule.PlayListID.Value)
                 'send the loaded music to the zone
 
-                CType(Source(e.Schedule.SourceID.Value), AVSource_AudioPlayer).Player.AddToNowPlayingList(ldList, Remote.AddToQueueEnum.ReplaceAndPlayNow, True)
+                CType(SourceByZoneID(e.ZoneID), AVSource_AudioPlayer).Player.AddToNowPlayingList(ldList, Remote.AddToQueueEnum.ReplaceAndPlayNow, True)
 
             End If
         End If
