@@ -76,6 +76,7 @@ Public Class SystemSvcFixture
                          <add key="MaxEventPacketLength" value="80"/>
                          <add key="RampDownTime" value="3"/>
                          <add key="NoCoverArtPath" value=<%= Path.Combine(Folder, "NoCoverArt.png") %>/>
+                         <add key="MaxWaitForImageDownloadInSecs" value="5"/>
                          <add key="WMPMediaFolder" value=<%= music %>/>
                          <add key="UseDotNetSerialPort" value="false"/>
                          <add key="SerialPortNameFormat" value=<%= Path.Combine(Folder, "ttyT{0}") %>/>
@@ -375,6 +376,25 @@ Public Class SystemSvcTests
             Assert.True(img.GetPixel(30, 5).G > 200)    ' band above the image
             Assert.True(img.GetPixel(30, 30).G < 60)     ' the red image
         End Using
+        ' cover art at a URL that takes half a second to come is waited for (up to 5 seconds here)
+        Dim probe As New TcpListener(IPAddress.Loopback, 0)
+        probe.Start()
+        Dim port As Integer = CType(probe.LocalEndpoint, IPEndPoint).Port
+        probe.Stop()
+        Dim server As New HttpListener()
+        server.Prefixes.Add("http://127.0.0.1:" & port & "/")
+        server.Start()
+        Task.Run(Sub()
+            Dim request As HttpListenerContext = server.GetContext()
+            Threading.Thread.Sleep(500)
+            Using square As New Bitmap(40, 40)
+                square.Save(request.Response.OutputStream, Imaging.ImageFormat.Png)
+            End Using
+            request.Response.Close()
+        End Sub)
+        ' (a square, where the image for no cover art is 40 x 20)
+        Assert.Equal(40, _Svc.GetArtwork2("http://127.0.0.1:" & port & "/square.png", ImageModeEnum.Raw, 0, 0, 0, 0, 0, 0).Height)
+        server.Close()
         ' a reflection adds its share below the image
         Assert.Equal(90, _Svc.GetArtwork2("no-such-album", ImageModeEnum.AspectFit, 60, 60, 50, Color.White.ToArgb(), 0, 0).Height)
         ' and leaves the image it reflects upright: red above blue (24-bit: libgdiplus flips no ARGB image)

@@ -45,7 +45,7 @@ Partial Public Class SystemSvc
                 End If
 
                 If Not System.Configuration.ConfigurationManager.AppSettings("MaxWaitForImageDownloadInSecs") Is Nothing Then
-                    MaxWaitForImageDownload = CInt(System.Configuration.ConfigurationManager.AppSettings("MaxWaitForImageDownloadInSecs"))
+                    MaxWaitForImageDownload = CInt(System.Configuration.ConfigurationManager.AppSettings("MaxWaitForImageDownloadInSecs")) * 1000
                 End If
 
                 If Not System.Configuration.ConfigurationManager.AppSettings("NoCoverArtPath") Is Nothing Then
