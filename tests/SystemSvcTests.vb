@@ -556,6 +556,46 @@ Public Class SystemSvcTests
         Loop While Now < deadline
         Assert.True(Now < deadline)
     End Sub
+
+    <Fact>
+    Public Sub EventsTooLargeForOneDatagramTogetherGoOutInTwo()
+        ' under the default packet limit, in an AppDomain of its own
+        Dim folder As String = Path.Combine(Path.GetTempPath(), "SystemSvcEvents-" & Guid.NewGuid.ToString("N"))
+        Directory.CreateDirectory(folder)
+        Using events As New UdpClient(New IPEndPoint(IPAddress.Loopback, 0))
+            events.Client.ReceiveTimeout = 10000
+            Dim config As String = Path.Combine(folder, "service.config")
+            Call <configuration><appSettings>
+                     <add key="MulticastGroupIPAddress" value="127.0.0.1"/>
+                     <add key="MulticastGroupPortNumber" value=<%= CStr(CType(events.Client.LocalEndPoint, IPEndPoint).Port) %>/>
+                 </appSettings></configuration>.Save(config)
+            Dim domain As AppDomain = AppDomain.CreateDomain("SystemSvcEvents", Nothing, New AppDomainSetup With {.ApplicationBase = AppDomain.CurrentDomain.BaseDirectory, .ConfigurationFile = config})
+            Try
+                domain.DoCallBack(AddressOf SendTwoNamesOf40000Bytes)
+                Dim sender As New IPEndPoint(IPAddress.Any, 0)
+                Assert.Equal("1", XElement.Parse(System.Text.Encoding.UTF8.GetString(events.Receive(sender))).<ZoneEvent>.Single().@ID)
+                Assert.Equal("2", XElement.Parse(System.Text.Encoding.UTF8.GetString(events.Receive(sender))).<ZoneEvent>.Single().@ID)
+                domain.DoCallBack(AddressOf CloseManager)
+            Finally
+                AppDomain.Unload(domain)
+            End Try
+        End Using
+        Directory.Delete(folder, True)
+    End Sub
+
+    Private Shared Manager As NotificationManager
+
+    Private Shared Sub SendTwoNamesOf40000Bytes()
+        Manager = New NotificationManager
+        Dim names As CTNotificationEvent() = {New CTNotificationEvent(1, LanraLorCategoryEnum.Zone, "Name", New String("é"c, 20000)),
+                                              New CTNotificationEvent(2, LanraLorCategoryEnum.Zone, "Name", New String("é"c, 20000))}
+        Manager.AddSystemEventHandler(names(0))
+        Manager.AddSystemEventHandler(names(1))
+    End Sub
+
+    Private Shared Sub CloseManager()
+        Manager.Close()
+    End Sub
 End Class
 
 ''' <summary>

@@ -21,7 +21,8 @@ Public Class NotificationManager
     Private LastItemSent As XElement = Nothing
     Private WithEvents KeepAliveTimer As New System.Timers.Timer(3000)
     Private appTerminating As Boolean = False
-    Private MaxEventPacketLength As Integer = 65536
+    ' The most a UDP datagram over IPv4 carries.
+    Private MaxEventPacketLength As Integer = 65507
     Public Shared PacketID As Integer = 0
 
     Public Sub New()
@@ -179,10 +180,10 @@ Public Class NotificationManager
                             eventSet.Add(New XElement(Entry.Key.ToString(), Entry.Value))
                         Next
 
-                        ' The limit is compared against string character counts, not encoded
-                        ' bytes, and includes the event being added. An event too long even for
+                        ' The limit is compared against the UTF-8 bytes of the packet as it is sent,
+                        ' with the event being added and the packet ID. An event too long even for
                         ' an empty packet goes out in a packet of its own.
-                        If (eventSet.ToString().Length + superSet.ToString().Length) < Me.MaxEventPacketLength OrElse Not superSet.HasElements Then
+                        If Encoding.UTF8.GetByteCount(New XElement(superSet.Name, New XAttribute("ID", PacketID), superSet.Elements(), eventSet).ToString()) <= Me.MaxEventPacketLength OrElse Not superSet.HasElements Then
                             tempQ.Dequeue()
                             'Add the the super packet of events
                             superSet.Add(eventSet)
