@@ -798,17 +798,14 @@ Namespace AVMatrixSwitch
 
         Public Overrides Sub SetTunerBand(ByVal band As MediaItemTypeEnum)
             Dim tunerid As String
-            Dim tuner As AVSource_NUVO_Tuner
             If Me.TunerID.Value = 0 Then
                 tunerid = "A"
-                tuner = Me
             Else
                 tunerid = "B"
-                tuner = Me
             End If
 
             'Only change bands if we have to
-            If tuner.StationBand.Value <> band Then
+            If StationBand.Value <> band Then
                 Select Case band
                     Case MediaItemTypeEnum.AM
                         SendCommand(NuvoCommandTypes.TunerChangeToAM, tunerid, Nothing)
