@@ -564,12 +564,7 @@ Public Class SystemSvcTests
         Directory.CreateDirectory(folder)
         Using events As New UdpClient(New IPEndPoint(IPAddress.Loopback, 0))
             events.Client.ReceiveTimeout = 10000
-            Dim config As String = Path.Combine(folder, "service.config")
-            Call <configuration><appSettings>
-                     <add key="MulticastGroupIPAddress" value="127.0.0.1"/>
-                     <add key="MulticastGroupPortNumber" value=<%= CStr(CType(events.Client.LocalEndPoint, IPEndPoint).Port) %>/>
-                 </appSettings></configuration>.Save(config)
-            Dim domain As AppDomain = AppDomain.CreateDomain("SystemSvcEvents", Nothing, New AppDomainSetup With {.ApplicationBase = AppDomain.CurrentDomain.BaseDirectory, .ConfigurationFile = config})
+            Dim domain As AppDomain = EventsDomain("SystemSvcEvents", folder, events)
             Try
                 domain.DoCallBack(AddressOf SendTwoNamesOf40000Bytes)
                 Dim sender As New IPEndPoint(IPAddress.Any, 0)
@@ -609,13 +604,7 @@ Public Class SystemSvcLicenceTests
         Dim folder As String = Path.Combine(Path.GetTempPath(), "SystemSvcLicence-" & Guid.NewGuid.ToString("N"))
         Directory.CreateDirectory(folder)
         Using events As New UdpClient(New IPEndPoint(IPAddress.Loopback, 0))
-            Dim config As String = Path.Combine(folder, "service.config")
-            Call <configuration><appSettings>
-                     <add key="ApplicationDataPath" value=<%= folder %>/>
-                     <add key="MulticastGroupIPAddress" value="127.0.0.1"/>
-                     <add key="MulticastGroupPortNumber" value=<%= CStr(CType(events.Client.LocalEndPoint, IPEndPoint).Port) %>/>
-                 </appSettings></configuration>.Save(config)
-            Dim domain As AppDomain = AppDomain.CreateDomain("SystemSvcLicence", Nothing, New AppDomainSetup With {.ApplicationBase = AppDomain.CurrentDomain.BaseDirectory, .ConfigurationFile = config})
+            Dim domain As AppDomain = EventsDomain("SystemSvcLicence", folder, events)
             Try
                 Dim gate As SystemSvcGateInDomain = CType(domain.CreateInstanceAndUnwrap(GetType(SystemSvcGateInDomain).Assembly.FullName, GetType(SystemSvcGateInDomain).FullName), SystemSvcGateInDomain)
                 ' served before the start / after the start with the evaluation over / once the licence is valid again
@@ -656,6 +645,22 @@ End Class
 ''' The service program (LanraLor.exe, its fixed ports) in a folder of its own: each start ends
 ''' with Enter, after which its data/config.xml is read.
 ''' </summary>
+''' <summary>
+''' An AppDomain of its own whose config file points ApplicationDataPath at folder and the event
+''' notifications at the UDP port of events.
+''' </summary>
+Friend Module SystemSvcDomain
+    Public Function EventsDomain(ByVal name As String, ByVal folder As String, ByVal events As UdpClient) As AppDomain
+        Dim config As String = Path.Combine(folder, "service.config")
+        Call <configuration><appSettings>
+                 <add key="ApplicationDataPath" value=<%= folder %>/>
+                 <add key="MulticastGroupIPAddress" value="127.0.0.1"/>
+                 <add key="MulticastGroupPortNumber" value=<%= CStr(CType(events.Client.LocalEndPoint, IPEndPoint).Port) %>/>
+             </appSettings></configuration>.Save(config)
+        Return AppDomain.CreateDomain(name, Nothing, New AppDomainSetup With {.ApplicationBase = AppDomain.CurrentDomain.BaseDirectory, .ConfigurationFile = config})
+    End Function
+End Module
+
 Friend Module SavedConfig
     Private ReadOnly Wcf As New ChannelFactory(Of ISystemSvc)(New BasicHttpBinding(), New EndpointAddress("http://127.0.0.1:8731/BelnoVio/SystemSvc/Basic"))
 
