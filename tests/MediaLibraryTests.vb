@@ -179,6 +179,11 @@ Public Class AlbumArtworkCacheTests
             urls.Add(New Uri(Path.Combine(Path.GetDirectoryName(file), i & ".png")).AbsoluteUri)
         Next
         urls.ForEach(Sub(u) cache.AddArtworkFromURLToCache(u))
+        ' the cache is listed while images are still being added
+        Dim adding As Threading.Tasks.Task = Threading.Tasks.Task.Run(Sub() Enumerable.Range(0, 300).ToList().ForEach(Sub(n) cache.AddArtworkToCache(Guid.NewGuid.ToString(), PngBytes(1, 1), ArtworkSourceEnum.FromURL, ArtworkTypeEnum.PNG, 1, 1, False)))
+        While Not adding.IsCompleted
+            Assert.NotEmpty(cache.GetCachedItems(0, 1000))
+        End While
         Dim until As Date = Now.AddSeconds(10)
         While urls.Any(Function(u) cache.isArtworkInCache(u) = ArtworkCacheStatus.InProcess) AndAlso Now < until
             Threading.Thread.Sleep(50)

@@ -318,15 +318,17 @@ Public Class AlbumArtworkCache
     ''' </summary>
     Public Function GetCachedItems(ByVal StartIndex As Integer, ByVal MaxItems As Integer) As [String]()
         Dim list As ArrayList = New ArrayList
-        If (StartIndex < AlbumCache.Count) Then
-            For i As Integer = StartIndex To ((StartIndex + MaxItems) - 1)
-                If (i < AlbumCache.Count) Then
-                    list.Add(AlbumCache.Keys(i))
-                Else
-                    Exit For
-                End If
-            Next i
-        End If
+        SyncLock CacheLock
+            If (StartIndex < AlbumCache.Count) Then
+                For i As Integer = StartIndex To ((StartIndex + MaxItems) - 1)
+                    If (i < AlbumCache.Count) Then
+                        list.Add(AlbumCache.Keys(i))
+                    Else
+                        Exit For
+                    End If
+                Next i
+            End If
+        End SyncLock
         If list.Count <> 0 Then
             Return DirectCast(list.ToArray(GetType(System.String)), String())
         End If
