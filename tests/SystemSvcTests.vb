@@ -377,10 +377,7 @@ Public Class SystemSvcTests
             Assert.True(img.GetPixel(30, 30).G < 60)     ' the red image
         End Using
         ' cover art at a URL that takes half a second to come is waited for (up to 5 seconds here)
-        Dim probe As New TcpListener(IPAddress.Loopback, 0)
-        probe.Start()
-        Dim port As Integer = CType(probe.LocalEndpoint, IPEndPoint).Port
-        probe.Stop()
+        Dim port As Integer = FreePort()
         Dim server As New HttpListener()
         server.Prefixes.Add("http://127.0.0.1:" & port & "/")
         server.Start()
